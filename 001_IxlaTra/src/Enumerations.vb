@@ -426,11 +426,11 @@ End Class
 
 ''' <summary>
 ''' Field lists for one import or export mapping. New instances start as an Import mapping with
-''' qbTableName.Empty.
+''' qbTableName.None.
 ''' </summary>
 Public Class Mapping
     Public MappingName As String = ""
-    Public QuickBooksReferenceTable As Enumerations.qbTableName = qbTableName.Empty
+    Public QuickBooksReferenceTable As Enumerations.qbTableName = qbTableName.None
     Public mMappingType As Enumerations.MappingType = MappingType.Import
     Public ImportMappingFieldRequiredList As List(Of String) = New List(Of String)
     Public ImportMappingFieldList As List(Of String) = New List(Of String)

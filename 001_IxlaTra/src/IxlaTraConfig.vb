@@ -386,7 +386,7 @@ Public Class IxlaTraConfig
                 ' the CInt lines.
                 If settingsNode.Item(0).SelectSingleNode("QuantityOfRecordsToRqPerQuery") IsNot Nothing Then QuantityOfRecordsToRqPerQuery = settingsNode.Item(0).SelectSingleNode("QuantityOfRecordsToRqPerQuery").InnerText
                 If settingsNode.Item(0).SelectSingleNode("AppendXmlResponseOnFile") IsNot Nothing Then AppendXmlResponseOnFile = settingsNode.Item(0).SelectSingleNode("AppendXmlResponseOnFile").InnerText
-                If settingsNode.Item(0).SelectSingleNode("SetOperationFieldToNULL") IsNot Nothing Then SetOperationFieldToNULL = False
+                If settingsNode.Item(0).SelectSingleNode("SetOperationFieldToNULL") IsNot Nothing Then SetOperationFieldToNULL = settingsNode.Item(0).SelectSingleNode("SetOperationFieldToNULL").InnerText
                 If settingsNode.Item(0).SelectSingleNode("SetOperationFieldToResult") IsNot Nothing Then SetOperationFieldToResult = settingsNode.Item(0).SelectSingleNode("SetOperationFieldToResult").InnerText
                 If settingsNode.Item(0).SelectSingleNode("SetLSDataQBAddedQBUpdated") IsNot Nothing Then SetLSDataQBAddedQBUpdated = settingsNode.Item(0).SelectSingleNode("SetLSDataQBAddedQBUpdated").InnerText
                 If settingsNode.Item(0).SelectSingleNode("RunningOnTerminalServer") IsNot Nothing Then RunningOnTerminalServer = settingsNode.Item(0).SelectSingleNode("RunningOnTerminalServer").InnerText
@@ -421,7 +421,7 @@ Public Class IxlaTraConfig
                 ' eight entries and one empty piece after the trailing "-". Because of this split,
                 ' no field may contain "-".
                 shortCutValuesArray = Split(ShortCutListString, "-")
-                For Each str In shortCutValuesArray
+                For Each str As String In shortCutValuesArray
                     ' Save always ends the string with "-", so the last piece is empty and must be
                     ' skipped rather than parsed.
                     If str = "" Then Continue For

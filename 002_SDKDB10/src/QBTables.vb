@@ -253,13 +253,13 @@ Public Class QBTables
                ' there.
                item.Name = "Preferences"
                item.TableNameDB = "Preferences"
-               item.TableNameEnumValue = qbTableName.qbPreferences
+               item.TableNameEnumValue = qbTableName.Preferences
                tableList.Add(item)
 
                Dim item1 As New QBTable
                item1.Name = "Host"
                item1.TableNameDB = "Host"
-               item1.TableNameEnumValue = qbTableName.qbHost
+               item1.TableNameEnumValue = qbTableName.Host
                tableList.Add(item1)
 
                'Set Global Table Properties
@@ -471,7 +471,7 @@ Public Class QBTables
                    Case "Preferences"
                        Dim newItem = itemLoop
                        newItem.Name = "Preferences"
-                       newItem.TableNameEnumValue = qbTableName.qbPreferences
+                       newItem.TableNameEnumValue = qbTableName.Preferences
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -484,7 +484,7 @@ Public Class QBTables
                    Case "Host"
                        Dim newItem = itemLoop
                        newItem.Name = "Host"
-                       newItem.TableNameEnumValue = qbTableName.qbHost
+                       newItem.TableNameEnumValue = qbTableName.Host
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -497,7 +497,7 @@ Public Class QBTables
                    Case "account"
                        Dim newItem = itemLoop
                        newItem.Name = "Account"
-                       newItem.TableNameEnumValue = qbTableName.qbAccount
+                       newItem.TableNameEnumValue = qbTableName.Account
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -514,7 +514,7 @@ Public Class QBTables
                    Case "bill"
                        Dim newItem = itemLoop
                        newItem.Name = "Bill"
-                       newItem.TableNameEnumValue = qbTableName.qbBill
+                       newItem.TableNameEnumValue = qbTableName.Bill
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsAggregate = False
@@ -538,7 +538,7 @@ Public Class QBTables
                    Case "billpaymentcheck"
                        Dim newItem6 = itemLoop
                        newItem6.Name = "Bill Payment Check"
-                       newItem6.TableNameEnumValue = qbTableName.qbBillPaymentCheck
+                       newItem6.TableNameEnumValue = qbTableName.BillPaymentCheck
                        newItem6.SelectableVersion = 2
                        newItem6.IsAggregate = False
                        newItem6.IsTxn = True
@@ -561,7 +561,7 @@ Public Class QBTables
                    Case "billpaymentcreditcard"
                        Dim newItem6 = itemLoop
                        newItem6.Name = "Bill Payment Credit Card"
-                       newItem6.TableNameEnumValue = qbTableName.qbBillPaymentCreditCard
+                       newItem6.TableNameEnumValue = qbTableName.BillPaymentCreditCard
                        newItem6.SelectableVersion = 2
                        newItem6.IsAggregate = False
                        newItem6.IsTxn = True
@@ -582,7 +582,7 @@ Public Class QBTables
                    Case "charge"
                        Dim newItem = itemLoop
                        newItem.Name = "Charge"
-                       newItem.TableNameEnumValue = qbTableName.qbCharge
+                       newItem.TableNameEnumValue = qbTableName.Charge
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -599,7 +599,7 @@ Public Class QBTables
                    Case "check"
                        Dim newItem = itemLoop
                        newItem.Name = "Check"
-                       newItem.TableNameEnumValue = qbTableName.qbCheck
+                       newItem.TableNameEnumValue = qbTableName.Check
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -619,7 +619,7 @@ Public Class QBTables
                    Case "class"
                        Dim newItem = itemLoop
                        newItem.Name = "Class"
-                       newItem.TableNameEnumValue = qbTableName.qbClass
+                       newItem.TableNameEnumValue = qbTableName.[Class]
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -636,7 +636,7 @@ Public Class QBTables
                    Case "creditcardcharge"
                        Dim newItem = itemLoop
                        newItem.Name = "Credit Card Charge"
-                       newItem.TableNameEnumValue = qbTableName.qbCreditCardCharge
+                       newItem.TableNameEnumValue = qbTableName.CreditCardCharge
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -656,7 +656,7 @@ Public Class QBTables
                    Case "creditcardcredit"
                        Dim newItem = itemLoop
                        newItem.Name = "Credit Card Credit"
-                       newItem.TableNameEnumValue = qbTableName.qbCreditCardCredit
+                       newItem.TableNameEnumValue = qbTableName.CreditCardCredit
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -676,7 +676,7 @@ Public Class QBTables
                    Case "creditmemo"
                        Dim newItem = itemLoop
                        newItem.Name = "Credit Memo"
-                       newItem.TableNameEnumValue = qbTableName.qbCreditMemo
+                       newItem.TableNameEnumValue = qbTableName.CreditMemo
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -699,7 +699,7 @@ Public Class QBTables
                    Case "customermsg"
                        Dim newItem = itemLoop
                        newItem.Name = "Customer Message"
-                       newItem.TableNameEnumValue = qbTableName.qbCustomerMsg
+                       newItem.TableNameEnumValue = qbTableName.CustomerMessage
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -716,7 +716,7 @@ Public Class QBTables
                    Case "customertype"
                        Dim newItem = itemLoop
                        newItem.Name = "Customer Type"
-                       newItem.TableNameEnumValue = qbTableName.qbCustomerType
+                       newItem.TableNameEnumValue = qbTableName.CustomerType
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -733,7 +733,7 @@ Public Class QBTables
                    Case "standardterms"
                        Dim newItem = itemLoop
                        newItem.Name = "Standard Terms"
-                       newItem.TableNameEnumValue = qbTableName.qbStandardTerms
+                       newItem.TableNameEnumValue = qbTableName.StandardTerms
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -756,7 +756,7 @@ Public Class QBTables
                    Case "datedriventerms"
                        Dim newItem = itemLoop
                        newItem.Name = "Date Driven Terms"
-                       newItem.TableNameEnumValue = qbTableName.qbDateDrivenTerms
+                       newItem.TableNameEnumValue = qbTableName.DateDrivenTerms
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -775,7 +775,7 @@ Public Class QBTables
                    Case "terms"
                        Dim newItem = itemLoop
                        newItem.Name = "Terms"
-                       newItem.TableNameEnumValue = qbTableName.qbTerms
+                       newItem.TableNameEnumValue = qbTableName.Terms
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -821,7 +821,7 @@ Public Class QBTables
                    Case "deposit"
                        Dim newItem = itemLoop
                        newItem.Name = "Deposit"
-                       newItem.TableNameEnumValue = qbTableName.qbDeposit
+                       newItem.TableNameEnumValue = qbTableName.Deposit
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -901,7 +901,7 @@ Public Class QBTables
                    Case "employee"
                        Dim newItem = itemLoop
                        newItem.Name = "Employee"
-                       newItem.TableNameEnumValue = qbTableName.qbEmployee
+                       newItem.TableNameEnumValue = qbTableName.Employee
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -935,7 +935,7 @@ Public Class QBTables
                    Case "customer"
                        Dim newItem = itemLoop
                        newItem.Name = "Customer"
-                       newItem.TableNameEnumValue = qbTableName.qbCustomer
+                       newItem.TableNameEnumValue = qbTableName.Customer
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -958,7 +958,7 @@ Public Class QBTables
                    Case "othername"
                        Dim newItem = itemLoop
                        newItem.Name = "Other Name"
-                       newItem.TableNameEnumValue = qbTableName.qbOtherName
+                       newItem.TableNameEnumValue = qbTableName.OtherName
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -977,7 +977,7 @@ Public Class QBTables
                    Case "vendor"
                        Dim newItem = itemLoop
                        newItem.Name = "Vendor"
-                       newItem.TableNameEnumValue = qbTableName.qbVendor
+                       newItem.TableNameEnumValue = qbTableName.Vendor
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -997,7 +997,7 @@ Public Class QBTables
                    Case "entity"
                        Dim newItem = itemLoop
                        newItem.Name = "Entity"
-                       newItem.TableNameEnumValue = qbTableName.qbEntity
+                       newItem.TableNameEnumValue = qbTableName.Entity
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -1049,7 +1049,7 @@ Public Class QBTables
                    Case "estimate"
                        Dim newItem = itemLoop
                        newItem.Name = "Estimate"
-                       newItem.TableNameEnumValue = qbTableName.qbEstimate
+                       newItem.TableNameEnumValue = qbTableName.Estimate
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1082,7 +1082,7 @@ Public Class QBTables
                    Case "inventoryadjustment"
                        Dim newItem = itemLoop
                        newItem.Name = "Inventory Adjustment"
-                       newItem.TableNameEnumValue = qbTableName.qbInventoryAdjustment
+                       newItem.TableNameEnumValue = qbTableName.InventoryAdjustment
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1129,7 +1129,7 @@ Public Class QBTables
                    Case "invoice"
                        Dim newItem = itemLoop
                        newItem.Name = "Invoice"
-                       newItem.TableNameEnumValue = qbTableName.qbInvoice
+                       newItem.TableNameEnumValue = qbTableName.Invoice
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1150,7 +1150,7 @@ Public Class QBTables
                    Case "itemdiscount"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Discount"
-                       newItem.TableNameEnumValue = qbTableName.qbItemDiscount
+                       newItem.TableNameEnumValue = qbTableName.ItemDiscount
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1169,7 +1169,7 @@ Public Class QBTables
                    Case "itemfixedasset"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Fixed Asset"
-                       newItem.TableNameEnumValue = qbTableName.qbItemFixedAsset
+                       newItem.TableNameEnumValue = qbTableName.ItemFixedAsset
                        newItem.SelectableVersion = 3
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1188,7 +1188,7 @@ Public Class QBTables
                    Case "itemgroup"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Group"
-                       newItem.TableNameEnumValue = qbTableName.qbItemGroup
+                       newItem.TableNameEnumValue = qbTableName.ItemGroup
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1208,7 +1208,7 @@ Public Class QBTables
                    Case "iteminventory"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Inventory"
-                       newItem.TableNameEnumValue = qbTableName.qbItemInventory
+                       newItem.TableNameEnumValue = qbTableName.ItemInventory
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1241,7 +1241,7 @@ Public Class QBTables
                    Case "iteminventoryassembly"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Inventory Assembly"
-                       newItem.TableNameEnumValue = qbTableName.qbItemInventoryAssembly
+                       newItem.TableNameEnumValue = qbTableName.ItemInventoryAssembly
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1261,7 +1261,7 @@ Public Class QBTables
                    Case "itemnoninventory"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Non Inventory"
-                       newItem.TableNameEnumValue = qbTableName.qbItemNonInventory
+                       newItem.TableNameEnumValue = qbTableName.ItemNonInventory
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1284,7 +1284,7 @@ Public Class QBTables
                    Case "itemothercharge"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Other Charge"
-                       newItem.TableNameEnumValue = qbTableName.qbItemOtherCharge
+                       newItem.TableNameEnumValue = qbTableName.ItemOtherCharge
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1305,7 +1305,7 @@ Public Class QBTables
                    Case "itempayment"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Payment"
-                       newItem.TableNameEnumValue = qbTableName.qbItemPayment
+                       newItem.TableNameEnumValue = qbTableName.ItemPayment
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1324,7 +1324,7 @@ Public Class QBTables
                    Case "itemsalestax"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Sales Tax"
-                       newItem.TableNameEnumValue = qbTableName.qbItemSalesTax
+                       newItem.TableNameEnumValue = qbTableName.ItemSalesTax
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1361,7 +1361,7 @@ Public Class QBTables
                    Case "itemsalestaxgroup"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Sales Tax Group"
-                       newItem.TableNameEnumValue = qbTableName.qbItemSalesTaxGroup
+                       newItem.TableNameEnumValue = qbTableName.ItemSalesTaxGroup
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1382,7 +1382,7 @@ Public Class QBTables
                    Case "itemservice"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Service"
-                       newItem.TableNameEnumValue = qbTableName.qbItemService
+                       newItem.TableNameEnumValue = qbTableName.ItemService
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1403,7 +1403,7 @@ Public Class QBTables
                    Case "itemsubtotal"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Subtotal"
-                       newItem.TableNameEnumValue = qbTableName.qbItemSubtotal
+                       newItem.TableNameEnumValue = qbTableName.ItemSubtotal
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1422,7 +1422,7 @@ Public Class QBTables
                    Case "items"
                        Dim newItem = itemLoop
                        newItem.Name = "Items"
-                       newItem.TableNameEnumValue = qbTableName.qbItems
+                       newItem.TableNameEnumValue = qbTableName.Item
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = True
                        newItem.IsTxn = False
@@ -1454,7 +1454,7 @@ Public Class QBTables
                    Case "itemreceipt"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Receipt"
-                       newItem.TableNameEnumValue = qbTableName.qbItemReceipt
+                       newItem.TableNameEnumValue = qbTableName.ItemReceipt
                        newItem.SelectableVersion = 3
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1476,7 +1476,7 @@ Public Class QBTables
                    Case "jobtype"
                        Dim newItem = itemLoop
                        newItem.Name = "Job Type"
-                       newItem.TableNameEnumValue = qbTableName.qbJobType
+                       newItem.TableNameEnumValue = qbTableName.JobType
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1517,7 +1517,7 @@ Public Class QBTables
                    Case "journalentry"
                        Dim newItem = itemLoop
                        newItem.Name = "Journal Entry"
-                       newItem.TableNameEnumValue = qbTableName.qbJournalEntry
+                       newItem.TableNameEnumValue = qbTableName.JournalEntry
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1536,7 +1536,7 @@ Public Class QBTables
                    Case "paymentmethod"
                        Dim newItem = itemLoop
                        newItem.Name = "Payment Method"
-                       newItem.TableNameEnumValue = qbTableName.qbPaymentMethod
+                       newItem.TableNameEnumValue = qbTableName.PaymentMethod
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1553,7 +1553,7 @@ Public Class QBTables
                    Case "payrollitemwage"
                        Dim newItem = itemLoop
                        newItem.Name = "Payroll Item Wage"
-                       newItem.TableNameEnumValue = qbTableName.qbPayrollItemWage
+                       newItem.TableNameEnumValue = qbTableName.PayrollItemWage
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1570,7 +1570,7 @@ Public Class QBTables
                    Case "payrollitemnonwage"
                        Dim newItem = itemLoop
                        newItem.Name = "Payroll Item Non Wage"
-                       newItem.TableNameEnumValue = qbTableName.qbPayrollItemNonWage
+                       newItem.TableNameEnumValue = qbTableName.PayrollItemNonWage
                        newItem.SelectableVersion = 3
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1615,7 +1615,7 @@ Public Class QBTables
                    Case "purchaseorder"
                        Dim newItem = itemLoop
                        newItem.Name = "Purchase Order"
-                       newItem.TableNameEnumValue = qbTableName.qbPurchaseOrder
+                       newItem.TableNameEnumValue = qbTableName.PurchaseOrder
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1635,7 +1635,7 @@ Public Class QBTables
                    Case "receivepayment"
                        Dim newItem = itemLoop
                        newItem.Name = "Receive Payment"
-                       newItem.TableNameEnumValue = qbTableName.qbReceivePayment
+                       newItem.TableNameEnumValue = qbTableName.ReceivePayment
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1654,7 +1654,7 @@ Public Class QBTables
                    Case "receivepaymenttodeposit"
                        Dim newItem = itemLoop
                        newItem.Name = "Receive Payment to Deposit"
-                       newItem.TableNameEnumValue = qbTableName.qbReceivePaymentToDeposit
+                       newItem.TableNameEnumValue = qbTableName.ReceivePaymentToDeposit
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1699,7 +1699,7 @@ Public Class QBTables
                    Case "salesorder"
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Order"
-                       newItem.TableNameEnumValue = qbTableName.qbSalesOrder
+                       newItem.TableNameEnumValue = qbTableName.SalesOrder
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1750,7 +1750,7 @@ Public Class QBTables
                    Case "salesreceipt"
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Receipt"
-                       newItem.TableNameEnumValue = qbTableName.qbSalesReceipt
+                       newItem.TableNameEnumValue = qbTableName.SalesReceipt
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1769,7 +1769,7 @@ Public Class QBTables
                    Case "salesrep"
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Rep"
-                       newItem.TableNameEnumValue = qbTableName.qbSalesRep
+                       newItem.TableNameEnumValue = qbTableName.SalesRep
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1786,7 +1786,7 @@ Public Class QBTables
                    Case "salestaxcode"
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Tax Code"
-                       newItem.TableNameEnumValue = qbTableName.qbSalesTaxCode
+                       newItem.TableNameEnumValue = qbTableName.SalesTaxCode
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1816,7 +1816,7 @@ Public Class QBTables
                    Case "salestaxpaymentcheck"
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Tax Payment Check"
-                       newItem.TableNameEnumValue = qbTableName.qbSalesTaxPaymentCheck
+                       newItem.TableNameEnumValue = qbTableName.SalesTaxPaymentChecks
                        newItem.SelectableVersion = 3
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1835,7 +1835,7 @@ Public Class QBTables
                    Case "shipmethod"
                        Dim newItem = itemLoop
                        newItem.Name = "Ship Method"
-                       newItem.TableNameEnumValue = qbTableName.qbShipMethod
+                       newItem.TableNameEnumValue = qbTableName.ShipMethod
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1852,7 +1852,7 @@ Public Class QBTables
                    Case "template"
                        Dim newItem = itemLoop
                        newItem.Name = "Template"
-                       newItem.TableNameEnumValue = qbTableName.qbTemplate
+                       newItem.TableNameEnumValue = qbTableName.Template
                        newItem.SelectableVersion = 3
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1871,7 +1871,7 @@ Public Class QBTables
                    Case "timetracking"
                        Dim newItem = itemLoop
                        newItem.Name = "Time Tracking"
-                       newItem.TableNameEnumValue = qbTableName.qbTimeTracking
+                       newItem.TableNameEnumValue = qbTableName.TimeTracking
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1888,7 +1888,7 @@ Public Class QBTables
                    Case "todo"
                        Dim newItem = itemLoop
                        newItem.Name = "To Do"
-                       newItem.TableNameEnumValue = qbTableName.qbToDo
+                       newItem.TableNameEnumValue = qbTableName.ToDo
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1905,7 +1905,7 @@ Public Class QBTables
                    Case "vendorcredit"
                        Dim newItem = itemLoop
                        newItem.Name = "Vendor Credit"
-                       newItem.TableNameEnumValue = qbTableName.qbVendorCredit
+                       newItem.TableNameEnumValue = qbTableName.VendorCredit
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1927,7 +1927,7 @@ Public Class QBTables
                    Case "vendortype"
                        Dim newItem = itemLoop
                        newItem.Name = "Vendor Type"
-                       newItem.TableNameEnumValue = qbTableName.qbVendorType
+                       newItem.TableNameEnumValue = qbTableName.VendorType
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1944,7 +1944,7 @@ Public Class QBTables
                    Case "arrefundcreditcard"
                        Dim newItem = itemLoop
                        newItem.Name = "AR Refund Credit Card"
-                       newItem.TableNameEnumValue = qbTableName.qbARRefundCreditCard
+                       newItem.TableNameEnumValue = qbTableName.ARRefundCreditCard
                        newItem.SelectableVersion = 5
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1973,7 +1973,7 @@ Public Class QBTables
                    Case "buildassembly"
                        Dim newItem = itemLoop
                        newItem.Name = "Build Assembly"
-                       newItem.TableNameEnumValue = qbTableName.qbBuildAssembly
+                       newItem.TableNameEnumValue = qbTableName.BuildAssembly
                        newItem.SelectableVersion = 5
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -2002,7 +2002,7 @@ Public Class QBTables
                    Case "pricelevel"
                        Dim newItem = itemLoop
                        newItem.Name = "Price Level"
-                       newItem.TableNameEnumValue = qbTableName.qbPriceLevel
+                       newItem.TableNameEnumValue = qbTableName.PriceLevel
                        newItem.SelectableVersion = 4
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2020,7 +2020,7 @@ Public Class QBTables
                    Case "vehicle"
                        Dim newItem = itemLoop
                        newItem.Name = "Vehicle"
-                       newItem.TableNameEnumValue = qbTableName.qbVehicle
+                       newItem.TableNameEnumValue = qbTableName.Vehicle
                        newItem.SelectableVersion = 6
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2037,7 +2037,7 @@ Public Class QBTables
                    Case "vehiclemileage"
                        Dim newItem = itemLoop
                        newItem.Name = "Vehicle Mileage"
-                       newItem.TableNameEnumValue = qbTableName.qbVehicleMileage
+                       newItem.TableNameEnumValue = qbTableName.VehicleMileage
                        newItem.SelectableVersion = 6
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -2054,7 +2054,7 @@ Public Class QBTables
                    Case "dataextdef"
                        Dim newItem = itemLoop
                        newItem.Name = "Custom Field Definitions"
-                       newItem.TableNameEnumValue = qbTableName.qbDataExtDef
+                       newItem.TableNameEnumValue = qbTableName.CustomFieldDefinitions
                        newItem.SelectableVersion = 2
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2070,7 +2070,7 @@ Public Class QBTables
                    Case "currency"
                        Dim newItem = itemLoop
                        newItem.Name = "Currency"
-                       newItem.TableNameEnumValue = qbTableName.qbCurrency
+                       newItem.TableNameEnumValue = qbTableName.Currency
                        newItem.SelectableVersion = 8
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2087,7 +2087,7 @@ Public Class QBTables
                    Case "company"
                        Dim newItem = itemLoop
                        newItem.Name = "Company"
-                       newItem.TableNameEnumValue = qbTableName.qbCompany
+                       newItem.TableNameEnumValue = qbTableName.Company
                        newItem.SelectableVersion = 1
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2103,7 +2103,7 @@ Public Class QBTables
                    Case "transaction"
                        Dim newItem = itemLoop
                        newItem.Name = "Transaction"
-                       newItem.TableNameEnumValue = qbTableName.qbTransaction
+                       newItem.TableNameEnumValue = qbTableName.Transaction
                        newItem.SelectableVersion = 4
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -2143,7 +2143,7 @@ Public Class QBTables
                    Case "unitofmeasureset"
                        Dim newItem = itemLoop
                        newItem.Name = "Unit Of Measure Set"
-                       newItem.TableNameEnumValue = qbTableName.qbUnitOfMeasureSet
+                       newItem.TableNameEnumValue = qbTableName.UnitOfMeasure
                        newItem.SelectableVersion = 7
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2174,7 +2174,7 @@ Public Class QBTables
                    Case "billingrate"
                        Dim newItem = itemLoop
                        newItem.Name = "Billing Rate"
-                       newItem.TableNameEnumValue = qbTableName.qbBillingRate
+                       newItem.TableNameEnumValue = qbTableName.BillingRate
                        newItem.SelectableVersion = 6
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2193,7 +2193,7 @@ Public Class QBTables
                    Case "inventorysite"
                        Dim newItem = itemLoop
                        newItem.Name = "Inventory Site"
-                       newItem.TableNameEnumValue = qbTableName.qbInventorySite
+                       newItem.TableNameEnumValue = qbTableName.InventorySite
                        newItem.SelectableVersion = 10
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2210,7 +2210,7 @@ Public Class QBTables
                    Case "itemsites"
                        Dim newItem = itemLoop
                        newItem.Name = "Item Sites"
-                       newItem.TableNameEnumValue = qbTableName.qbItemSites
+                       newItem.TableNameEnumValue = qbTableName.ItemSites
                        newItem.SelectableVersion = 10
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2239,7 +2239,7 @@ Public Class QBTables
                    Case "transferinventory"
                        Dim newItem = itemLoop
                        newItem.Name = "Transfer Inventory"
-                       newItem.TableNameEnumValue = qbTableName.qbTransferInventory
+                       newItem.TableNameEnumValue = qbTableName.TransferInventory
                        newItem.SelectableVersion = 10
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -2257,7 +2257,7 @@ Public Class QBTables
                    Case "transfer"
                        Dim newItem = itemLoop
                        newItem.Name = "Transfer"
-                       newItem.TableNameEnumValue = qbTableName.qbTransfer
+                       newItem.TableNameEnumValue = qbTableName.Transfer
                        newItem.SelectableVersion = 12
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -2274,7 +2274,7 @@ Public Class QBTables
                    Case "ListMerge"
                        Dim newItem = itemLoop
                        newItem.Name = "ListMerge"
-                       newItem.TableNameEnumValue = qbTableName.qbMListMerge
+                       newItem.TableNameEnumValue = qbTableName.ListMerge
                        newItem.SelectableVersion = 12
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2304,7 +2304,7 @@ Public Class QBTables
                    Case "workerscompcode"
                        Dim newItem = itemLoop
                        newItem.Name = "Workers Comp Code"
-                       newItem.TableNameEnumValue = qbTableName.qbWorkersCompCode
+                       newItem.TableNameEnumValue = qbTableName.WorkersCompCode
                        newItem.SelectableVersion = 12
                        ' ratehistory is found by name, so its position relative to
                        ' workerscompcode does not matter.

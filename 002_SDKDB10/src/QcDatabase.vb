@@ -223,18 +223,18 @@ Partial Public Class QcDatabase
 
             ' Access is not dispatched here. For any type without a matching branch, "Tables were
             ' added" is still logged even though no table work was done.
-            If mDatabaseType = DatabaseType.SQLServerDB Then
+            If mDatabaseType = DatabaseType.SQLServer Then
                 CreateTablesForSQL(overwriteTable, False, "", "")
             End If
             If mDatabaseType = DatabaseType.Azure Then
                 CreateTablesForAzure(overwriteTable, False, "", "")
 
             End If
-            If mDatabaseType = DatabaseType.MySQLDB Then
+            If mDatabaseType = DatabaseType.MySQL Then
                 CreateTablesForMySQL(overwriteTable, False, "", "")
             End If
 
-            If mDatabaseType = DatabaseType.OracleDB Then
+            If mDatabaseType = DatabaseType.Oracle Then
 
                 CreateTablesForOracle(overwriteTable, False, "", "")
 
@@ -268,7 +268,7 @@ Partial Public Class QcDatabase
 
         Dim stemp() As String
 
-        If mDatabaseType = DatabaseType.AccessDB Then
+        If mDatabaseType = DatabaseType.Access Then
             ' For Access the name is a file path. Only the last segment is kept for messages,
             ' while m_MDBPath keeps the full path. For example, "C:\Data\Sync.mdb" gives
             ' "Sync.mdb".
@@ -301,7 +301,7 @@ Partial Public Class QcDatabase
 
         End If
 
-        If mDatabaseType = DatabaseType.SQLServerDB Then
+        If mDatabaseType = DatabaseType.SQLServer Then
             oConnSQL = New SqlConnection(mConnectionString)
 ' Target of the retry from EndError after an existing database was dropped.
 CreateDB:
@@ -328,7 +328,7 @@ SkipSQL:
 
         End If
 SkipAzure:
-        If mDatabaseType = DatabaseType.MySQLDB Then    ' MySql
+        If mDatabaseType = DatabaseType.MySQL Then    ' MySql
 
 CreateMyDB:
             oConnMySQL = New MySqlConnection(mConnectionString)
@@ -342,7 +342,7 @@ CreateMyDB:
             End If
         End If
 SkipMySQL:
-        If mDatabaseType = DatabaseType.OracleDB Then
+        If mDatabaseType = DatabaseType.Oracle Then
 
             If _CreateTables Then
                 CreateTablesForOracle(Overwrite, False, "", "")
@@ -354,7 +354,7 @@ SkipOracle:
         Exit Sub
 EndError:
 
-        If mDatabaseType = DatabaseType.SQLServerDB Then
+        If mDatabaseType = DatabaseType.SQLServer Then
 
             ' Only a message containing "exists" is handled. Any other SQL Server error goes
             ' straight to the final log entry.
@@ -379,7 +379,7 @@ EndError:
             End If
         End If
 
-        If mDatabaseType = DatabaseType.MySQLDB Then
+        If mDatabaseType = DatabaseType.MySQL Then
             If Err.Description.Contains("exists") Then
                 If Overwrite Then
                     commandMySQL = New MySqlCommand("DROP DATABASE " + QuoteMySQLName(mDatabaseName), oConnMySQL)
@@ -408,15 +408,15 @@ EndError:
     Public Sub CreateTable(ByVal _databaseType As DatabaseType, Optional ByVal overwriteTable As Boolean = False, Optional _openConnection As Boolean = False, Optional _tableNameDBToCreate As String = "", Optional _connectionString As String = "")
 
         Select Case _databaseType
-            Case DatabaseType.AccessDB
+            Case DatabaseType.Access
                 CreateTablesForAccess(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)
-            Case DatabaseType.SQLServerDB
+            Case DatabaseType.SQLServer
                 CreateTablesForSQL(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)
             Case DatabaseType.Azure
                 CreateTablesForAzure(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)
-            Case DatabaseType.MySQLDB
+            Case DatabaseType.MySQL
                 CreateTablesForMySQL(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)
-            Case DatabaseType.OracleDB
+            Case DatabaseType.Oracle
                 CreateTablesForOracle(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)
         End Select
 

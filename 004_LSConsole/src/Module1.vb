@@ -291,7 +291,7 @@ StopHere:
         System.Console.WriteLine(mStringToConsole)
     End Sub
 
-    Private Sub RecordEvent_RecordEvent(ByVal _CountSent As Integer, ByVal _CountTotal As Integer) Handles mQBInterface.RecordEvent_RecordEvent
+    Private Sub RecordEvent_RecordEvent(ByVal _CountSent As Integer, ByVal _CountTotal As Integer)
 
         mCounterEvent = mCounterEvent + 1
         Dim _Tmp = "Sent: " + _CountSent.ToString + " of " + _CountTotal.ToString
@@ -302,7 +302,7 @@ StopHere:
 
     End Sub
 
-    Private Sub StatusEvent_StatusEvent(ByVal _Status As String, ByRef _Cancel As Boolean) Handles mQBInterface.StatusEvent_StatusEvent
+    Private Sub StatusEvent_StatusEvent(ByVal _Status As String, ByRef _Cancel As Boolean)
         If mTaskStatus = _Status Then
             Exit Sub
         Else
@@ -313,11 +313,11 @@ StopHere:
         _Cancel = mCancel
     End Sub
 
-    Private Sub CancelEvent_CancelEvent() Handles mQBInterface.CancelEvent_CancelEvent
+    Private Sub CancelEvent_CancelEvent()
         System.Console.WriteLine("Cancelling...")
     End Sub
 
-    Private Sub TaskCancelledEvent(ByVal _Date As String) Handles mQBInterface.TaskCancelledEvent
+    Private Sub TaskCancelledEvent(ByVal _Date As String)
         mCancel = False
         System.Console.WriteLine("Cancelled at: " + _Date)
         mCancel = False
@@ -333,7 +333,7 @@ StopHere:
 
     Private Function EncrypterAccessCode() As String
 
-        Dim _AccessCode As String = "<ACCESS_CODE>"
+        Dim _AccessCode As String = "ACCESS_CODE"
 
         Dim _AccessCodeTemp As String = ""
         For Each _Char As String In _AccessCode
@@ -430,7 +430,7 @@ StopHere:
 
     Public Function UnEncrypterAccessCode(ByVal _EncrypterAccessCode As String) As Boolean
 
-        Dim _AccessCode As String = "<ACCESS_CODE>"
+        Dim _AccessCode As String = "ACCESS_CODE"
 
         Dim _AccessCodeTemp As String = ""
         For Each _Char As String In _EncrypterAccessCode

@@ -20,7 +20,7 @@ Partial Public Class ARRefundCreditCards
                 Return False
             End If
             ' True starts a new iterator, so this first request returns only the first block.
-            GetRecordAndDataStart(TableNameQB, qbTableName.ARRefundCreditCardQuery, True)
+            GetRecordAndDataStart(TableNameQB, qbTableName.ARRefundCreditCard, True)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent() 'This event is setup at the collection class 
@@ -64,7 +64,7 @@ Partial Public Class ARRefundCreditCards
                 End If
                 ' False continues the iterator begun by the first request, using gIteratorID,
                 ' instead of starting a new query.
-                GetRecordAndDataStart(TableNameQB, qbTableName.ARRefundCreditCardQuery, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.ARRefundCreditCard, False, gIteratorID)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent() 'This event is setup at the collection class 
@@ -112,7 +112,7 @@ Partial Public Class ARRefundCreditCards
                 ' swallowed, so the refresh still goes ahead.
                 HandlesDeletedTxnFromQB()    'This function allows to delete records in database that were deleted in QB but are still in DB
             End If
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.ARRefundCreditCardQuery)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.ARRefundCreditCard)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent() 'This event is setup at the collection class 
@@ -167,7 +167,7 @@ Partial Public Class ARRefundCreditCards
     ''' </summary>
     Private Sub HandlesDeletedTxnFromQB()
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.ARRefundCreditCardQuery)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.ARRefundCreditCard)
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then
                 WalkTxnDeletedRetQueryRs()
@@ -359,7 +359,7 @@ Partial Public Class ARRefundCreditCards
                 Return
             End If
             ' The query uses gIDKEYUpdating, which UpdateQB set from this record's TxnID.
-            SendRequestToQB_TxnID(TableNameQB, qbTableName.ARRefundCreditCardQuery, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, qbTableName.ARRefundCreditCard, gIDKEYUpdating)
             GetAttributes(TableNameQB)
             ' A response is written only when severity is not Error and a response exists.
             If gStatusSeverity <> "Error" And gResponse <> "" Then

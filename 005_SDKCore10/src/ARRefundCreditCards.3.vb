@@ -159,7 +159,7 @@ Partial Public Class ARRefundCreditCards
     End Sub
 
     ''' <summary>
-    ''' SQLAzure shares the SQL Server path. Any other DbType writes nothing. Failures here are only
+    ''' Azure shares the SQL Server path. Any other DbType writes nothing. Failures here are only
     ''' logged, with no NewError entry.
     ''' </summary>
     Private Sub SendResponseToDatabase(ByVal _aRRefundCreditCardtList As List(Of ARRefundCreditCard))
@@ -167,9 +167,9 @@ Partial Public Class ARRefundCreditCards
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_aRRefundCreditCardtList)
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_aRRefundCreditCardtList)
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_aRRefundCreditCardtList)
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_aRRefundCreditCardtList)

@@ -170,7 +170,7 @@ Partial Public Class ARRefundCreditCards
             Dim ToDateMacro As String = gTask.ToDate
             ' All and None keep the task's own FromDate and ToDate. Any other macro is turned into
             ' a date range here.
-            If DateMacro <> qbReportDateMacro.All And DateMacro <> qbReportDateMacro.None Then
+            If DateMacro <> qbReportDateMacro.All And DateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(DateMacro, fromDate, ToDateMacro)
             End If
 

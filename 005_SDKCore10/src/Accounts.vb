@@ -75,7 +75,7 @@ Public Class Accounts
                 .OpenAggregateOnly("AccountQueryRq", "", "", "")
 
                 'Create the filter elements
-                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.ActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
 
                 'Close the Aggregate for the Request
                 .EndAggregate("AccountQueryRq")
@@ -1007,7 +1007,7 @@ Public Class Accounts
 #Region "Send and Handles Responses Data To Database"
 
     ''' <summary>
-    ''' Hands the list to the writer for gDatabaseSchema.DbType. SQLServerCE goes through the SQL
+    ''' Hands the list to the writer for gDatabaseSchema.DbType. Azure goes through the SQL
     ''' Server writer and oConnSQL. Any other type writes nothing and logs nothing.
     ''' </summary>
     Private Sub SendResponseToDatabase(_accountList As List(Of Account))
@@ -1017,9 +1017,9 @@ Public Class Accounts
                     AccessPopulate(_accountList)
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_accountList)
-                Case Enumerations.DatabaseType.SQLServerCE
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_accountList)
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_accountList)
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_accountList)

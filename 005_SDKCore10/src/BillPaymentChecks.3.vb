@@ -279,7 +279,7 @@ ModifyRecord:
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_billPaymentCheckList)
 
-                Case DatabaseType.SQLServerAzure
+                Case DatabaseType.Azure
                     SQLServerPopulate(_billPaymentCheckList)
 
                 Case DatabaseType.MySQL

@@ -19,11 +19,11 @@ Partial Public Class BillPaymentChecks
     Public Const RefreshAllows = True
 
 
-    Public Event StatusEvent(statusMessage As String)
-    Public Event RecordEvent()
-    Public Event CancelEvent()
-    Public Event ChildTableEvent()
-    Public Event ChildRecordEvent()
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ChildTableEvent As ChildTableEventEventHandler
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 
 
     Private mResponseQueue As New Queue(Of String)
@@ -191,7 +191,7 @@ Partial Public Class BillPaymentChecks
 
             ' For a macro other than ALL or None, the range comes from FromDataMacroToDateRange
             ' rather than from the task's dates.
-            If DateMacro <> qbReportDateMacro.ALL And DateMacro <> qbReportDateMacro.None Then
+            If DateMacro <> qbReportDateMacro.ALL And DateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(DateMacro, FromDate, EndDate)
             End If
 

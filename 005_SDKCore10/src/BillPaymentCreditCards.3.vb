@@ -193,17 +193,17 @@ Partial Public Class BillPaymentCreditCards
     Private Sub SendResponseToDatabase(ByVal _billPaymentCreditCardList As List(Of BillPaymentCreditCard))
         Try
             ' DbType values with no Case here write nothing and raise no error. SQLServer and
-            ' SQLServerSchema share one writer.
+            ' Azure share one writer.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_billPaymentCreditCardList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_billPaymentCreditCardList)
-                Case DatabaseType.SQLServerSchema
+                Case DatabaseType.Azure
                     SQLServerPopulate(_billPaymentCreditCardList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_billPaymentCreditCardList)
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate(_billPaymentCreditCardList)
             End Select
         Catch ex As Exception

@@ -24,7 +24,7 @@ Public Class BillingRates
 #Region "Constants"
 	Public Const TableNameQB As String = "BillingRate"
 	Public Const TableNameDB As String = "billingrate"
-	Public Const EnumTableName As qbTableName = qbTableName.qbBillingRate
+	Public Const EnumTableName As qbTableName = qbTableName.BillingRate
 	''' <summary>
 	''' Adding to QuickBooks and refreshing from it are allowed; updating and deleting there are
 	''' not. UpdateQB acts only on "add" and "refresh".
@@ -546,19 +546,19 @@ Public Class BillingRates
 #Region "Send Response To Database"
 	Private Sub SendResponseToDatabase()
 		Try
-			' dbSQL and dbSQLServer share the SQL Server path; any other DbType writes nothing.
+			' SQLServer and Azure share the SQL Server path; any other DbType writes nothing.
 			' Per-record errors are caught inside each method, so this catch sees only what
 			' escapes them.
 			Select Case gDatabaseSchema.DbType
-				Case DatabaseType.dbAccess
+				Case DatabaseType.Access
 					AccessPopulate()
-				Case DatabaseType.dbSQL
+				Case DatabaseType.Azure
 					SQLServerPopulate()
-				Case DatabaseType.dbSQLServer
+				Case DatabaseType.SQLServer
 					SQLServerPopulate()
-				Case DatabaseType.dbMySql
+				Case DatabaseType.MySQL
 					MySQLServerPopulate()
-				Case DatabaseType.dbOracle
+				Case DatabaseType.Oracle
 					OraclePopulate()
 			End Select
 		Catch ex As Exception

@@ -148,21 +148,21 @@ Modify:
 
     Public Sub SendResponseToDatabase(_billList As List(Of Bill))
         Try
-            ' SQL Express uses the SQL Server path. Any other DbType writes nothing.
+            ' Azure uses the SQL Server path. Any other DbType writes nothing.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.AccessDB
+                Case DatabaseType.Access
                     AccessPopulate(_billList)
 
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_billList)
 
-                Case DatabaseType.SQLExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate(_billList)
 
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_billList)
 
-                Case DatabaseType.OracleDB
+                Case DatabaseType.Oracle
                     OraclePopulate(_billList)
 
             End Select

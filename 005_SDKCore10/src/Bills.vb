@@ -21,15 +21,15 @@ Partial Public Class Bills
     Public Const RefreshAllows As Boolean = True
 
     'declare the event to send status messages to the DataProvider
-    Public Event StatusEvent(ByVal Status As String)
+    Public Event StatusEvent As StatusEventEventHandler
     'declare the event to send the processed records to the DataProvider
-    Public Event RecordEvent(ByVal r As TableRecord)
+    Public Event RecordEvent As RecordEventEventHandler
     'declare the event that cancels the process
-    Public Event CancelEvent()
+    Public Event CancelEvent As CancelEventEventHandler
     'declare the event that indicates a child table to populate. 
-    Public Event ChildTableEvent(ByVal UseQuery As Boolean, ByVal FromDate As String, ByVal ToDate As String)
+    Public Event ChildTableEvent As ChildTableEventEventHandler
     'declare the event that indicates a child record to populate. 
-    Public Event ChildRecordEvent(ByVal TableRecordId As String)
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 
 
     ''this variable is used to hold the responses from quickbooks

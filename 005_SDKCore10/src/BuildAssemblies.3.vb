@@ -316,13 +316,13 @@ Partial Public Class BuildAssemblies
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_buildAssemblyList)
-                Case DatabaseType.mssqlserver
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_buildAssemblyList)
-                Case DatabaseType.sqlExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate(_buildAssemblyList)
-                Case DatabaseType.mysqlserver
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_buildAssemblyList)
-                Case DatabaseType.OracleODBC
+                Case DatabaseType.Oracle
                     OraclePopulate(_buildAssemblyList)
             End Select
 

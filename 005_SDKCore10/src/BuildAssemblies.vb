@@ -47,10 +47,10 @@ Partial Public Class BuildAssemblies
 
     Public Event StatusEvent(ByVal statusMessage As String)
 
-    Public Event RecordEvent(ByVal itemName As String, ByVal itemNumber As Int32, ByVal totalNumberOfItems As Int32)
+    Public Event RecordEvent(ByVal _CountSent As Integer, ByVal _CountTotal As Integer)
     Public Event CancelEvent()
 
-    Public Event ChildTableEvent(ByVal childTableName As String, ByVal numberOfChildRecords As Int32)
+    Public Event ChildTableEvent(ByVal _TableName As String)
     Public Event ChildRecordEvent(ByVal childRecordNumber As Int32, ByVal numberOfChildRecords As Int32)
 
 #End Region
@@ -254,7 +254,7 @@ Partial Public Class BuildAssemblies
 
             ' None and All carry no range of their own, so only other macros go through the date
             ' conversion.
-            If qbReportDateMacro <> qbReportDateMacro.None And qbReportDateMacro <> qbReportDateMacro.All Then
+            If qbReportDateMacro <> qbReportDateMacro.Custom And qbReportDateMacro <> qbReportDateMacro.All Then
                 FromDataMacroToDateRange(qbReportDateMacro, fromDate, toDateOriginal)
             End If
 

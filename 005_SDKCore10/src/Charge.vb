@@ -180,7 +180,7 @@ Public Class Charge
                     Else
                         Desc = dr("Desc")
                     End If
-                Case DatabaseType.SQLDB
+                Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
@@ -192,13 +192,13 @@ Public Class Charge
                     Else
                         Desc = dr("Desc")
                     End If
-                Case DatabaseType.OracleDB
+                Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
                         Desc = dr("Description")
                     End If
-                Case DatabaseType.PgSQL
+                Case DatabaseType.PostgreSQL
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

@@ -20,7 +20,7 @@ Partial Public Class Charges
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbCharge, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.Charge, True, "")
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent()
@@ -60,7 +60,7 @@ Partial Public Class Charges
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                GetRecordAndDataStart(TableNameQB, qbTableName.qbCharge, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.Charge, False, gIteratorID)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -100,7 +100,7 @@ Partial Public Class Charges
             ' Deleted transactions are cleared before the changed ones are queried. Failures there
             ' are logged inside and do not stop the refresh.
             If gHandlesDeletedTxnFromQB Then HandlesDeletedTxnFromQB()
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.qbCharge)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.Charge)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent()
@@ -155,7 +155,7 @@ Partial Public Class Charges
     ''' </summary>
     Private Sub HandlesDeletedTxnFromQB()
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.qbCharge)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.Charge)
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then
                 WalkTxnDeletedRetQueryRs()
@@ -296,7 +296,7 @@ Partial Public Class Charges
                 RaiseEvent CancelEvent()
                 Exit Sub
             End If
-            SendRequestToQB_TxnID(TableNameQB, qbTableName.qbCharge, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, qbTableName.Charge, gIDKEYUpdating)
             GetAttributes(TableNameQB)
             ' A "Warning" severity still counts as success, provided a response came back.
             If gStatusSeverity <> "Error" And gResponse <> "" Then

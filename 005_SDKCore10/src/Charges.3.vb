@@ -1,6 +1,6 @@
 Imports System.Data.OleDb
 Imports System.Xml.XPath
-Imports Interop
+'Imports Interop
 Imports SDKDB10
 Partial Public Class Charges
 #Region "Variables"
@@ -314,23 +314,23 @@ Partial Public Class Charges
 
     ''' <summary>
     ''' Exceptions are logged and swallowed here, so the caller goes on to mark the row. Database
-    ''' types not listed below write nothing. SQLServer and SQLServerOLE share the same populate
+    ''' types not listed below write nothing. SQLServer and Azure share the same populate
     ''' routine.
     ''' </summary>
     Private Sub SendResponseToDatabase(_chargeList As List(Of Charge))
 
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.AccessDatabase
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate(_chargeList)
 
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_chargeList)
-                Case Enumerations.DatabaseType.SQLServerOLE
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_chargeList)
-                Case Enumerations.DatabaseType.MySQLDatabase
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_chargeList)
-                Case Enumerations.DatabaseType.OracleDatabase
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_chargeList)
             End Select
         Catch ex As Exception

@@ -202,7 +202,7 @@ Partial Public Class Charges
             toDate1 = gTask.ToDate
 
             ' Any date macro other than None or All replaces the task's FromDate and ToDate.
-            If DateMacro <> qbReportDateMacro.None And DateMacro <> qbReportDateMacro.All Then
+            If DateMacro <> qbReportDateMacro.Custom And DateMacro <> qbReportDateMacro.All Then
                 FromDataMacroToDateRange(DateMacro, fromDate1, toDate1)
             End If
 

@@ -22,7 +22,7 @@ Partial Public Class Checks
                 Return False
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.checknbr, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.Check, True, "")
 
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -80,7 +80,7 @@ Partial Public Class Checks
                     Return False
                 End If
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.checknbr, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.Check, False, gIteratorID)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
@@ -138,7 +138,7 @@ Partial Public Class Checks
             ' that method and do not stop the refresh.
             If gHandlesDeletedTxnFromQB Then HandlesDeletedTxnFromQB()
 
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.checknbr)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.Check)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -250,7 +250,7 @@ Partial Public Class Checks
     Private Sub HandlesDeletedTxnFromQB()
 
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.checknbr)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.Check)
 
             GetAttributesTxnDeleted()
 

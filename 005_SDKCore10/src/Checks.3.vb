@@ -172,7 +172,7 @@ Partial Public Class Checks
                 Exit Sub
             End If
             'the RQ is used to refresh a record **from QB to the DB** 
-            SendRequestToQB_TxnID(TableNameQB, qbTableName.CheckQB, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, qbTableName.Check, gIDKEYUpdating)
             'Update information Status Code and Status Message
             GetAttributes(TableNameQB)
             ' Parsing needs both a non-error severity and a non-empty response. If no Check comes

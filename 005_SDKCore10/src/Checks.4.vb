@@ -156,10 +156,10 @@ Partial Public Class Checks
                 Case DatabaseType.Access
                     AccessPopulate(_checkList)
 
-                Case DatabaseType.Sql
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_checkList)
 
-                Case DatabaseType.SqLite
+                Case DatabaseType.Azure
                     SQLServerPopulate(_checkList)
 
                 Case DatabaseType.MySQL

@@ -20,11 +20,11 @@ Partial Public Class Checks
     Public Const FullPopulate As Boolean = True
     Public Const RefreshAllows As Boolean = True
 
-    Public Event StatusEvent(ByVal sStatus As String)
-    Public Event RecordEvent(ByVal lTotalRecords As Integer)
-    Public Event CancelEvent()
-    Public Event ChildTableEvent(ByVal TableQB As String)
-    Public Event ChildRecordEvent(ByVal tableQbAndRecordIndex As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ChildTableEvent As ChildTableEventEventHandler
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 
     Private mResponseQueue As New Queue(Of String)
     Private mRecordCount As Integer = 0

@@ -690,13 +690,13 @@ Public Class Classes
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.MSSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MSSQLServerXPress
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case Enumerations.DatabaseType.OracleServer
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

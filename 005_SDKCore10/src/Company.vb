@@ -198,7 +198,7 @@ Public Class Company
 #Region "Trace and Save Methods"
 
     ''' <summary>
-    ''' SQLEXPRESS uses the same path as SQLSERVER. A DbType not listed here writes nothing and logs
+    ''' Azure uses the same path as SQLServer. A DbType not listed here writes nothing and logs
     ''' nothing.
     ''' </summary>
     Private Sub SendResponseToDatabase()
@@ -210,7 +210,7 @@ Public Class Company
                 Case DatabaseType.SQLSERVER
                     SQLServerPopulate()
 
-                Case DatabaseType.SQLEXPRESS
+                Case DatabaseType.Azure
                     SQLServerPopulate()
 
                 Case DatabaseType.MySQL

@@ -67,7 +67,7 @@ Public Class ComponentItemLineRet
             End If
             'Desc
             Select Case gDatabaseSchema.DbType
-                ' The description column is Desc here but Description for SQLite and Oracle. A
+                ' The description column is Desc here but Description for Azure and Oracle. A
                 ' database type not listed in this Select leaves Desc unchanged.
                 Case Enumerations.DatabaseType.MYSQL
                     If IsDBNull(dr("Desc")) Then
@@ -75,19 +75,19 @@ Public Class ComponentItemLineRet
                     Else
                         Desc = dr("Desc")
                     End If
-                Case Enumerations.DatabaseType.MSJET
+                Case Enumerations.DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
                         Desc = dr("Desc")
                     End If
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
                         Desc = dr("Desc")
                     End If
-                Case Enumerations.DatabaseType.SQLITE
+                Case Enumerations.DatabaseType.Azure
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

@@ -29,7 +29,7 @@ Partial Public Class CreditCardCharges
                 Return False
             End If
 
-            Call GetRecordAndDataStart(TableNameQB, qbTableName.qbCreditCardCharge, True, "")
+            Call GetRecordAndDataStart(TableNameQB, qbTableName.CreditCardCharge, True, "")
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
@@ -87,7 +87,7 @@ Partial Public Class CreditCardCharges
 
                 ' Later batches continue the iterator by gIteratorID. Passing True with an empty
                 ' ID, as the first call does, would start the query over.
-                Call GetRecordAndDataStart(TableNameQB, qbTableName.qbCreditCardCharge, False, gIteratorID)
+                Call GetRecordAndDataStart(TableNameQB, qbTableName.CreditCardCharge, False, gIteratorID)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
@@ -143,7 +143,7 @@ Partial Public Class CreditCardCharges
                 Call HandlesDeletedTxnFromQB()
             End If
 
-            Call SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.qbCreditCardCharge)
+            Call SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.CreditCardCharge)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
@@ -247,7 +247,7 @@ Partial Public Class CreditCardCharges
 
         Try
 
-            Call SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.qbCreditCardCharge)
+            Call SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.CreditCardCharge)
             Call GetAttributesTxnDeleted()
 
             If gStatusCode = "0" Then

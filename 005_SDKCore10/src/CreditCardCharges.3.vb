@@ -287,16 +287,16 @@ Retry:
     Private Sub SendResponseToDatabase(_creditCardChargeList As List(Of CreditCardCharge))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MicrosoftAccessMDB
+                Case DatabaseType.Access
                     AccessPopulate(_creditCardChargeList)
-                Case DatabaseType.MicrosoftSQLServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_creditCardChargeList)
                 ' The internal SQL Server variant shares the standard SQL Server writer.
-                Case DatabaseType.MicrosoftSQLServerBetaInternal
+                Case DatabaseType.Azure
                     SQLServerPopulate(_creditCardChargeList)
-                Case DatabaseType.MySQLServer55
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_creditCardChargeList)
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate(_creditCardChargeList)
             End Select
         Catch ex As Exception

@@ -1,6 +1,6 @@
 #If LATEBINDING Then
 #Else
-Imports Interop.QBFC13
+'Imports Interop.QBFC13
 
 #End If
 

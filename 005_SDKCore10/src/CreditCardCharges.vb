@@ -9,18 +9,18 @@ Partial Public Class CreditCardCharges
     Public creditCardChargeListToUpd As New List(Of CreditCardCharge)
 
 
-    Public Const EnumTableName = qbTableName.CreditCardChargeEnum
+    Public Const EnumTableName = qbTableName.CreditCardCharge
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
     Public Const FullPopulate As Boolean = True
     Public Const RefreshAllows As Boolean = True
 
-    Public Event StatusEvent(ByVal status As String)
-    Public Event RecordEvent()
-    Public Event CancelEvent()
-    Public Event ChildTableEvent(ByVal childRecords As Integer, ByVal ChildTable As String)
-    Public Event ChildRecordEvent(ByVal childReocords As Integer)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ChildTableEvent As ChildTableEventEventHandler
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 
     ''' <summary>
     ''' Raw response text held between receiving a page and parsing it.
@@ -56,7 +56,7 @@ Partial Public Class CreditCardCharges
                 Return PopulateBlockDateInChunk()
             End If
 
-            GetRecordCount(TableNameQB, qbTableName.CreditCardChargeEnum)
+            GetRecordCount(TableNameQB, qbTableName.CreditCardCharge)
             If gRetCount = "0" Then
                 'if no records are returned the count will be zero you can exit
             Else
@@ -77,7 +77,7 @@ Partial Public Class CreditCardCharges
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
-                SendRequestToQB(TableNameQB, qbTableName.CreditCardChargeEnum)
+                SendRequestToQB(TableNameQB, qbTableName.CreditCardCharge)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -179,7 +179,7 @@ Partial Public Class CreditCardCharges
 
             ' A date macro other than unmatched or None is turned into the range; otherwise the
             ' task's FromDate and ToDate are used as given.
-            If dateMarco <> Enumerations.qbReportDateMacro.qbUnmatched And dateMarco <> Enumerations.qbReportDateMacro.None Then
+            If dateMarco <> Enumerations.qbReportDateMacro.All And dateMarco <> Enumerations.qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(dateMarco, fromDate, toDate)
             End If
 
@@ -197,7 +197,7 @@ Partial Public Class CreditCardCharges
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditCardChargeEnum, fromDate, inProgressFromDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditCardCharge, fromDate, inProgressFromDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -328,7 +328,7 @@ Partial Public Class CreditCardCharges
     Private Sub GetRecordsFromQb()
         Dim creditCardChargeParsedList As New List(Of CreditCardCharge)
         Try
-            GetRecordAndDataStart(TableNameQB, qbTableName.CreditCardChargeEnum, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.CreditCardCharge, True, "")
             mResponseQueue.Enqueue(gResponse)
             ' The first page's count plus the iterator's remaining count gives the full total,
             ' e.g. 1000 returned + 1500 remaining = 2500.
@@ -357,7 +357,7 @@ Partial Public Class CreditCardCharges
                 End While
                 ' Later pages continue the same iterator by its ID instead of starting a new
                 ' query.
-                GetRecordAndDataStart(TableNameQB, qbTableName.CreditCardChargeEnum,
+                GetRecordAndDataStart(TableNameQB, qbTableName.CreditCardCharge,
                                  False, gIteratorID)
                 mResponseQueue.Enqueue(gResponse)
                 creditCardChargeParsedList = New List(Of CreditCardCharge)

@@ -331,18 +331,18 @@ out:
 #Region "DATABASE UPDATE"
     Private Sub SendResponseToDatabase(ByVal _creditCardCreditList As List(Of CreditCardCredit))
         Try
-            ' SQL Server and SQL Server Express share one populate routine. Any other DbType
+            ' SQL Server and Azure share one populate routine. Any other DbType
             ' matches no case, and nothing is written, with no error raised.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_creditCardCreditList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_creditCardCreditList)
-                Case DatabaseType.SQLServerExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate(_creditCardCreditList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_creditCardCreditList)
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate(_creditCardCreditList)
             End Select
         Catch ex As Exception

@@ -24,11 +24,11 @@ Partial Public Class CreditCardCredits
 
 #Region " Events"
     'Fire Events
-    Public Event StatusEvent(Msg As String)
-    Public Event RecordEvent(recordSent As Integer, recordId As String)
-    Public Event CancelEvent()
-    Public Event ChildTableEvent(tableName As String, parentTable As String, parentId As String)
-    Public Event ChildRecordEvent(record As QbTable, tableName As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ChildTableEvent As ChildTableEventEventHandler
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 #End Region
 
 #Region " Class Methods"
@@ -197,7 +197,7 @@ Partial Public Class CreditCardCredits
 
             ' A named date macro replaces the task's FromDate and ToDate. AllDates and aNotSet
             ' keep them as set.
-            If dateMacro <> qbReportDateMacro.AllDates And dateMacro <> qbReportDateMacro.aNotSet Then FromDataMacroToDateRange(dateMacro, fromDate, toDate)
+            If dateMacro <> qbReportDateMacro.All And dateMacro <> qbReportDateMacro.Custom Then FromDataMacroToDateRange(dateMacro, fromDate, toDate)
             Do
 
                 creditCardCreditList = New List(Of CreditCardCredit)

@@ -97,13 +97,13 @@ Public Class CreditMemoLineGroupRet
                     Else
                         Me.Desc = CType(dr("Desc"), String)
                     End If
-                Case DatabaseType.MSAcc
+                Case DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
                     Else
                         Me.Desc = CType(dr("Desc"), String)
                     End If
-                Case DatabaseType.MSSql
+                Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
                     Else

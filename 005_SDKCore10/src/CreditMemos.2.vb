@@ -35,7 +35,7 @@ Partial Public Class CreditMemos
             End If
 
             'Send XML request to QuickBooks
-            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.qbCreditMemo, True, "")
+            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.CreditMemo, True, "")
             RaiseEvent StatusEvent("QuickBooks Queried")
             'check for Cancel button event
             If gCancel Then
@@ -112,7 +112,7 @@ Partial Public Class CreditMemos
                 'repeatable call due to iterator capability of quickbooks table
                 'Send XML request to QuickBooks
                 'gIteratorID is from xml response
-                GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.qbCreditMemo, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.CreditMemo, False, gIteratorID)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 'check for Cancel button event
                 If gCancel Then
@@ -173,7 +173,7 @@ Partial Public Class CreditMemos
 
             '====================================
             'EXTERNAL FUNCTION:Send XML request to QuickBooks
-            SendRequestToQB_RefreshOperation(TableNameQB, Enumerations.qbTableName.qbCreditMemo)
+            SendRequestToQB_RefreshOperation(TableNameQB, Enumerations.qbTableName.CreditMemo)
             RaiseEvent StatusEvent("QuickBooks Queried")
 
             'check for Cancel button event
@@ -295,7 +295,7 @@ Partial Public Class CreditMemos
 
             'we don't need to create the txndeleted table at this time.  We will later.  
             'We are just making this call to get the records and see which ones apply to this table
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, Enumerations.qbTableName.qbCreditMemo)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, Enumerations.qbTableName.CreditMemo)
             ' Only status code "0" leads to reading or deleting anything. Any other code leaves
             ' the database as it was, and the refresh goes on.
             GetAttributesTxnDeleted()

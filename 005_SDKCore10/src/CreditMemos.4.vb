@@ -383,7 +383,7 @@ Partial Public Class CreditMemos
     End Sub
 #Region "Send Response"
     ''' <summary>
-    ''' SQLServer and MSSQLNative share one writer. Any other database type writes nothing, and
+    ''' SQLServer and Azure share one writer. Any other database type writes nothing, and
     ''' exceptions are logged but not rethrown.
     ''' </summary>
     Private Sub SendResponseToDatabase(ByVal _creditMemoList As List(Of CreditMemo))
@@ -393,7 +393,7 @@ Partial Public Class CreditMemos
                     AccessPopulate(_creditMemoList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_creditMemoList)
-                Case DatabaseType.MSSQLNative
+                Case DatabaseType.Azure
                     SQLServerPopulate(_creditMemoList)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_creditMemoList)

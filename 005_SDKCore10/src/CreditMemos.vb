@@ -24,23 +24,23 @@ Partial Public Class CreditMemos
     ''' <summary>
     ''' Status event which is raised when the object's progress changes.
     ''' </summary>
-    Public Event StatusEvent(ByVal Status As String)
+    Public Event StatusEvent As StatusEventEventHandler
     ''' <summary>
     ''' Record event which is raised when the object's backend database records are added, updated, or deleted.
     ''' </summary>
-    Public Event RecordEvent(ByVal TableName As String, ByVal RecordID As String)
+    Public Event RecordEvent As RecordEventEventHandler
     ''' <summary>
     ''' Cancel event which is raised when the object is successfully cancelled.
     ''' </summary>
-    Public Event CancelEvent()
+    Public Event CancelEvent As CancelEventEventHandler
     ''' <summary>
     ''' Child table event which is raised when the object's child table (table which are generated from current object) are populated.
     ''' </summary>
-    Public Event ChildTableEvent(ByVal ParentTableName As String, ByVal ChildTableName As String, ByVal ParentTableRecordNumber As Integer, ByVal ChildTableRecordCount As Integer)
+    Public Event ChildTableEvent As ChildTableEventEventHandler
     ''' <summary>
     ''' Child record event which is raised when the object's child tables update records on the database.
     ''' </summary>
-    Public Event ChildRecordEvent(ByVal ParentTableName As String, ByVal ChildTableName As String, ByVal ParentRecordID As String, ByVal ChildRecordCount As Integer)
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 
     ''' <summary>
     ''' Populate the object from the QuickBooks company file.
@@ -215,7 +215,7 @@ Partial Public Class CreditMemos
             Dim gToDate As String = gTask.ToDate
             ' Any macro other than AllDates or All is resolved into an explicit range,
             ' replacing the task's FromDate and ToDate.
-            If qbReportDateMacro <> qbReportDateMacro.AllDates And qbReportDateMacro <> qbReportDateMacro.All Then
+            If qbReportDateMacro <> qbReportDateMacro.All And qbReportDateMacro <> qbReportDateMacro.All Then
                 FromDataMacroToDateRange(qbReportDateMacro, FromDate, gToDate)
             End If
 

@@ -685,15 +685,15 @@ Public Class Currencies
     '--------------------------------------------------------------------------------------
     Private Sub SendResponseToDatabase()
         Try
-            ' SqlAzure shares the SQL Server path. A DbType not listed writes nothing. The
+            ' Azure shares the SQL Server path. A DbType not listed writes nothing. The
             ' populate subs catch errors per row, so this Catch only sees failures outside their
             ' loops.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.Sql
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SqlAzure
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySql
                     MySQLServerPopulate()

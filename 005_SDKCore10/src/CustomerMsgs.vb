@@ -29,7 +29,7 @@ Public Class CustomerMsgs
     ''' means changing those strings too.
     ''' </summary>
     Public Const TableNameDB As String = "customermsg"
-    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.CustomerMsg
+    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.CustomerMessage
     Public Const InsertAllows As Boolean = True
     ''' <summary>
     ''' UpdateQB handles only add, refresh and delete. There is no update path.
@@ -69,7 +69,7 @@ Public Class CustomerMsgs
                 Return False
             End If
 
-            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.CustomerMsg)
+            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.CustomerMessage)
             ' gRetCount is compared as a string. Any value other than "0" goes on to the full
             ' query.
             If gRetCount <> "0" Then
@@ -80,7 +80,7 @@ Public Class CustomerMsgs
                     Return False
                 End If
 
-                SendRequestToQB(TableNameQB, qbTableName.CustomerMsg)
+                SendRequestToQB(TableNameQB, qbTableName.CustomerMessage)
 
                 RaiseEvent StatusEvent("QuickBooks Queried") 'Status Event here
                 If gCancel Then
@@ -185,7 +185,7 @@ Public Class CustomerMsgs
             'Do first. Otherwise, refresh duplicates.
             HandlesDeletedListFromQB()
 
-            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.CustomerMsg)
+            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.CustomerMessage)
             If gRetCount <> "0" Then
 
                 RaiseEvent StatusEvent("Querying QuickBooks")
@@ -196,7 +196,7 @@ Public Class CustomerMsgs
 
                 ' Unlike Populate, the refresh path has no table reset. Existing rows are kept and
                 ' each record from the response is upserted.
-                SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.CustomerMsg)
+                SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.CustomerMessage)
 
                 RaiseEvent StatusEvent("QuickBooks Queried") 'Status Event here
                 If gCancel Then
@@ -267,7 +267,7 @@ Public Class CustomerMsgs
     Private Sub HandlesDeletedListFromQB()
         Try
             'Query QB for the deleted list records.
-            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.CustomerMsg)
+            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.CustomerMessage)
             GetAttributesListDeleted()
 
             If gStatusCode = "0" Then
@@ -434,7 +434,7 @@ Public Class CustomerMsgs
                 Return
             End If
 
-            SendRequestToQB_ListID(TableNameQB, qbTableName.CustomerMsg, gIDKEYUpdating)
+            SendRequestToQB_ListID(TableNameQB, qbTableName.CustomerMessage, gIDKEYUpdating)
 
             GetAttributes(TableNameQB)
 
@@ -689,7 +689,7 @@ Public Class CustomerMsgs
 
 
     ''' <summary>
-    ''' SQLExpress uses the SQL Server path. Any other DbType writes nothing. Exceptions here are
+    ''' Azure uses the SQL Server path. Any other DbType writes nothing. Exceptions here are
     ''' only logged, so callers cannot tell that the write failed.
     ''' </summary>
     Private Sub SendResponseToDatabase()
@@ -699,7 +699,7 @@ Public Class CustomerMsgs
                     AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()

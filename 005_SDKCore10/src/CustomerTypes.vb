@@ -521,7 +521,7 @@ Public Class CustomerTypes
                     AccessPopulate()
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.SQLServerAzure
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()

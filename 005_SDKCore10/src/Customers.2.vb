@@ -250,7 +250,7 @@ Partial Public Class Customers
 
             ' Any macro other than None or All replaces FromDate and ToDate with the range the
             ' macro resolves to.
-            If lDateMacroToQuery <> qbReportDateMacro.None And lDateMacroToQuery <> qbReportDateMacro.All Then
+            If lDateMacroToQuery <> qbReportDateMacro.Custom And lDateMacroToQuery <> qbReportDateMacro.All Then
 
                 FromDataMacroToDateRange(lDateMacroToQuery, lFromDate, lToDate)
 

@@ -11,7 +11,7 @@ Partial Public Class Customers
     Private Sub HandlesDeletedListFromQB()
         Try
             'Querying ListDeleted response from QuickBooks
-            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.qbCustomer)
+            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.Customer)
 
             'Get XML attributes
             GetAttributesListDeleted()
@@ -332,7 +332,7 @@ Partial Public Class Customers
                 Return
             End If
 
-            SendRequestToQB_ListID(TableNameQB, qbTableName.qbCustomer, gIDKEYUpdating)
+            SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, gIDKEYUpdating)
             GetAttributes(TableNameQB)
             If gStatusSeverity <> "Error" And gResponse <> "" Then
                 customerList = New List(Of Customer)

@@ -123,7 +123,7 @@ Partial Public Class Customers
 
                         ' Populate record after the add has completed
                         ' Create a new response from qb for the database 
-                        SendRequestToQB_ListID(TableNameQB, qbTableName.ADD, errName)
+                        SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, errName)
                         Call GetAttributes(TableNameQB)
 
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
@@ -227,7 +227,7 @@ Partial Public Class Customers
                 ' Reads the record as it now stands in QuickBooks into lists2x before modifying
                 ' it. Its custom fields are what each database value is compared against further
                 ' down.
-                SendRequestToQB_ListID(TableNameQB, qbTableName.ADD, _tempCustomer.ListID)
+                SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, _tempCustomer.ListID)
                 Call GetAttributes(TableNameQB)
 
                 'If the status severity is not error and there is a response from quickbooks then walk the response. 
@@ -357,7 +357,7 @@ Partial Public Class Customers
 
                     ' Populate record after the add has completed
                     ' Create a new response from qb for the database 
-                    SendRequestToQB_ListID(TableNameQB, qbTableName.ADD, errName)
+                    SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, errName)
                     Call GetAttributes(TableNameQB)
 
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
@@ -440,13 +440,13 @@ Partial Public Class Customers
     Public Sub SendResponseToDatabase(ByVal _customerList As List(Of Customer))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     AccessPopulate(_customerList)
-                Case DatabaseType.SQLServer, DatabaseType.SQLServerCE
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     SQLServerPopulate(_customerList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_customerList)
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OracleServerPopulate(_customerList)
             End Select
         Catch ex As Exception

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports Interop.QBFC10
+'Imports Interop.QBFC10
 Imports Enumerations
 Imports MySql.Data.MySqlClient
 

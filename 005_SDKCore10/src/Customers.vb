@@ -19,11 +19,11 @@ Partial Public Class Customers
     Public Const FullPopulate As Boolean = False
     Public Const RefreshAllows As Boolean = True
 
-    Public Event StatusEvent(ByVal text As String)
-    Public Event RecordEvent(ByVal text As String)
-    Public Event CancelEvent()
-    Public Event ChildTableEvent(childTableName As String)
-    Public Event ChildRecordEvent(RecordCount As Integer, totalcount As Integer, childTableName As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ChildTableEvent As ChildTableEventEventHandler
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 
     ''' <summary>
     ''' These fields are reset at the start of each threaded run. The reader thread fills

@@ -9,7 +9,7 @@ Imports Oracle.ManagedDataAccess.Client
 Public Class DataExtDefs
     Public Const TableNameQB As String = "DataExtDef"
     Public Const TableNameDB As String = "dataextdef"
-    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.QBTDataExtDef
+    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.CustomFieldDefinitions
     Public Const InsertAllows As Boolean = False
     Public Const UpdateAllows As Boolean = False
     Public Const DeleteAllows As Boolean = False
@@ -41,7 +41,7 @@ Public Class DataExtDefs
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            SendRequestToQB(TableNameQB, Enumerations.qbTableName.QBTDataExtDef)
+            SendRequestToQB(TableNameQB, Enumerations.qbTableName.CustomFieldDefinitions)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
                 RaiseEvent CancelEvent()
@@ -122,7 +122,7 @@ Public Class DataExtDefs
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            GetRecordCountFullPopulateTables(TableNameQB, Enumerations.qbTableName.QBTDataExtDef)
+            GetRecordCountFullPopulateTables(TableNameQB, Enumerations.qbTableName.CustomFieldDefinitions)
             ' A zero count skips the query and falls through to the status message checks below.
             If gRetCount = "0" Then
                 'no more records to refresh.
@@ -132,7 +132,7 @@ Public Class DataExtDefs
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_RefreshOperation(TableNameQB, Enumerations.qbTableName.QBTDataExtDef)
+                SendRequestToQB_RefreshOperation(TableNameQB, Enumerations.qbTableName.CustomFieldDefinitions)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -871,15 +871,15 @@ Public Class DataExtDefs
         Try
             'Populating  the Qb Item Data table 
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.dbAccess
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.dbSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.dbSQLServer2005
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.dbMySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case Enumerations.DatabaseType.dbOracle
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()
             End Select
             Exit Sub

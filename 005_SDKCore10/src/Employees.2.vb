@@ -197,7 +197,7 @@ Partial Public Class Employees
                 Return
             End If
 
-            SendRequestToQB_ListID("Employee", qbTableName.qEmployee, gIDKEYUpdating)
+            SendRequestToQB_ListID("Employee", qbTableName.Employee, gIDKEYUpdating)
             GetAttributes(TableNameQB)
 
             If gStatusSeverity <> "Error" And gResponse <> "" Then
@@ -422,7 +422,7 @@ Partial Public Class Employees
                         'End of Update 11-23-2017 Fields to update
 
                         If gRefreshDatabase Then
-                            SendRequestToQB_ListID("Employee", qbTableName.qEmployee, _strResponseEmployeeId)
+                            SendRequestToQB_ListID("Employee", qbTableName.Employee, _strResponseEmployeeId)
                             GetAttributes(TableNameQB)
 
                             If gStatusSeverity <> "Error" And gResponse <> "" Then

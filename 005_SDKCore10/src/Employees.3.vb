@@ -253,7 +253,7 @@ Partial Public Class Employees
                 Case Is = DatabaseType.SQLServer
                     SQLServerPopulate(_employeeList)
 
-                Case Is = DatabaseType.SQLServerNativeClient
+                Case Is = DatabaseType.Azure
                     SQLServerPopulate(_employeeList)
 
                 Case Is = DatabaseType.MySQL

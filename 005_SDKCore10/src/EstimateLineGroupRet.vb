@@ -61,14 +61,14 @@ Public Class EstimateLineGroupRet
             If IsDBNull(dr("ItemGroupRef_ListID")) Then ItemGroupRef_ListID = "" Else ItemGroupRef_ListID = dr("ItemGroupRef_ListID")
             If IsDBNull(dr("ItemGroupRef_FullName")) Then ItemGroupRef_FullName = "" Else ItemGroupRef_FullName = dr("ItemGroupRef_FullName")
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MS_Access : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
-                Case Enumerations.DatabaseType.MS_SQLServer : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
+                Case Enumerations.DatabaseType.Access : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
+                Case Enumerations.DatabaseType.SQLServer : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
                 Case Enumerations.DatabaseType.MySQL : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
                 ' Oracle databases read the description from the "Description" column, while the
                 ' other types use "Desc". For a DbType not listed here, Desc keeps its earlier
                 ' value.
-                Case Enumerations.DatabaseType.Oracle_Express : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
-                Case Enumerations.DatabaseType.Oracle_Other : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
+                Case Enumerations.DatabaseType.Oracle : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
+                Case Enumerations.DatabaseType.Oracle : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
             End Select
             ' Non-string columns are converted to text here, so Quantity and TotalAmount are
             ' stored as strings.

@@ -418,7 +418,7 @@ Public Class EstimateLineRet
             ' lookup below reports a Group item.
             Dim qbType As Enumerations.qbTableName = Nothing
 
-            qbType = Enumerations.qbTableName.EstimateLineRet
+            qbType = Enumerations.qbTableName.None
             With gXmlBuilder
 
                 .OpenAggregateOnly("EstimateLineAdd", "", "", "")
@@ -440,7 +440,7 @@ Public Class EstimateLineRet
                 If Desc <> "" Then .CreateElement("Desc", Desc)
 
                 ' Quantity is never sent for a Group item.
-                If qbType <> Enumerations.qbTableName.Group Then
+                If qbType <> Enumerations.qbTableName.ItemSalesTax Then
                     ' Decimal.Parse reads the text using the current culture. For example, "12.50"
                     ' gives 12.5 under en-US. Text that does not parse throws, the catch logs it,
                     ' and no further elements of this line are written.
@@ -451,7 +451,7 @@ Public Class EstimateLineRet
 
                 ' Rate takes precedence: RatePercent is written only when Rate is empty. Neither
                 ' one is sent for a Group item.
-                If qbType <> Enumerations.qbTableName.Group Then
+                If qbType <> Enumerations.qbTableName.ItemSalesTax Then
                     If Rate <> "" Then
                         .CreateElement("Rate", .QBFormatPrice(Decimal.Parse(Rate)))
                     Else
@@ -520,7 +520,7 @@ Public Class EstimateLineRet
             ' non-Group.
             Dim qbType As Enumerations.qbTableName = Nothing
 
-            qbType = Enumerations.qbTableName.EstimateLineRet
+            qbType = Enumerations.qbTableName.None
             With gXmlBuilder
 
                 .OpenAggregateOnly("EstimateLineMod", "", "", "")
@@ -545,12 +545,12 @@ Public Class EstimateLineRet
 
                 ' Quantity, Rate and RatePercent are left out for a Group item, exactly as in the
                 ' add request.
-                If qbType <> Enumerations.qbTableName.Group Then
+                If qbType <> Enumerations.qbTableName.ItemSalesTax Then
                     If Quantity <> "" Then .CreateElement("Quantity", .QBFormatDecimal(Decimal.Parse(Quantity)))
                 End If
                 If UnitOfMeasure <> "" Then .CreateElement("UnitOfMeasure", UnitOfMeasure)
 
-                If qbType <> Enumerations.qbTableName.Group Then
+                If qbType <> Enumerations.qbTableName.ItemSalesTax Then
                     ' Rate takes precedence over RatePercent here too.
                     If Rate <> "" Then
                         .CreateElement("Rate", .QBFormatPrice(Decimal.Parse(Rate)))

@@ -369,10 +369,10 @@ Partial Public Class Estimates
                 Case DatabaseType.Access
                     AccessPopulate(_estimateList)
 
-                Case DatabaseType.MSSQLServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_estimateList)
 
-                Case DatabaseType.MSSQLServerNative
+                Case DatabaseType.Azure
                     SQLServerPopulate(_estimateList)
 
                 Case DatabaseType.MySQL

@@ -137,15 +137,15 @@ Public Class InvoiceLineRet
             ' QBPOS schemas name the column Description while the others use Desc. Any other
             ' DbType matches no Case and leaves Desc unchanged.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.dbTypeAccess
+                Case Enumerations.DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case Enumerations.DatabaseType.dbTypeSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case Enumerations.DatabaseType.dbTypeMySql
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case Enumerations.DatabaseType.dbTypeQBPOSv3
+                Case Enumerations.DatabaseType.QBPOSv3
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
-                Case Enumerations.DatabaseType.dbTypeQBPOSv5
+                Case Enumerations.DatabaseType.QBPOSv5
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
             End Select
 
@@ -257,7 +257,7 @@ Public Class InvoiceLineRet
     ''' </summary>
     Public Sub BuildXml_AddRq()
         Dim dTemp As Decimal
-        Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.Noneqb
+        Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.None
         Try
             ' 'set up xml data
             gXmlBuilder.OpenAggregateOnly("InvoiceLineAdd", "", "", "")
@@ -290,7 +290,7 @@ Public Class InvoiceLineRet
                 gXmlBuilder.CreateElement("Desc", Desc)
             End If
             'See if item is not a summary item
-            If ItemType <> Enumerations.qbTableName.SalesTaxItemqbp3 Then
+            If ItemType <> Enumerations.qbTableName.ItemSalesTax Then
                 'Not mandatory. Not used for sales tax line items
                 If Quantity <> "" And Quantity <> "0.00" And Quantity <> "0.00000" Then
                     ' Only the exact strings "0.00" and "0.00000" count as zero. "0" or "0.0"
@@ -305,7 +305,7 @@ Public Class InvoiceLineRet
                 gXmlBuilder.CreateElement("UnitOfMeasure", UnitOfMeasure)
             End If
             'See if item is not a summary item
-            If ItemType <> Enumerations.qbTableName.SalesTaxItemqbp3 Then
+            If ItemType <> Enumerations.qbTableName.ItemSalesTax Then
                 'Not mandatory. Not used for sales tax item
                 'Need to check to see which one is filled in
                 If Rate <> "" Then
@@ -442,7 +442,7 @@ Public Class InvoiceLineRet
         Try
 
             Dim dTemp As Decimal
-            Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.Noneqb
+            Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.None
             gXmlBuilder.OpenAggregateOnly("InvoiceLineMod", "", "", "")
             ' Without TxnLineID the element is left out. CheckBeforeSend_ModRq reports that case
             ' beforehand.
@@ -463,8 +463,8 @@ Public Class InvoiceLineRet
 
             If Desc <> "" Then gXmlBuilder.CreateElement("Desc", Desc)
             'See if item is a summary item
-            If ItemType <> Enumerations.qbTableName.SalesTaxItemqbp3 _
-                    And ItemType <> Enumerations.qbTableName.InventorySiteLocationqb Then
+            If ItemType <> Enumerations.qbTableName.ItemSalesTax _
+                    And ItemType <> Enumerations.qbTableName.ItemSubtotal Then
                 'Not mandatory. Not used for Inventory Site Locations or sales tax item
                 '			 'Not in 3.0
                 'Need to check to see which one is filled in
@@ -480,8 +480,8 @@ Public Class InvoiceLineRet
             End If
             If UnitOfMeasure <> "" Then gXmlBuilder.CreateElement("UnitOfMeasure", UnitOfMeasure)
             'See if item is a summary item
-            If ItemType <> Enumerations.qbTableName.SalesTaxItemqbp3 _
-                    And ItemType <> Enumerations.qbTableName.InventorySiteLocationqb Then
+            If ItemType <> Enumerations.qbTableName.ItemSalesTax _
+                    And ItemType <> Enumerations.qbTableName.ItemSubtotal Then
 
                 'Note mandatory. Not used for Inventory Site Locations or sales tax item
                 'Need to check to see which one is filled in
@@ -506,7 +506,7 @@ Public Class InvoiceLineRet
             End If
             ' Only the exact string "0.00" is skipped here. "0.00000" is still sent, unlike in the
             ' add.
-            If ItemType <> Enumerations.qbTableName.InventorySiteLocationqb Then
+            If ItemType <> Enumerations.qbTableName.ItemSubtotal Then
                 'Not mandatory. Not used for Inventory Site Locations
                 If Amount <> "" And Amount <> "0.00" Then
                     'Not mandatory if updating using Rate and Quantiy

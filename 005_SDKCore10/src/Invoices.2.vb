@@ -25,10 +25,10 @@ Partial Public Class Invoices
                 HandlesDeletedTxnFromQB()
             End If
 
-            If gTask.Operation = TaskOperation.UpdateTable Then
-                GetRecordAndDataStartRefresh(TableNameQB, qbTableName.Invoices, True, "")
+            If gTask.Operation = TaskOperation.Refresh Then
+                GetRecordAndDataStartRefresh(TableNameQB, qbTableName.Invoice, True, "")
             Else
-                GetRecordAndDataStart(TableNameQB, qbTableName.Invoices, True, "")
+                GetRecordAndDataStart(TableNameQB, qbTableName.Invoice, True, "")
             End If
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -92,12 +92,12 @@ Partial Public Class Invoices
                     Return False
                 End If
 
-                If gTask.Operation = TaskOperation.UpdateTable Then
+                If gTask.Operation = TaskOperation.Refresh Then
                     ' Later pages pass False and the iterator ID from the previous response to
                     ' continue the same query.
-                    GetRecordAndDataStartRefresh(TableNameQB, qbTableName.Invoices, False, gIteratorID)
+                    GetRecordAndDataStartRefresh(TableNameQB, qbTableName.Invoice, False, gIteratorID)
                 Else
-                    GetRecordAndDataStart(TableNameQB, qbTableName.Invoices, False, gIteratorID)
+                    GetRecordAndDataStart(TableNameQB, qbTableName.Invoice, False, gIteratorID)
                 End If
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -159,7 +159,7 @@ Partial Public Class Invoices
                 HandlesDeletedTxnFromQB()
             End If
 
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.Invoices)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.Invoice)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -275,7 +275,7 @@ Partial Public Class Invoices
 
         Try
 
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.Invoices)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.Invoice)
 
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then

@@ -169,7 +169,7 @@ Partial Public Class Invoices
 
             ' The query uses gIDKEYUpdating, not the parameter, which is only used in the error
             ' log.
-            SendRequestToQB_TxnID(TableNameQB, qbTableName.tblInvoice, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, qbTableName.Invoice, gIDKEYUpdating)
             GetAttributes(TableNameQB)
             If gStatusSeverity <> "Error" And gResponse <> "" Then
 
@@ -288,7 +288,7 @@ Partial Public Class Invoices
                     '===========================End Custom Fields
                     If gRefreshDatabase Then
                         'This part will update the CustomerLinkedToInvoice list
-                        SendRequestToQB_TxnID(TableNameQB, qbTableName.tblInvoice, txnId)
+                        SendRequestToQB_TxnID(TableNameQB, qbTableName.Invoice, txnId)
                         GetAttributes(TableNameQB)
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
                             invoiceList = New List(Of Invoice)

@@ -9,12 +9,12 @@ Partial Public Class Invoices
 
             ' A DbType not listed here writes nothing and raises no error.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSACCESS
+                Case DatabaseType.Access
                     AccessPopulate(_invoiceList)
-                Case DatabaseType.MSSQLSERVER
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_invoiceList)
                 ' SQL Server 2012 uses the same routine as SQL Server.
-                Case DatabaseType.MSSQL2012Server
+                Case DatabaseType.Azure
                     SQLServerPopulate(_invoiceList)
                 Case DatabaseType.MYSQL
                     MySQLServerPopulate(_invoiceList)

@@ -102,7 +102,7 @@ Public Class ItemGroupLineRet
                         Me.Desc = dr("Desc")
                     End If
 
-                Case DatabaseType.SQLSERVER_EXPRESS
+                Case DatabaseType.Azure
 
                     If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
@@ -110,7 +110,7 @@ Public Class ItemGroupLineRet
                         Me.Desc = dr("Desc")
                     End If
 
-                Case DatabaseType.MICROSOFT_ACCESSS
+                Case DatabaseType.Access
 
                     If IsDBNull(dr("Description")) Then
                         Me.Desc = ""

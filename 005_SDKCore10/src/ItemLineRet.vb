@@ -79,13 +79,13 @@ Public Class ItemLineRet
             If (IsDBNull(dr("SerialNumber"))) Then SerialNumber = "" Else SerialNumber = dr("SerialNumber")
             If (IsDBNull(dr("LotNumber"))) Then LotNumber = "" Else LotNumber = dr("LotNumber")
 
-            ' The description column has a different name per database type. PostGres, SQL and
+            ' The description column has a different name per database type. PostgreSQL, SQLServer and
             ' Oracle use "Desc", while CSV and MySQL use "Description". Any other DbType leaves
             ' Desc unchanged, because there is no Case Else.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.PostGres
+                Case DatabaseType.PostgreSQL
                     If (IsDBNull(dr("Desc"))) Then [Desc] = "" Else [Desc] = dr("Desc")
-                Case DatabaseType.SQL
+                Case DatabaseType.SQLServer
                     If (IsDBNull(dr("Desc"))) Then [Desc] = "" Else [Desc] = dr("Desc")
                 Case DatabaseType.Oracle
                     If (IsDBNull(dr("Desc"))) Then [Desc] = "" Else [Desc] = dr("Desc")

@@ -317,7 +317,7 @@ Partial Public Class ItemPayments
     End Sub
 
     ''' <summary>
-    ''' Writes the returned records through the writer for the configured database type. SQLServerLS
+    ''' Writes the returned records through the writer for the configured database type. Azure
     ''' uses the same writer as SQL Server.
     ''' </summary>
     Private Sub SendResponseToDatabase(_itemPaymentList As List(Of ItemPayment))
@@ -326,7 +326,7 @@ Partial Public Class ItemPayments
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access : AccessPopulate(_itemPaymentList)
                 Case DatabaseType.SQLServer : SQLServerPopulate(_itemPaymentList)
-                Case DatabaseType.SQLServerLS : SQLServerPopulate(_itemPaymentList)
+                Case DatabaseType.Azure : SQLServerPopulate(_itemPaymentList)
                 Case DatabaseType.MySQL : MySQLServerPopulate(_itemPaymentList)
                 Case DatabaseType.Oracle : OraclePopulate(_itemPaymentList)
             End Select

@@ -11,7 +11,7 @@ Partial Public Class ItemPayments
 
     Public Const TableNameQB As String = "ItemPayment"
     Public Const TableNameDB As String = "itempayment"
-    Public Const EnumTableName As qbTableName = qbTableName.QB_Item_Payment
+    Public Const EnumTableName As qbTableName = qbTableName.ItemPayment
     Public Const FullPopulate As Boolean = True
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
@@ -253,7 +253,7 @@ Partial Public Class ItemPayments
             Dim ToDay = gTask.ToDate
             ' A date macro is turned into an explicit range. A custom range or an unused macro
             ' keeps the task's FromDate and ToDate.
-            If dateMacro <> qbReportDateMacro.CustomDateRange And dateMacro <> qbReportDateMacro.NotUsed Then
+            If dateMacro <> qbReportDateMacro.Custom And dateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(dateMacro, fromDate, ToDay)
             End If
             Do

@@ -30,7 +30,7 @@ Partial Public Class ItemReceipts
             If _error = "" Then
                 ' Reads the receipt as QuickBooks holds it now. _List keeps its custom field
                 ' values, which are compared further down to decide which fields need a request.
-                SendRequestToQB_TxnID(TableNameQB, qbTableName.qbItemReceipts, _tempItemReceipt.TxnID)
+                SendRequestToQB_TxnID(TableNameQB, qbTableName.ItemReceipt, _tempItemReceipt.TxnID)
                 GetAttributes(TableNameQB)
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
                     Call WalkItemReceiptQueryRs(_List, gResponse, False, False)
@@ -132,7 +132,7 @@ Partial Public Class ItemReceipts
 
                     ' Re-reads after the custom field changes, so the refresh below carries their
                     ' values.
-                    Call SendRequestToQB_TxnID(TableNameQB, qbTableName.qbItemReceipts, _TxnID)
+                    Call SendRequestToQB_TxnID(TableNameQB, qbTableName.ItemReceipt, _TxnID)
                     GetAttributes(TableNameQB)
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
                         gOperationResult = "Updated"
@@ -220,11 +220,11 @@ Partial Public Class ItemReceipts
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Call AccessPopulate(_itemReceipList)
-                Case DatabaseType.SQLServer_2005
+                Case DatabaseType.SQLServer
                     Call SQLServerPopulate(_itemReceipList)
-                Case DatabaseType.SQLServer_2008
+                Case DatabaseType.Azure
                     Call SQLServerPopulate(_itemReceipList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     Call MySQLServerPopulate(_itemReceipList)
                 Case DatabaseType.Oracle
                     Call OraclePopulate(_itemReceipList)

@@ -1,6 +1,6 @@
 #Region "Imports"
 Imports System.Data.Odbc
-Imports Interop.QBFC11
+'Imports Interop.QBFC11
 Imports EDI.Constant
 Imports EDI.MySQL
 Imports Oracle.ManagedDataAccess.Client

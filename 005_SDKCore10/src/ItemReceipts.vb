@@ -14,7 +14,7 @@ Partial Public Class ItemReceipts
 
     Public Const TableNameQB As String = "ItemReceipt"
     Public Const TableNameDB As String = "itemreceipt"
-    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.qbItemReceiptTable
+    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.ItemReceipt
     Public Const InsertAllows As Boolean = True, UpdateAllows As Boolean = True, DeleteAllows As Boolean = True, FullPopulate As Boolean = True, RefreshAllows As Boolean = True
 
     Private mRecordCount As Integer = 0
@@ -168,7 +168,7 @@ Partial Public Class ItemReceipts
 
             ' Any macro except qbAllDates and qbNone is converted into a from/to range. For those
             ' two, the task's own dates are used.
-            If reportDateMacro <> qbReportDateMacro.qbAllDates And reportDateMacro <> qbReportDateMacro.qbNone Then
+            If reportDateMacro <> qbReportDateMacro.All And reportDateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(reportDateMacro, fromDate, tDate)
             End If
 

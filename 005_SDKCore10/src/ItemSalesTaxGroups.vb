@@ -1109,7 +1109,7 @@ Public Class ItemSalesTaxGroups
     End Sub
 
     ''' <summary>
-    ''' Picks the writer for the configured database; SQL Server and SQL Server Express share one.
+    ''' Picks the writer for the configured database; SQL Server and Azure share one.
     ''' Any other database type writes nothing, and errors from the writer are only logged.
     ''' </summary>
     Private Sub SendResponseToDatabase(_itemSalesTaxGroupList As List(Of ItemSalesTaxGroup))
@@ -1121,9 +1121,9 @@ Public Class ItemSalesTaxGroups
                     AccessPopulate(_itemSalesTaxGroupList)
                 Case Enumerations.DatabaseType.SqlServer
                     SQLServerPopulate(_itemSalesTaxGroupList)
-                Case Enumerations.DatabaseType.SqlServerEXPRESS
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_itemSalesTaxGroupList)
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_itemSalesTaxGroupList)
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_itemSalesTaxGroupList)

@@ -1150,15 +1150,15 @@ Retry:
         Try
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.dtMSAccess
+                Case DatabaseType.Access
                     AccessPopulate(_itemSalesTaxList)
-                Case DatabaseType.dtMSSQL2000
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_itemSalesTaxList)
-                Case DatabaseType.dtMSSQL2008
+                Case DatabaseType.Azure
                     SQLServerPopulate(_itemSalesTaxList)
-                Case DatabaseType.dtMySQL
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_itemSalesTaxList)
-                Case DatabaseType.dtOracle
+                Case DatabaseType.Oracle
                     OraclePopulate(_itemSalesTaxList)
             End Select
 
@@ -1629,7 +1629,7 @@ Retry:
 
     End Sub
     ''' <summary>
-    ''' Same flow as AccessPopulate through SqlClient. Both SQL Server 2000 and 2008 use this
+    ''' Same flow as AccessPopulate through SqlClient. Both SQL Server and Azure use this
     ''' method.
     ''' </summary>
     Private Sub SQLServerPopulate(_itemSalesTaxList As List(Of ItemSalesTax))

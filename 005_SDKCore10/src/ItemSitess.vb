@@ -585,14 +585,14 @@ Public Class ItemSitess
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_itemSitesList)
-                Case DatabaseType.SQL_Server
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_itemSitesList)
-                ' Remote servers without sa rights use the same SqlClient writer.
-                Case DatabaseType.SQL_Server_Remote_NoSA
+                ' Azure uses the same SqlClient writer.
+                Case DatabaseType.Azure
                     SQLServerPopulate(_itemSitesList)
-                Case DatabaseType.MySQL_5_Server
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_itemSitesList)
-                Case DatabaseType.ORACLE_11i_Server
+                Case DatabaseType.Oracle
                     OraclePopulate(_itemSitesList)
             End Select
         Catch ex As Exception

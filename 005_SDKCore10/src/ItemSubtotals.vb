@@ -966,7 +966,7 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
         'This function should call the correct database function depending on the DB type
         'The response to the database needs to be created on the particular task
         Try
-            ' A DbType not listed writes nothing, and SQL Server CE goes through the SqlClient
+            ' A DbType not listed writes nothing, and Azure goes through the SqlClient
             ' path. Errors are logged here and not rethrown, so callers go on as if the write
             ' succeeded.
             Select Case gDatabaseSchema.DbType
@@ -974,11 +974,11 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                     AccessPopulate(_itemSubtotalList)
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_itemSubtotalList)
-                Case Enumerations.DatabaseType.SQLServerCE
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_itemSubtotalList)
-                Case Enumerations.DatabaseType.MySqlServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_itemSubtotalList)
-                Case Enumerations.DatabaseType.OracleServer
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_itemSubtotalList)
             End Select
         Catch ex As Exception

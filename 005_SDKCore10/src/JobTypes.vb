@@ -605,14 +605,14 @@ Public Class JobTypes
 
     Private Sub SendResponseToDatabase()
         Try
-            ' SQLServer and SQLServerNative share one writer. Any other DbType writes nothing, and
+            ' SQLServer and Azure share one writer. Any other DbType writes nothing, and
             ' errors are only logged.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLServerNative
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()

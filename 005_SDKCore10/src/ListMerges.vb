@@ -203,7 +203,7 @@ Public Class ListMerges
 
                     AccessPopulate(_tempMergeRecord)
 
-                Case DatabaseType.mssql, DatabaseType.mssql05
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     SQLServerPopulate(_tempMergeRecord)
 
                 Case DatabaseType.mysql

@@ -265,7 +265,7 @@ Partial Module Module_SDKCore
 #Region "List Deleted"
 
     ''' <summary>
-    ''' Routes one deleted-list record to the writer for the configured database type. SQL Express
+    ''' Routes one deleted-list record to the writer for the configured database type. Azure
     ''' and SQL Server share one writer. A type with no case here writes nothing.
     ''' </summary>
     Public Sub SendListDeletedRecordsToDatabase(_ListDeletedRet As ListDeletedRet)
@@ -274,9 +274,9 @@ Partial Module Module_SDKCore
         ' itself, such as gDatabaseSchema not being set.
         Try
             Select Case gDatabaseSchema.DbType
-                Case DBType.MSAccess
+                Case DBType.Access
                     SendListDeletedRecordsToDatabaseAccess(_ListDeletedRet)
-                Case DBType.SQLExpress
+                Case DBType.Azure
                     SendListDeletedRecordsToDatabaseSql(_ListDeletedRet)
                 Case DBType.SQLServer
                     SendListDeletedRecordsToDatabaseSql(_ListDeletedRet)
@@ -294,7 +294,7 @@ Partial Module Module_SDKCore
     End Sub
 
     ''' <summary>
-    ''' Writer for deleted-list records on SQL Server and SQL Express. SqlClient binds parameters by
+    ''' Writer for deleted-list records on SQL Server and Azure. SqlClient binds parameters by
     ''' name, so the order of the Add calls does not affect binding here.
     ''' </summary>
     Private Sub SendListDeletedRecordsToDatabaseSql(_ListDeletedRet As ListDeletedRet)

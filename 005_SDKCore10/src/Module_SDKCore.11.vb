@@ -138,7 +138,7 @@ Partial Module Module_SDKCore
     End Sub
 
     ''' <summary>
-    ''' Deletes all child rows of one parent. ASP and MSSQL both go through SqlClient. A DbType not
+    ''' Deletes all child rows of one parent. Azure and SQLServer both go through SqlClient. A DbType not
     ''' listed does nothing.
     ''' </summary>
     Public Sub DeleteChildRecordFromDB(_tableNameDB As String, _PARENT_IDKEY As String)
@@ -147,9 +147,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     DeleteChildRecordFromDBAccess(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.ASP
+                Case Enumerations.DatabaseType.Azure
                     DeleteChildRecordFromDBSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteChildRecordFromDBSql(_tableNameDB, _PARENT_IDKEY)
                 Case Enumerations.DatabaseType.MySQL
                     DeleteChildRecordFromDBMySql(_tableNameDB, _PARENT_IDKEY)
@@ -265,9 +265,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     DeleteChildRecordFromDBByTxnLineIDAccess(_tableNameDB, _TxnLineID)
-                Case Enumerations.DatabaseType.ASP
+                Case Enumerations.DatabaseType.Azure
                     DeleteChildRecordFromDBByTxnLineIDSql(_tableNameDB, _TxnLineID)
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteChildRecordFromDBByTxnLineIDSql(_tableNameDB, _TxnLineID)
                 Case Enumerations.DatabaseType.MySQL
                     DeleteChildRecordFromDBByTxnLineIDMySql(_tableNameDB, _TxnLineID)
@@ -374,9 +374,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     DeleteChildGroupRecordFromDBAccess(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.ASP
+                Case Enumerations.DatabaseType.Azure
                     DeleteChildGroupRecordFromDBSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteChildGroupRecordFromDBSql(_tableNameDB, _GroupPARENT_IDKEY)
                 Case Enumerations.DatabaseType.MySQL
                     DeleteChildGroupRecordFromDBMySql(_tableNameDB, _GroupPARENT_IDKEY)
@@ -484,9 +484,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     DeleteRecordFromDBAccess(_tableNameDB, _LogError)
-                Case Enumerations.DatabaseType.ASP
+                Case Enumerations.DatabaseType.Azure
                     DeleteRecordFromDBSql(_tableNameDB, _LogError)
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteRecordFromDBSql(_tableNameDB, _LogError)
                 Case Enumerations.DatabaseType.MySQL
                     DeleteRecordFromDBMySql(_tableNameDB, _LogError)

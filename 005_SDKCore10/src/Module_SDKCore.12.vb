@@ -102,19 +102,19 @@ Partial Module Module_SDKCore
     Public Sub DeleteHeaderRecordFromDB(_tableNameDB As String, _TxnID As String)
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.dtAccess
+                Case DatabaseType.Access
                     DeleteHeaderRecordFromDBAccess(_tableNameDB, _TxnID)
 
-                Case DatabaseType.dtSqlServer
+                Case DatabaseType.SQLServer
                     DeleteHeaderRecordFromDBSql(_tableNameDB, _TxnID)
 
-                Case DatabaseType.dtAzure
+                Case DatabaseType.Azure
                     DeleteHeaderRecordFromDBSql(_tableNameDB, _TxnID)
 
-                Case DatabaseType.dtMySQL
+                Case DatabaseType.MySQL
                     DeleteHeaderRecordFromDBMySql(_tableNameDB, _TxnID)
 
-                Case DatabaseType.dtOracle
+                Case DatabaseType.Oracle
                     DeleteHeaderRecordFromDBOracle(_tableNameDB, _TxnID)
 
             End Select
@@ -532,14 +532,14 @@ Partial Module Module_SDKCore
             ' now. The payroll liability check uses the TransactionModified filter name instead of
             ' Modified.
             If gTable.IsTxn Then
-                If gTable.TableNameEnumValue = qbTableName.ST_PayrollliabilityCheck Then
+                If gTable.TableNameEnumValue = qbTableName.Transaction Then
 
                     ' If gLatestDatetime cannot be parsed, Date.Parse throws. No request is sent,
                     ' and gResponse keeps the reply from the previous call.
-                    gXmlBuilder.AddDateFilter("TransactionModified", gXmlBuilder.QBFormatDateTime(Date.Parse(GlobalVariable.gLatestDatetime)), gXmlBuilder.QBFormatDateTime(Date.Now), qbDateMacro.mNone)
+                    gXmlBuilder.AddDateFilter("TransactionModified", gXmlBuilder.QBFormatDateTime(Date.Parse(GlobalVariable.gLatestDatetime)), gXmlBuilder.QBFormatDateTime(Date.Now), qbDateMacro.Custom)
 
                 Else
-                    gXmlBuilder.AddDateFilter("Modified", gXmlBuilder.QBFormatDateTime(Date.Parse(GlobalVariable.gLatestDatetime)), gXmlBuilder.QBFormatDateTime(Date.Now), qbDateMacro.mNone)
+                    gXmlBuilder.AddDateFilter("Modified", gXmlBuilder.QBFormatDateTime(Date.Parse(GlobalVariable.gLatestDatetime)), gXmlBuilder.QBFormatDateTime(Date.Now), qbDateMacro.Custom)
                 End If
 
                 ' Line items and linked transactions are requested only when the global flag is on
@@ -578,7 +578,7 @@ Partial Module Module_SDKCore
             End If
             ' Customer refreshes ask for only ListID, FullName and Name. Any other customer field
             ' is absent from the reply.
-            If gTable.TableNameEnumValue = qbTableName.ST_Customer Then
+            If gTable.TableNameEnumValue = qbTableName.Customer Then
                 With gXmlBuilder
                     .CreateElement("IncludeRetElement", "ListID")
                     .CreateElement("IncludeRetElement", "FullName")

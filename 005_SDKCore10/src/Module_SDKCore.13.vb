@@ -199,7 +199,7 @@ Partial Module Module_SDKCore
                     SetOperationFieldListIDAccess(_tableName, _ListID)
                 Case DatabaseType.SQLServer
                     SetOperationFieldListIDSql(_tableName, _ListID)
-                Case DatabaseType.AzureSQL
+                Case DatabaseType.Azure
                     SetOperationFieldListIDSql(_tableName, _ListID)
                 Case DatabaseType.MySQL
                     SetOperationFieldListIDMySql(_tableName, _ListID)
@@ -382,7 +382,7 @@ Partial Module Module_SDKCore
                     SetOperationFieldTxnIDAccess(_tableName, _TxnID)
                 Case DatabaseType.SQLServer
                     SetOperationFieldTxnIDSql(_tableName, _TxnID)
-                Case DatabaseType.AzureSQL
+                Case DatabaseType.Azure
                     SetOperationFieldTxnIDSql(_tableName, _TxnID)
                 Case DatabaseType.MySQL
                     SetOperationFieldTxnIDMySql(_tableName, _TxnID)
@@ -557,7 +557,7 @@ Partial Module Module_SDKCore
                     SetLSDataFieldListIDAccess(_tableName, _ListID)
                 Case DatabaseType.SQLServer
                     SetLSDataFieldListIDSql(_tableName, _ListID)
-                Case DatabaseType.AzureSQL
+                Case DatabaseType.Azure
                     SetLSDataFieldListIDSql(_tableName, _ListID)
                 Case DatabaseType.MySQL
                     SetLSDataFieldListIDMySql(_tableName, _ListID)

@@ -624,7 +624,7 @@ Partial Module Module_SDKCore
         Try
             ' With neither id given, no request is sent.
             If _ListID = "" And _FullName = "" Then
-                Return qbTableName.qbNone
+                Return qbTableName.None
             End If
             Dim d As New XMLBLDR
             Dim xmlup As String = ""
@@ -652,24 +652,24 @@ Partial Module Module_SDKCore
                 ' Types are checked in this order: sales tax, discount, subtotal. Any other item
                 ' type gives qbNone.
                 If ItemSalesTaxList1.Count > 0 Then
-                    Return qbTableName.qbSalesTaxItem
+                    Return qbTableName.ItemSalesTax
                 End If
                 Dim ItemDiscountList1 = lnode.SelectNodes("//ItemDiscountRet")
                 If ItemDiscountList1.Count > 0 Then
-                    Return qbTableName.qbDiscountItem
+                    Return qbTableName.ItemDiscount
                 End If
                 Dim ItemSubtotalList1 = lnode.SelectNodes("//ItemSubtotalRet")
                 If ItemSubtotalList1.Count > 0 Then
-                    Return qbTableName.qbSubtotalItem
+                    Return qbTableName.ItemSubtotal
                 End If
             End If
-            Return qbTableName.qbNone
+            Return qbTableName.None
         Catch ex As Exception
             ' qbNone is also returned when the request or the parsing fails, so it does not prove
             ' the item is of some other type.
             glog.LogEntry(gError, ex.Message + ". Method: CheckItemType", gMyName)
             NewError("ModuleDLL", "CheckItemType", ex.Message)
-            Return qbTableName.qbNone
+            Return qbTableName.None
         End Try
     End Function
 

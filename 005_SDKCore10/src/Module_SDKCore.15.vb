@@ -167,7 +167,7 @@ Partial Module Module_SDKCore
                 Return _accessKeywords.Contains(UCase(_nameCorrected))
             Case DatabaseType.SQLServer
                 Return _sqlServerKeywords.Contains(UCase(_nameCorrected))
-            Case DatabaseType.SQLServer_2005_Compact
+            Case DatabaseType.Azure
                 Return _sqlServerKeywords.Contains(UCase(_nameCorrected))
             Case DatabaseType.MySQL
                 Return _mySqlKeywords.Contains(UCase(_nameCorrected))
@@ -292,14 +292,14 @@ Partial Module Module_SDKCore
                     gConnectionString = gDatabaseSchema.ConnectionString
                 Case DatabaseType.SQLServer
                     ' SQL Server and MySQL get ";database=" and DbName appended to the schema's
-                    ' connection string. Access, the Compact type and Oracle use it unchanged.
+                    ' connection string. Access, Azure and Oracle use it unchanged.
                     oConnSQL = New SqlConnection(gDatabaseSchema.ConnectionString & ";database=" & gDatabaseSchema.DbName)
                     If oConnSQL.State = ConnectionState.Closed Then
                         oConnSQL.Open()
                     End If
                     ' Set only after Open has succeeded, and to the same string that was opened.
                     gConnectionString = gDatabaseSchema.ConnectionString & ";database=" & gDatabaseSchema.DbName
-                Case DatabaseType.SQLServer_2005_Compact
+                Case DatabaseType.Azure
                     oConnSQL = New SqlConnection(gDatabaseSchema.ConnectionString)
                     If oConnSQL.State = ConnectionState.Closed Then
                         oConnSQL.Open()

@@ -22,16 +22,16 @@ Partial Module Module_SDKCore
             ' Only the connection matching the schema's database type is closed; any other type
             ' falls through and nothing is closed.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.dbAccess
+                Case DatabaseType.Access
                     oConnAccess.Close()
-                Case DatabaseType.dbSQL
+                Case DatabaseType.Azure
                     oConnSQL.Close()
-                ' SQL Server and SQL Express share the single SqlConnection.
-                Case DatabaseType.dbSQLEx
+                ' SQL Server and Azure share the single SqlConnection.
+                Case DatabaseType.SQLServer
                     oConnSQL.Close()
-                Case DatabaseType.dbMySQL
+                Case DatabaseType.MySQL
                     oConnMySQL.Close()
-                Case DatabaseType.dbOracle
+                Case DatabaseType.Oracle
                     oConnOracle.Close()
             End Select
 
@@ -98,13 +98,13 @@ Partial Module Module_SDKCore
             lngYear = Microsoft.VisualBasic.DateAndTime.Year(Date.Now)
 
             Select Case _ReportDateMacro
-                Case qbReportDateMacro.qbCustom
+                Case qbReportDateMacro.Custom
                     _FromReportDate = "2000-01-01"
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbAll
+                Case qbReportDateMacro.All
                     ' Leaves both strings exactly as the caller passed them.
                     Exit Sub
-                Case qbReportDateMacro.qbLastMonth
+                Case qbReportDateMacro.LastMonth
                     ' Moving back (day - 1) days lands on the first of this month. The next line
                     ' steps one month earlier. For example, from 15 March this gives 1 March, then
                     ' 1 February.
@@ -113,11 +113,11 @@ Partial Module Module_SDKCore
                     ' Moving back day-many days lands on the last day of the previous month. For
                     ' example, 15 March minus 15 days gives the end of February.
                     _ToReportDate = DateAdd(DateInterval.Day, (0 - lngDay), Date.Now).ToString
-                Case qbReportDateMacro.qbLastMonthToDate
+                Case qbReportDateMacro.LastMonthToDate
                     _FromReportDate = DateAdd(DateInterval.Day, (1 - lngDay), Date.Now).ToString
                     _FromReportDate = DateAdd(DateInterval.Month, -1, DateTime.Parse(_FromReportDate)).ToString
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbLastQuarter
+                Case qbReportDateMacro.LastQuarter
                     ' This is the index of the current quarter, 0 to 3. It is then turned into the
                     ' first month of the previous quarter. January to March becomes October of
                     ' last year (10). Index 1 stays 1, which is January. Index 2 gives 4 and index
@@ -135,7 +135,7 @@ Partial Module Module_SDKCore
                     _ToReportDate = DateAdd(DateInterval.Month, 3, DateTime.Parse(_FromReportDate)).ToString
                     ' Three months on, minus one day, is the last day of that quarter.
                     _ToReportDate = DateAdd(DateInterval.Day, -1, DateTime.Parse(_ToReportDate)).ToString
-                Case qbReportDateMacro.qbLastQuarterToDate
+                Case qbReportDateMacro.LastQuarterToDate
                     lngQuarter = Int((lngMonth - 1) / 3)
                     If lngQuarter = 0 Then
                         lngQuarter = 10
@@ -146,35 +146,35 @@ Partial Module Module_SDKCore
 
                     _FromReportDate = DateSerial(lngYear, lngQuarter, 1).ToString
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbLastWeek
+                Case qbReportDateMacro.LastWeek
                     _FromReportDate = DateAdd(DateInterval.WeekOfYear, -1, Date.Now).ToString
                     ' With Sunday first, Weekday returns 1 for Sunday. Moving back (weekday - 1)
                     ' days therefore reaches that week's Sunday, and +6 days is Saturday.
-                    lngDay = Microsoft.VisualBasic.DateAndTime.Weekday(DateTime.Parse(_FromReportDate), FirstDayOfWeek.Sunday)
+                    lngDay = Microsoft.VisualBasic.DateAndTime.Weekday(DateTime.Parse(_FromReportDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday)
                     _FromReportDate = DateAdd(DateInterval.Day, (1 - lngDay), DateTime.Parse(_FromReportDate)).ToString()
                     _ToReportDate = DateAdd(DateInterval.Day, 6, DateTime.Parse(_FromReportDate)).ToString()
-                Case qbReportDateMacro.qbLastWeekToDate
+                Case qbReportDateMacro.LastWeekToDate
                     _FromReportDate = DateAdd(DateInterval.WeekOfYear, -1, Date.Now).ToString
-                    lngDay = Microsoft.VisualBasic.DateAndTime.Weekday(DateTime.Parse(_FromReportDate), FirstDayOfWeek.Sunday)
+                    lngDay = Microsoft.VisualBasic.DateAndTime.Weekday(DateTime.Parse(_FromReportDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday)
                     _FromReportDate = DateAdd(DateInterval.Day, (1 - lngDay), DateTime.Parse(_FromReportDate)).ToString()
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbLastYear
+                Case qbReportDateMacro.LastYear
                     _FromReportDate = DateSerial(lngYear - 1, 1, 1).ToString
                     _ToReportDate = DateSerial(lngYear - 1, 12, 31).ToString
-                Case qbReportDateMacro.qbLastYearToDate
+                Case qbReportDateMacro.LastYearToDate
                     _FromReportDate = DateSerial(lngYear - 1, 1, 1).ToString
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbNextFourWeeks
+                Case qbReportDateMacro.NextFourWeeks
                     _FromReportDate = DateAdd(DateInterval.Day, 1, Date.Now).ToString
                     _ToReportDate = DateAdd(DateInterval.WeekOfYear, 4, DateTime.Parse(_FromReportDate)).ToString
-                Case qbReportDateMacro.qbNextMonth
+                Case qbReportDateMacro.NextMonth
                     ' Clamping to day 1 after adding a month keeps month-end dates right. For
                     ' example, 31 January plus one month gives 28 or 29 February, then 1 February.
                     _FromReportDate = DateAdd(DateInterval.Month, 1, Date.Now).ToString
                     _FromReportDate = DateSerial(Microsoft.VisualBasic.DateAndTime.Year(DateTime.Parse(_FromReportDate)), Microsoft.VisualBasic.DateAndTime.Month(DateTime.Parse(_FromReportDate)), 1).ToString
                     _ToReportDate = DateAdd(DateInterval.Month, 1, DateTime.Parse(_FromReportDate)).ToString
                     _ToReportDate = DateAdd(DateInterval.Day, -1, DateTime.Parse(_ToReportDate)).ToString
-                Case qbReportDateMacro.qbNextQuarter
+                Case qbReportDateMacro.NextQuarter
                     ' This is the first month of the next quarter. October to December rolls over
                     ' to January of next year.
                     Select Case lngMonth
@@ -191,47 +191,47 @@ Partial Module Module_SDKCore
                     _FromReportDate = DateSerial(lngYear, lngQuarter, 1)
                     _ToReportDate = DateAdd(DateInterval.Month, 3, DateTime.Parse(_FromReportDate)).ToString
                     _ToReportDate = DateAdd(DateInterval.Day, -1, DateTime.Parse(_ToReportDate)).ToString
-                Case qbReportDateMacro.qbNextWeek
+                Case qbReportDateMacro.NextWeek
                     _FromReportDate = DateAdd(DateInterval.WeekOfYear, 1, Date.Now).ToString
-                    _FromReportDate = DateAdd(DateInterval.Day, (1 - Microsoft.VisualBasic.DateAndTime.Weekday(DateTime.Parse(_FromReportDate), FirstDayOfWeek.Sunday)), DateTime.Parse(_FromReportDate)).ToString
+                    _FromReportDate = DateAdd(DateInterval.Day, (1 - Microsoft.VisualBasic.DateAndTime.Weekday(DateTime.Parse(_FromReportDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday)), DateTime.Parse(_FromReportDate)).ToString
                     _ToReportDate = DateAdd(DateInterval.Day, 6, DateTime.Parse(_FromReportDate)).ToString
-                Case qbReportDateMacro.qbNextYear
+                Case qbReportDateMacro.NextYear
                     _FromReportDate = DateSerial(lngYear + 1, 1, 1).ToString
                     _ToReportDate = DateSerial(lngYear + 1, 12, 31)
-                Case qbReportDateMacro.qbThisMonth
+                Case qbReportDateMacro.ThisMonth
                     _FromReportDate = DateSerial(lngYear, lngMonth, 1).ToString
                     _ToReportDate = DateAdd(DateInterval.Month, 1, DateTime.Parse(_FromReportDate)).ToString
                     _ToReportDate = DateAdd(DateInterval.Day, -1, DateTime.Parse(_ToReportDate)).ToString
-                Case qbReportDateMacro.qbThisMonthToDate
+                Case qbReportDateMacro.ThisMonthToDate
                     _FromReportDate = DateSerial(lngYear, lngMonth, 1).ToString
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbThisQuarter
+                Case qbReportDateMacro.ThisQuarter
                     ' This is the first month of the current quarter. For example, August: Int(7 /
                     ' 3) * 3 + 1 = 7, which is July.
                     lngQuarter = Int((lngMonth - 1) / 3) * 3 + 1
                     _FromReportDate = DateSerial(lngYear, lngQuarter, 1).ToString
                     _ToReportDate = DateAdd(DateInterval.Month, 3, DateTime.Parse(_FromReportDate)).ToString
                     _ToReportDate = DateAdd(DateInterval.Day, -1, DateTime.Parse(_ToReportDate)).ToString
-                Case qbReportDateMacro.qbThisQuarterToDate
+                Case qbReportDateMacro.ThisQuarterToDate
                     lngQuarter = Int((lngMonth - 1) / 3) * 3 + 1
                     _FromReportDate = DateSerial(lngYear, lngQuarter, 1).ToString
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbThisWeek
-                    _FromReportDate = DateAdd(DateInterval.Day, (1 - Microsoft.VisualBasic.DateAndTime.Weekday(Date.Now, FirstDayOfWeek.Sunday)), Date.Now).ToString
+                Case qbReportDateMacro.ThisWeek
+                    _FromReportDate = DateAdd(DateInterval.Day, (1 - Microsoft.VisualBasic.DateAndTime.Weekday(Date.Now, Microsoft.VisualBasic.FirstDayOfWeek.Sunday)), Date.Now).ToString
                     _ToReportDate = DateAdd(DateInterval.Day, 6, DateTime.Parse(_FromReportDate)).ToString
-                Case qbReportDateMacro.qbThisWeekToDate
-                    _FromReportDate = DateAdd(DateInterval.Day, (1 - Microsoft.VisualBasic.DateAndTime.Weekday(Date.Now, FirstDayOfWeek.Sunday)), Date.Now).ToString
+                Case qbReportDateMacro.ThisWeekToDate
+                    _FromReportDate = DateAdd(DateInterval.Day, (1 - Microsoft.VisualBasic.DateAndTime.Weekday(Date.Now, Microsoft.VisualBasic.FirstDayOfWeek.Sunday)), Date.Now).ToString
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbThisYear
+                Case qbReportDateMacro.ThisYear
                     _FromReportDate = DateSerial(lngYear, 1, 1).ToString
                     _ToReportDate = DateSerial(lngYear, 12, 31).ToString
-                Case qbReportDateMacro.qbThisYearToDate
+                Case qbReportDateMacro.ThisYearToDate
                     _FromReportDate = DateSerial(lngYear, 1, 1).ToString
                     _ToReportDate = Date.Now.ToString
-                Case qbReportDateMacro.qbToday
+                Case qbReportDateMacro.Today
                     _FromReportDate = Date.Now.ToString
                     _ToReportDate = Date.Now
-                Case qbReportDateMacro.qbYesterday
+                Case qbReportDateMacro.Yesterday
                     _FromReportDate = DateAdd(DateInterval.Day, -1, Date.Now).ToString
                     _ToReportDate = _FromReportDate
             End Select

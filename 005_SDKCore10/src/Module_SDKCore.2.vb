@@ -270,7 +270,7 @@ Partial Module Module_SDKCore
                     Return GetDataForRecordsNotSyncedByTableNameAccess(_tableNameDB)
                 Case Enumerations.DatabaseType.SQLServer
                     Return GetDataForRecordsNotSyncedByTableNameSql(_tableNameDB)
-                Case Enumerations.DatabaseType.SQLServerExpress
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataForRecordsNotSyncedByTableNameSql(_tableNameDB)
                 Case Enumerations.DatabaseType.MySQL
                     Return GetDataForRecordsNotSyncedByTableNameMySql(_tableNameDB)
@@ -469,7 +469,7 @@ Partial Module Module_SDKCore
                     Return GetDataRecordsToUpdateByTableNameAccess(_tableNameDB)
                 Case Enumerations.DatabaseType.SQLServer
                     Return GetDataRecordsToUpdateByTableNameSql(_tableNameDB)
-                Case Enumerations.DatabaseType.SQLServerExpress
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataRecordsToUpdateByTableNameSql(_tableNameDB)
                 Case Enumerations.DatabaseType.MySQL
                     Return GetDataRecordsToUpdateByTableNameMySql(_tableNameDB)
@@ -654,7 +654,7 @@ Partial Module Module_SDKCore
                     Return GetRecordToRefreshByTableNameAccess(_tableNameDB)
                 Case Enumerations.DatabaseType.SQLServer
                     Return GetRecordToRefreshByTableNameSql(_tableNameDB)
-                Case Enumerations.DatabaseType.SQLServerExpress
+                Case Enumerations.DatabaseType.Azure
                     Return GetRecordToRefreshByTableNameSql(_tableNameDB)
                 Case Enumerations.DatabaseType.MySQL
                     Return GetRecordToRefreshByTableNameMySql(_tableNameDB)

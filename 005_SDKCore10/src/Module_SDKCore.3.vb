@@ -81,10 +81,10 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return SelectCountRecordsToUpdateByTableNameAccess(_tableNameDB)
-                Case DatabaseType.Mssql
+                Case DatabaseType.SQLServer
                     Return SelectCountRecordsToUpdateByTableNameSql(_tableNameDB)
-                ' SQL Server Express uses the same SqlClient path as full SQL Server.
-                Case DatabaseType.Sqlexp
+                ' Azure uses the same SqlClient path as SQL Server.
+                Case DatabaseType.Azure
                     Return SelectCountRecordsToUpdateByTableNameSql(_tableNameDB)
                 Case DatabaseType.MySql
                     Return SelectCountRecordsToUpdateByTableNameMySql(_tableNameDB)
@@ -260,9 +260,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsToMergeToQBAccess()
-                Case DatabaseType.Mssql
+                Case DatabaseType.SQLServer
                     Return GetDataRecordsToMergeToQBSql()
-                Case DatabaseType.Sqlexp
+                Case DatabaseType.Azure
                     Return GetDataRecordsToMergeToQBSql()
                 Case DatabaseType.MySql
                     Return GetDataRecordsToMergeToQBMySql()
@@ -402,9 +402,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsToAddByTableNameAccess(_tableNameDB)
-                Case DatabaseType.Mssql
+                Case DatabaseType.SQLServer
                     Return GetDataRecordsToAddByTableNameSql(_tableNameDB)
-                Case DatabaseType.Sqlexp
+                Case DatabaseType.Azure
                     Return GetDataRecordsToAddByTableNameSql(_tableNameDB)
                 Case DatabaseType.MySql
                     Return GetDataRecordsToAddByTableNameMySql(_tableNameDB)
@@ -572,9 +572,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return SelectCountRecordsToAddByTableNameAccess(_tableNameDB)
-                Case DatabaseType.Mssql
+                Case DatabaseType.SQLServer
                     Return SelectCountRecordsToAddByTableNameSql(_tableNameDB)
-                Case DatabaseType.Sqlexp
+                Case DatabaseType.Azure
                     Return SelectCountRecordsToAddByTableNameSql(_tableNameDB)
                 Case DatabaseType.MySql
                     Return SelectCountRecordsToAddByTableNameMySql(_tableNameDB)

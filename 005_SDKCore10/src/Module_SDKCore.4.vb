@@ -28,7 +28,7 @@ Partial Module Module_SDKCore
 #Region "Record By ID"
 
     ''' <summary>
-    ''' Returns the backend's own reader type boxed as Object, and SQL_CE shares the SqlClient path.
+    ''' Returns the backend's own reader type boxed as Object, and Azure shares the SqlClient path.
     ''' Callers must cast to the reader that matches gDatabaseSchema.DbType.
     ''' </summary>
     Public Function GetDataRecordsToDeleteByTableName(ByVal _tableNameDB As String) As Object
@@ -40,7 +40,7 @@ Partial Module Module_SDKCore
                     Return GetDataRecordsToDeleteByTableNameMySql(_tableNameDB)
                 Case DatabaseType.Oracle
                     Return GetDataRecordsToDeleteByTableNameOracle(_tableNameDB)
-                Case DatabaseType.SQL_Server, DatabaseType.SQL_CE
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetDataRecordsToDeleteByTableNameSql(_tableNameDB)
             End Select
             ' This is reached for any DbType without a branch. Callers get Nothing both for an
@@ -221,7 +221,7 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetTableRecordFromDatabaseByListIDAccess(_tableNameDB, _ListID)
-                Case DatabaseType.SQL_Server, DatabaseType.SQL_CE
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByListIDSql(_tableNameDB, _ListID)
                 Case DatabaseType.MySQL
                     Return GetTableRecordFromDatabaseByListIDMySql(_tableNameDB, _ListID)
@@ -380,7 +380,7 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetTableRecordFromDatabaseByFullNameAccess(_tableNameDB, _FullName)
-                Case DatabaseType.SQL_Server, DatabaseType.SQL_CE
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByFullNameSql(_tableNameDB, _FullName)
                 Case DatabaseType.MySQL
                     Return GetTableRecordFromDatabaseByFullNameMySql(_tableNameDB, _FullName)
@@ -525,7 +525,7 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetTableRecordFromDatabaseByTxnIDAccess(_tableNameDB, _TxnID)
-                Case DatabaseType.SQL_Server, DatabaseType.SQL_CE
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByTxnIDSql(_tableNameDB, _TxnID)
                 Case DatabaseType.MySQL
                     Return GetTableRecordFromDatabaseByTxnIDMySql(_tableNameDB, _TxnID)

@@ -27,17 +27,17 @@ Partial Module Module_SDKCore
     Public Function GetDataRecordsByTableName(ByVal _tableNameDB As String) As Object
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.LSAccess
+                Case Enumerations.DatabaseType.Access
                     Return GetDataRecordsByTableNameAccess(_tableNameDB)
-                ' SQL 2008 and SQL 2016 share one code path, and the same holds for every
+                ' SQL Server and Azure share one code path, and the same holds for every
                 ' dispatcher below.
-                Case Enumerations.DatabaseType.LSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     Return GetDataRecordsByTableNameSql(_tableNameDB)
-                Case Enumerations.DatabaseType.LSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataRecordsByTableNameSql(_tableNameDB)
-                Case Enumerations.DatabaseType.LSMySql
+                Case Enumerations.DatabaseType.MySQL
                     Return GetDataRecordsByTableNameMySql(_tableNameDB)
-                Case Enumerations.DatabaseType.LSOracle
+                Case Enumerations.DatabaseType.Oracle
                     Return GetDataRecordsByTableNameOracle(_tableNameDB)
                 Case Else
                     Return Nothing
@@ -185,15 +185,15 @@ Partial Module Module_SDKCore
     Public Function GetDataRecordsByTableChildName(ByVal _tableNameDB As String, ByVal _PARENT_IDKEY As String) As Object
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.LSAccess
+                Case Enumerations.DatabaseType.Access
                     Return GetDataRecordsByTableChildNameAccess(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     Return GetDataRecordsByTableChildNameSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataRecordsByTableChildNameSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSMySql
+                Case Enumerations.DatabaseType.MySQL
                     Return GetDataRecordsByTableChildNameMySql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSOracle
+                Case Enumerations.DatabaseType.Oracle
                     Return GetDataRecordsByTableChildNameOracle(_tableNameDB, _PARENT_IDKEY)
                 Case Else
                     Return Nothing
@@ -310,15 +310,15 @@ Partial Module Module_SDKCore
 
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.LSAccess
+                Case Enumerations.DatabaseType.Access
                     Return GetDataRecordsByTableChildNameGroupPARENTAccess(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     Return GetDataRecordsByTableChildNameGroupPARENTSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataRecordsByTableChildNameGroupPARENTSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSMySql
+                Case Enumerations.DatabaseType.MySQL
                     Return GetDataRecordsByTableChildNameGroupPARENTMySql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSOracle
+                Case Enumerations.DatabaseType.Oracle
                     Return GetDataRecordsByTableChildNameGroupPARENTOracle(_tableNameDB, _GroupPARENT_IDKEY)
                 Case Else
                     Return Nothing
@@ -426,15 +426,15 @@ Partial Module Module_SDKCore
     Public Function GetDataRecordsDataExtRetTable(ByVal _tableNameDB As String, ByVal _PARENT_IDKEY As String) As Object
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.LSAccess
+                Case Enumerations.DatabaseType.Access
                     Return GetDataRecordsDataExtRetTableAccess(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     Return GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSMySql
+                Case Enumerations.DatabaseType.MySQL
                     Return GetDataRecordsDataExtRetTableMySql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSOracle
+                Case Enumerations.DatabaseType.Oracle
                     Return GetDataRecordsDataExtRetTableOracle(_tableNameDB, _PARENT_IDKEY)
                 Case Else
                     Return Nothing
@@ -550,15 +550,15 @@ Partial Module Module_SDKCore
 
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.LSAccess
+                Case Enumerations.DatabaseType.Access
                     Return GetDataRecordsByTableGroupPARENTNameAccess(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     Return GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSMySql
+                Case Enumerations.DatabaseType.MySQL
                     Return GetDataRecordsByTableGroupPARENTNameMySql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case Enumerations.DatabaseType.LSOracle
+                Case Enumerations.DatabaseType.Oracle
                     Return GetDataRecordsByTableGroupPARENTNameOracle(_tableNameDB, _GroupPARENT_IDKEY)
                 Case Else
                     Return Nothing

@@ -116,7 +116,7 @@ Partial Module Module_SDKCore
                     DataExtDefPopulateAccess(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
                 Case DatabaseType.SQLServer
                     DataExtDefPopulateSql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
-                Case DatabaseType.SQLAzure
+                Case DatabaseType.Azure
                     DataExtDefPopulateSql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
                 Case DatabaseType.MySql
                     DataExtDefPopulateMySql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
@@ -361,7 +361,7 @@ Partial Module Module_SDKCore
                 If gTask.DateMacro <> qbDateMacro.All Then
                     ' AccountTransaction takes a different date name from the other transaction
                     ' tables.
-                    If gTable.TableNameEnumValue = qbTableName.AccountTransaction Then
+                    If gTable.TableNameEnumValue = qbTableName.Transaction Then
                         _reportDateName = "Transaction"
                     Else
                         _reportDateName = "Txn"
@@ -369,7 +369,7 @@ Partial Module Module_SDKCore
                     ' Zero selects the explicit FromDate/ToDate range. Any other macro is sent by
                     ' itself with empty dates.
                     If gTask.DateMacro = 0 Then
-                        gXmlBuilder.AddDateFilter(_reportDateName, gTask.FromDate, gTask.ToDate, qbDateMacro.None)
+                        gXmlBuilder.AddDateFilter(_reportDateName, gTask.FromDate, gTask.ToDate, qbDateMacro.Custom)
                     Else
                         gXmlBuilder.AddDateFilter(_reportDateName, "", "", gTask.DateMacro)
                     End If
@@ -440,14 +440,14 @@ Partial Module Module_SDKCore
             If gTable.IsTxn Then
                 ' Transaction tables filter on modification time here, not on transaction date.
                 If gLatestDatetimeFound Then
-                    If gTable.TableNameEnumValue = qbTableName.AccountTransaction Then
+                    If gTable.TableNameEnumValue = qbTableName.Transaction Then
                         _reportDateName = "TransactionModified"
                     Else
                         _reportDateName = "Modified"
                     End If
                     ' DateTime.Parse throws if gLatestDatetime cannot be parsed. The catch below
                     ' then clears gResponse and no count is read.
-                    gXmlBuilder.AddDateFilter(_reportDateName, gXmlBuilder.QBFormatDateTime(DateTime.Parse((GlobalVariable.gLatestDatetime))), gXmlBuilder.QBFormatDateTime(DateTime.Now), qbDateMacro.None)
+                    gXmlBuilder.AddDateFilter(_reportDateName, gXmlBuilder.QBFormatDateTime(DateTime.Parse((GlobalVariable.gLatestDatetime))), gXmlBuilder.QBFormatDateTime(DateTime.Now), qbDateMacro.Custom)
                 End If
             Else
                 If gTable.TableNameEnumValue <> qbTableName.ARRefundCreditCard And

@@ -61,7 +61,7 @@ Partial Module Module_SDKCore
                     If gTable.HasLineItems Then gXmlBuilder.CreateElement("IncludeLineItems", "1")
                     If gTable.HasLinkedTxns Then gXmlBuilder.CreateElement("IncludeLinkedTxns", "1")
                 End If
-            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.DataExtDef And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate Then
+            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.CustomFieldDefinitions And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate Then
                 gXmlBuilder.CreateElement("ActiveStatus", "All")
                 ' Currency gets ActiveStatus but never a modified-date range here.
                 If Not gTable.TableNameEnumValue = Enumerations.qbTableName.Currency Then
@@ -146,7 +146,7 @@ Partial Module Module_SDKCore
                     If gTable.HasLineItems Then gXmlBuilder.CreateElement("IncludeLineItems", "1")
                     If gTable.HasLinkedTxns Then gXmlBuilder.CreateElement("IncludeLinkedTxns", "1")
                 End If
-            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.DataExtDef And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate Then
+            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.CustomFieldDefinitions And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate Then
                 gXmlBuilder.CreateElement("ActiveStatus", "All")
                 ' Unlike GetRecordAndDataStart, Currency is not excluded from the modified-date
                 ' range here.
@@ -444,7 +444,7 @@ Partial Module Module_SDKCore
                 Else
                     gXmlBuilder.AddDateFilter("Modified", gXmlBuilder.QBFormatDateTime(CStr(DateTime.Parse(CStr(GlobalVariable.gLatestDatetime)))), gXmlBuilder.QBFormatDateTime(CStr(DateTime.Now)), Enumerations.qbDateMacro.Custom)
                 End If
-            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.DataExtDef And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate And Not gTable.TableNameEnumValue = Enumerations.qbTableName.TxnDeleted And Not gTable.TableNameEnumValue = Enumerations.qbTableName.ListDeleted Then
+            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.CustomFieldDefinitions And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate And Not gTable.TableNameEnumValue = Enumerations.qbTableName.TxnDeleted And Not gTable.TableNameEnumValue = Enumerations.qbTableName.ListDeleted Then
                 gXmlBuilder.CreateElement("ActiveStatus", "All")
                 ' List tables omit FromModifiedDate when no latest date is set, so the query
                 ' covers everything modified up to now.
@@ -487,7 +487,7 @@ Partial Module Module_SDKCore
                         gXmlBuilder.AddDateFilter(dateFilterName, "", "", gTask.DateMacro)
                     End If
                 End If
-            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.DataExtDef And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate And Not gTable.TableNameEnumValue = Enumerations.qbTableName.TxnDeleted And Not gTable.TableNameEnumValue = Enumerations.qbTableName.ListDeleted And Not gTable.TableNameEnumValue = Enumerations.qbTableName.SpecialAccount And Not gTable.TableNameEnumValue = Enumerations.qbTableName.SpecialItem Then
+            ElseIf Not gTable.TableNameEnumValue = Enumerations.qbTableName.Company And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Host And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Preferences And Not gTable.TableNameEnumValue = Enumerations.qbTableName.Template And Not gTable.TableNameEnumValue = Enumerations.qbTableName.CustomFieldDefinitions And Not gTable.TableNameEnumValue = Enumerations.qbTableName.BillingRate And Not gTable.TableNameEnumValue = Enumerations.qbTableName.TxnDeleted And Not gTable.TableNameEnumValue = Enumerations.qbTableName.ListDeleted And Not gTable.TableNameEnumValue = Enumerations.qbTableName.SpecialAccount And Not gTable.TableNameEnumValue = Enumerations.qbTableName.SpecialItem Then
                 gXmlBuilder.CreateElement("ActiveStatus", "All")
                 If Not gTable.TableNameEnumValue = Enumerations.qbTableName.Currency Then
                     If gTask.DateMacro = Enumerations.qbDateMacro.Custom Then

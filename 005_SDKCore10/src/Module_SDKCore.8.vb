@@ -40,7 +40,7 @@ Partial Module Module_SDKCore
                 If gTask.DateMacro <> 1 Then    'only 1 option for testing: "AllDatesAsMacro"
                     ' Only tnTransaction uses the "Transaction" prefix for its date filter tag;
                     ' every other transaction table uses "Txn".
-                    If gTable.TableNameEnumValue = qbTableName.tnTransaction Then _xmlTag = "Transaction" Else _xmlTag = "Txn"
+                    If gTable.TableNameEnumValue = qbTableName.Transaction Then _xmlTag = "Transaction" Else _xmlTag = "Txn"
                     If gTask.DateMacro = 0 Then 'Using custom Dates
                         gXmlBuilder.AddDateFilter(_xmlTag, gTask.FromDate, gTask.ToDate, 0)
                     Else 'Using a DateMacro
@@ -67,21 +67,21 @@ Partial Module Module_SDKCore
                 ' These list tables get neither ActiveStatus nor a modified-date filter, so every
                 ' record is returned. Customer is listed here but still gets IncludeListMetaData
                 ' further down.
-                If Not (gTable.TableNameEnumValue = qbTableName.tnAccount) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnTemplate) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnEmployee) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemDiscount) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemFixedAsset) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemGroup) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemInventoryAssembly) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemNonInventory) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemOtherCharge) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnCustomer) Then
+                If Not (gTable.TableNameEnumValue = qbTableName.Account) And
+                Not (gTable.TableNameEnumValue = qbTableName.Template) And
+                Not (gTable.TableNameEnumValue = qbTableName.Employee) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemDiscount) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemFixedAsset) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemGroup) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemInventoryAssembly) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemNonInventory) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemOtherCharge) And
+                Not (gTable.TableNameEnumValue = qbTableName.Customer) Then
 
                     gXmlBuilder.CreateElement("ActiveStatus", "All")
 
                     'Timestamp Criteria
-                    If Not gTable.TableNameEnumValue = qbTableName.tnPriceLevel Then
+                    If Not gTable.TableNameEnumValue = qbTableName.PriceLevel Then
                         'Use custom time filter
                         If gTask.DateMacro = 0 Then
                             'Filter Records by Timestamp
@@ -107,7 +107,7 @@ Partial Module Module_SDKCore
 
             ' Customer queries ask for list metadata with IncludeMaxCapacity inside it, in place
             ' of ActiveStatus and date filters.
-            If gTable.TableNameEnumValue = qbTableName.tnCustomer Then
+            If gTable.TableNameEnumValue = qbTableName.Customer Then
                 gXmlBuilder.OpenAggregateOnly("IncludeListMetaData", "", "", "")
                 gXmlBuilder.CreateElement("IncludeMaxCapacity", "1")
                 gXmlBuilder.EndAggregate("IncludeListMetaData")
@@ -159,7 +159,7 @@ Partial Module Module_SDKCore
                 'Use a date filter for Transactions
                 If gTask.DateMacro <> 1 Then    'only 1 option for testing: "AllDatesAsMacro"
                     ' This uses the same tag prefix rule as SendRequestToQB.
-                    If gTable.TableNameEnumValue = qbTableName.tnTransaction Then _xmlTag = "Transaction" Else _xmlTag = "Txn"
+                    If gTable.TableNameEnumValue = qbTableName.Transaction Then _xmlTag = "Transaction" Else _xmlTag = "Txn"
 
                     'Add date filter with the specified _FromDate and _ToDate 
                     gXmlBuilder.AddDateFilter(_xmlTag, _FromDate, _ToDate, 0)
@@ -180,20 +180,20 @@ Partial Module Module_SDKCore
                 End If
 
             Else    'not a Transaction . . .
-                If Not (gTable.TableNameEnumValue = qbTableName.tnAccount) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnTemplate) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnEmployee) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemDiscount) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemFixedAsset) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemGroup) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemInventoryAssembly) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemNonInventory) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnItemOtherCharge) And
-                Not (gTable.TableNameEnumValue = qbTableName.tnCustomer) Then
+                If Not (gTable.TableNameEnumValue = qbTableName.Account) And
+                Not (gTable.TableNameEnumValue = qbTableName.Template) And
+                Not (gTable.TableNameEnumValue = qbTableName.Employee) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemDiscount) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemFixedAsset) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemGroup) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemInventoryAssembly) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemNonInventory) And
+                Not (gTable.TableNameEnumValue = qbTableName.ItemOtherCharge) And
+                Not (gTable.TableNameEnumValue = qbTableName.Customer) Then
                     gXmlBuilder.CreateElement("ActiveStatus", "All")
 
                     'Timestamp Criteria
-                    If Not gTable.TableNameEnumValue = qbTableName.tnPriceLevel Then
+                    If Not gTable.TableNameEnumValue = qbTableName.PriceLevel Then
                         'Filter Records by Timestamp
                         If _FromDate <> "" And _FromDate <> "0001-01-01 00:00:00" Then 'leave this blank if the record has never been modified
                             gXmlBuilder.CreateElement("FromModifiedDate", _FromDate)
@@ -213,7 +213,7 @@ Partial Module Module_SDKCore
                 gXmlBuilder.CreateElement("OwnerID", "0")
             End If
 
-            If gTable.TableNameEnumValue = qbTableName.tnCustomer Then
+            If gTable.TableNameEnumValue = qbTableName.Customer Then
                 gXmlBuilder.OpenAggregateOnly("IncludeListMetaData", "", "", "")
                 gXmlBuilder.CreateElement("IncludeMaxCapacity", "1")
                 gXmlBuilder.EndAggregate("IncludeListMetaData")

@@ -85,7 +85,7 @@ Partial Module Module_SDKCore
         End Try
     End Sub
     ''' <summary>
-    ''' Dispatches on the configured database type. MSSQL2005 and MSSQL2008 share the same routine.
+    ''' Dispatches on the configured database type. Azure and SQLServer share the same routine.
     ''' Any other DbType value falls through and deletes nothing, without an error.
     ''' </summary>
     Public Sub DeleteDataExtDefRecordFromDB(_tableNameDB As String, _DataExtID As String)
@@ -93,9 +93,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     DeleteDataExtDefRecordFromDBAccess(_tableNameDB, _DataExtID)
-                Case Enumerations.DatabaseType.MSSQL2005
+                Case Enumerations.DatabaseType.Azure
                     DeleteDataExtDefRecordFromDBSql(_tableNameDB, _DataExtID)
-                Case Enumerations.DatabaseType.MSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteDataExtDefRecordFromDBSql(_tableNameDB, _DataExtID)
                 Case Enumerations.DatabaseType.MySQL
                     DeleteDataExtDefRecordFromDBMySql(_tableNameDB, _DataExtID)
@@ -214,9 +214,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     DeleteListRecordFromDBAccess(_tableNameDB, _ListID, _RecordDeleted)
-                Case Enumerations.DatabaseType.MSSQL2005
+                Case Enumerations.DatabaseType.Azure
                     DeleteListRecordFromDBSql(_tableNameDB, _ListID, _RecordDeleted)
-                Case Enumerations.DatabaseType.MSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteListRecordFromDBSql(_tableNameDB, _ListID, _RecordDeleted)
                 Case Enumerations.DatabaseType.MySQL
                     DeleteListRecordFromDBMySql(_tableNameDB, _ListID, _RecordDeleted)
@@ -334,9 +334,9 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     SendTxnDeletedRecordsToDatabaseAccess(_TxnDeletedRet)
-                Case Enumerations.DatabaseType.MSSQL2005
+                Case Enumerations.DatabaseType.Azure
                     SendTxnDeletedRecordsToDatabaseSql(_TxnDeletedRet)
-                Case Enumerations.DatabaseType.MSSQL2008
+                Case Enumerations.DatabaseType.SQLServer
                     SendTxnDeletedRecordsToDatabaseSql(_TxnDeletedRet)
                 Case Enumerations.DatabaseType.MySQL
                     SendTxnDeletedRecordsToDatabaseMySQL(_TxnDeletedRet)

@@ -604,11 +604,11 @@ Partial Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     PopulateErrorTablesAccess()
-                Case DatabaseType.SqlServer2000
+                Case DatabaseType.Azure
                     PopulateErrorTablesSqlServer()
                 Case DatabaseType.SqlServer
                     PopulateErrorTablesSqlServer()
-                Case DatabaseType.MySqlServer
+                Case DatabaseType.MySQL
                     PopulateErrorTablesMySQLServer()
                 Case DatabaseType.Oracle
                     PopulateErrorTablesOracle()

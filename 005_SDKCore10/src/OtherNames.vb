@@ -15,7 +15,7 @@ Public Class OtherNames
     ''' </summary>
     Public Const TableNameQB As String = "OtherName"
     Public Const TableNameDB As String = "othername"
-    Public Const EnumTableName As qbTableName = qbTableName.tOtherName
+    Public Const EnumTableName As qbTableName = qbTableName.OtherName
 
     ''' <summary>
     ''' Capability flags for this table; every operation is allowed.
@@ -875,14 +875,14 @@ RetryOtherNameMod:
     ' SendResponseToDatabase Used when updating to QuickBooks
     Private Sub SendResponseToDatabase()
         Try
-            ' Dispatches by backend. SQLServerLight shares the SQL Server path, and any other type
+            ' Dispatches by backend. Azure shares the SQL Server path, and any other type
             ' writes nothing. Each routine writes the records in otherNameList.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess : AccessPopulate()
+                Case DatabaseType.Access : AccessPopulate()
                 Case DatabaseType.SQLServer : SQLServerPopulate()
-                Case DatabaseType.SQLServerLight : SQLServerPopulate()
+                Case DatabaseType.Azure : SQLServerPopulate()
                 Case DatabaseType.Mysql : MySQLServerPopulate()
-                Case DatabaseType.OracleODP : OraclePopulate()
+                Case DatabaseType.Oracle : OraclePopulate()
             End Select
 
         Catch ex As Exception

@@ -723,13 +723,13 @@ Public Class PaymentMethods
     'Sends the Response to the Database. This code is the code that populates it's respective table on your database
     Private Sub SendResponseToDatabase()
         Try
-            ' SqlServer and SqlServerNew share one path. Any other DbType writes nothing.
+            ' SQLServer and Azure share one path. Any other DbType writes nothing.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
                 Case DatabaseType.SqlServer
                     SQLServerPopulate()
-                Case DatabaseType.SqlServerNew
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()

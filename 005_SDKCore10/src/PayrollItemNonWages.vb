@@ -276,14 +276,14 @@ Public Class PayrollItemNonWages
 	''' </summary>
 	Private Sub SendResponseToDatabase()
 		Try
-			' MSSQL11 and MSSQL12 share one writer. Any other DbType writes nothing and raises no
+			' SQLServer and Azure share one writer. Any other DbType writes nothing and raises no
 			' error.
 			Select Case (gDatabaseSchema.DbType)
 				Case DatabaseType.ACCESS
 					AccessPopulate()
-				Case DatabaseType.MSSQL11
+				Case DatabaseType.SQLServer
 					SQLServerPopulate()
-				Case DatabaseType.MSSQL12
+				Case DatabaseType.Azure
 					SQLServerPopulate()
 				Case DatabaseType.MySQL
 					MySQLServerPopulate()

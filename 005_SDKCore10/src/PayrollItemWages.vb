@@ -20,7 +20,7 @@ Public Class PayrollItemWages
     Public payrollItemWageListToUpd As New List(Of PayrollItemWage)
     Public Const TableNameQB As String = "PayrollItemWage"
     Public Const TableNameDB As String = "payrollitemwage"
-    Public Const EnumTableName As qbTableName = qbTableName.enumPayrollItemWages
+    Public Const EnumTableName As qbTableName = qbTableName.PayrollItemWage
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = False
     Public Const DeleteAllows As Boolean = True
@@ -531,7 +531,7 @@ Public Class PayrollItemWages
         End Try
     End Sub
     ''' <summary>
-    ''' Picks the writer by database type, and both SQL Server types use the SqlClient writer. An
+    ''' Picks the writer by database type, and SQL Server and Azure use the SqlClient writer. An
     ''' unknown type writes nothing and logs nothing. Exceptions leaving a writer are only logged
     ''' here and are not passed to NewError.
     ''' </summary>
@@ -540,13 +540,13 @@ Public Class PayrollItemWages
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.SQLServerOLEDB
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLServerNET
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQLServerNET
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case DatabaseType.OracleNET
+                Case DatabaseType.Oracle
                     OraclePopulate()
                 Case Else
             End Select

@@ -666,7 +666,7 @@ RedoIfError:
     End Sub
 
     ''' <summary>
-    ''' SQLExpress and SQLServer share one writer; any other DbType writes nothing. Exceptions are
+    ''' Azure and SQLServer share one writer; any other DbType writes nothing. Exceptions are
     ''' only logged here, so callers cannot see a failure.
     ''' </summary>
     Private Sub SendResponseToDatabase()
@@ -676,7 +676,7 @@ RedoIfError:
 
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SQLExpress
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()

@@ -86,14 +86,14 @@ Public Class PurchaseOrderLineGroupRet
                         Desc = dr("Desc")
                     End If
 
-                Case DatabaseType.MSSql
+                Case DatabaseType.SQLServer
                     'automatic check for null values
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
                         Desc = dr("Desc")
                     End If
-                Case DatabaseType.SQLite
+                Case DatabaseType.Azure
                     'automatic check for null values
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""

@@ -225,7 +225,7 @@ Public Class PurchaseOrderLineRet
                     Else
                         Desc = CType(dr.Item("Desc"), String)
                     End If
-                Case DatabaseType.PgSql
+                Case DatabaseType.PostgreSQL
                     If IsDBNull(dr.Item("Desc")) Then
                         Desc = ""
                     Else
@@ -517,7 +517,7 @@ Public Class PurchaseOrderLineRet
             ' This default lets Quantity and Rate be written when no ItemRef is given or
             ' CheckItemType returns another type. Only a qbTable_BASE_Aggregate result suppresses
             ' them.
-            Dim qbt As qbTableName = qbTableName.qbTable_PurchaseOrderLineRet
+            Dim qbt As qbTableName = qbTableName.None
 
             ' The line is written into the shared gXmlBuilder rather than a new document. The
             ' caller is expected to have opened the enclosing aggregate and to close it
@@ -545,7 +545,7 @@ Public Class PurchaseOrderLineRet
             If Desc <> "" Then tx.CreateElement("Desc", Desc)
             ' Quantity and Rate are left out when the item resolves to qbTable_BASE_Aggregate; all
             ' other fields are written regardless of item type.
-            If qbt <> qbTableName.qbTable_BASE_Aggregate Then
+            If qbt <> qbTableName.ItemSalesTax Then
                 If Quantity <> "" Then
                     ' Quantity must parse with Decimal.Parse under the current culture. Otherwise
                     ' the catch below runs and nothing after this point is written, including the
@@ -554,7 +554,7 @@ Public Class PurchaseOrderLineRet
                 End If
             End If
             If UnitOfMeasure <> "" Then tx.CreateElement("UnitOfMeasure", UnitOfMeasure)
-            If qbt <> qbTableName.qbTable_BASE_Aggregate Then
+            If qbt <> qbTableName.ItemSalesTax Then
                 If Rate <> "" Then
                     ' Rate is formatted with QBFormatPrice, while Quantity uses QBFormatDecimal
                     ' and Amount uses QBFormatDecimalTotal. Each element keeps its own formatter.
@@ -668,7 +668,7 @@ Public Class PurchaseOrderLineRet
     ''' </seealso>
     Public Sub BuildXml_ModRq()
         Try
-            Dim qbt As qbTableName = qbTableName.qbTable_PurchaseOrderLineRet
+            Dim qbt As qbTableName = qbTableName.None
             Dim tx As XMLBLDR = gXmlBuilder
 
             tx.OpenAggregateOnly("PurchaseOrderLineMod", "", "", "")
@@ -693,13 +693,13 @@ Public Class PurchaseOrderLineRet
             End If
             If ManufacturerPartNumber <> "" Then tx.CreateElement("ManufacturerPartNumber", ManufacturerPartNumber)
             If Desc <> "" Then tx.CreateElement("Desc", Desc)
-            If qbt <> qbTableName.qbTable_BASE_Aggregate Then
+            If qbt <> qbTableName.ItemSalesTax Then
                 If Quantity <> "" Then
                     tx.CreateElement("Quantity", tx.QBFormatDecimal(Decimal.Parse(Quantity)))
                 End If
             End If
             If UnitOfMeasure <> "" Then tx.CreateElement("UnitOfMeasure", UnitOfMeasure)
-            If qbt <> qbTableName.qbTable_BASE_Aggregate Then
+            If qbt <> qbTableName.ItemSalesTax Then
                 If Rate <> "" Then
                     tx.CreateElement("Rate", tx.QBFormatPrice(Decimal.Parse(Rate)))
                 End If

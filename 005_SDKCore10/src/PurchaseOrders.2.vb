@@ -49,7 +49,7 @@ Partial Public Class PurchaseOrders
             '(gGetIteratorCount is the amount of records to return per request. This is set in Initialize)
             ' (gIteratorID is set only on a call with Iterator = continue. Returned from
             ' rsXML. The request XMl is stored for print purposes
-            GetRecordAndDataStart(TableNameQB, qbTableName.PurchaseOrder_, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.PurchaseOrder, True, "")
             ' The True flag and empty ID start a new iterator. Later calls pass False and
             ' gIteratorID to continue it.
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -152,7 +152,7 @@ Partial Public Class PurchaseOrders
                 '(gGetIteratorCount is the amount of records to return per request. This is set in Initialize)
                 ' (gIteratorID is set only on a call with Iterator = continue. Returned from
                 ' rsXML. The request XMl is stored for print purposes
-                GetRecordAndDataStart(TableNameQB, qbTableName.PurchaseOrder_, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.PurchaseOrder, False, gIteratorID)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 'This is an example of allowing for Cancel during long procedures to give ui control to user
                 'This method is a good place to put it, because a request/response has been sent/received
@@ -241,7 +241,7 @@ Partial Public Class PurchaseOrders
             '-----------------------------------------------------------------------------------------------------------------------
             'This method builds the Request XML, then Send it to QB, and receives the Response (abstract method). 
             ' The request XMl is stored for print purposes
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.PurchaseOrder_)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.PurchaseOrder)
             ' An empty gResponse means no reply was received. gStatusMessage then holds the
             ' reason, which is logged.
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -374,7 +374,7 @@ Partial Public Class PurchaseOrders
             ' from QuickBooks
             ' The TxnID's are added to PurchaseOrder.TxnDeletedRetList
             '*************************************************************************************************************
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.PurchaseOrder_)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.PurchaseOrder)
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then
                 'Response successfully retrieved, so we parse the TxnDeletedRet List

@@ -486,13 +486,13 @@ Partial Public Class PurchaseOrders
     Public Sub SendResponseToDatabase(_purchaseOrderList As List(Of PurchaseOrder))
         Try
 
-            ' SQL and SQLNCLI share the SQL Server writer; any other DbType writes nothing.
+            ' SQLServer and Azure share the SQL Server writer; any other DbType writes nothing.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_purchaseOrderList)
-                Case Enumerations.DatabaseType.SQL
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_purchaseOrderList)
-                Case Enumerations.DatabaseType.SQLNCLI
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_purchaseOrderList)
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_purchaseOrderList)

@@ -45,9 +45,9 @@ Public Class QBConnection
             gmyRqPro.OpenConnection("", AppName)
 
             If _CompanyPath = "" Then
-                gTicket = gmyRqPro.BeginSession("", QBFileMode.qbFileOpenDoNotCare)
+                gTicket = gmyRqPro.BeginSession("", QBXMLRP2Lib.QBFileMode.qbFileOpenDoNotCare)
             Else
-                gTicket = gmyRqPro.BeginSession(_CompanyPath, QBFileMode.qbFileOpenDoNotCare)
+                gTicket = gmyRqPro.BeginSession(_CompanyPath, QBXMLRP2Lib.QBFileMode.qbFileOpenDoNotCare)
             End If
 
             glog.LogEntry(gInfo, "Connected", gMyName, False)

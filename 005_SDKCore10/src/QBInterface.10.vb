@@ -238,7 +238,7 @@ Partial Public Class QBInterface
                             ' clears gAppendData before the table runs. gTask is shared by every
                             ' table in the loop, so once NoDateFilter is set it stays set for all
                             ' later tables too.
-                            gTask.DateMacro = qbDateMacro.NoDateFilter
+                            gTask.DateMacro = qbDateMacro.All
                             gLatestDatetimeFound = True
                             gAppendData = ""
                         End If
@@ -1094,7 +1094,7 @@ Partial Public Class QBInterface
                             ' modified date was found, not gTask.Operation. It is Update when a
                             ' date was found and Populate when it was not.
                             If gLatestDatetimeFound Then
-                                s_qbInterface_tskOperation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Update)
+                                s_qbInterface_tskOperation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.UpdateQuickBooks)
                             Else
                                 s_qbInterface_tskOperation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Populate)
                             End If

@@ -16,7 +16,7 @@ Partial Public Class QBInterface
             Dim refreshInvoiceTxnIDList As New List(Of String)
 
             'For bi-directional
-            For Each _receivePayment In gReceivePaymentListLinkedToInvoice
+            For Each _receivePayment As ReceivePayment In gReceivePaymentListLinkedToInvoice
                 ' Only entries applied to an "Invoice" are collected. Other TxnType values are
                 ' ignored.
                 For Each _appliedToTxnRet In _receivePayment.appliedToTxnRetList
@@ -36,7 +36,7 @@ Partial Public Class QBInterface
             Dim refreshSalesOrderTxnIDList As New List(Of String)
             Dim refreshBillTxnIDList As New List(Of String)
 
-            For Each _invoice In gInvoiceListLinkedToSalesOrder
+            For Each _invoice As Invoice In gInvoiceListLinkedToSalesOrder
                 For Each _linkedTxn In _invoice.linkedTxnList
                     ' A link of type "Invoice" adds its PARENT_IDKEY to the sales order refresh,
                     ' and a link of type "Bill" adds it to the bill refresh. Other types are
@@ -550,7 +550,7 @@ Partial Public Class QBInterface
     End Function
 
     ''' <summary>
-    ''' SQL_onpremises goes through the same SqlClient lookup as SQL_azure. An unlisted DbType, an
+    ''' SQLServer goes through the same SqlClient lookup as Azure. An unlisted DbType, an
     ''' error, or no history row all return Nothing (DateTime.MinValue), so callers cannot tell
     ''' these cases apart.
     ''' </summary>
@@ -560,9 +560,9 @@ Partial Public Class QBInterface
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     latestdateModified = GetLatestDateModifiedTableAccess(_tableName)
-                Case DatabaseType.SQL_azure
+                Case DatabaseType.Azure
                     latestdateModified = GetLatestDateModifiedTableSql_Azure(_tableName)
-                Case DatabaseType.SQL_onpremises
+                Case DatabaseType.SQLServer
                     latestdateModified = GetLatestDateModifiedTableSql_Azure(_tableName)
                 Case DatabaseType.MySQL
                     latestdateModified = GetLatestDateModifiedTableMySQL(_tableName)

@@ -357,11 +357,11 @@ Partial Public Class QBInterface
             ' Each routine catches and logs its own errors, so this catch only sees failures in
             ' the dispatch itself.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     UpdateHistoryTableAccess(_tableName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime)
                 Case DatabaseType.SQLServer
                     UpdateHistoryTableSql_Azure(_tableName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime)
-                Case DatabaseType.SqlServerAzure
+                Case DatabaseType.Azure
                     UpdateHistoryTableSql_Azure(_tableName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime)
                 Case DatabaseType.MySQL
                     UpdateHistoryTableMySQL(_tableName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime)
@@ -496,7 +496,7 @@ Partial Public Class QBInterface
             ' Only the listed DbType values run a query. Any other value returns the empty
             ' DataTable.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     dataReaderAccess = Nothing
                     commandAccess = New OleDb.OleDbCommand(sSqlStmt, oConnAccess)
                     dataReaderAccess = commandAccess.ExecuteReader()
@@ -508,7 +508,7 @@ Partial Public Class QBInterface
                     commandSQL = New System.Data.SqlClient.SqlCommand(sSqlStmt, oConnSQL)
                     dataReaderSql = commandSQL.ExecuteReader()
                     sourceTable.Load(dataReaderSql)
-                Case DatabaseType.SqlServerAzure
+                Case DatabaseType.Azure
                     dataReaderSql = Nothing
                     commandSQL = New System.Data.SqlClient.SqlCommand(sSqlStmt, oConnSQL)
                     dataReaderSql = commandSQL.ExecuteReader()

@@ -33,17 +33,17 @@ Partial Public Class QBInterface
             gConnectionString = gDatabaseSchema.ConnectionString()
           End If
 
-        Case DatabaseType.SqlServer_1 'Sql Server
+        Case DatabaseType.SQLServer 'Sql Server
           If oConnSQL.State = ConnectionState.Closed Then
-            ' SqlServer_1 gets the database name appended to the connection string, while
-            ' SqlServer_2 below uses the stored string as is; gConnectionString keeps the string
+            ' SQLServer gets the database name appended to the connection string, while
+            ' Azure below uses the stored string as is; gConnectionString keeps the string
             ' without the appended name in both cases.
             oConnSQL = New SqlConnection(gDatabaseSchema.ConnectionString() + ";database=" + gDatabaseSchema.DbName)
             oConnSQL.Open()
             gConnectionString = gDatabaseSchema.ConnectionString()
           End If
 
-        Case DatabaseType.SqlServer_2 'Sql Server
+        Case DatabaseType.Azure 'Sql Server
           If oConnSQL.State = ConnectionState.Closed Then
             oConnSQL = New SqlConnection(gDatabaseSchema.ConnectionString())
             oConnSQL.Open()
@@ -80,10 +80,10 @@ Partial Public Class QBInterface
         Case DatabaseType.Access 'Access
           oConnAccess.Close()
 
-        Case DatabaseType.SqlServer_1 'SqlServer
+        Case DatabaseType.SQLServer 'SqlServer
           oConnSQL.Close()
 
-        Case DatabaseType.SqlServer_2 'SqlServer
+        Case DatabaseType.Azure 'SqlServer
           oConnSQL.Close()
 
         Case DatabaseType.MySql 'MySql
@@ -120,10 +120,10 @@ Partial Public Class QBInterface
         Case DatabaseType.Access 'Access
           GetAddUpdateDeleteRecordCountAccess(_Tables)
 
-        Case DatabaseType.SqlServer_1 'Sql Server
+        Case DatabaseType.SQLServer 'Sql Server
           GetAddUpdateDeleteRecordCountSql(_Tables)
 
-        Case DatabaseType.SqlServer_2 'Sql Server
+        Case DatabaseType.Azure 'Sql Server
           GetAddUpdateDeleteRecordCountSql(_Tables)
 
         Case DatabaseType.MySql 'MySql

@@ -383,7 +383,7 @@ Partial Public Class QBInterface
                     ' the second. ForceUpdateToQuickBooks in the config chooses the forced routine
                     ' for both.
                     Select Case gTask.Operation
-                        Case TaskOperation.UpdateAddToQuickBooks 'Update Add to QuickBooks
+                        Case TaskOperation.RefreshDatabaseAndUpdateQuickBooks 'Update Add to QuickBooks
                             gRefreshDatabase = True
 
                             If gForceUpdateToQuickBooks = True Then
@@ -393,9 +393,9 @@ Partial Public Class QBInterface
                                 Call UpdateQuickBooks(_taskName, _AccessCode)
                             End If
 
-                        Case TaskOperation.PopulateDatabase    'Populate Database
+                        Case TaskOperation.Populate    'Populate Database
                             Call Populate(_taskName, _AccessCode)
-                        Case TaskOperation.RefreshDatabase    'Refresh Database
+                        Case TaskOperation.Refresh    'Refresh Database
                             gRefreshDatabase = True
                             Call RefreshDatabaseFromQB(_taskName, _AccessCode)
                         Case TaskOperation.PopulateReport

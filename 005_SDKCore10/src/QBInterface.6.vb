@@ -83,7 +83,7 @@ Partial Public Class QBInterface
                     ' Writes an opening history row with zero counts and no result text. The row
                     ' for the same task name is rewritten with gRecordSent and the end time once
                     ' Populate succeeds.
-                    UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.OperationType).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, "", gTaskStartTime.ToString, "", gTaskStartTime.ToString)
+                    UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, "", gTaskStartTime.ToString, "", gTaskStartTime.ToString)
 
                     gTaskOperationResponse = gReportToRun.Populate
                     gTaskEndTime = Date.Now
@@ -110,7 +110,7 @@ Partial Public Class QBInterface
                                 OKText = "Completed"
                             End If
 
-                            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.OperationType).GetEnumDescriptionByCode(gTask.Operation), gRecordSent, 0, 0, OKText, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
+                            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRecordSent, 0, 0, OKText, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
 
                             SendEmailNotification(True, False, "", gTaskReportList)
 

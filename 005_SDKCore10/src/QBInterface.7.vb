@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Threading
 
 Imports Enumerations
-Imports Interop.QBXMLRP2
+'Imports Interop.QBXMLRP2
 Imports MySql.Data.MySqlClient
 Imports Oracle.ManagedDataAccess.Client
 
@@ -102,7 +102,7 @@ Partial Public Class QBInterface
             Dim rowsDeleted As Integer = 0
 
             'Update the task execution history table. That is we are marking the start of the task. Nothing has been processed yet.
-            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.Operation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, "", gTaskStartTime.ToString, "", gTaskStartTime.ToString)
+            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, "", gTaskStartTime.ToString, "", gTaskStartTime.ToString)
 
             'Process each table
             For Each TableName As String In gTask.Tables
@@ -349,9 +349,9 @@ Partial Public Class QBInterface
                             strSDKTableName = "currencies"
                         End If
                         'Update history table
-                        UpdateHistoryTable(strSDKTableName, gEnum.GetQBEnumByEnumType(EnumType.Operation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted, strTemp, gTableStartTime.ToString, gTableEndTime.ToString)
+                        UpdateHistoryTable(strSDKTableName, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted, strTemp, gTableStartTime.ToString, gTableEndTime.ToString)
                         'Indicate the table that has run with success and any rows added, updated or deleted
-                        RaiseEvent TableCompleted(strSDKTableName, gEnum.GetQBEnumByEnumType(EnumType.Operation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted)
+                        RaiseEvent TableCompleted(strSDKTableName, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted)
                     End If
                 End If
                 ' This follows the same pluralization rule as the success branch, so the same
@@ -377,7 +377,7 @@ Partial Public Class QBInterface
                         ' changes always write their history row.
                         glog.LogEntry(gInfo, "Table name: " + strSDKTableName + ". RowsAdded: 0. RowsUpdated: 0. RowsDeleted: 0", gMyName, False)
                     Else
-                        UpdateHistoryTable(strSDKTableName, gEnum.GetQBEnumByEnumType(EnumType.Operation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, strTemp, gTableStartTime.ToString, gTableEndTime.ToString)
+                        UpdateHistoryTable(strSDKTableName, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, strTemp, gTableStartTime.ToString, gTableEndTime.ToString)
                     End If
                     ' Only tables whose populate returned False are listed here; tables skipped by
                     ' Continue For are not.
@@ -428,7 +428,7 @@ SuccessExit:
                 strTaskTemp = "Completed"
             End If
             'Place in history table
-            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.Operation).GetEnumDescriptionByCode(gTask.Operation), rowsAdded, rowsUpdated, rowsDeleted, strTaskTemp, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
+            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), rowsAdded, rowsUpdated, rowsDeleted, strTaskTemp, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
 
             ' The e-mail goes out before the error list is sent and before both connections close.
             SendEmailNotification(True, False, "", gTaskReportList)

@@ -107,7 +107,7 @@ Partial Public Class QBInterface
                 ' Opens the task history row with zero counts and an empty status. The same start
                 ' time fills both time slots, and the row is updated at the end of a completed
                 ' run.
-                UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.QBTaskOperation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, "", gTaskStartTime.ToString, "", gTaskStartTime.ToString)
+                UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, "", gTaskStartTime.ToString, "", gTaskStartTime.ToString)
 
                 ' Tables run one at a time in the order listed in the task. Cancellation is
                 ' checked only between tables.
@@ -775,16 +775,16 @@ Partial Public Class QBInterface
                                 currentTableNameDBReplaceCheckAndTransaction = "currencies"
                             End If
 
-                            UpdateHistoryTable(currentTableNameDBReplaceCheckAndTransaction, gEnum.GetQBEnumByEnumType(EnumType.QBTaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted, Result, gTableStartTime.ToString, gTableEndTime.ToString)
+                            UpdateHistoryTable(currentTableNameDBReplaceCheckAndTransaction, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted, Result, gTableStartTime.ToString, gTableEndTime.ToString)
 
                             Dim operation As String = ""
                             ' The label follows whether a previous date was found, not which
                             ' handler ran. The four Populate tables are therefore reported as a
                             ' refresh once a date exists.
                             If gLatestDatetimeFound = True Then
-                                operation = gEnum.GetQBEnumByEnumType(EnumType.QBTaskOperation).GetEnumDescriptionByCode(TaskOperation.RefreshFromQB)
+                                operation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Refresh)
                             Else
-                                operation = gEnum.GetQBEnumByEnumType(EnumType.QBTaskOperation).GetEnumDescriptionByCode(TaskOperation.ToPopulateOperationFromQBName)
+                                operation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Populate)
                             End If
 
                             RaiseEvent TableCompleted(currentTableNameDBReplaceCheckAndTransaction, operation, gRowsAdded, gRowsUpdated, gRowsDeleted)
@@ -803,7 +803,7 @@ Partial Public Class QBInterface
                         If gDontUpdateHistoryTable Then
                             glog.LogEntry(gInfo, "Table name: " & currentTableNameDBReplaceCheckAndTransaction & ". RowsAdded: 0. RowsUpdated: 0. RowsDeleted: 0", gMyName, False)
                         Else
-                            UpdateHistoryTable(currentTableNameDBReplaceCheckAndTransaction, gEnum.GetQBEnumByEnumType(EnumType.QBTaskOperation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, Result, gTableStartTime.ToString, gTableEndTime.ToString)
+                            UpdateHistoryTable(currentTableNameDBReplaceCheckAndTransaction, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), 0, 0, 0, Result, gTableStartTime.ToString, gTableEndTime.ToString)
 
                         End If
 
@@ -872,7 +872,7 @@ Partial Public Class QBInterface
 
                 ' Completes the task row opened before the loop with the totals and status. The
                 ' end time fills both trailing time slots.
-                UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.QBTaskOperation).GetEnumDescriptionByCode(gTask.Operation), searchAndReplace, updates, inserts, status, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
+                UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), searchAndReplace, updates, inserts, status, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
                 SendEmailNotification(True, False, "", gTaskReportList)
                 ' Must run before CloseDatabaseConnection, because the errors are written to the
                 ' database. The same order is kept on the cancel and error routes.

@@ -275,7 +275,7 @@ Public Class ReceivePaymentToDeposits
     End Sub
 
     ''' <summary>
-    ''' SQLServerXML is written through the same path as SQLServer. Any other DbType matches no case
+    ''' Azure is written through the same path as SQLServer. Any other DbType matches no case
     ''' and writes nothing, without a log entry. Exceptions that reach this level are only logged,
     ''' and NewError is not called.
     ''' </summary>
@@ -285,9 +285,9 @@ Public Class ReceivePaymentToDeposits
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.SQLServer, DatabaseType.SQLServerXML
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case DatabaseType.Oracle
                     OraclePopulate()

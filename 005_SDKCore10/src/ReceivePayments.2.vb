@@ -24,7 +24,7 @@ Partial Public Class ReceivePayments
                 Return False
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.RECEIVE_PAYMENT_TABLE, True)
+            GetRecordAndDataStart(TableNameQB, qbTableName.ReceivePayment, True)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -73,7 +73,7 @@ Partial Public Class ReceivePayments
                     Return False
                 End If
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.RECEIVE_PAYMENT_TABLE, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.ReceivePayment, False, gIteratorID)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
@@ -125,7 +125,7 @@ Partial Public Class ReceivePayments
                 HandlesDeletedTxnFromQB()
             End If
 
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.RECEIVE_PAYMENT_TABLE)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.ReceivePayment)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -186,7 +186,7 @@ Partial Public Class ReceivePayments
     ''' </summary>
     Private Sub HandlesDeletedTxnFromQB()
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.RECEIVE_PAYMENT_TABLE)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.ReceivePayment)
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then
                 WalkTxnDeletedRetQueryRs()
@@ -416,7 +416,7 @@ Partial Public Class ReceivePayments
                 RaiseEvent CancelEvent()
                 Return
             End If
-            SendRequestToQB_TxnID(TableNameQB, qbTableName.RECEIVE_PAYMENT_TABLE, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, qbTableName.ReceivePayment, gIDKEYUpdating)
             GetAttributes(TableNameQB)
             If Not (gStatusSeverity = "Error") And Not (gResponse = "") Then
                 receivePaymentList = New List(Of ReceivePayment)

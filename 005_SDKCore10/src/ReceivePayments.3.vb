@@ -284,15 +284,15 @@ DoLoop:
     Private Sub SendResponseToDatabase(_receivePaymentList As List(Of ReceivePayment))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     AccessPopulate(_receivePaymentList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_receivePaymentList)
-                Case DatabaseType.MSSQLServerWindows
+                Case DatabaseType.Azure
                     SQLServerPopulate(_receivePaymentList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_receivePaymentList)
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate(_receivePaymentList)
             End Select
         Catch ex As Exception

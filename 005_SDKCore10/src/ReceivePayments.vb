@@ -10,7 +10,7 @@ Partial Public Class ReceivePayments
     ''' </summary>
     Public receivePaymentList As New List(Of ReceivePayment)
     Public receivePaymentListToUpd As New List(Of ReceivePayment)
-    Public Const EnumTableName = qbTableName.qcReceivePayment
+    Public Const EnumTableName = qbTableName.ReceivePayment
 
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
@@ -24,11 +24,11 @@ Partial Public Class ReceivePayments
     ''' the fetch loop.
     ''' </summary>
     Private mRecordCount As Integer = 0
-    Public Event StatusEvent(ByVal Message As String)
-    Public Event RecordEvent(ByVal CurrentProcess As String, ByVal TotalRecord As Integer, ByVal CurrentRecord As Integer, ByVal CurrentElapsedTime As Long)
-    Public Event CancelEvent()
-    Public Event ChildTableEvent(ByVal ChildTableName As String)
-    Public Event ChildRecordEvent(ByVal CurrentProcess As String, ByVal TotalRecord As Integer, ByVal CurrentRecord As Integer, ByVal CurrentElapsedTime As Long)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ChildTableEvent As ChildTableEventEventHandler
+    Public Event ChildRecordEvent As ChildRecordEventEventHandler
 
     ''' <summary>
     ''' Raw responses from QuickBooks, written and read only by the worker thread.
@@ -57,7 +57,7 @@ Partial Public Class ReceivePayments
             If gTask.NumberOfDayInChunk > 0 Then
                 Return PopulateBlockDateInChunk()
             End If
-            GetRecordCount(TableNameQB, qbTableName.qcReceivePayment)
+            GetRecordCount(TableNameQB, qbTableName.ReceivePayment)
             ' A count of "0" skips every query and drops to the status message checks below.
             If gRetCount = "0" Then
 
@@ -79,7 +79,7 @@ Partial Public Class ReceivePayments
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB(TableNameQB, qbTableName.qcReceivePayment)
+                SendRequestToQB(TableNameQB, qbTableName.ReceivePayment)
 
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
@@ -189,7 +189,7 @@ Partial Public Class ReceivePayments
             ' For every macro except LastFiscalYear and Custom, the macro is turned into
             ' fromDate and toDate here. For those two, the task's own FromDate and ToDate are
             ' used as they are.
-            If fromDateMacro <> qbReportDateMacro.qcLastFiscalYear And fromDateMacro <> qbReportDateMacro.qcCustom Then
+            If fromDateMacro <> qbReportDateMacro.All And fromDateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(fromDateMacro, fromDate, toDate)
             End If
             Do
@@ -204,7 +204,7 @@ Partial Public Class ReceivePayments
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.qcReceivePayment, fromDate, fromDateToString)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.ReceivePayment, fromDate, fromDateToString)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -321,7 +321,7 @@ Partial Public Class ReceivePayments
     Private Sub GetRecordsFromQb()
         Dim tempReceivePaymentList As New List(Of ReceivePayment)
         Try
-            GetRecordAndDataStart(TableNameQB, qbTableName.qcReceivePayment, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.ReceivePayment, True, "")
             mResponseQueue.Enqueue(gResponse)
             ' The total is the first batch's count plus what the iterator reports as
             ' remaining. With 1000 returned and 1500 remaining, the total is 2500.
@@ -346,7 +346,7 @@ Partial Public Class ReceivePayments
                     While mResponseQueue.Count > 10
                         Thread.Sleep(100)
                     End While
-                    GetRecordAndDataStart(TableNameQB, qbTableName.qcReceivePayment, False, gIteratorID)
+                    GetRecordAndDataStart(TableNameQB, qbTableName.ReceivePayment, False, gIteratorID)
                     mResponseQueue.Enqueue(gResponse)
                     tempReceivePaymentList = New List(Of ReceivePayment)()
                     TracePopulateSave(TableNameQB, mResponseQueue.Peek())

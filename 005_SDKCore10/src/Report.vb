@@ -87,14 +87,14 @@ Partial Public Class Report
     ''' </summary>
     Public Function GetProfitAndLossStandard(_ReportFilters As ReportFilter) As Report
         Try
-            ReportGroup = qbReportByGroup.qbRBG_GET_TOTAL_ASSET
-            ReportType = qbReportType.qbR_TYPE_PROFIT_LOSS_STANDARD
+            ReportGroup = qbReportByGroup.CompanyAndFinancial
+            ReportType = qbReportType.GeneralSummaryReport
             ' Listing "All Classes" switches to the by-class summary. If the report allows a class
             ' filter, the whole list is also sent as that filter.
             If _ReportFilters.ClassFullNameList.Contains("All Classes") Then
-                ReportName = qbReportName.qbR_NAME_PROFIT_LOSS_BY_CLASS_SUMMARY
+                ReportName = qbReportName.ProfitAndLossByClass
             Else
-                ReportName = qbReportName.qbR_NAME_PROFIT_LOSS_STANDARD
+                ReportName = qbReportName.ProfitAndLossStandard
             End If
             ReportFilters = _ReportFilters
             If gCancel Then
@@ -156,7 +156,7 @@ Partial Public Class Report
             End If
 
             Dim ReportDateMacro As qbReportDateMacro = ReportFilters.ReportDateMacro
-            If ReportDateMacro = qbReportDateMacro.qbRDM_BY_DATES Then
+            If ReportDateMacro = qbReportDateMacro.Custom Then
                 ' AsOfToday only moves the end date, and only under the BY_DATES macro. A
                 ' passed-days run below overrides it.
                 If ReportFilters.AsOfToday Then
@@ -171,7 +171,7 @@ Partial Public Class Report
                 ReportFilters.FromReportDate = gXmlBuilder.QBFormatDate(Date.Now.AddDays(-ReportFilters.RunPassedDays).ToString)
                 ReportFilters.ToReportDate = gXmlBuilder.QBFormatDate(Date.Now.ToString)
                 runPassedDays = True
-                ReportDateMacro = qbReportDateMacro.qbRDM_BY_DATES
+                ReportDateMacro = qbReportDateMacro.Custom
             End If
             Dim FromReportDate As String = ReportFilters.FromReportDate
             Dim ToReportDate As String = ReportFilters.ToReportDate
@@ -234,22 +234,22 @@ Partial Public Class Report
                             Dim lastitem As Boolean = False
                             Dim addSpecial As Boolean = False
                             For Each col As ReportColumn In Row.coldata
-                                If col.colType = qbReportColType.qbRCT_EmployeeName Then
+                                If col.colType = qbReportColType.EmployeeName Then
                                     If col.colValue <> tempName Then
                                         lastitem = True
                                     Else
                                         lastitem = False
                                     End If
                                 End If
-                                If col.colType = qbReportColType.qbRCT_ItemService Then
+                                If col.colType = qbReportColType.ItemService Then
                                     addSpecial = True
                                     colitem = col
                                 End If
-                                If col.colType = qbReportColType.qbRCT_RateHour Then
+                                If col.colType = qbReportColType.RateHour Then
                                     Hoursitem = col
                                 End If
                             Next
-                            If Row.rowCategory = qbRowCategory.qbRC_DATA Then
+                            If Row.rowCategory = qbRowCategory.DataRow Then
                                 If Not addSpecial Then
                                     Row.coldata.Add(colitem)
                                     Row.coldata.Add(Hoursitem)
@@ -298,7 +298,7 @@ Partial Public Class Report
             ' single day.
             Dim numberOfDay As Long = ReportFilters.NumberOfDayInChunk
             Dim ReportDateMacro As qbReportDateMacro = ReportFilters.ReportDateMacro
-            If ReportDateMacro = qbReportDateMacro.qbRDM_BY_DATES Then
+            If ReportDateMacro = qbReportDateMacro.Custom Then
                 If ReportFilters.AsOfToday Then
                     ReportFilters.ToReportDate = gXmlBuilder.QBFormatDate(Date.Now.ToString)
                 End If
@@ -306,7 +306,7 @@ Partial Public Class Report
             If ReportFilters.RunPassedDays > 0 Then
                 ReportFilters.FromReportDate = gXmlBuilder.QBFormatDate(Date.Now.AddDays(-ReportFilters.RunPassedDays).ToString)
                 ReportFilters.ToReportDate = gXmlBuilder.QBFormatDate(Date.Now.ToString)
-                ReportDateMacro = qbReportDateMacro.qbRDM_BY_DATES
+                ReportDateMacro = qbReportDateMacro.Custom
             End If
             Dim FromReportDate As String = ReportFilters.FromReportDate
             Dim ToReportDate As String = ReportFilters.ToReportDate
@@ -317,7 +317,7 @@ Partial Public Class Report
             End If
             ' Chunking needs explicit dates, so any other macro is first turned into a From/To
             ' pair. The loop below parses both strings as dates.
-            If Not ReportDateMacro = qbReportDateMacro.qbRDM_BY_DATES Then
+            If Not ReportDateMacro = qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(ReportDateMacro, FromReportDate, ToReportDate)
             End If
             Do While True
@@ -333,7 +333,7 @@ Partial Public Class Report
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 ' Every chunk is sent as BY_DATES without the passed-days flag, so each request
                 ' carries both FromReportDate and ToReportDate.
-                SendReportRqToQB(qbReportDateMacro.qbRDM_BY_DATES, FromReportDate, endday)
+                SendReportRqToQB(qbReportDateMacro.Custom, FromReportDate, endday)
                 Dim rootName As String = gEnum.GetQBEnumByEnumType(EnumType.qbReportType).GetEnumXMLtagByCode(ReportType)
                 If gResponse = "" Then
                     TraceErrorSave(ReportDisplayName, "Rq: " & gXmlBuilder.GetXmlRequest & ". Rs: " & gResponseQBError)
@@ -405,16 +405,18 @@ Partial Public Class Report
     ''' <summary>
     ''' Derives each column's database name: a ROWDATA column from its title, any other from its
     ''' type description with the title passed as the third argument. The insert routines repeat
-    ''' this rule, so both must change together.
+    ''' this rule, so both must change together. Each name is added to gColDBNameList, so a repeated
+    ''' name gets the same numbered suffix the insert routines give it.
     ''' </summary>
     Private Sub CreateColDBName()
         Try
             For Each col As ReportColumn In columnDescList
-                If col.colType = qbReportColType.qbRCT_ROWDATA Then
+                If col.colType = qbReportColType.RowData Then
                     col.colDBName = CorrectFieldName(col.colValue, False, "")
                 Else
                     col.colDBName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(col.colType), False, col.colValue)
                 End If
+                gColDBNameList.Add(col.colDBName)
             Next
         Catch ex As Exception
             glog.LogEntry(gError, "CreateColDBName " & ReportDisplayName & "  Report. " & ex.Message, gMyName, False)
@@ -431,25 +433,25 @@ Partial Public Class Report
         Try
             glog.LogEntry(gInfo, "Creating database table for report: " & ReportDisplayName & ". On database: " & gTask.DatabaseName, gMyName, False)
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.dbMicrosoftAccess
+                Case DatabaseType.Access
                     If ReportFilters.UseStandardizeColumns Then
                         CreateReportTableStandardizeColumnsAccess()
                     Else
                         CreateReportTableAccess()
                     End If
-                Case DatabaseType.dbMicrosoftSQLServer, DatabaseType.dbMicrosoftSQLServer2, DatabaseType.dbMicrosoftSQLServer3
+                Case DatabaseType.SQLServer, DatabaseType.Azure, DatabaseType.Azure
                     If ReportFilters.UseStandardizeColumns Then
                         CreateReportTableStandardizeColumnsSqlServer()
                     Else
                         CreateReportTableSqlServer()
                     End If
-                Case DatabaseType.dbMySQLServer
+                Case DatabaseType.MySQL
                     If ReportFilters.UseStandardizeColumns Then
                         CreateReportTableStandardizeColumnsMySQLServer()
                     Else
                         CreateReportTableMySQLServer()
                     End If
-                Case DatabaseType.dbOracleServer
+                Case DatabaseType.Oracle
                     If ReportFilters.UseStandardizeColumns Then
                         CreateReportTableStandardizeColumnsOracle()
                     Else
@@ -469,13 +471,13 @@ Partial Public Class Report
     Private Sub SendReportDataToDatabase()
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.dbMicrosoftAccess
+                Case DatabaseType.Access
                     SendReportDataToDatabaseAccess()
-                Case DatabaseType.dbMicrosoftSQLServer, DatabaseType.dbMicrosoftSQLServer2, DatabaseType.dbMicrosoftSQLServer3
+                Case DatabaseType.SQLServer, DatabaseType.Azure, DatabaseType.Azure
                     SendReportDataToDatabaseSqlServer()
-                Case DatabaseType.dbMySQLServer
+                Case DatabaseType.MySQL
                     SendReportDataToDatabaseMySQLServer()
-                Case DatabaseType.dbOracleServer
+                Case DatabaseType.Oracle
                     SendReportDataToDatabaseOracle()
             End Select
         Catch ex As System.Exception
@@ -514,7 +516,7 @@ Partial Public Class Report
                 commandSQL.Parameters.Clear()
                 ' A text row has no cells, so only its category and text are written. RowDataType
                 ' stays unset.
-                If Row.rowCategory = qbRowCategory.qbRC_SPECIAL Then
+                If Row.rowCategory = qbRowCategory.TextRow Then
                     With commandSQL
                         If ReportFilters.UseStandardizeColumns Then
                             ' In standardized mode the three row columns take the last three
@@ -550,7 +552,7 @@ Partial Public Class Report
                         ' colID 3 reads columnDescList(2). The name is derived by the same rule as
                         ' in CreateColDBName, so both must change together or insert columns stop
                         ' matching the table.
-                        If columnDescList(col.colID - 1).colType = qbReportColType.qbRCT_ROWDATA Then
+                        If columnDescList(col.colID - 1).colType = qbReportColType.RowData Then
                             FieldName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False, "")
                         Else
                             FieldName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False, columnDescList(col.colID - 1).colValue)
@@ -684,7 +686,7 @@ NextRow:
                 ' the same order as their placeholders appear in sParaList.
                 commandAccess = New OleDbCommand
                 commandAccess.Parameters.Clear()
-                If Row.rowCategory = qbRowCategory.qbRC_SPECIAL Then
+                If Row.rowCategory = qbRowCategory.TextRow Then
                     With commandAccess
                         If ReportFilters.UseStandardizeColumns Then
                             Dim DBname1 As String = "col" & (gColDBNameUseStandardizeColumnsList.Count - 2)
@@ -710,7 +712,7 @@ NextRow:
                     Dim colID As Integer = 0
                     gColDBNameList = New List(Of String)
                     For Each col As ReportColumn In Row.coldata
-                        If columnDescList(col.colID - 1).colType = qbReportColType.qbRCT_ROWDATA Then
+                        If columnDescList(col.colID - 1).colType = qbReportColType.RowData Then
                             FieldName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False, "")
                         Else
                             FieldName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False, columnDescList(col.colID - 1).colValue)
@@ -826,7 +828,7 @@ NextRow:
                 ' MySqlClient binds these @ parameters by name, as on SQL Server.
                 commandMySQL = New MySqlCommand
                 commandMySQL.Parameters.Clear()
-                If Row.rowCategory = qbRowCategory.qbRC_SPECIAL Then
+                If Row.rowCategory = qbRowCategory.TextRow Then
                     With commandMySQL
                         If ReportFilters.UseStandardizeColumns Then
                             Dim DBname1 As String = "col" & (gColDBNameUseStandardizeColumnsList.Count - 2)
@@ -852,7 +854,7 @@ NextRow:
                     Dim colID As Integer = 0
                     gColDBNameList = New List(Of String)
                     For Each col As ReportColumn In Row.coldata
-                        If columnDescList(col.colID - 1).colType = qbReportColType.qbRCT_ROWDATA Then
+                        If columnDescList(col.colID - 1).colType = qbReportColType.RowData Then
                             FieldName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False, "")
                         Else
                             FieldName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False, columnDescList(col.colID - 1).colValue)
@@ -973,7 +975,7 @@ NextRow:
                 SQLInsert = "INSERT INTO " & DatabaseTableName & " ( "
                 commandOracle = New OracleCommand
                 commandOracle.Parameters.Clear()
-                If Row.rowCategory = qbRowCategory.qbRC_SPECIAL Then
+                If Row.rowCategory = qbRowCategory.TextRow Then
                     With commandOracle
                         ' OracleCommand binds by position unless BindByName is set, so the
                         ' Parameters order must follow the placeholder order in sParaList. There
@@ -995,7 +997,7 @@ NextRow:
                             RaiseEvent CancelEvent()
                             Exit Sub
                         End If
-                        If columnDescList(col.colID - 1).colType = qbReportColType.qbRCT_ROWDATA Then
+                        If columnDescList(col.colID - 1).colType = qbReportColType.RowData Then
                             FieldName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False, "")
                         Else
                             FieldName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False, columnDescList(col.colID - 1).colValue)
@@ -1095,19 +1097,19 @@ NextRow:
                 .OpenAggregateOnly(rootName & "QueryRq", "", "", "")
                 .CreateElement(rootName & "Type", gEnum.GetQBEnumByEnumType(EnumType.qbReportName).GetEnumXMLtagByCode(ReportName))
                 ' FiscalYear is sent only for balance sheet reports.
-                If ReportType = qbReportType.qbR_TYPE_BALANCE_SHEET Then
+                If ReportType = qbReportType.BudgetSummaryReport Then
                     .CreateElement("FiscalYear", ReportFilters.FiscalYear)
                 End If
                 If AllowsBudgetCriterion Then
-                    If ReportFilters.BudgetCriterion <> qbReportBudgetCriterion.qbRT_NONE Then
-                        .CreateElement("BudgetCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbReportBudgetCriterion).GetEnumXMLtagByCode(ReportFilters.BudgetCriterion))
+                    If ReportFilters.BudgetCriterion <> qbBudgetCriterion.None Then
+                        .CreateElement("BudgetCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbBudgetCriterion).GetEnumXMLtagByCode(ReportFilters.BudgetCriterion))
                     End If
                 End If
-                If _ReportDateMacro = qbReportDateMacro.qbRDM_BY_DATES Then
+                If _ReportDateMacro = qbReportDateMacro.Custom Then
                     .OpenAggregateOnly("ReportPeriod", "", "", "")
                     ' For these report names, a passed-days run writes only ToReportDate, with its
                     ' value taken from _FromReportDate. FromReportDate is not sent.
-                    If _runpassedDays And (ReportName = qbReportName.qbR_NAME_NEW_CUSTOMER_SALES Or ReportName = qbReportName.qbR_NAME_NEW_ITEM_SALES Or ReportName = qbReportName.qbR_NAME_NEW_VENDOR_PURCHASES Or ReportName = qbReportName.qbR_NAME_NEW_PAYEE_EXPENSES Or ReportName = qbReportName.qbR_NAME_PAYROLL_PAYCHECK_LIST_DETAIL Or ReportName = qbReportName.qbR_NAME_PAYROLL_PAYCHECK_LIST_SUMMARY Or ReportName = qbReportName.qbR_NAME_PROFIT_LOSS_BY_CLASS_DETAIL Or ReportName = qbReportName.qbR_NAME_PROFIT_LOSS_BY_CLASS_SUMMARY) Then
+                    If _runpassedDays And (ReportName = qbReportName.NewCustomerSales Or ReportName = qbReportName.NewItemSales Or ReportName = qbReportName.NewVendorPurchases Or ReportName = qbReportName.NewPayeeExpenses Or ReportName = qbReportName.PayrollPaycheckListDetail Or ReportName = qbReportName.PayrollPaycheckListSummary Or ReportName = qbReportName.ProfitLossByClassDetail Or ReportName = qbReportName.ProfitAndLossByClass) Then
                         Dim qbdate As String = .QBFormatDate(_ToReportDate)
                         ' A date that formats to an empty string is left out of ReportPeriod.
                         If qbdate <> "" Then
@@ -1131,9 +1133,9 @@ NextRow:
                 ' A type filter takes precedence over a list of account names; when both are
                 ' empty, no filter is sent. The entity and item filters follow the same rule.
                 If AllowsReportAccountFilter Then
-                    If ReportFilters.AccountTypeFilter <> qbReportAccountTypeFilter.qbRAT_NONE Then
+                    If ReportFilters.AccountTypeFilter <> qbAccountTypeFilter.None Then
                         .OpenAggregateOnly("ReportAccountFilter", "", "", "")
-                        .CreateElement("AccountTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportAccountTypeFilter).GetEnumXMLtagByCode(ReportFilters.AccountTypeFilter))
+                        .CreateElement("AccountTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbAccountTypeFilter).GetEnumXMLtagByCode(ReportFilters.AccountTypeFilter))
                         .EndAggregate("ReportAccountFilter")
                     Else
                         If ReportFilters.AccountFullNameList.Count > 0 Then
@@ -1146,9 +1148,9 @@ NextRow:
                     End If
                 End If
                 If AllowsReportEntityFilter Then
-                    If ReportFilters.EntityTypeFilter <> qbReportEntityTypeFilter.qbRENT_NONE Then
+                    If ReportFilters.EntityTypeFilter <> qbEntityTypeFilter.None Then
                         .OpenAggregateOnly("ReportEntityFilter", "", "", "")
-                        .CreateElement("EntityTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportEntityTypeFilter).GetEnumXMLtagByCode(ReportFilters.EntityTypeFilter))
+                        .CreateElement("EntityTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbEntityTypeFilter).GetEnumXMLtagByCode(ReportFilters.EntityTypeFilter))
                         .EndAggregate("ReportEntityFilter")
                     Else
                         If ReportFilters.EntityFullNameList.Count > 0 Then
@@ -1161,9 +1163,9 @@ NextRow:
                     End If
                 End If
                 If AllowsReportItemFilter Then
-                    If ReportFilters.ItemTypeFilter <> qbItemTypeFilter.qbITF_NONE Then
+                    If ReportFilters.ItemTypeFilter <> qbItemTypeFilter.None Then
                         .OpenAggregateOnly("ReportItemFilter", "", "", "")
-                        .CreateElement("ItemTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportItemTypeFilter).GetEnumXMLtagByCode(ReportFilters.ItemTypeFilter))
+                        .CreateElement("ItemTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbItemTypeFilter).GetEnumXMLtagByCode(ReportFilters.ItemTypeFilter))
                         .EndAggregate("ReportItemFilter")
                     Else
                         If ReportFilters.ItemFullNameList.Count > 0 Then
@@ -1204,43 +1206,43 @@ NextRow:
                     If ReportFilters.TxnTypeFilterList.Count > 0 Then
                         .OpenAggregateOnly("ReportTxnTypeFilter", "", "", "")
                         For Each TF As qbTxnTypeFilter In ReportFilters.TxnTypeFilterList
-                            .CreateElement("TxnTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportTxnTypeFilter).GetEnumXMLtagByCode(TF))
+                            .CreateElement("TxnTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTxnTypeFilter).GetEnumXMLtagByCode(TF))
                         Next
                         .EndAggregate("ReportTxnTypeFilter")
                     End If
                 End If
                 If AllowsReportDetailLevelFilter Then
-                    If ReportFilters.ReportDetailLevelFilter <> qbReportDetailLevelFilter.qbRLF_NAS_DEFAULT Then
+                    If ReportFilters.ReportDetailLevelFilter <> qbReportDetailLevelFilter.NotSet Then
                         .CreateElement("ReportDetailLevelFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportDetailLevelFilter).GetEnumXMLtagByCode(ReportFilters.ReportDetailLevelFilter))
                     End If
                 End If
                 If AllowsReportPostingStatusFilter Then
-                    If ReportFilters.ReportPostingStatusFilter <> qbPostingStatus.qbPS_NONE Then
-                        .CreateElement("ReportPostingStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportPostingStatus).GetEnumXMLtagByCode(ReportFilters.ReportPostingStatusFilter))
-                    ElseIf ReportType = qbReportType.qbR_TYPE_GENERAL_LEDGER Then
-                        .CreateElement("ReportPostingStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportPostingStatus).GetEnumXMLtagByCode(qbReportPostingStatus.qbRPS_POSTED))
+                    If ReportFilters.ReportPostingStatusFilter <> qbReportPostingStatusFilter.None Then
+                        .CreateElement("ReportPostingStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportPostingStatusFilter).GetEnumXMLtagByCode(ReportFilters.ReportPostingStatusFilter))
+                    ElseIf ReportType = qbReportType.GeneralDetailReport Then
+                        .CreateElement("ReportPostingStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportPostingStatusFilter).GetEnumXMLtagByCode(qbReportPostingStatusFilter.Posting))
                     End If
                 End If
                 If AllowsSummarizeColumnsBy Then
-                    If ReportFilters.SummarizeColumnsBy <> qbSummarizeColumnsBy.qbSCB_NONE Then
-                        .CreateElement("SummarizeColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbReportSummarizeColumnsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeColumnsBy))
+                    If ReportFilters.SummarizeColumnsBy <> qbSummarizeColumnsRowsBy.None Then
+                        .CreateElement("SummarizeColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeColumnsRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeColumnsBy))
                     End If
                 End If
                 If AllowsSummarizeBudgetColumnsBy Then
-                    If ReportFilters.SummarizeBudgetColumnsBy <> qbSummarizeBudgetColumnsBy.qbSBC_NONE Then
-                        .CreateElement("SummarizeBudgetColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbReportSummarizeBudgetColumnsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetColumnsBy))
+                    If ReportFilters.SummarizeBudgetColumnsBy <> qbSummarizeBudgetColumnsBy.None Then
+                        .CreateElement("SummarizeBudgetColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetColumnsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetColumnsBy))
                     End If
                 End If
                 If AllowsSummarizeRowsBy Then
-                    If ReportFilters.SummarizeRowsBy <> qbSummarizeRowsBy.qbSRB_NONE Then
-                        .CreateElement("SummarizeRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbReportSummarizeColumnsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeRowsBy))
-                    ElseIf ReportType = qbReportType.qbR_TYPE_GENERAL_LEDGER Then
-                        .CreateElement("SummarizeRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbReportSummarizeColumnsBy).GetEnumXMLtagByCode(qbSummarizeColumnsBy.qbSCB_NO_NAMES))
+                    If ReportFilters.SummarizeRowsBy <> qbSummarizeColumnsRowsBy.None Then
+                        .CreateElement("SummarizeRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeColumnsRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeRowsBy))
+                    ElseIf ReportType = qbReportType.GeneralDetailReport Then
+                        .CreateElement("SummarizeRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeColumnsRowsBy).GetEnumXMLtagByCode(qbSummarizeColumnsRowsBy.TotalOnly))
                     End If
                 End If
                 If AllowsSummarizeBudgetRowsBy Then
-                    If ReportFilters.SummarizeBudgetRowsBy <> qbSummarizeBudgetRowsBy.qbSBR_NONE Then
-                        .CreateElement("SummarizeBudgetRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbReportSummarizeBudgetRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetRowsBy))
+                    If ReportFilters.SummarizeBudgetRowsBy <> qbSummarizeBudgetRowsBy.None Then
+                        .CreateElement("SummarizeBudgetRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetRowsBy))
                     End If
                 End If
                 If AllowsIncludeColumn Then
@@ -1250,7 +1252,7 @@ NextRow:
                     Next
                 End If
                 If AllowsIncludeAccounts Then
-                    If ReportFilters.IncludeAccounts <> qbIncludeAccount.qbIA_NONE Then
+                    If ReportFilters.IncludeAccounts <> qbIncludeAccounts.None Then
                         .CreateElement("IncludeAccounts", gEnum.GetQBEnumByEnumType(EnumType.qbIncludeAccounts).GetEnumXMLtagByCode(ReportFilters.IncludeAccounts))
                     End If
                 End If
@@ -1259,25 +1261,25 @@ NextRow:
                     ' The as-of element name depends on the report type. Balance sheet, profit and
                     ' loss and any type not listed leave it empty.
                     Select Case ReportType
-                        Case qbReportType.qbR_TYPE_AGED_PAYABLES_SUMMARY,
-                         qbReportType.qbR_TYPE_AGED_RECEIVABLES_SUMMARY,
-                         qbReportType.qbR_TYPE_CUSTOMER_BALANCE_SUMMARY,
-                         qbReportType.qbR_TYPE_CUSTOMER_BALANCE_DETAIL,
-                         qbReportType.qbR_TYPE_VENDOR_BALANCE_SUMMARY,
-                         qbReportType.qbR_TYPE_VENDOR_BALANCE_DETAIL,
-                         qbReportType.qbR_TYPE_AGED_PAYABLES_DETAIL,
-                         qbReportType.qbR_TYPE_AGED_RECEIVABLES_DETAIL
+                        Case qbReportType.AgingReport,
+                         qbReportType.AgingReport,
+                         qbReportType.AgingReport,
+                         qbReportType.AgingReport,
+                         qbReportType.AgingReport,
+                         qbReportType.AgingReport,
+                         qbReportType.AgingReport,
+                         qbReportType.AgingReport
                             ReportAsOfxmlTag = "ReportAgingAsOf"
-                        Case qbReportType.qbR_TYPE_OPEN_PURCHASE_ORDERS_DETAIL
+                        Case qbReportType.GeneralDetailReport
                             ReportAsOfxmlTag = "ReportOpenBalanceAsOf"
-                        Case qbReportType.qbR_TYPE_OPEN_SALES_ORDERS_DETAIL
+                        Case qbReportType.GeneralDetailReport
                             ReportAsOfxmlTag = "ReportOpenBalanceAsOf"
-                        Case qbReportType.qbR_TYPE_GENERAL_LEDGER
+                        Case qbReportType.GeneralDetailReport
                             ReportAsOfxmlTag = "ReportOpenBalanceAsOf"
-                        Case qbReportType.qbR_TYPE_BALANCE_SHEET
-                        Case qbReportType.qbR_TYPE_PROFIT_LOSS_STANDARD
+                        Case qbReportType.BudgetSummaryReport
+                        Case qbReportType.GeneralSummaryReport
                     End Select
-                    If ReportFilters.ReportAsOf <> qbAsOfDateMacro.qbADM_NONE Then
+                    If ReportFilters.ReportAsOf <> qbReportAsOf.None Then
                         .CreateElement(ReportAsOfxmlTag, gEnum.GetQBEnumByEnumType(EnumType.qbReportAsOf).GetEnumXMLtagByCode(ReportFilters.ReportAsOf))
                     End If
                 End If
@@ -1288,22 +1290,22 @@ NextRow:
                     End If
                 End If
                 If AllowsReportCalendar Then
-                    If ReportFilters.ReportCalendar <> qbReportTimeCalendar.qbRTC_NONE Then
-                        .CreateElement("ReportCalendar", gEnum.GetQBEnumByEnumType(EnumType.qbReportTimeCalendar).GetEnumXMLtagByCode(ReportFilters.ReportCalendar))
+                    If ReportFilters.ReportCalendar <> qbReportCalendar.None Then
+                        .CreateElement("ReportCalendar", gEnum.GetQBEnumByEnumType(EnumType.qbReportCalendar).GetEnumXMLtagByCode(ReportFilters.ReportCalendar))
                     End If
                 End If
                 If AllowsReturnRows Then
-                    If ReportFilters.ReturnRows <> qbReportReturnZeroRowNonZeroRowEnable.qbRRZRNZREN_NONE Then
-                        .CreateElement("ReturnRows", gEnum.GetQBEnumByEnumType(EnumType.qbReportReturnZeroRowNonZeroRowEnable).GetEnumXMLtagByCode(ReportFilters.ReturnRows))
+                    If ReportFilters.ReturnRows <> qbReturnColumnsRows.None Then
+                        .CreateElement("ReturnRows", gEnum.GetQBEnumByEnumType(EnumType.qbReturnColumnsRows).GetEnumXMLtagByCode(ReportFilters.ReturnRows))
                     End If
                 End If
                 If AllowsReturnColumns Then
-                    If ReportFilters.ReturnColumns <> qbReportReturnZeroRowNonZeroRowEnable.qbRRZRNZREN_NONE Then
-                        .CreateElement("ReturnColumns", gEnum.GetQBEnumByEnumType(EnumType.qbReportReturnZeroRowNonZeroRowEnable).GetEnumXMLtagByCode(ReportFilters.ReturnColumns))
+                    If ReportFilters.ReturnColumns <> qbReturnColumnsRows.None Then
+                        .CreateElement("ReturnColumns", gEnum.GetQBEnumByEnumType(EnumType.qbReturnColumnsRows).GetEnumXMLtagByCode(ReportFilters.ReturnColumns))
                     End If
                 End If
                 If AllowsReportBasis Then
-                    If ReportFilters.ReportBasis <> qbReportBasis.qbRB_NONE Then
+                    If ReportFilters.ReportBasis <> qbReportBasis.None Then
                         .CreateElement("ReportBasis", gEnum.GetQBEnumByEnumType(EnumType.qbReportBasis).GetEnumXMLtagByCode(ReportFilters.ReportBasis))
                     End If
                 End If
@@ -1408,7 +1410,7 @@ NextRow:
 
                     If attrib.GetNamedItem("dataType") IsNot Nothing Then
                         ' Any dataType attribute is recorded as string; its value is not read.
-                        colDesc.dataType = qbColumnsDataType.qbCDT_STRING
+                        colDesc.dataType = qbColumnsDataType.STRTYPE
                     End If
 
                     Dim ColTitleList As XmlNodeList = ColDescNode.SelectNodes("./ColTitle")
@@ -1437,7 +1439,7 @@ NextRow:
                     Try
                         colDesc.colType = gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumCodeByXmlTag(ColDescNode.SelectSingleNode("./ColType").InnerText)
                     Catch ex As Exception
-                        colDesc.colType = qbReportColType.qbRCT_ROWDATA
+                        colDesc.colType = qbReportColType.RowData
                     End Try
                     columnDescList.Add(colDesc)
                 Next
@@ -1450,7 +1452,7 @@ NextRow:
                     Dim row As New ReportRow
                     Dim ChildNode As XmlNode = NodeListRD.Item(i)
                     If ChildNode.Name = "DataRow" Then
-                        row.rowCategory = qbRowCategory.qbRC_DATA
+                        row.rowCategory = qbRowCategory.DataRow
                         Dim DataRowAttrlist As XmlAttributeCollection = ChildNode.Attributes
                         If Not DataRowAttrlist.GetNamedItem("rowNumber") Is Nothing Then
                             row.rowNumber = Integer.Parse(DataRowAttrlist.GetNamedItem("rowNumber").Value)
@@ -1482,7 +1484,7 @@ NextRow:
                                 If Not attrib.GetNamedItem("value") Is Nothing Then
                                     coldata.colValue = attrib.GetNamedItem("value").Value
                                 End If
-                                coldata.dataType = qbColumnsDataType.qbCDT_STRING
+                                coldata.dataType = qbColumnsDataType.STRTYPE
                                 coldata.titleRow = -1
                                 ' The cell type comes from the column at colID - 1, so ColDesc ids
                                 ' must run 1, 2, 3 in order. A colID beyond the list throws into
@@ -1496,7 +1498,7 @@ NextRow:
                     End If
                     If ChildNode.Name = "TextRow" Then
                         ' A text row keeps only its text, with rowType 0 and no cells.
-                        row.rowCategory = qbRowCategory.qbRC_SPECIAL
+                        row.rowCategory = qbRowCategory.TextRow
                         Dim TextRowAttrlist As XmlAttributeCollection = ChildNode.Attributes
                         If Not TextRowAttrlist.GetNamedItem("rowNumber") Is Nothing Then
                             row.rowNumber = Integer.Parse(TextRowAttrlist.GetNamedItem("rowNumber").Value)
@@ -1508,7 +1510,7 @@ NextRow:
                         row.coldata = New List(Of ReportColumn)
                     End If
                     If ChildNode.Name = "SubtotalRow" Then
-                        row.rowCategory = qbRowCategory.qbRC_SUTBTOTAL
+                        row.rowCategory = qbRowCategory.SubtotalRow
                         Dim SubtotalRowAttrlist As XmlAttributeCollection = ChildNode.Attributes
                         If Not SubtotalRowAttrlist.GetNamedItem("rowNumber") Is Nothing Then
                             row.rowNumber = Integer.Parse(SubtotalRowAttrlist.GetNamedItem("rowNumber").Value)
@@ -1539,17 +1541,17 @@ NextRow:
                                 If Not attrib.GetNamedItem("value") Is Nothing Then
                                     coldata.colValue = attrib.GetNamedItem("value").Value
                                 End If
-                                coldata.dataType = qbColumnsDataType.qbCDT_UNKNOWN
+                                coldata.dataType = qbColumnsDataType.None
                                 coldata.titleRow = -1
                                 ' Subtotal and total cells are typed ROWDATA with an unknown data
                                 ' type, instead of taking the column's type.
-                                coldata.colType = qbReportColType.qbRCT_ROWDATA
+                                coldata.colType = qbReportColType.RowData
                                 row.coldata.Add(coldata)
                             Next
                         End If
                     End If
                     If ChildNode.Name = "TotalRow" Then
-                        row.rowCategory = qbRowCategory.qbRC_TOTAL
+                        row.rowCategory = qbRowCategory.TotalRow
                         Dim TotalRowAttrlist As XmlAttributeCollection = ChildNode.Attributes
                         If Not TotalRowAttrlist.GetNamedItem("rowNumber") Is Nothing Then
                             row.rowNumber = Integer.Parse(TotalRowAttrlist.GetNamedItem("rowNumber").Value)
@@ -1581,9 +1583,9 @@ NextRow:
                                 If Not attrib.GetNamedItem("value") Is Nothing Then
                                     coldata.colValue = attrib.GetNamedItem("value").Value
                                 End If
-                                coldata.dataType = qbColumnsDataType.qbCDT_UNKNOWN
+                                coldata.dataType = qbColumnsDataType.None
                                 coldata.titleRow = -1
-                                coldata.colType = qbReportColType.qbRCT_ROWDATA
+                                coldata.colType = qbReportColType.RowData
                                 row.coldata.Add(coldata)
                             Next
                         End If
@@ -1609,30 +1611,30 @@ NextRow:
                 ' NumColumns = 5 they get ids 6, 7 and 8 at list indexes 5, 6 and 7. They carry
                 ' the names the insert routines fall back to when a row has no such column.
                 .colID = NumColumns + 1
-                .dataType = qbColumnsDataType.qbCDT_STRING
+                .dataType = qbColumnsDataType.STRTYPE
                 .colValue = "RowCategory"
                 ' Added columns get titleRow 1; data cells use -1.
                 .titleRow = 1
-                .colType = qbReportColType.qbRCT_ROWDATA
+                .colType = qbReportColType.RowData
             End With
             columnDescList.Add(colDesc)
             colDesc = New ReportColumn
             With colDesc
                 .colID = NumColumns + 2
-                .dataType = qbColumnsDataType.qbCDT_STRING
+                .dataType = qbColumnsDataType.STRTYPE
                 .colValue = "RowDataType"
                 .titleRow = 1
-                .colType = qbReportColType.qbRCT_ROWDATA
+                .colType = qbReportColType.RowData
             End With
             columnDescList.Add(colDesc)
 
             colDesc = New ReportColumn
             With colDesc
                 .colID = NumColumns + 3
-                .dataType = qbColumnsDataType.qbCDT_STRING
+                .dataType = qbColumnsDataType.STRTYPE
                 .colValue = "RowDataValue"
                 .titleRow = 1
-                .colType = qbReportColType.qbRCT_ROWDATA
+                .colType = qbReportColType.RowData
             End With
             columnDescList.Add(colDesc)
 

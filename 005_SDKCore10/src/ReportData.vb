@@ -37,6 +37,6 @@ Public Class ReportColumn
     ''' </summary>
     Public titleRow As Integer = -1
     Public colValue As String = ""
-    Public colType As qbReportColType = qbReportColType.REPCOL_STANDARD
+    Public colType As qbReportColType = qbReportColType.None
     Public colDBName As String = ""
 End Class

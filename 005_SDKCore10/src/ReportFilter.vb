@@ -8,13 +8,13 @@ Public Class ReportFilter
     Public FromReportDate As String = ""
     Public ToReportDate As String = ""
     Public AsOfToday As Boolean = False
-    Public ReportDateMacro As qbReportDateMacro = qbReportDateMacro.FROM_TO
+    Public ReportDateMacro As qbReportDateMacro = qbReportDateMacro.Custom
     Public RunPassedDays As Integer = 0
     Public UseStandardizeColumns As Boolean = True
     Public NumberOfDayInChunk As Long = 0
     Public AppendReportToExistingTables As Boolean = False
     Public DeleteExistingDataFirst As Boolean = False
-    Public AccountTypeFilter As qbAccountTypeFilter = qbAccountTypeFilter.OnlyThisAccount
+    Public AccountTypeFilter As qbAccountTypeFilter = qbAccountTypeFilter.None
     ''' <summary>
     ''' Every list starts empty, not Nothing, so a new filter can be added to without a null check.
     ''' </summary>
@@ -26,12 +26,12 @@ Public Class ReportFilter
     ''' </summary>
     Public AccountListIDWithChildren As String
     Public AccountFullNameWithChildren As String
-    Public EntityTypeFilter As qbEntityTypeFilter = qbEntityTypeFilter.OnlyThisEntity
+    Public EntityTypeFilter As qbEntityTypeFilter = qbEntityTypeFilter.None
     Public EntityListIDList As New List(Of String)
     Public EntityFullNameList As New List(Of String)
     Public EntityListIDWithChildren As String
     Public EntityFullNameWithChildren As String
-    Public ItemTypeFilter As qbItemTypeFilter = qbItemTypeFilter.OnlyThisItem
+    Public ItemTypeFilter As qbItemTypeFilter = qbItemTypeFilter.None
     Public ItemListIDList As New List(Of String)
     Public ItemFullNameList As New List(Of String)
     Public ItemListIDWithChildren As String
@@ -55,18 +55,18 @@ Public Class ReportFilter
     Public BudgetCriterion As qbBudgetCriterion
     Public SummarizeBudgetColumnsBy As qbSummarizeBudgetColumnsBy
     Public SummarizeBudgetRowsBy As qbSummarizeBudgetRowsBy
-    Public ReportDetailLevelFilter As qbReportDetailLevelFilter = qbReportDetailLevelFilter.DetailReport
-    Public ReportPostingStatusFilter As qbReportPostingStatusFilter = qbReportPostingStatusFilter.NA
+    Public ReportDetailLevelFilter As qbReportDetailLevelFilter = qbReportDetailLevelFilter.NotSet
+    Public ReportPostingStatusFilter As qbReportPostingStatusFilter = qbReportPostingStatusFilter.None
     Public IncludeColumn As New List(Of qbIncludeColumn)
-    Public IncludeAccounts As qbIncludeAccounts = qbIncludeAccounts.NA
+    Public IncludeAccounts As qbIncludeAccounts = qbIncludeAccounts.None
     Public IncludeSubcolumns As Boolean
-    Public ReportAsOf As qbReportAsOf = qbReportAsOf.NA
+    Public ReportAsOf As qbReportAsOf = qbReportAsOf.None
     Public SummarizeRowsBy As qbSummarizeColumnsRowsBy
     Public SummarizeColumnsBy As qbSummarizeColumnsRowsBy
-    Public ReturnRows As qbReturnColumnsRows = qbReturnColumnsRows.NA
-    Public ReturnColumns As qbReturnColumnsRows = qbReturnColumnsRows.NA
-    Public ReportBasis As qbReportBasis = qbReportBasis.NA
-    Public ReportCalendar As qbReportCalendar = qbReportCalendar.NA
+    Public ReturnRows As qbReturnColumnsRows = qbReturnColumnsRows.None
+    Public ReturnColumns As qbReturnColumnsRows = qbReturnColumnsRows.None
+    Public ReportBasis As qbReportBasis = qbReportBasis.None
+    Public ReportCalendar As qbReportCalendar = qbReportCalendar.None
     Public RowCategoryNotToQueryList As New List(Of qbRowCategory)
 
 End Class

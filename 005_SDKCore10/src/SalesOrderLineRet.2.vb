@@ -89,8 +89,8 @@ Public Class SalesOrderLineRet
             Else
                 ItemRef_FullName = dr("ItemRef_FullName")
             End If
-            ' The description column is "Desc" for MySql, Oracle and Postgres but "Description"
-            ' for SqlSvr and SQLite. A DbType outside these five leaves Desc holding whatever it
+            ' The description column is "Desc" for MySql, Oracle and PostgreSQL but "Description"
+            ' for SQLServer and Azure. A DbType outside these five leaves Desc holding whatever it
             ' held before the call.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.MySql
@@ -105,19 +105,19 @@ Public Class SalesOrderLineRet
                     Else
                         Desc = dr("Desc")
                     End If
-                Case Enumerations.DatabaseType.Postgres
+                Case Enumerations.DatabaseType.PostgreSQL
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
                         Desc = dr("Desc")
                     End If
-                Case Enumerations.DatabaseType.SqlSvr
+                Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
                         Desc = dr("Description")
                     End If
-                Case Enumerations.DatabaseType.SQLite
+                Case Enumerations.DatabaseType.Azure
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
@@ -361,7 +361,7 @@ Public Class SalesOrderLineRet
     Public Sub BuildXml_AddRq()
         Try
             Dim DecQty As Decimal = 0
-            Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.noTableName
+            Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.None
             ' Writes into the shared gXmlBuilder. The caller must have an open request for the
             ' SalesOrderLineAdd aggregate to sit in.
             With gXmlBuilder
@@ -389,7 +389,7 @@ Public Class SalesOrderLineRet
                 End If
                 ' ItemType stays noTableName when ItemRef is empty, so in that case Quantity and
                 ' Amount are both still written.
-                If ItemType <> Enumerations.qbTableName.Group Then
+                If ItemType <> Enumerations.qbTableName.ItemSalesTax Then
                     If Quantity <> "" Then
                         ' If Decimal.Parse rejects Quantity, the Catch below takes over. Nothing
                         ' after this point is written, including the closing SalesOrderLineAdd
@@ -418,7 +418,7 @@ Public Class SalesOrderLineRet
                     End If
                     .EndAggregate("ClassRef")
                 End If
-                If ItemType <> Enumerations.qbTableName.SalesTaxGroupItem Then
+                If ItemType <> Enumerations.qbTableName.ItemSubtotal Then
                     ' Only the exact text "0.00" is skipped. "0", "0.000" or a comma-decimal
                     ' "0,00" still send an Amount element. For example, a zero amount read as "0"
                     ' is sent as an explicit zero.
@@ -494,7 +494,7 @@ Public Class SalesOrderLineRet
     Public Sub BuildXml_ModRq()
         Try
             Dim DecQty As Decimal = 0
-            Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.noTableName
+            Dim ItemType As Enumerations.qbTableName = Enumerations.qbTableName.None
 
             With gXmlBuilder
                 ' Elements are written in the same order as in BuildXml_AddRq. Insert any new
@@ -529,7 +529,7 @@ Public Class SalesOrderLineRet
                 End If
                 ' Only SalesOrderGroupItem suppresses Rate and RatePercent. The add request never
                 ' suppresses them.
-                If ItemType <> Enumerations.qbTableName.SalesOrderGroupItem Then
+                If ItemType <> Enumerations.qbTableName.ItemSalesTax Then
                     If Rate <> "" Then
                         .CreateElement("Rate", .QBFormatPrice(Decimal.Parse(Rate)))
                     ElseIf RatePercent <> "" Then
@@ -546,7 +546,7 @@ Public Class SalesOrderLineRet
                     End If
                     .EndAggregate("ClassRef")
                 End If
-                If ItemType <> Enumerations.qbTableName.SalesTaxGroupItem Then
+                If ItemType <> Enumerations.qbTableName.ItemSubtotal Then
                     If Amount <> "" Then
                         .CreateElement("Amount", .QBFormatDecimalTotal(Decimal.Parse(Amount)))
                     End If

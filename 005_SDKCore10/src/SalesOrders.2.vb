@@ -32,7 +32,7 @@ Partial Public Class SalesOrders
 
             ' Only the first request differs for a refresh operation. It opens the iterator that
             ' the loop below continues.
-            If gTask.Operation = TaskOperation.ufRefreshQB Then
+            If gTask.Operation = TaskOperation.Refresh Then
                 GetRecordAndDataStartRefresh(TableNameQB, qbTableName.SalesOrder, True, "")
             Else
                 GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, True, "")

@@ -477,15 +477,15 @@ Partial Public Class SalesOrders
 
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MDB
+                Case DatabaseType.Access
                     Me.AccessPopulate(_salesOrderList)
                 Case DatabaseType.SQLServer
                     Me.SQLServerPopulate(_salesOrderList)
-                Case DatabaseType.SQLServerNative
+                Case DatabaseType.Azure
                     Me.SQLServerPopulate(_salesOrderList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     Me.MySQLServerPopulate(_salesOrderList)
-                Case DatabaseType.OracleODBC
+                Case DatabaseType.Oracle
                     Me.OraclePopulate(_salesOrderList)
             End Select
 

@@ -6,7 +6,7 @@ Partial Public Class SalesOrders
     Public salesOrderListToUpd As List(Of SalesOrder)
     Public Const TableNameQB As String = "SalesOrder"
     Public Const TableNameDB As String = "salesorder"
-    Public Const EnumTableName As qbTableName = qbTableName.qbSalesOrder
+    Public Const EnumTableName As qbTableName = qbTableName.SalesOrder
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
@@ -26,8 +26,8 @@ Partial Public Class SalesOrders
     End Sub
 #End Region
 #Region "Populate Routine"
-    Event ChildRecordEvent()
-    Event ChildTableEvent(TableName As String)
+    Event ChildRecordEvent As ChildRecordEventEventHandler
+    Event ChildTableEvent As ChildTableEventEventHandler
     Private mRecordCount As Integer
     ''' <summary>
     ''' Chooses a path: date windows when NumberOfDayInChunk is above zero, paging when the count
@@ -47,7 +47,7 @@ Partial Public Class SalesOrders
             If gTask.NumberOfDayInChunk > 0 Then
                 Return PopulateBlockDateInChunk()
             End If
-            Call GetRecordCount(TableNameQB, qbTableName.qbSalesOrder)
+            Call GetRecordCount(TableNameQB, qbTableName.SalesOrder)
             If gRetCount = "0" Then
             Else
                 ' If the count does not parse, the code falls through to the single-request path.
@@ -65,7 +65,7 @@ Partial Public Class SalesOrders
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                Call SendRequestToQB(TableNameQB, qbTableName.qbSalesOrder)
+                Call SendRequestToQB(TableNameQB, qbTableName.SalesOrder)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -169,7 +169,7 @@ Partial Public Class SalesOrders
 
             ' All and Custom use FromDate and ToDate as stored. Any other macro is first converted
             ' into an explicit range.
-            If dateMacro <> qbReportDateMacro.qbReportDateMacro_All And dateMacro <> qbReportDateMacro.qbReportDateMacro_Custom Then
+            If dateMacro <> qbReportDateMacro.All And dateMacro <> qbReportDateMacro.Custom Then
                 Call FromDataMacroToDateRange(dateMacro, fromDatetxt, toDateTxt)
             End If
 
@@ -186,7 +186,7 @@ Partial Public Class SalesOrders
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                Call SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.qbSalesOrder, fromDatetxt, toDate)
+                Call SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.SalesOrder, fromDatetxt, toDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -311,9 +311,9 @@ Partial Public Class SalesOrders
         Dim aSalesOrderList = New List(Of SalesOrder)
         Try
             If gTask.Operation = TaskOperation.Refresh Then
-                Call GetRecordAndDataStartRefresh(TableNameQB, qbTableName.qbSalesOrder, True, "")
+                Call GetRecordAndDataStartRefresh(TableNameQB, qbTableName.SalesOrder, True, "")
             Else
-                Call GetRecordAndDataStart(TableNameQB, qbTableName.qbSalesOrder, True, "")
+                Call GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, True, "")
             End If
 
             mResponseQueue.Enqueue(gResponse)
@@ -339,9 +339,9 @@ Partial Public Class SalesOrders
                     Thread.Sleep(100)
                 Loop
                 If gTask.Operation = TaskOperation.Refresh Then
-                    Call GetRecordAndDataStartRefresh(TableNameQB, qbTableName.qbSalesOrder, False, gIteratorID)
+                    Call GetRecordAndDataStartRefresh(TableNameQB, qbTableName.SalesOrder, False, gIteratorID)
                 Else
-                    Call GetRecordAndDataStart(TableNameQB, qbTableName.qbSalesOrder, False, gIteratorID)
+                    Call GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, False, gIteratorID)
                 End If
                 mResponseQueue.Enqueue(gResponse)
                 aSalesOrderList = New List(Of SalesOrder)

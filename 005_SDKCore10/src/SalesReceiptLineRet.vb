@@ -91,7 +91,7 @@ Public Class SalesReceiptLineRet
             If IsDBNull(dr("ItemRef_ListID")) Then ItemRef_ListID = "" Else ItemRef_ListID = dr("ItemRef_ListID")
             If IsDBNull(dr("ItemRef_FullName")) Then ItemRef_FullName = "" Else ItemRef_FullName = dr("ItemRef_FullName")
             ' The description column is "Desc" for MySql, Oracle and SqlServer, and "Description"
-            ' for Access and SQLite. Any other DbType leaves Desc at its previous value.
+            ' for Access and Azure. Any other DbType leaves Desc at its previous value.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.MySql
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
@@ -101,7 +101,7 @@ Public Class SalesReceiptLineRet
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.Access
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
-                Case Enumerations.DatabaseType.SQLite
+                Case Enumerations.DatabaseType.Azure
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
             End Select
             If IsDBNull(dr("Quantity")) Then Quantity = "" Else Quantity = dr("Quantity")

@@ -33,7 +33,7 @@ Partial Public Class SalesReceipts
                 Return False
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.TABLE_SALES_RECEIPT, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.SalesReceipt, True, "")
 
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -103,7 +103,7 @@ Partial Public Class SalesReceipts
 
                 ' The first request passes True and an empty ID. Each later request passes False
                 ' and the iterator ID left by the previous call.
-                GetRecordAndDataStart(TableNameQB, qbTableName.TABLE_SALES_RECEIPT, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.SalesReceipt, False, gIteratorID)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -176,7 +176,7 @@ Partial Public Class SalesReceipts
 
             End If
 
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.TABLE_SALES_RECEIPT)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.SalesReceipt)
             RaiseEvent StatusEvent("QuickBooks Queried")
 
 
@@ -294,7 +294,7 @@ Partial Public Class SalesReceipts
 
         Try
 
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.TABLE_SALES_RECEIPT)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.SalesReceipt)
             GetAttributesTxnDeleted()
 
             If gStatusCode = "0" Then

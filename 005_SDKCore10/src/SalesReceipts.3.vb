@@ -16,7 +16,7 @@ Partial Public Class SalesReceipts
                 Exit Sub
             End If
 
-            SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.qb_salesreceiptQueryRq, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.SalesReceipt, gIDKEYUpdating)
 
             GetAttributes(TableNameQB)
             If gStatusSeverity <> "Error" And gResponse <> "" Then
@@ -253,7 +253,7 @@ Partial Public Class SalesReceipts
 
                         ' The receipt is queried again by its new TxnID so the database gets the
                         ' values QuickBooks now holds, including the custom fields just set.
-                        SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.qb_salesreceiptQueryRq, newTxnID)
+                        SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.SalesReceipt, newTxnID)
 
                         GetAttributes(TableNameQB)
                         If gStatusSeverity <> "Error" And gResponse <> "" Then

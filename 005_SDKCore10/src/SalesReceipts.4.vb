@@ -432,9 +432,9 @@ tryagain:
                     AccessPopulate(_salesReceiptList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_salesReceiptList)
-                ' SQL Express is written the same way as SQL Server. Any other DbType writes
+                ' Azure is written the same way as SQL Server. Any other DbType writes
                 ' nothing and raises no error.
-                Case DatabaseType.SQLExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate(_salesReceiptList)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_salesReceiptList)

@@ -238,7 +238,7 @@ Partial Public Class SalesReceipts
             Dim tempFromDate As String = gTask.FromDate
             Dim tempToDate As String = gTask.ToDate
             ' A date macro, when set, replaces FromDate and ToDate with the range it stands for.
-            If gTask.DateMacro <> Enumerations.qbReportDateMacro.none And gTask.DateMacro <> Enumerations.qbReportDateMacro.nullString Then FromDataMacroToDateRange(gTask.DateMacro, tempFromDate, tempToDate)
+            If gTask.DateMacro <> Enumerations.qbReportDateMacro.Custom And gTask.DateMacro <> Enumerations.qbReportDateMacro.Custom Then FromDataMacroToDateRange(gTask.DateMacro, tempFromDate, tempToDate)
 
             'here we are spliting date 
 

@@ -702,7 +702,7 @@ Letsgoagain:
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.MSSqlServer2005, Enumerations.DatabaseType.MSSqlServer2008
+                Case Enumerations.DatabaseType.SQLServer, Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySql
                     MySQLServerPopulate()

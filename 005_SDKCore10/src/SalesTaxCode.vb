@@ -72,7 +72,7 @@ Public Class SalesTaxCode
 
             '-----------
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSSql2008
+                Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
@@ -84,19 +84,19 @@ Public Class SalesTaxCode
                     Else
                         Desc = dr("Desc")
                     End If
-                Case DatabaseType.PgSql
+                Case DatabaseType.PostgreSQL
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
                         Desc = dr("Desc")
                     End If
-                Case DatabaseType.MSAzure
+                Case DatabaseType.Azure
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
                         Desc = dr("Description")
                     End If
-                Case DatabaseType.OracleODBC
+                Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

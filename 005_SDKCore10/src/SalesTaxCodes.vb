@@ -663,7 +663,7 @@ Public Class SalesTaxCodes
     End Sub
 
     ''' <summary>
-    ''' Routes the write by gDatabaseSchema.DbType. SQLServer and SQLClient share SQLServerPopulate,
+    ''' Routes the write by gDatabaseSchema.DbType. SQLServer and Azure share SQLServerPopulate,
     ''' and any other type writes nothing. Exceptions here are only logged, not passed to NewError.
     ''' </summary>
     Private Sub SendResponseToDatabase()
@@ -675,7 +675,7 @@ Public Class SalesTaxCodes
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
                     Exit Select
-                Case DatabaseType.SQLClient
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                     Exit Select
                 Case DatabaseType.MySQL

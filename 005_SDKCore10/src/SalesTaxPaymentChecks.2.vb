@@ -18,7 +18,7 @@ Partial Public Class SalesTaxPaymentChecks
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            GetRecordAndDataStart(TableNameQB, qbTableName.SalesTaxPaymentCheck, True)
+            GetRecordAndDataStart(TableNameQB, qbTableName.SalesTaxPaymentChecks, True)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent()
@@ -60,7 +60,7 @@ Partial Public Class SalesTaxPaymentChecks
                 End If
                 ' False with gIteratorID continues the iterator opened at the first query instead
                 ' of starting a new one. Each pass reads the next batch.
-                GetRecordAndDataStart(TableNameQB, qbTableName.SalesTaxPaymentCheck, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.SalesTaxPaymentChecks, False, gIteratorID)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -104,7 +104,7 @@ Partial Public Class SalesTaxPaymentChecks
             If gHandlesDeletedTxnFromQB = True Then
                 HandlesDeletedTxnFromQB()
             End If
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.SalesTaxPaymentCheck)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.SalesTaxPaymentChecks)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent()
@@ -160,7 +160,7 @@ Partial Public Class SalesTaxPaymentChecks
     ''' </summary>
     Private Sub HandlesDeletedTxnFromQB()
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.SalesTaxPaymentCheck)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.SalesTaxPaymentChecks)
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then
                 WalkTxnDeletedRetQueryRs()
@@ -324,7 +324,7 @@ Partial Public Class SalesTaxPaymentChecks
                 Return
             End If
             ' The query uses gIDKEYUpdating, set by UpdateQB to this record's TxnID.
-            SendRequestToQB_TxnID(TableNameQB, qbTableName.SalesTaxPaymentCheck, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, qbTableName.SalesTaxPaymentChecks, gIDKEYUpdating)
             GetAttributes(TableNameQB)
             ' Both a non-error severity and a non-empty response are needed before the result is
             ' walked.

@@ -247,7 +247,7 @@ Partial Public Class SalesTaxPaymentChecks
 #Region "Send XML response to db"
     Private Sub SendResponseToDatabase(_salesTaxPaymentCheckList As List(Of SalesTaxPaymentCheck))
         Try
-            ' SQLServerHybrid shares the SQL Server path, and any other DbType writes nothing.
+            ' Azure shares the SQL Server path, and any other DbType writes nothing.
             ' Failures here are only logged and not passed to NewError, so the caller still goes
             ' on to set the operation field.
             Select Case gDatabaseSchema.DbType
@@ -255,7 +255,7 @@ Partial Public Class SalesTaxPaymentChecks
                     AccessPopulate(_salesTaxPaymentCheckList)
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_salesTaxPaymentCheckList)
-                Case Enumerations.DatabaseType.SQLServerHybrid
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_salesTaxPaymentCheckList)
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_salesTaxPaymentCheckList)

@@ -1,4 +1,4 @@
-Imports Interop.QBFC16
+'Imports Interop.QBFC16
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports Oracle.ManagedDataAccess.Client

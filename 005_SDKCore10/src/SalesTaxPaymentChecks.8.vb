@@ -2,6 +2,11 @@ Imports Enumerations
 Imports SDKDB10
 Imports System.Xml
 Partial Public Class SalesTaxPaymentChecks
+    Public Delegate Sub StatusEventEventHandler(_Status As String)
+    Public Delegate Sub RecordEventEventHandler(_CountSent As Integer, _CountTotal As Integer)
+    Public Delegate Sub ChildRecordEventEventHandler(_CountSent As Integer, _CountTotal As Integer)
+    Public Delegate Sub ChildTableEventEventHandler(_TableName As String)
+    Public Delegate Sub CancelEventEventHandler()
     ''' <summary>
     ''' Reads one SalesTaxPaymentCheckRet node and its line items into a new record, then appends it
     ''' to the list. Any child element that is absent leaves that field at its default value.

@@ -8,7 +8,7 @@ Partial Public Class SalesTaxPaymentChecks
     'Populate
     Public Const TableNameQB As String = "SalesTaxPaymentCheck"
     Public Const TableNameDB As String = "salestaxpaymentcheck"
-    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.QBSalesTaxPaymentCheck
+    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.SalesTaxPaymentChecks
 
 
     'Permissions for CRUD
@@ -188,7 +188,7 @@ Partial Public Class SalesTaxPaymentChecks
             Dim toDate As String = gTask.ToDate
 
             ' A date macro other than qbNull or qbNone replaces the task's FromDate and ToDate.
-            If toDateMacro <> Enumerations.qbReportDateMacro.qbNull And toDateMacro <> Enumerations.qbReportDateMacro.qbNone Then FromDataMacroToDateRange(toDateMacro, fromDate, toDate)
+            If toDateMacro <> Enumerations.qbReportDateMacro.Custom And toDateMacro <> Enumerations.qbReportDateMacro.Custom Then FromDataMacroToDateRange(toDateMacro, fromDate, toDate)
 
             Do While (True)
                 salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)

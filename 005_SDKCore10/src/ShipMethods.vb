@@ -711,14 +711,14 @@ Public Class ShipMethods
     Private Sub SendResponseToDatabase()
 
         Try
-            ' SQL and SQLDirect both use the SQL Server path. Any other database type writes
+            ' SQLServer and Azure both use the SQL Server path. Any other database type writes
             ' nothing.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SQL
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.SQLDirect
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySql
                     MySQLServerPopulate()

@@ -218,10 +218,10 @@ Public Class Templates
                     AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                ' SQL Express shares the SQL Server path.
-                Case DatabaseType.SQLExpress
+                ' Azure shares the SQL Server path.
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQL5
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case DatabaseType.Oracle
                     OraclePopulate()

@@ -808,9 +808,9 @@ Public Class Termss
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_termsObj)
-                Case DatabaseType.MSSQLServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_termsObj)
-                Case DatabaseType.LocalDB2016
+                Case DatabaseType.Azure
                     SQLServerPopulate(_termsObj)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_termsObj)

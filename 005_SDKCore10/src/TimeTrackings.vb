@@ -223,7 +223,7 @@ Public Class TimeTrackings
             vToDate = gTask.ToDate
             ' For ALL or NONE, the task's own FromDate and ToDate are used as given. Other macros
             ' derive the range through FromDataMacroToDateRange.
-            If vDateMacro <> qbReportDateMacro.ALL And vDateMacro <> qbReportDateMacro.NONE Then
+            If vDateMacro <> qbReportDateMacro.ALL And vDateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(vDateMacro, vFromDate, vToDate)
             End If
             Do
@@ -624,11 +624,11 @@ Public Class TimeTrackings
     Private Sub SendResponseToDatabase(_timeTrackingList As List(Of TimeTracking))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     AccessPopulate(_timeTrackingList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_timeTrackingList)
-                Case DatabaseType.SQLServer2
+                Case DatabaseType.Azure
                     SQLServerPopulate(_timeTrackingList)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_timeTrackingList)

@@ -691,9 +691,9 @@ Public Class ToDos
                     AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLServerExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case DatabaseType.Oracle
                     OraclePopulate()

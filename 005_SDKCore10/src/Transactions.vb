@@ -18,7 +18,7 @@ Partial Public Class Transactions
     ''' </summary>
     Public Const TableNameDB As String = "transaction"
     'Number referring to the enumTableName() list of properties
-    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.qbTransaction
+    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.Transaction
     Public Const InsertAllows As Boolean = False
     Public Const UpdateAllows As Boolean = False
     Public Const DeleteAllows As Boolean = False
@@ -312,7 +312,7 @@ Partial Public Class Transactions
     Private Sub GetRecordsFromQb()
         Dim lTransactionList As New List(Of Transaction)
         Try
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbTransaction)
+            GetRecordAndDataStart(TableNameQB, qbTableName.Transaction, True)
             mResponseQueue.Enqueue(gResponse)
 
             ' gTotalRecord is rebuilt from the first reply as the records returned plus the
@@ -345,7 +345,7 @@ Partial Public Class Transactions
                     Threading.Thread.Sleep(100)
                 End While
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.qbTransaction, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.Transaction, False, gIteratorID)
                 mResponseQueue.Enqueue(gResponse)
                 lTransactionList = New List(Of Transaction)
 
@@ -412,7 +412,7 @@ Partial Public Class Transactions
             lToDate1 = gTask.ToDate
             ' A named date macro is turned into an explicit range. With no macro or a custom one,
             ' the task's FromDate and ToDate are used as entered.
-            If lDateMacro <> qbReportDateMacro.qbNULL And lDateMacro <> qbReportDateMacro.qbCustom Then
+            If lDateMacro <> qbReportDateMacro.Custom And lDateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(lDateMacro, lFromDate, lToDate1)
             End If
 
@@ -489,7 +489,7 @@ Partial Public Class Transactions
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbTransaction)
+            GetRecordAndDataStart(TableNameQB, qbTableName.Transaction, True)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent()
@@ -536,7 +536,7 @@ Partial Public Class Transactions
                     Return False
                 End If
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.qbTransaction, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.Transaction, False, gIteratorID)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
@@ -611,7 +611,7 @@ Partial Public Class Transactions
                     AccessPopulate(_transactionList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_transactionList)
-                Case DatabaseType.SQLAzure
+                Case DatabaseType.Azure
                     SQLServerPopulate(_transactionList)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_transactionList)

@@ -25,7 +25,7 @@ Public Class TransferInventories
     ''' <summary>
     ''' EnumTableName is passed with TableNameQB to the QuickBooks request builders.
     ''' </summary>
-    Public Const EnumTableName As qbTableName = qbTableName.qbTransferInventory
+    Public Const EnumTableName As qbTableName = qbTableName.TransferInventory
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
@@ -870,7 +870,7 @@ Public Class TransferInventories
             '-----------------------------------------------------------------------------------------------------------------
             'Send Request And Get Response Xml From QuickBooks
             '-----------------------------------------------------------------------------------------------------------------
-            SendRequestToQB_TxnID(TableNameQB, qbTableName.qbTransferInventory, gIDKEYUpdating)
+            SendRequestToQB_TxnID(TableNameQB, qbTableName.TransferInventory, gIDKEYUpdating)
             GetAttributes(TableNameQB)
             If gStatusSeverity <> "Error" And gResponse <> "" Then
                 transferInventoryList = New List(Of TransferInventory)
@@ -1191,7 +1191,7 @@ Public Class TransferInventories
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Private Sub SendResponseToDatabase(_transferInventoryList As List(Of TransferInventory))
         Try
-            ' SQLServer and SQLServer_14 share a path, and any other DbType writes nothing. Errors
+            ' SQLServer and Azure share a path, and any other DbType writes nothing. Errors
             ' here are only logged and are not recorded with NewError.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
@@ -1199,7 +1199,7 @@ Public Class TransferInventories
 
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_transferInventoryList)
-                Case DatabaseType.SQLServer_14
+                Case DatabaseType.Azure
                     SQLServerPopulate(_transferInventoryList)
 
                 Case DatabaseType.MySQL

@@ -908,11 +908,11 @@ Public Class Transfers
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_transferList)
-                Case DatabaseType.SQLServer_2005
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_transferList)
-                Case DatabaseType.MySQLServer_5
+                Case DatabaseType.Azure
                     SQLServerPopulate(_transferList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_transferList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_transferList)

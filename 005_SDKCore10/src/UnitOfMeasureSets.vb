@@ -20,7 +20,7 @@ Public Class UnitOfMeasureSets
 
     Public Const TableNameQB As String = "UnitOfMeasureSet"
     Public Const TableNameDB As String = "unitofmeasureset"
-    Public Const EnumTableName As qbTableName = qbTableName.UnitOfMeasureSet
+    Public Const EnumTableName As qbTableName = qbTableName.UnitOfMeasure
     Public Const InsertAllows As Boolean = True
     ''' <summary>
     ''' UpdateQB acts only on the add and refresh operations.
@@ -60,7 +60,7 @@ Public Class UnitOfMeasureSets
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.UnitOfMeasureSet)
+            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.UnitOfMeasure)
 
             ' With a record count of "0" no query is sent, and the outcome depends on the message
             ' checks after this block.
@@ -71,7 +71,7 @@ Public Class UnitOfMeasureSets
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB(TableNameQB, qbTableName.UnitOfMeasureSet)
+                SendRequestToQB(TableNameQB, qbTableName.UnitOfMeasure)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -168,7 +168,7 @@ Public Class UnitOfMeasureSets
             ' so the refresh continues.
             HandlesDeletedListFromQB()
 
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.UnitOfMeasureSet)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.UnitOfMeasure)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -234,7 +234,7 @@ Public Class UnitOfMeasureSets
     ''' </summary>
     Private Sub HandlesDeletedListFromQB()
         Try
-            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.UnitOfMeasureSet)
+            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.UnitOfMeasure)
             GetAttributesListDeleted()
 
             If gStatusCode = "0" Then  'Records received.
@@ -408,7 +408,7 @@ Public Class UnitOfMeasureSets
                 Exit Sub
             End If
 
-            SendRequestToQB_ListID(TableNameQB, qbTableName.UnitOfMeasureSet, gIDKEYUpdating)
+            SendRequestToQB_ListID(TableNameQB, qbTableName.UnitOfMeasure, gIDKEYUpdating)
             GetAttributes(TableNameQB)
 
             ' A response is usable when the severity is anything but Error and the text is
@@ -540,9 +540,9 @@ Public Class UnitOfMeasureSets
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.MSSQL_Normal
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.MSSQL_User
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()

@@ -49,15 +49,15 @@ Public Class Vehicle
 
             'Specific QB list fields
             Select Case gDatabaseSchema.DbType
-                ' The description column is Desc for MsSQL, MySQL and Oracle but Description for
-                ' SQLite and Xml. A database kind not listed here leaves Desc unchanged.
-                Case DatabaseType.MsSQL
+                ' The description column is Desc for SQLServer, MySQL and Oracle but Description for
+                ' Azure and Xml. A database kind not listed here leaves Desc unchanged.
+                Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case DatabaseType.MySQL
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case DatabaseType.Oracle
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.SQLite
+                Case DatabaseType.Azure
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case DatabaseType.Xml
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")

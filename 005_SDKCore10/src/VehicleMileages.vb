@@ -236,7 +236,7 @@ Public Class VehicleMileages
             ' ALL_DATES and MACRO_NONE keep FromDate as given, and other macros are resolved to a
             ' range here. The loop calls Date.Parse on DateFrom and gTask.ToDate, so both must
             ' hold parseable dates by this point.
-            If DateMacro <> Enumerations.qbReportDateMacro.ALL_DATES And DateMacro <> Enumerations.qbReportDateMacro.MACRO_NONE Then
+            If DateMacro <> Enumerations.qbReportDateMacro.All And DateMacro <> Enumerations.qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(DateMacro, DateFrom, gTask.ToDate)
             End If
             While (1)
@@ -1055,9 +1055,9 @@ Public Class VehicleMileages
                     AccessPopulate(_vehicleMileageList)
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_vehicleMileageList)
-                Case Enumerations.DatabaseType.SQLServerNative
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_vehicleMileageList)
-                Case Enumerations.DatabaseType.MySQLServerNative
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_vehicleMileageList)
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_vehicleMileageList)

@@ -26,7 +26,7 @@ Public Class Vehicles
     ''' constant changes only the helper calls that take TableNameDB.
     ''' </summary>
     Public Const TableNameDB As String = "vehicle"
-    Public Const EnumTableName As qbTableName = qbTableName.Vehicle_
+    Public Const EnumTableName As qbTableName = qbTableName.Vehicle
 
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
@@ -757,12 +757,12 @@ Public Class Vehicles
                     Call AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLCEServer
-                    ' SQLCEServer shares the SQL Server path and its connection oConnSQL.
+                Case DatabaseType.Azure
+                    ' Azure shares the SQL Server path and its connection oConnSQL.
                     SQLServerPopulate()
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

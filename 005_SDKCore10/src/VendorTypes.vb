@@ -638,11 +638,11 @@ Public Class VendorTypes
                     AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.AzureSQL
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

@@ -29,7 +29,7 @@ Partial Public Class Vendors
             End If
 
             ' needs a query rs
-            SendRequestToQB_PopulateOperation(TableNameQB, CheckQBObject(TableNameQB), True)
+            GetRecordAndDataStart(TableNameQB, EnumTableName, True)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -80,7 +80,7 @@ Partial Public Class Vendors
 
                 ' Later batches pass False and the iterator ID so QuickBooks continues the same
                 ' query instead of starting a new one.
-                SendRequestToQB_PopulateOperation(TableNameQB, CheckQBObject(TableNameQB), False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, EnumTableName, False, gIteratorID)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then

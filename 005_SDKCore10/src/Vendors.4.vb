@@ -207,15 +207,15 @@ Partial Public Class Vendors
         Try
             ' SQL Azure uses the SQL Server path. Any other database type writes nothing.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.dbAccess
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate(_vendorList)
-                Case Enumerations.DatabaseType.dbSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_vendorList)
-                Case Enumerations.DatabaseType.dbSQLAzure
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_vendorList)
-                Case Enumerations.DatabaseType.dbMySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_vendorList)
-                Case Enumerations.DatabaseType.dbOracleServer
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_vendorList)
             End Select
         Catch ex As Exception

@@ -254,7 +254,7 @@ Partial Public Class Vendors
             Dim startDate As String = gTask.FromDate
             Dim endDate As String = gTask.ToDate
             ' Find the startRange and the Endrange
-            If dataMacro <> qbReportDateMacro.All And dataMacro <> qbReportDateMacro.None Then
+            If dataMacro <> qbReportDateMacro.All And dataMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(dataMacro, startDate, endDate)
             End If
             ' start the chunk loop

@@ -36,9 +36,9 @@ Public Class WorkersCompCode
 
             '' With description difference 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
-                Case DatabaseType.SQLite
+                Case DatabaseType.Azure
                     If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
                 Case DatabaseType.MySQL
                     If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")

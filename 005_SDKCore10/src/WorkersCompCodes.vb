@@ -755,7 +755,7 @@ Public Class WorkersCompCodes
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.Sql2000, DatabaseType.SqlStandard
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()

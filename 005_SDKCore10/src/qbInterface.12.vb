@@ -210,19 +210,19 @@ Partial Public Class QBInterface
     ''' </summary>
     Private Sub CheckIfTableHasRecords()
         Try
-            ' Plain SQL Server is handled by the OleDb (_Access) variant over oConnAccess. Both
-            ' Azure types share the SqlClient variant. For any other type nothing runs and
+            ' Access is handled by the OleDb (_Access) variant over oConnAccess. SQL Server and
+            ' Azure share the SqlClient variant. For any other type nothing runs and
             ' gTableHasRecords keeps its previous value.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.DTSQLServer
+                Case DatabaseType.Access
                     CheckIfTableHasRecords_Access()
-                Case DatabaseType.DTSQLServer_Azure
+                Case DatabaseType.SQLServer
                     CheckIfTableHasRecords_SQLServer_Azure()
-                Case DatabaseType.DTSQLServer_AzureBacPac
+                Case DatabaseType.Azure
                     CheckIfTableHasRecords_SQLServer_Azure()
-                Case DatabaseType.DTMySQL
+                Case DatabaseType.MySQL
                     CheckIfTableHasRecords_MySQL()
-                Case DatabaseType.DTOracle
+                Case DatabaseType.Oracle
                     CheckIfTableHasRecords_Oracle()
             End Select
 
@@ -393,15 +393,15 @@ Partial Public Class QBInterface
                                               ByVal _tableStartTime As String, ByVal _tableEndTime As String, ByVal _tableModifiedDateTime As String)
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.DTSQLServer
+                Case DatabaseType.Access
                     UpdateHistoryTableAccess_ByTaskName(_taskName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime, _tableModifiedDateTime)
-                Case DatabaseType.DTSQLServer_Azure
+                Case DatabaseType.SQLServer
                     UpdateHistoryTableSql_Azure_ByTaskName(_taskName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime, _tableModifiedDateTime)
-                Case DatabaseType.DTSQLServer_AzureBacPac
+                Case DatabaseType.Azure
                     UpdateHistoryTableSql_Azure_ByTaskName(_taskName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime, _tableModifiedDateTime)
-                Case DatabaseType.DTMySQL
+                Case DatabaseType.MySQL
                     UpdateHistoryTableMySQL_ByTaskName(_taskName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime, _tableModifiedDateTime)
-                Case DatabaseType.DTOracle
+                Case DatabaseType.Oracle
                     UpdateHistoryTableOracle_ByTaskName(_taskName, _operation, _Added, _Updated, _Deleted, _tableResult, _tableStartTime, _tableEndTime, _tableModifiedDateTime)
             End Select
 
@@ -411,7 +411,7 @@ Partial Public Class QBInterface
     End Sub
 
     ''' <summary>
-    ''' SqlClient version used for both Azure database types. It deletes then inserts, and the two
+    ''' SqlClient version used for SQL Server and Azure. It deletes then inserts, and the two
     ''' commands are separate, with no transaction around them.
     ''' </summary>
     Private Sub UpdateHistoryTableSql_Azure_ByTaskName(ByVal _taskName As String, ByVal _operation As String, ByVal _Added As Integer, ByVal _Updated As Integer, ByVal _Deleted As Integer, ByVal _tableResult As String,

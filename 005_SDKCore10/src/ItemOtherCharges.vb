@@ -1,0 +1,1210 @@
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+Imports System.Xml
+Imports System.Threading
+Imports MySql.Data.MySqlClient
+Imports Oracle.ManagedDataAccess.Client
+Imports Enumerations
+
+''' <summary>
+''' Keeps the itemothercharge table and its child tables (salesorpurchaseret, salesandpurchaseret) in step with QuickBooks ItemOtherCharge records. Each item is also mirrored into the shared items table. Requests,
+''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
+''' so only one operation of this class runs at a time.
+''' </summary>
+Public Class ItemOtherCharges
+    'list of ItemOtherCharge records parsed from QuickBooks
+    Public itemOtherChargeList As New List(Of ItemOtherCharge)
+    'list of ItemOtherCharge records read from the database to send to QuickBooks
+    Public itemOtherChargeListToUpd As New List(Of ItemOtherCharge)
+
+    Public Const TableNameQB As String = "ItemOtherCharge"
+    Public Const TableNameDB As String = "itemothercharge"
+    Public Const EnumTableName As qbTableName = qbTableName.ItemOtherCharge
+    Public Const InsertAllows As Boolean = True
+    Public Const UpdateAllows As Boolean = True
+    Public Const DeleteAllows As Boolean = True
+    Public Const FullPopulate As Boolean = True
+    Public Const RefreshAllows As Boolean = True
+    'Counts the records received from QuickBooks during a block populate
+    Private mRecordCount As Integer = 0
+
+    ' Events to communicate with the application front-end
+    Public Event StatusEvent(_Status As String)
+    Public Event RecordEvent(_CountSent As Integer, _CountTotal As Integer)
+    Public Event CancelEvent()
+    Public Event ChildTableEvent(_TableName As String)
+    Public Event ChildRecordEvent(_CountSent As Integer, _CountTotal As Integer)
+
+    'Raw responses and parsed blocks passed from the retrieval thread to the writing thread
+    Private mResponseQueue As New Queue(Of String)
+    Private mItemOtherChargeParsedQueue As New Queue(Of List(Of ItemOtherCharge))
+
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'Populate
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    Public Function Populate() As Boolean
+        ' Full load of the table. Date chunks are used when NumberOfDayInChunk is above 0 (transactions
+        ' only), blocks when the count exceeds AmountRecordsPerQuery, otherwise one request. An empty or
+        ' unsupported table counts as success.
+        Try
+            glog.LogEntry(gInfo, "Populating ItemOtherCharge Table.", gMyName)
+            RaiseEvent StatusEvent("Populating ItemOtherCharge Table.")
+            gRecordSent = 0
+            itemOtherChargeList = New List(Of ItemOtherCharge)
+            RaiseEvent StatusEvent("Querying Record count from QuickBooks.")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            GetRecordCount(TableNameQB, EnumTableName)
+            If gRetCount <> "0" Then
+                If Int32.TryParse(gRetCount, gtotalRecord) Then
+                    If gtotalRecord > gTask.AmountRecordsPerQuery Then
+                        If gPopulateMultiThreading Then
+                            Return PopulateBlockMultiThreat()
+                        Else
+                            Return PopulateBlock()
+                        End If
+                    End If
+                End If
+
+                RaiseEvent StatusEvent("Querying QuickBooks")
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                SendRequestToQB(TableNameQB, EnumTableName)
+                RaiseEvent StatusEvent("QuickBooks Queried")
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                If gResponse = "" Then
+                    glog.LogEntry(gError, "ItemOtherCharge: " & gStatusMessage, gMyName)
+                    Return False
+                End If
+                GetAttributes(TableNameQB)
+                If gStatusCode = "-1" Then
+                    glog.LogEntry(gError, "ItemOtherCharge: " & gStatusMessage, gMyName)
+                    Return False
+                End If
+                If gStatusCode = "0" Then
+                    TracePopulateSave(TableNameQB)
+                    WalkItemOtherChargeQueryRs(itemOtherChargeList)
+                    RaiseEvent StatusEvent("Sending records to database")
+                    If gCancel Then
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+                    'create the table only when populate is called and there are records to send back
+                    If gAppendData = "del" And gCreateTablesFromScratch And gTableHasRecords = False Then
+                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                    ElseIf gAppendData = "del" And gCreateTablesFromScratch = False And gTableHasRecords = False Then
+                        DeleteRecordFromDB(TableNameDB)
+                    End If
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating ItemOtherCharge Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+                    gtotalRecord = itemOtherChargeList.Count
+                    gRecordSent = 0
+                    SendResponseToDatabase(itemOtherChargeList)
+                    Return True
+                End If
+            End If
+
+            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Or gStatusMessage.Contains("This feature is not enabled") Then
+                glog.LogEntry(gInfo, "ItemOtherCharge is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName)
+            Else
+                glog.LogEntry(gWarning, "Could not populate ItemOtherCharge Table. " & gStatusMessage, gMyName)
+            End If
+            Return True
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error Populating ItemOtherCharge Table. " & ex.Message, gMyName)
+            NewError(TableNameQB, "Error Populating ", ex.Message)
+            Return False
+        End Try
+    End Function
+
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'PopulateBlockMultiThreat    Retrieves blocks on a second thread while this one writes them
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    Private Function PopulateBlockMultiThreat() As Boolean
+        ' The countdown moves by AmountRecordsPerQuery per block written, from the count that
+        ' Populate read, so the loop ends after the last block.
+        Dim remainingRecords As Integer = gtotalRecord
+        Try
+            mResponseQueue = New Queue(Of String)
+            mItemOtherChargeParsedQueue = New Queue(Of List(Of ItemOtherCharge))
+            mRecordCount = 0
+            itemOtherChargeList = New List(Of ItemOtherCharge)
+            RaiseEvent StatusEvent("Querying QuickBooks")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch And gTableHasRecords = False Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False And gTableHasRecords = False Then
+                DeleteRecordFromDB(TableNameDB)
+            End If
+            Dim QbRecordRetrieval As New Thread(AddressOf GetRecordsFromQb)
+            QbRecordRetrieval.Start()
+
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating ItemOtherCharge Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            While True
+                If gCancel Then
+                    QbRecordRetrieval.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                If mItemOtherChargeParsedQueue.Count = 0 Then
+                    ' The retrieval thread has ended and nothing is left to write.
+                    If QbRecordRetrieval.IsAlive = False And mItemOtherChargeParsedQueue.Count = 0 Then
+                        Exit While
+                    End If
+                    Thread.Sleep(10)
+                    Continue While
+                End If
+                RaiseEvent StatusEvent("Sending records to database")
+                remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
+                itemOtherChargeList = mItemOtherChargeParsedQueue.Dequeue
+                SendResponseToDatabase(itemOtherChargeList)
+                itemOtherChargeList = New List(Of ItemOtherCharge)
+                If remainingRecords <= 0 Then
+                    Exit While
+                End If
+            End While
+            Return True
+        Catch ex As Exception
+            glog.LogEntry(gError, "Populate Block MultiThreat ItemOtherCharge Table. " & ex.Message, gMyName)
+            NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message)
+            TraceErrorSave(TableNameQB, "")
+            Return False
+        End Try
+    End Function
+
+    'Retrieval thread of PopulateBlockMultiThreat: queries QuickBooks with an iterator and queues each parsed block.
+    Private Sub GetRecordsFromQb()
+        ' A local list per block, so this thread never touches the list the writing thread uses.
+        Dim _blockList As New List(Of ItemOtherCharge)
+        Try
+            GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
+            mResponseQueue.Enqueue(gResponse)
+            gtotalRecord = CInt(gRetCount) + CInt(gIteratorRemainingCount)
+            mRecordCount = CInt(gRetCount)
+            TracePopulateSave(TableNameQB, mResponseQueue.Peek)
+            WalkItemOtherChargeQueryRs(_blockList, mResponseQueue.Dequeue)
+            mItemOtherChargeParsedQueue.Enqueue(_blockList)
+            RaiseEvent StatusEvent("QuickBooks Queried")
+            If gCancel Then
+                Return
+            End If
+            While mRecordCount < gtotalRecord
+                If gCancel Then
+                    Return
+                End If
+                While mResponseQueue.Count > 10
+                    Thread.Sleep(100)
+                End While
+                GetRecordAndDataStart(TableNameQB, EnumTableName, False, gIteratorID)
+                mResponseQueue.Enqueue(gResponse)
+                _blockList = New List(Of ItemOtherCharge)
+                TracePopulateSave(TableNameQB, mResponseQueue.Peek)
+                WalkItemOtherChargeQueryRs(_blockList, mResponseQueue.Dequeue)
+                mItemOtherChargeParsedQueue.Enqueue(_blockList)
+                mRecordCount += CInt(gRetCount)
+            End While
+        Catch ex As Exception
+            ' Abort and cancel end the thread through here on purpose and are not reported.
+            If ex.Message.Contains("Thread was being aborted") Or gCancel Then
+                Return
+            End If
+            glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemOtherCharge Table. " & ex.Message, gMyName)
+            NewError(TableNameQB, "GetRecordsFromQb", ex.Message)
+        End Try
+    End Sub
+
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'PopulateBlock    Gets the records in blocks of AmountRecordsPerQuery and writes each block before asking for the next
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    Private Function PopulateBlock() As Boolean
+        Try
+            gRecordSent = 0
+            mRecordCount = 0
+            itemOtherChargeList = New List(Of ItemOtherCharge)
+            RaiseEvent StatusEvent("Querying QuickBooks")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            GetRecordAndDataStart(TableNameQB, EnumTableName, True)
+            RaiseEvent StatusEvent("QuickBooks Queried")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            WalkItemOtherChargeQueryRs(itemOtherChargeList)
+            RaiseEvent StatusEvent("Sending records to database")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch And gTableHasRecords = False Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False And gTableHasRecords = False Then
+                DeleteRecordFromDB(TableNameDB)
+            End If
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating ItemOtherCharge Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            SendResponseToDatabase(itemOtherChargeList)
+
+            'the total is what the first block returned plus what the iterator says remains
+            gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
+            mRecordCount += Integer.Parse(gRetCount)
+            TracePopulateSave(TableNameQB, mRecordCount.ToString)
+            Do While mRecordCount < gtotalRecord
+                itemOtherChargeList = New List(Of ItemOtherCharge)
+                RaiseEvent StatusEvent("Querying QuickBooks")
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                GetRecordAndDataStart(TableNameQB, EnumTableName, False, gIteratorID)
+                RaiseEvent StatusEvent("QuickBooks Queried")
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                mRecordCount += Integer.Parse(gRetCount)
+                WalkItemOtherChargeQueryRs(itemOtherChargeList)
+                RaiseEvent StatusEvent("Sending records to database")
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                SendResponseToDatabase(itemOtherChargeList)
+                TracePopulateSave(TableNameQB, mRecordCount.ToString)
+            Loop
+            Return True
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error Populating Block ItemOtherCharge Table. " & ex.Message, gMyName)
+            NewError(TableNameQB, "Error Populating Block ", ex.Message)
+            Return False
+        End Try
+    End Function
+
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'RefreshFromQB    Brings the records changed in QuickBooks since the last run into the database
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    Public Function RefreshFromQB() As Boolean
+        ' Deletions are applied first, then one refresh request fetches the changed records. Returns
+        ' False when nothing changed as well as on errors.
+        Try
+            glog.LogEntry(gInfo, "Refreshing ItemOtherCharge Table.", gMyName)
+            RaiseEvent StatusEvent("Refreshing ItemOtherCharge Table.")
+            gRecordSent = 0
+            itemOtherChargeList = New List(Of ItemOtherCharge)
+            RaiseEvent StatusEvent("Querying QuickBooks")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            HandlesDeletedListFromQB()
+            SendRequestToQB_RefreshOperation(TableNameQB, EnumTableName)
+            RaiseEvent StatusEvent("QuickBooks Queried")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ItemOtherCharge: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode = "-1" Then
+                glog.LogEntry(gError, "ItemOtherCharge: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            If gStatusCode = "0" Then
+                TraceRefreshSave(TableNameQB)
+                WalkItemOtherChargeQueryRs(itemOtherChargeList)
+                RaiseEvent StatusEvent("Sending records to database")
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                gtotalRecord = itemOtherChargeList.Count
+                gRecordSent = 0
+                SendResponseToDatabase(itemOtherChargeList)
+                Return True
+            End If
+
+            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Or gStatusMessage.Contains("This feature is not enabled") Then
+                glog.LogEntry(gInfo, "ItemOtherCharge table records haven't changed since the last populate or refresh ran to the database.", gMyName)
+            ElseIf gStatusMessage = "ItemOtherCharge table. A query request did not find a matching object in QuickBooks" Then
+                glog.LogEntry(gInfo, gStatusMessage, gMyName)
+            Else
+                glog.LogEntry(gError, "Error Refreshing ItemOtherCharge table. " & gStatusMessage, gMyName)
+            End If
+            Return False
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error Refreshing ItemOtherCharge table. " & ex.Message, gMyName)
+            NewError(TableNameQB, "Error Refreshing ", ex.Message)
+            Return False
+        End Try
+    End Function
+
+    'Sync QB to DB. Applies the list records deleted in QuickBooks to the database.
+    Private Sub HandlesDeletedListFromQB()
+        Try
+            SendRequestToQB_ListDeletedQuery(TableNameQB, EnumTableName)
+            GetAttributesListDeleted()
+            If gStatusCode = "0" Then
+                WalkListDeletedRetQueryRs()
+                If gDeleteDeletedRecordsFromDatabase Then
+                    Dim justlogged As Boolean = True
+                    For Each ld As ListDeletedRet In gListDeletedRetList
+                        DeleteChildRecordFromDB("salesorpurchaseret", ld.ListID)
+                        DeleteChildRecordFromDB("salesandpurchaseret", ld.ListID)
+                        DeleteListRecordFromDB("items", ld.ListID, False)
+                        DeleteListRecordFromDB(TableNameDB, ld.ListID, justlogged)
+                        If justlogged Then
+                            glog.LogEntry(gInfo, ld.PrintData, "ListDeleted")
+                        End If
+                    Next
+                End If
+                If gSendDeletedRecordsToDatabase Then
+                    For Each ld As ListDeletedRet In gListDeletedRetList
+                        SendListDeletedRecordsToDatabase(ld)
+                    Next
+                End If
+            End If
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error HandlesDeletedListFromQB ItemOtherCharge table. " & ex.Message, gMyName)
+            NewError(TableNameQB, "HandlesDeletedListFromQB", ex.Message)
+        End Try
+    End Sub
+
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    Public Function UpdateQB() As Boolean
+        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (salesorpurchaseret, salesandpurchaseret). A failure on one row is
+        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        Try
+            glog.LogEntry(gInfo, "Updating to QuickBooks. ItemOtherCharge table.", gMyName)
+            RaiseEvent StatusEvent("Updating to QuickBooks. ItemOtherCharge table.")
+            gRecordSent = 0
+            Dim _requestID As Integer = 1
+            gResponseXmlList = New List(Of Tuple(Of String, String))
+            gRequestXmlList = New List(Of Tuple(Of String, String))
+            itemOtherChargeListToUpd = New List(Of ItemOtherCharge)
+
+            RaiseEvent StatusEvent("Querying database...")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            ReadRecordsToUpdate(GetRecordToRefreshByTableName(TableNameDB))
+            ReadRecordsToUpdate(GetDataRecordsToUpdateByTableName(TableNameDB))
+            ReadRecordsToUpdate(GetDataRecordsToAddByTableName(TableNameDB))
+            ReadRecordsToUpdate(GetDataRecordsToDeleteByTableName(TableNameDB))
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            For Each _record As ItemOtherCharge In itemOtherChargeListToUpd
+                dataReaderObject = GetDataRecordsByTableChildName("salesorpurchaseret", _record.ListID)
+                If dataReaderObject IsNot Nothing Then
+                    While dataReaderObject.Read()
+                        Dim _line As New SalesOrPurchaseRet
+                        _line.SetDataFromDB(dataReaderObject)
+                        _record.salesOrPurchaseRetList.Add(_line)
+                    End While
+                    dataReaderObject.Close()
+                End If
+                dataReaderObject = GetDataRecordsByTableChildName("salesandpurchaseret", _record.ListID)
+                If dataReaderObject IsNot Nothing Then
+                    While dataReaderObject.Read()
+                        Dim _line As New SalesAndPurchaseRet
+                        _line.SetDataFromDB(dataReaderObject)
+                        _record.salesAndPurchaseRetList.Add(_line)
+                    End While
+                    dataReaderObject.Close()
+                End If
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+            Next
+            RaiseEvent StatusEvent("Database queried")
+
+            gRecordDeleteCount = gTableList.GetTableByTableNameDB(gCurrentTableNameDB).DeleteCount
+            gRecordAddCount = gTableList.GetTableByTableNameDB(gCurrentTableNameDB).InsertCount
+            gRecordUpdateCount = gTableList.GetTableByTableNameDB(gCurrentTableNameDB).UpdateCount
+            gRecordRefreshCount = gTableList.GetTableByTableNameDB(gCurrentTableNameDB).RefreshCount
+
+            For Each _record As ItemOtherCharge In itemOtherChargeListToUpd
+                Try
+                    gIDKEYUpdating = _record.ListID
+                    gUserData = _record.UserData
+                    ' Operation must be exactly one of these four lowercase words.
+                    If _record.Operation = "delete" Then
+                        DeleteRecords(_record)
+                    End If
+                    If _record.Operation = "add" Then
+                        AddRecords(_record, _requestID)
+                    End If
+                    If _record.Operation = "update" Then
+                        ModRecords(_record, _requestID)
+                    End If
+                    If _record.Operation = "refresh" Then
+                        RefreshRecords(_record)
+                    End If
+                    _requestID = _requestID + 1
+                Catch ex As Exception
+                    _requestID = _requestID + 1
+                    glog.LogEntry(gError, "Error Updating QuickBooks ItemOtherCharge table. ListID:" & _record.ListID & ". " & ex.Message, gMyName)
+                    NewError(TableNameQB, "UpdateQB", ex.Message, gIDKEYUpdating)
+                    Continue For
+                End Try
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+            Next
+            TraceUpdateSave(TableNameQB)
+            Return True
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error Updating QuickBooks ItemOtherCharge table. " & ex.Message, gMyName)
+            NewError(TableNameQB, "UpdateQB", ex.Message)
+            Return False
+        End Try
+    End Function
+
+    'Adds the rows of one reader to the list of records to send, and closes the reader. A Nothing reader adds nothing.
+    Private Sub ReadRecordsToUpdate(_reader As Object)
+        dataReaderObject = _reader
+        If dataReaderObject IsNot Nothing Then
+            While dataReaderObject.Read()
+                Dim _record As New ItemOtherCharge
+                _record.SetDataFromDB(dataReaderObject)
+                itemOtherChargeListToUpd.Add(_record)
+            End While
+            dataReaderObject.Close()
+        End If
+    End Sub
+
+    'Re-reads one record from QuickBooks by gIDKEYUpdating and overwrites the database copy, keeping its UserData.
+    Private Sub RefreshRecords(_tempItemOtherCharge As ItemOtherCharge)
+        Try
+            RaiseEvent StatusEvent("Refreshing records from QuickBooks")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Exit Sub
+            End If
+            SendRequestToQB_ListID(TableNameQB, EnumTableName, gIDKEYUpdating)
+            GetAttributes(TableNameQB)
+            If gStatusSeverity <> "Error" And gResponse <> "" Then
+                itemOtherChargeList = New List(Of ItemOtherCharge)
+                WalkItemOtherChargeQueryRs(itemOtherChargeList, gResponse)
+                itemOtherChargeList.First.UserData = gUserData
+                SendResponseToDatabase(itemOtherChargeList)
+                gOperationResult = "Refreshed"
+                SetOperationFieldListID(TableNameDB, itemOtherChargeList.First.ListID)
+                RaiseEvent StatusEvent("Record refreshed on the database...")
+            Else
+                If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
+                    glog.LogEntry(gWarning, "ItemOtherCharge is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName)
+                End If
+                glog.LogEntry(gError, "Error Refreshing database ItemOtherCharge Table. " & gStatusMessage, gMyName)
+                NewError(TableNameQB, "Refreshing database: ", gStatusMessage, gIDKEYUpdating)
+            End If
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error Refresh By ListID from QuickBooks. ItemOtherCharge table. ListID:" & _tempItemOtherCharge.ListID & ". " & ex.Message, gMyName)
+            NewError(TableNameQB, "RefreshRecords", ex.Message, gIDKEYUpdating)
+        End Try
+    End Sub
+
+    'Deletes one record in QuickBooks and, when gRefreshDatabase is set, its rows in the database.
+    Private Sub DeleteRecords(_tempItemOtherCharge As ItemOtherCharge)
+        Try
+            If gIsTrialMode Then
+                glog.LogEntry(gWarning, "To delete records, you need to be on a subscription model. You are on the trial model right now.", gMyName)
+                Exit Sub
+            End If
+            RaiseEvent StatusEvent("Deleting records from QuickBooks")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Exit Sub
+            End If
+            DeleteListRecordFromQB(_tempItemOtherCharge.ListID, TableNameQB)
+            gRequestXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gXmlBuilder.GetXmlRequest()))
+            gResponseXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gResponse & gResponseQBError))
+            If gStatusCode = "0" Then
+                gRecordDeleted = gRecordDeleted + 1
+                RaiseEvent RecordEvent(gRecordDeleted, gRecordDeleteCount)
+                glog.LogEntry(gInfo, "Record deleted on QuickBooks: " & _tempItemOtherCharge.ListID, gMyName)
+                If gRefreshDatabase Then
+                    DeleteRecordRows(_tempItemOtherCharge.ListID)
+                    glog.LogEntry(gInfo, "Record deleted on the database: " & _tempItemOtherCharge.ListID, gMyName)
+                    RaiseEvent StatusEvent("Record deleted on the database...")
+                Else
+                    glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName)
+                End If
+            Else
+                NewError(TableNameQB, "DeleteRecords", gStatusMessage, gIDKEYUpdating)
+                glog.LogEntry(gError, "Error deleting record. Table: ItemOtherCharge. Record: " & _tempItemOtherCharge.ListID & ". " & gStatusMessage, gMyName)
+                If gSetOperationFieldToResult Then
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemOtherCharge.ListID)
+                End If
+                RaiseEvent StatusEvent("Error deleting record from QuickBooks...")
+            End If
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error deleting record from QuickBooks. ItemOtherCharge table. ListID:" & _tempItemOtherCharge.ListID & ". " & ex.Message, gMyName)
+            NewError(TableNameQB, "DeleteRecords", ex.Message, gIDKEYUpdating)
+        End Try
+    End Sub
+
+    'Removes the database rows of one record: its own row, its child rows and its items row.
+    Private Sub DeleteRecordRows(_ListID As String)
+        DeleteListRecordFromDB(TableNameDB, _ListID)
+        DeleteChildRecordFromDB("salesorpurchaseret", _ListID)
+        DeleteChildRecordFromDB("salesandpurchaseret", _ListID)
+        DeleteListRecordFromDB("items", _ListID)
+    End Sub
+
+    'Sends one database row to QuickBooks as a new record; on success the row is replaced by the record QuickBooks returns, with its new ListID.
+    Private Sub AddRecords(_tempItemOtherCharge As ItemOtherCharge, _requestID As Integer)
+        Try
+            RaiseEvent StatusEvent("Adding records to QuickBooks")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Exit Sub
+            End If
+            Dim _checkBeforeSend As String = _tempItemOtherCharge.CheckBeforeSend_AddRq()
+            If _checkBeforeSend = "" Then
+                BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
+                If _tempItemOtherCharge.BuildXml_AddRq() <> "" Then
+                    Exit Sub
+                End If
+                BuildXmlTableFooterAddRq(TableNameQB)
+                gResponse = gXmlBuilder.NewSendRequest()
+                GetAttributesFromAddRs(TableNameQB)
+                If gResponseQBError <> "" Then
+                    gOperationResult = "Error"
+                Else
+                    gOperationResult = gStatusSeverity
+                End If
+                gRequestXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gXmlBuilder.GetXmlRequest()))
+                gResponseXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gResponse))
+                gRecordAdded = gRecordAdded + 1
+                If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
+                    If gRefreshDatabase Then
+                        'the row stored under the database's ListID is replaced by the record of the add response
+                        DeleteRecordRows(_tempItemOtherCharge.ListID)
+                        RaiseEvent StatusEvent("Record deleted on the database...")
+                        itemOtherChargeList = New List(Of ItemOtherCharge)
+                        WalkItemOtherChargeQueryRs(itemOtherChargeList, gResponse, True)
+                        itemOtherChargeList.First.UserData = gUserData
+                        SendResponseToDatabase(itemOtherChargeList)
+                        gOperationResult = "Added"
+                        SetOperationFieldListID(TableNameDB, itemOtherChargeList.First.ListID)
+                        RaiseEvent StatusEvent("Record refreshed on the database...")
+                    ElseIf gSetOperationFieldToResult Then
+                        gOperationResult = "Added"
+                        SetOperationFieldListID(TableNameDB, _tempItemOtherCharge.ListID)
+                    End If
+                Else
+                    NewError(TableNameQB, "AddRecords", gStatusMessage, gIDKEYUpdating)
+                    glog.LogEntry(gError, "Error adding record. Table: ItemOtherCharge. " & gStatusMessage, gMyName)
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemOtherCharge.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                End If
+            Else
+                gRequestXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gXmlBuilder.GetXmlRequest()))
+                gResponseXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, _checkBeforeSend))
+                glog.LogEntry(gError, "ItemOtherCharge table. ListID: " & _tempItemOtherCharge.ListID & ". Error . " & _checkBeforeSend, gMyName)
+                If gSetOperationFieldToResult Then
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemOtherCharge.ListID)
+                End If
+                NewError(TableNameQB, "AddRecords", _checkBeforeSend, gIDKEYUpdating)
+                RaiseEvent StatusEvent("Error parsing record from database...")
+            End If
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error adding record to QuickBooks from database. ItemOtherCharge table. ListID:" & _tempItemOtherCharge.ListID & ". " & ex.Message, gMyName)
+            NewError(TableNameQB, "AddRecords", ex.Message, gIDKEYUpdating)
+        End Try
+    End Sub
+
+    'Sends one edited database row to QuickBooks; on status 3200 the EditSequence is taken from the response and the request is sent again.
+    Private Sub ModRecords(_tempItemOtherCharge As ItemOtherCharge, _requestID As Integer)
+        Try
+            RaiseEvent StatusEvent("Modifying records to QuickBooks")
+            If gCancel Then
+                RaiseEvent CancelEvent()
+                Exit Sub
+            End If
+            Dim _checkBeforeSend As String = _tempItemOtherCharge.CheckBeforeSend_ModRq()
+            If _checkBeforeSend = "" Then
+                Do
+                    BuildXmlTableHeaderModRq(TableNameQB, _requestID)
+                    If _tempItemOtherCharge.BuildXml_ModRq() <> "" Then
+                        Exit Sub
+                    End If
+                    BuildXmlTableFooterModRq(TableNameQB)
+                    gResponse = gXmlBuilder.NewSendRequest()
+                    GetAttributesFromModRs(TableNameQB)
+                    If gStatusCode <> "3200" Then
+                        Exit Do
+                    End If
+                    Dim _modRs As New List(Of ItemOtherCharge)
+                    WalkItemOtherChargeQueryRs(_modRs, gResponse, False, True)
+                    _tempItemOtherCharge.EditSequence = _modRs.First.EditSequence
+                Loop
+                If gResponseQBError <> "" Then
+                    gOperationResult = "Error"
+                Else
+                    gOperationResult = gStatusSeverity
+                End If
+                gRequestXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gXmlBuilder.GetXmlRequest()))
+                gResponseXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gResponse))
+                gRecordUpdated = gRecordUpdated + 1
+                If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
+                    gOperationResult = "Updated"
+                    If gRefreshDatabase Then
+                        itemOtherChargeList = New List(Of ItemOtherCharge)
+                        WalkItemOtherChargeQueryRs(itemOtherChargeList, gResponse, False, True)
+                        itemOtherChargeList.First.UserData = gUserData
+                        SendResponseToDatabase(itemOtherChargeList)
+                        SetOperationFieldListID(TableNameDB, itemOtherChargeList.First.ListID)
+                        RaiseEvent StatusEvent("Record refreshed on the database...")
+                    ElseIf gSetOperationFieldToResult Then
+                        SetOperationFieldListID(TableNameDB, _tempItemOtherCharge.ListID)
+                    End If
+                Else
+                    NewError(TableNameQB, "ModRecords", gStatusMessage, gIDKEYUpdating)
+                    glog.LogEntry(gError, "Error modifying record. Table: ItemOtherCharge. " & gStatusMessage, gMyName)
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemOtherCharge.ListID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                End If
+            Else
+                gRequestXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, gXmlBuilder.GetXmlRequest()))
+                gResponseXmlList.Add(Tuple.Create(_tempItemOtherCharge.ListID, _checkBeforeSend))
+                glog.LogEntry(gError, "ItemOtherCharge table. ListID: " & _tempItemOtherCharge.ListID & ". Error . " & _checkBeforeSend, gMyName)
+                If gSetOperationFieldToResult Then
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemOtherCharge.ListID)
+                End If
+                NewError(TableNameQB, "ModRecords", _checkBeforeSend, gIDKEYUpdating)
+                RaiseEvent StatusEvent("Error parsing record from database...")
+            End If
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error modifying record to QuickBooks from database. ItemOtherCharge table. ListID:" & _tempItemOtherCharge.ListID & ". " & ex.Message, gMyName)
+            NewError(TableNameQB, "ModRecords", ex.Message, gIDKEYUpdating)
+        End Try
+    End Sub
+
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'Response into the database
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'Writes parsed records to the database: each record's row (updated when it exists, inserted otherwise), then its child rows (replaced as a whole when sub-tables are populated), then its row in the items table.
+    'The connection must already be open; errors on one record are logged and the next record is written.
+    Private Sub SendResponseToDatabase(_itemOtherChargeList As List(Of ItemOtherCharge))
+        For Each _record As ItemOtherCharge In _itemOtherChargeList
+            Try
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Exit Sub
+                End If
+                gRecordSent += 1
+                RaiseEvent StatusEvent("Sending to database: ItemOtherCharge")
+                RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
+                If WriteRow(TableNameDB, "ListID", ItemOtherChargeColumns(_record), gSupportUserDataField = True Or gAppendData = "" Or gTableHasRecords = True) Then
+                    gRowsUpdated = gRowsUpdated + 1
+                Else
+                    gRowsAdded = gRowsAdded + 1
+                End If
+            Catch ex As Exception
+                glog.LogEntry(gError, "Error Populating database. ItemOtherCharge ListID:" & _record.ListID & ". " & ex.Message, gMyName)
+                NewError(TableNameQB, "SendResponseToDatabase", ex.Message)
+            End Try
+        Next
+        If gSupportSubTablesPopulate Then
+            For Each _record As ItemOtherCharge In _itemOtherChargeList
+                Try
+                    If gCancel Then
+                        RaiseEvent CancelEvent()
+                        Exit Sub
+                    End If
+                    DeleteChildRecordFromDB("salesorpurchaseret", _record.ListID)
+                    If _record.salesOrPurchaseRetList.Count > 0 Then
+                        RaiseEvent ChildTableEvent("SalesOrPurchase")
+                        RaiseEvent StatusEvent("Sending to database: SalesOrPurchase")
+                        Dim _count0 As Integer = 0
+                        For Each _line As SalesOrPurchaseRet In _record.salesOrPurchaseRetList
+                            _count0 += 1
+                            RaiseEvent ChildRecordEvent(_count0, _record.salesOrPurchaseRetList.Count)
+                            WriteRow("salesorpurchaseret", "", SalesOrPurchaseRetColumns(_line), False)
+                        Next
+                        RaiseEvent ChildTableEvent("")
+                    End If
+                    DeleteChildRecordFromDB("salesandpurchaseret", _record.ListID)
+                    If _record.salesAndPurchaseRetList.Count > 0 Then
+                        RaiseEvent ChildTableEvent("SalesAndPurchase")
+                        RaiseEvent StatusEvent("Sending to database: SalesAndPurchase")
+                        Dim _count1 As Integer = 0
+                        For Each _line As SalesAndPurchaseRet In _record.salesAndPurchaseRetList
+                            _count1 += 1
+                            RaiseEvent ChildRecordEvent(_count1, _record.salesAndPurchaseRetList.Count)
+                            WriteRow("salesandpurchaseret", "", SalesAndPurchaseRetColumns(_line), False)
+                        Next
+                        RaiseEvent ChildTableEvent("")
+                    End If
+                Catch ex As Exception
+                    glog.LogEntry(gError, "Error Populating database child tables. ItemOtherCharge ListID:" & _record.ListID & ". " & ex.Message, gMyName)
+                    NewError(TableNameQB, "SendResponseToDatabase", ex.Message)
+                End Try
+            Next
+        End If
+        'each item is mirrored into the shared items table
+        For Each _record As ItemOtherCharge In _itemOtherChargeList
+            Try
+                RaiseEvent StatusEvent("Sending to database: Item")
+                If gCancel Then
+                    RaiseEvent CancelEvent()
+                    Exit Sub
+                End If
+                DeleteListRecordFromDB("items", _record.ListID, False)
+                WriteRow("items", "", New List(Of String()) From {
+                    New String() {"ListID", "t", _record.ListID},
+                    New String() {"FullName", "t", If(_record.FullName <> "", _record.FullName, _record.Name)},
+                    New String() {"TableName", "t", TableNameDB},
+                    New String() {"BarCodeValue", "t", _record.BarCodeValue},
+                    New String() {"ExternalGUID", "t", _record.ExternalGUID}}, False)
+            Catch ex As Exception
+                glog.LogEntry(gError, "Error Populating items table. ListID:" & _record.ListID & ". " & ex.Message, gMyName)
+                NewError(TableNameQB, "SendResponseToDatabase", ex.Message)
+            End Try
+        Next
+    End Sub
+
+    'Columns of the itemothercharge table with the value each takes from the record, in the order they are written.
+    'Each entry is {column, kind, value}; kind d=date, n=decimal, i=integer, b=boolean, t=text, k=text written only when set.
+    Private Function ItemOtherChargeColumns(_row As ItemOtherCharge) As List(Of String())
+        Return New List(Of String()) From {
+            New String() {"ListID", "t", _row.ListID},
+            New String() {"TimeCreated", "d", _row.TimeCreated},
+            New String() {"TimeModified", "d", _row.TimeModified},
+            New String() {"EditSequence", "t", _row.EditSequence},
+            New String() {"Name", "t", _row.Name},
+            New String() {"FullName", "t", _row.FullName},
+            New String() {"BarCodeValue", "t", _row.BarCodeValue},
+            New String() {"AssignEvenIfUsed", "b", _row.AssignEvenIfUsed},
+            New String() {"AllowOverride", "b", _row.AllowOverride},
+            New String() {"IsActive", "b", _row.IsActive},
+            New String() {"ClassRef_ListID", "t", _row.ClassRef_ListID},
+            New String() {"ClassRef_FullName", "t", _row.ClassRef_FullName},
+            New String() {"ParentRef_ListID", "t", _row.ParentRef_ListID},
+            New String() {"ParentRef_FullName", "t", _row.ParentRef_FullName},
+            New String() {"Sublevel", "i", _row.Sublevel},
+            New String() {"IsTaxIncluded", "b", _row.IsTaxIncluded},
+            New String() {"SalesTaxCodeRef_ListID", "t", _row.SalesTaxCodeRef_ListID},
+            New String() {"SalesTaxCodeRef_FullName", "t", _row.SalesTaxCodeRef_FullName},
+            New String() {"SpecialItemType", "t", _row.SpecialItemType},
+            New String() {"CustomField1", "t", _row.CustomField1},
+            New String() {"CustomField2", "t", _row.CustomField2},
+            New String() {"CustomField3", "t", _row.CustomField3},
+            New String() {"CustomField4", "t", _row.CustomField4},
+            New String() {"CustomField5", "t", _row.CustomField5},
+            New String() {"CustomField6", "t", _row.CustomField6},
+            New String() {"CustomField7", "t", _row.CustomField7},
+            New String() {"CustomField8", "t", _row.CustomField8},
+            New String() {"CustomField9", "t", _row.CustomField9},
+            New String() {"CustomField10", "t", _row.CustomField10},
+            New String() {"CustomField11", "t", _row.CustomField11},
+            New String() {"CustomField12", "t", _row.CustomField12},
+            New String() {"CustomField13", "t", _row.CustomField13},
+            New String() {"CustomField14", "t", _row.CustomField14},
+            New String() {"CustomField15", "t", _row.CustomField15},
+            New String() {"ExternalGUID", "t", _row.ExternalGUID},
+            New String() {"UserData", "k", _row.UserData},
+            New String() {"LSData", "k", LSDataValue(_row.TimeCreated, _row.TimeModified)}}
+    End Function
+
+    'Columns of the salesorpurchaseret table for one line.
+    Private Function SalesOrPurchaseRetColumns(_row As SalesOrPurchaseRet) As List(Of String())
+        Return New List(Of String()) From {
+            New String() {"Desc", "t", _row.[Desc]},
+            New String() {"Price", "n", _row.Price},
+            New String() {"PricePercent", "n", _row.PricePercent},
+            New String() {"AccountRef_ListID", "t", _row.AccountRef_ListID},
+            New String() {"AccountRef_FullName", "t", _row.AccountRef_FullName},
+            New String() {"PARENT_IDKEY", "t", _row.PARENT_IDKEY},
+            New String() {"SeqNum", "k", If(_row.SeqNum <> -1, _row.SeqNum.ToString, "")}}
+    End Function
+
+    'Columns of the salesandpurchaseret table for one line.
+    Private Function SalesAndPurchaseRetColumns(_row As SalesAndPurchaseRet) As List(Of String())
+        Return New List(Of String()) From {
+            New String() {"SalesDesc", "t", _row.SalesDesc},
+            New String() {"SalesPrice", "n", _row.SalesPrice},
+            New String() {"IncomeAccountRef_ListID", "t", _row.IncomeAccountRef_ListID},
+            New String() {"IncomeAccountRef_FullName", "t", _row.IncomeAccountRef_FullName},
+            New String() {"PurchaseDesc", "t", _row.PurchaseDesc},
+            New String() {"PurchaseCost", "n", _row.PurchaseCost},
+            New String() {"PurchaseTaxCodeRef_ListID", "t", _row.PurchaseTaxCodeRef_ListID},
+            New String() {"PurchaseTaxCodeRef_FullName", "t", _row.PurchaseTaxCodeRef_FullName},
+            New String() {"ExpenseAccountRef_ListID", "t", _row.ExpenseAccountRef_ListID},
+            New String() {"ExpenseAccountRef_FullName", "t", _row.ExpenseAccountRef_FullName},
+            New String() {"PrefVendorRef_ListID", "t", _row.PrefVendorRef_ListID},
+            New String() {"PrefVendorRef_FullName", "t", _row.PrefVendorRef_FullName},
+            New String() {"PARENT_IDKEY", "t", _row.PARENT_IDKEY},
+            New String() {"SeqNum", "k", If(_row.SeqNum <> -1, _row.SeqNum.ToString, "")}}
+    End Function
+
+    'QBAdded when the record was never modified after it was created, QBUpdated when it was; "" when the option is off.
+    Private Function LSDataValue(_timeCreated As String, _timeModified As String) As String
+        If gSetLSDataQBAddedQBUpdated = False Or _timeCreated = "" Or _timeModified = "" Then Return ""
+        If Date.Parse(_timeCreated).CompareTo(Date.Parse(_timeModified)) = 0 Then Return "QBAdded"
+        If Date.Parse(_timeCreated).CompareTo(Date.Parse(_timeModified)) < 0 Then Return "QBUpdated"
+        Return ""
+    End Function
+
+    'The typed value of one column. Oracle keeps booleans as the text QuickBooks sends ("true"/"false").
+    Private Function ColumnValue(_column As String(), _oracle As Boolean) As Object
+        If _column(2) = "" Then Return Convert.DBNull
+        Select Case _column(1)
+            Case "d"
+                Return Convert.ToDateTime(_column(2))
+            Case "n"
+                Return Convert.ToDecimal(_column(2))
+            Case "i"
+                Return Int32.Parse(_column(2))
+            Case "b"
+                If _oracle Then Return _column(2)
+                Return Convert.ToBoolean(_column(2))
+        End Select
+        Return _column(2)
+    End Function
+
+    'The database name of a column: MySQL and Oracle name the QuickBooks field Desc "Description".
+    Private Function ColumnName(_column As String) As String
+        If _column = "Desc" And (gDatabaseSchema.DbType = DatabaseType.MySQL Or gDatabaseSchema.DbType = DatabaseType.Oracle) Then
+            Return "Description"
+        End If
+        Return _column
+    End Function
+
+    'The value of the key column among the columns.
+    Private Function KeyValue(_key As String, _columns As List(Of String())) As String
+        For Each _column As String() In _columns
+            If _column(0) = _key Then Return _column(2)
+        Next
+        Return ""
+    End Function
+
+    'Writes one row for the database kind of the task. With _checkExisting the row whose _key matches is
+    'updated when it exists: every column is set, empty ones to NULL, except k columns and the key. Otherwise
+    'a row of the non-empty columns is inserted. Returns True when an existing row was updated.
+    Private Function WriteRow(_table As String, _key As String, _columns As List(Of String()), _checkExisting As Boolean) As Boolean
+        Select Case gDatabaseSchema.DbType
+            Case DatabaseType.Access
+                Return AccessWriteRow(_table, _key, _columns, _checkExisting)
+            Case DatabaseType.SQLServer, DatabaseType.Azure
+                Return SQLServerWriteRow(_table, _key, _columns, _checkExisting)
+            Case DatabaseType.MySQL
+                Return MySQLServerWriteRow(_table, _key, _columns, _checkExisting)
+            Case DatabaseType.Oracle
+                Return OracleWriteRow(_table, _key, _columns, _checkExisting)
+        End Select
+        Return False
+    End Function
+
+    'Access (OleDb binds by position, so parameters are added in placeholder order, the key last)
+    Private Function AccessWriteRow(_table As String, _key As String, _columns As List(Of String()), _checkExisting As Boolean) As Boolean
+        Dim CommandText As String = ""
+        Dim fields As String = ""
+        Dim fieldvalues As String = ""
+        Dim tempRecordCount As Object = 0
+        If _checkExisting Then
+            commandAccess = New OleDbCommand("SELECT COUNT(*) FROM [" & _table & "] WHERE [" & _key & "] = @" & _key, oConnAccess)
+            commandAccess.Parameters.AddWithValue("@" & _key, KeyValue(_key, _columns))
+            tempRecordCount = commandAccess.ExecuteScalar
+        End If
+        commandAccess = New OleDbCommand
+        With commandAccess
+            .Parameters.Clear()
+            For Each _column As String() In _columns
+                If tempRecordCount > 0 Then
+                    If _column(0) = _key Or (_column(2) = "" And _column(1) = "k") Then Continue For
+                    .Parameters.AddWithValue("@" & _column(0), ColumnValue(_column, False))
+                    fields = fields & If(fields = "", "", ",") & "[" & _column(0) & "]=@" & _column(0)
+                ElseIf _column(2) <> "" Then
+                    .Parameters.AddWithValue("@" & _column(0), ColumnValue(_column, False))
+                    fields = fields & If(fields = "", "", ",") & "[" & _column(0) & "]"
+                    fieldvalues = fieldvalues & If(fieldvalues = "", "", ",") & "@" & _column(0)
+                End If
+            Next
+            If tempRecordCount > 0 Then
+                .Parameters.AddWithValue("@" & _key, KeyValue(_key, _columns))
+                CommandText = "UPDATE [" & _table & "] Set " & fields & " WHERE [" & _key & "]=@" & _key
+            Else
+                CommandText = "INSERT INTO [" & _table & "] ( " & fields & " ) VALUES ( " & fieldvalues & " )"
+            End If
+            .Connection = oConnAccess
+            .CommandType = CommandType.Text
+            .CommandText = CommandText
+        End With
+        commandAccess.ExecuteNonQuery()
+        commandAccess.Dispose()
+        Return tempRecordCount > 0
+    End Function
+
+    'SQL Server and Azure
+    Private Function SQLServerWriteRow(_table As String, _key As String, _columns As List(Of String()), _checkExisting As Boolean) As Boolean
+        Dim CommandText As String = ""
+        Dim fields As String = ""
+        Dim fieldvalues As String = ""
+        Dim tempRecordCount As Object = 0
+        If _checkExisting Then
+            commandSQL = New SqlCommand("SELECT COUNT(*) FROM [" & _table & "] WHERE [" & _key & "] = @" & _key, oConnSQL)
+            commandSQL.Parameters.AddWithValue("@" & _key, KeyValue(_key, _columns))
+            tempRecordCount = commandSQL.ExecuteScalar
+        End If
+        commandSQL = New SqlCommand
+        With commandSQL
+            .Parameters.Clear()
+            For Each _column As String() In _columns
+                If tempRecordCount > 0 Then
+                    If _column(0) = _key Or (_column(2) = "" And _column(1) = "k") Then Continue For
+                    .Parameters.AddWithValue("@" & _column(0), ColumnValue(_column, False))
+                    fields = fields & If(fields = "", "", ",") & "[" & _column(0) & "]=@" & _column(0)
+                ElseIf _column(2) <> "" Then
+                    .Parameters.AddWithValue("@" & _column(0), ColumnValue(_column, False))
+                    fields = fields & If(fields = "", "", ",") & "[" & _column(0) & "]"
+                    fieldvalues = fieldvalues & If(fieldvalues = "", "", ",") & "@" & _column(0)
+                End If
+            Next
+            If tempRecordCount > 0 Then
+                .Parameters.AddWithValue("@" & _key, KeyValue(_key, _columns))
+                CommandText = "UPDATE [" & _table & "] Set " & fields & " WHERE [" & _key & "]=@" & _key
+            Else
+                CommandText = "INSERT INTO [" & _table & "] ( " & fields & " ) VALUES ( " & fieldvalues & " )"
+            End If
+            .Connection = oConnSQL
+            .CommandType = CommandType.Text
+            .CommandText = CommandText
+        End With
+        commandSQL.ExecuteNonQuery()
+        commandSQL.Dispose()
+        Return tempRecordCount > 0
+    End Function
+
+    'MySQL
+    Private Function MySQLServerWriteRow(_table As String, _key As String, _columns As List(Of String()), _checkExisting As Boolean) As Boolean
+        Dim CommandText As String = ""
+        Dim fields As String = ""
+        Dim fieldvalues As String = ""
+        Dim tempRecordCount As Object = 0
+        If _checkExisting Then
+            commandMySQL = New MySqlCommand("SELECT COUNT(*) FROM " & _table & " WHERE " & _key & " = @" & _key, oConnMySQL)
+            commandMySQL.Parameters.AddWithValue("@" & _key, KeyValue(_key, _columns))
+            tempRecordCount = commandMySQL.ExecuteScalar
+        End If
+        commandMySQL = New MySqlCommand
+        With commandMySQL
+            .Parameters.Clear()
+            For Each _column As String() In _columns
+                If tempRecordCount > 0 Then
+                    If _column(0) = _key Or (_column(2) = "" And _column(1) = "k") Then Continue For
+                    .Parameters.AddWithValue("@" & ColumnName(_column(0)), ColumnValue(_column, False))
+                    fields = fields & If(fields = "", "", ",") & ColumnName(_column(0)) & "=@" & ColumnName(_column(0))
+                ElseIf _column(2) <> "" Then
+                    .Parameters.AddWithValue("@" & ColumnName(_column(0)), ColumnValue(_column, False))
+                    fields = fields & If(fields = "", "", ",") & ColumnName(_column(0))
+                    fieldvalues = fieldvalues & If(fieldvalues = "", "", ",") & "@" & ColumnName(_column(0))
+                End If
+            Next
+            If tempRecordCount > 0 Then
+                .Parameters.AddWithValue("@" & _key, KeyValue(_key, _columns))
+                CommandText = "UPDATE " & _table & " Set " & fields & " WHERE " & _key & "=@" & _key
+            Else
+                CommandText = "INSERT INTO " & _table & " ( " & fields & " ) VALUES ( " & fieldvalues & " )"
+            End If
+            .Connection = oConnMySQL
+            .CommandType = CommandType.Text
+            .CommandText = CommandText
+        End With
+        commandMySQL.ExecuteNonQuery()
+        commandMySQL.Dispose()
+        Return tempRecordCount > 0
+    End Function
+
+    'Oracle (binds by position, so parameters are added in placeholder order, the key last)
+    Private Function OracleWriteRow(_table As String, _key As String, _columns As List(Of String()), _checkExisting As Boolean) As Boolean
+        Dim CommandText As String = ""
+        Dim fields As String = ""
+        Dim fieldvalues As String = ""
+        Dim tempRecordCount As Object = 0
+        If _checkExisting Then
+            commandOracle = New OracleCommand("SELECT COUNT(*) FROM " & _table & " WHERE " & _key & " = :" & _key, oConnOracle)
+            commandOracle.Parameters.Add(New OracleParameter(_key, KeyValue(_key, _columns)))
+            tempRecordCount = commandOracle.ExecuteScalar
+        End If
+        commandOracle = New OracleCommand
+        With commandOracle
+            .Parameters.Clear()
+            For Each _column As String() In _columns
+                If tempRecordCount > 0 Then
+                    If _column(0) = _key Or (_column(2) = "" And _column(1) = "k") Then Continue For
+                    .Parameters.Add(New OracleParameter(ColumnName(_column(0)), ColumnValue(_column, True)))
+                    fields = fields & If(fields = "", "", ",") & ColumnName(_column(0)) & "=:" & ColumnName(_column(0))
+                ElseIf _column(2) <> "" Then
+                    .Parameters.Add(New OracleParameter(ColumnName(_column(0)), ColumnValue(_column, True)))
+                    fields = fields & If(fields = "", "", ",") & ColumnName(_column(0))
+                    fieldvalues = fieldvalues & If(fieldvalues = "", "", ",") & ":" & ColumnName(_column(0))
+                End If
+            Next
+            If tempRecordCount > 0 Then
+                .Parameters.Add(New OracleParameter(_key, KeyValue(_key, _columns)))
+                CommandText = "UPDATE " & _table & " Set " & fields & " WHERE " & _key & "=:" & _key
+            Else
+                CommandText = "INSERT INTO " & _table & " ( " & fields & " ) VALUES ( " & fieldvalues & " )"
+            End If
+            .Connection = oConnOracle
+            .CommandType = CommandType.Text
+            .CommandText = CommandText
+        End With
+        commandOracle.ExecuteNonQuery()
+        commandOracle.Dispose()
+        Return tempRecordCount > 0
+    End Function
+
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    ' Walk Tree
+    '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
+    'Parses the ItemOtherChargeQueryRs (or, with _AddRs/_ModRs, the AddRs/ModRs) of _Response, or of gResponse when none is given, into _itemOtherChargeList.
+    Private Sub WalkItemOtherChargeQueryRs(_itemOtherChargeList As List(Of ItemOtherCharge), Optional ByVal _Response As String = "", Optional ByVal _AddRs As Boolean = False, Optional ByVal _ModRs As Boolean = False)
+        Try
+            If gCancel Then Exit Sub
+            Dim xmldoc As New XmlDocument
+            xmldoc.XmlResolver = Nothing
+            If _Response <> "" Then
+                xmldoc.LoadXml(_Response)
+            Else
+                xmldoc.LoadXml(gResponse)
+            End If
+            Dim nodelist As XmlNodeList
+            If _AddRs Then
+                nodelist = xmldoc.GetElementsByTagName("ItemOtherChargeAddRs")
+            ElseIf _ModRs Then
+                nodelist = xmldoc.GetElementsByTagName("ItemOtherChargeModRs")
+            Else
+                nodelist = xmldoc.GetElementsByTagName("ItemOtherChargeQueryRs")
+            End If
+            If nodelist.Count > 0 Then
+                gResponseNode = nodelist.Item(0)
+                ' gStatusCode comes from the last GetAttributes call
+                If Convert.ToInt32(gStatusCode) < 0 Then
+                    Exit Sub
+                End If
+                Dim ListItemOtherChargeRet As XmlNodeList = gResponseNode.SelectNodes("//ItemOtherChargeRet")
+                For rCtr As Integer = 0 To ListItemOtherChargeRet.Count - 1
+                    If gCancel Then Exit Sub
+                    WalkItemOtherChargeRet(ListItemOtherChargeRet.Item(rCtr), _itemOtherChargeList)
+                Next
+            End If
+        Catch ex As Exception
+            glog.LogEntry(gError, "Error Parsing ItemOtherCharge Table." & ex.Message, gMyName)
+            NewError(TableNameQB, "WalkItemOtherChargeQueryRs", ex.Message)
+        End Try
+    End Sub
+
+    'Turns one ItemOtherChargeRet into a ItemOtherCharge with its lines and adds it to the list. A missing element leaves its field "".
+    Private Sub WalkItemOtherChargeRet(ByVal ItemOtherChargeRet As XmlNode, _itemOtherChargeList As List(Of ItemOtherCharge))
+        Try
+            If gCancel Then Exit Sub
+            If ItemOtherChargeRet Is Nothing Then Exit Sub
+            Dim _record As New ItemOtherCharge
+            With _record
+                If ItemOtherChargeRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemOtherChargeRet.SelectSingleNode("./ListID").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemOtherChargeRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemOtherChargeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemOtherChargeRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemOtherChargeRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemOtherChargeRet.SelectSingleNode("./EditSequence").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemOtherChargeRet.SelectSingleNode("./Name").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = ItemOtherChargeRet.SelectSingleNode("./FullName").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./BarCodeValue") IsNot Nothing Then .BarCodeValue = ItemOtherChargeRet.SelectSingleNode("./BarCodeValue").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./IsActive") IsNot Nothing Then .IsActive = ItemOtherChargeRet.SelectSingleNode("./IsActive").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./ClassRef/ListID") IsNot Nothing Then .ClassRef_ListID = ItemOtherChargeRet.SelectSingleNode("./ClassRef/ListID").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./ClassRef/FullName") IsNot Nothing Then .ClassRef_FullName = ItemOtherChargeRet.SelectSingleNode("./ClassRef/FullName").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./ParentRef/ListID") IsNot Nothing Then .ParentRef_ListID = ItemOtherChargeRet.SelectSingleNode("./ParentRef/ListID").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./ParentRef/FullName") IsNot Nothing Then .ParentRef_FullName = ItemOtherChargeRet.SelectSingleNode("./ParentRef/FullName").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./Sublevel") IsNot Nothing Then .Sublevel = ItemOtherChargeRet.SelectSingleNode("./Sublevel").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./IsTaxIncluded") IsNot Nothing Then .IsTaxIncluded = ItemOtherChargeRet.SelectSingleNode("./IsTaxIncluded").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./SalesTaxCodeRef/ListID") IsNot Nothing Then .SalesTaxCodeRef_ListID = ItemOtherChargeRet.SelectSingleNode("./SalesTaxCodeRef/ListID").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./SalesTaxCodeRef/FullName") IsNot Nothing Then .SalesTaxCodeRef_FullName = ItemOtherChargeRet.SelectSingleNode("./SalesTaxCodeRef/FullName").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./SpecialItemType") IsNot Nothing Then .SpecialItemType = ItemOtherChargeRet.SelectSingleNode("./SpecialItemType").InnerText
+                If ItemOtherChargeRet.SelectSingleNode("./ExternalGUID") IsNot Nothing Then .ExternalGUID = ItemOtherChargeRet.SelectSingleNode("./ExternalGUID").InnerText
+                If ItemOtherChargeRet.SelectNodes("./DataExtRet") IsNot Nothing Then SetCustomFieldByTableNameQB(TableNameQB, ItemOtherChargeRet.SelectNodes("./DataExtRet"), .CustomField1, .CustomField2, .CustomField3, .CustomField4, .CustomField5, .CustomField6, .CustomField7, .CustomField8, .CustomField9, .CustomField10, .CustomField11, .CustomField12, .CustomField13, .CustomField14, .CustomField15)
+            End With
+            Dim _nodes0 As XmlNodeList = ItemOtherChargeRet.SelectNodes("./SalesOrPurchase")
+            For _i0 As Integer = 0 To _nodes0.Count - 1
+                Dim _line0 As New SalesOrPurchaseRet
+                Dim _node0 As XmlNode = _nodes0.Item(_i0)
+                With _line0
+                    If _node0.SelectSingleNode("./Desc") IsNot Nothing Then .[Desc] = _node0.SelectSingleNode("./Desc").InnerText
+                    If _node0.SelectSingleNode("./Price") IsNot Nothing Then .Price = _node0.SelectSingleNode("./Price").InnerText
+                    If _node0.SelectSingleNode("./PricePercent") IsNot Nothing Then .PricePercent = _node0.SelectSingleNode("./PricePercent").InnerText
+                    If _node0.SelectSingleNode("./AccountRef/ListID") IsNot Nothing Then .AccountRef_ListID = _node0.SelectSingleNode("./AccountRef/ListID").InnerText
+                    If _node0.SelectSingleNode("./AccountRef/FullName") IsNot Nothing Then .AccountRef_FullName = _node0.SelectSingleNode("./AccountRef/FullName").InnerText
+                End With
+                _line0.PARENT_IDKEY = _record.ListID
+                _line0.SeqNum = _i0 + 1
+                _record.salesOrPurchaseRetList.Add(_line0)
+            Next
+            Dim _nodes1 As XmlNodeList = ItemOtherChargeRet.SelectNodes("./SalesAndPurchase")
+            For _i1 As Integer = 0 To _nodes1.Count - 1
+                Dim _line1 As New SalesAndPurchaseRet
+                Dim _node1 As XmlNode = _nodes1.Item(_i1)
+                With _line1
+                    If _node1.SelectSingleNode("./SalesDesc") IsNot Nothing Then .SalesDesc = _node1.SelectSingleNode("./SalesDesc").InnerText
+                    If _node1.SelectSingleNode("./SalesPrice") IsNot Nothing Then .SalesPrice = _node1.SelectSingleNode("./SalesPrice").InnerText
+                    If _node1.SelectSingleNode("./IncomeAccountRef/ListID") IsNot Nothing Then .IncomeAccountRef_ListID = _node1.SelectSingleNode("./IncomeAccountRef/ListID").InnerText
+                    If _node1.SelectSingleNode("./IncomeAccountRef/FullName") IsNot Nothing Then .IncomeAccountRef_FullName = _node1.SelectSingleNode("./IncomeAccountRef/FullName").InnerText
+                    If _node1.SelectSingleNode("./PurchaseDesc") IsNot Nothing Then .PurchaseDesc = _node1.SelectSingleNode("./PurchaseDesc").InnerText
+                    If _node1.SelectSingleNode("./PurchaseCost") IsNot Nothing Then .PurchaseCost = _node1.SelectSingleNode("./PurchaseCost").InnerText
+                    If _node1.SelectSingleNode("./PurchaseTaxCodeRef/ListID") IsNot Nothing Then .PurchaseTaxCodeRef_ListID = _node1.SelectSingleNode("./PurchaseTaxCodeRef/ListID").InnerText
+                    If _node1.SelectSingleNode("./PurchaseTaxCodeRef/FullName") IsNot Nothing Then .PurchaseTaxCodeRef_FullName = _node1.SelectSingleNode("./PurchaseTaxCodeRef/FullName").InnerText
+                    If _node1.SelectSingleNode("./ExpenseAccountRef/ListID") IsNot Nothing Then .ExpenseAccountRef_ListID = _node1.SelectSingleNode("./ExpenseAccountRef/ListID").InnerText
+                    If _node1.SelectSingleNode("./ExpenseAccountRef/FullName") IsNot Nothing Then .ExpenseAccountRef_FullName = _node1.SelectSingleNode("./ExpenseAccountRef/FullName").InnerText
+                    If _node1.SelectSingleNode("./PrefVendorRef/ListID") IsNot Nothing Then .PrefVendorRef_ListID = _node1.SelectSingleNode("./PrefVendorRef/ListID").InnerText
+                    If _node1.SelectSingleNode("./PrefVendorRef/FullName") IsNot Nothing Then .PrefVendorRef_FullName = _node1.SelectSingleNode("./PrefVendorRef/FullName").InnerText
+                End With
+                _line1.PARENT_IDKEY = _record.ListID
+                _line1.SeqNum = _i1 + 1
+                _record.salesAndPurchaseRetList.Add(_line1)
+            Next
+            _itemOtherChargeList.Add(_record)
+        Catch ex As Exception
+            glog.LogEntry(gError, ex.Message, gMyName)
+            NewError(TableNameQB, "WalkItemOtherChargeRet", ex.Message)
+        End Try
+    End Sub
+
+End Class
