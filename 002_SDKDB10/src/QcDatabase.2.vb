@@ -16,6 +16,8 @@ Imports Oracle.ManagedDataAccess.Client
 ''' </summary>
 Partial Public Class QcDatabase
 
+    ' The tables hold Unicode text whatever the server's default; with utf8mb4 the longer text
+    ' columns may also be kept off the row, so the widest tables fit InnoDB's row size.
     Private Sub CreateTablesForMySQL(ByVal overwriteTable As Boolean, ByVal openConnection As Boolean, ByVal tableNameDBToCreate As String, ByVal connectionString As String)
         Dim conn As New MySqlConnection(If(openConnection, connectionString, mConnectionString & ";database=" & mDatabaseName))
         Try
@@ -26,7 +28,7 @@ Partial Public Class QcDatabase
                     If overwriteTable Then
                         Call New MySqlCommand("DROP TABLE IF EXISTS " & tableName, conn).ExecuteNonQuery()
                     End If
-                    Call New MySqlCommand("CREATE TABLE IF NOT EXISTS " & tableName & " (" & ColumnList(table, DatabaseType.MySQL) & ")", conn).ExecuteNonQuery()
+                    Call New MySqlCommand("CREATE TABLE IF NOT EXISTS " & tableName & " (" & ColumnList(table, DatabaseType.MySQL) & ") DEFAULT CHARSET=utf8mb4", conn).ExecuteNonQuery()
                 Catch ex As Exception
                     gLog.LogEntry(gError, "Error description: CreateTablesForMySQL. " & table.TableNameDB & ". " & ex.Message, "SDKDB", False)
                 End Try

@@ -362,6 +362,8 @@ EndError:
                 If Overwrite Then
                     commandSQL = New SqlCommand("DROP DATABASE " + QuoteSQLName(mDatabaseName), oConnSQL)
                     gLog.LogEntry(gInfo, "Database: " & mDatabaseName & " was droped and recreated.", "SDKDB", False)
+                    ' The failed create left the connection open.
+                    oConnSQL.Close()
                     commandSQL.Connection.Open()
                     commandSQL.ExecuteNonQuery()
                     oConnSQL.Close()
@@ -384,6 +386,8 @@ EndError:
                 If Overwrite Then
                     commandMySQL = New MySqlCommand("DROP DATABASE " + QuoteMySQLName(mDatabaseName), oConnMySQL)
                     gLog.LogEntry(gInfo, "Database: " & mDatabaseName & " was droped and recreated. CreateDataBase", "SDKDB", False)
+                    ' The failed create left the connection open.
+                    oConnMySQL.Close()
                     commandMySQL.Connection.Open()
                     commandMySQL.ExecuteNonQuery()
                     oConnMySQL.Close()

@@ -195,7 +195,7 @@ Partial Public Class CreditCardCredits
             Dim fromDate As String = gTask.FromDate
             Dim toDate As String = gTask.ToDate
 
-            ' A named date macro replaces the task's FromDate and ToDate. AllDates and aNotSet
+            ' A named date macro replaces the task's FromDate and ToDate. All and Custom
             ' keep them as set.
             If dateMacro <> qbReportDateMacro.All And dateMacro <> qbReportDateMacro.Custom Then FromDataMacroToDateRange(dateMacro, fromDate, toDate)
             Do

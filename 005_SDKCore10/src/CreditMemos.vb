@@ -213,7 +213,7 @@ Partial Public Class CreditMemos
             Dim qbReportDateMacro As qbReportDateMacro = gTask.DateMacro
             Dim FromDate As String = gTask.FromDate
             Dim gToDate As String = gTask.ToDate
-            ' Any macro other than AllDates or All is resolved into an explicit range,
+            ' Any macro other than All is resolved into an explicit range,
             ' replacing the task's FromDate and ToDate.
             If qbReportDateMacro <> qbReportDateMacro.All And qbReportDateMacro <> qbReportDateMacro.All Then
                 FromDataMacroToDateRange(qbReportDateMacro, FromDate, gToDate)

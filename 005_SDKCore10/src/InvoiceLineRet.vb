@@ -272,7 +272,7 @@ Public Class InvoiceLineRet
                     If ItemRef_ListID <> "" Then
                         gXmlBuilder.CreateElement("ListID", ItemRef_ListID)
                         ' ItemType is looked up by whichever reference is sent. With no ItemRef it
-                        ' stays Noneqb, which passes every sales-tax check below.
+                        ' stays None, which passes every sales-tax check below.
                         ItemType = CheckItemType(ItemRef_ListID, "")
                     End If
                     ' ListID wins. FullName goes out only when there is no ListID, so each

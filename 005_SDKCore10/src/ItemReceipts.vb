@@ -166,7 +166,7 @@ Partial Public Class ItemReceipts
             Dim fromDate As String = gTask.FromDate
             Dim tDate As String = gTask.ToDate
 
-            ' Any macro except qbAllDates and qbNone is converted into a from/to range. For those
+            ' Any macro except All and Custom is converted into a from/to range. For those
             ' two, the task's own dates are used.
             If reportDateMacro <> qbReportDateMacro.All And reportDateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(reportDateMacro, fromDate, tDate)

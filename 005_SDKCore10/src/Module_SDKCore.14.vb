@@ -650,7 +650,7 @@ Partial Module Module_SDKCore
                 'Get SalesTax List
                 Dim ItemSalesTaxList1 = lnode.SelectNodes("//ItemSalesTaxRet")
                 ' Types are checked in this order: sales tax, discount, subtotal. Any other item
-                ' type gives qbNone.
+                ' type gives None.
                 If ItemSalesTaxList1.Count > 0 Then
                     Return qbTableName.ItemSalesTax
                 End If
@@ -665,7 +665,7 @@ Partial Module Module_SDKCore
             End If
             Return qbTableName.None
         Catch ex As Exception
-            ' qbNone is also returned when the request or the parsing fails, so it does not prove
+            ' None is also returned when the request or the parsing fails, so it does not prove
             ' the item is of some other type.
             glog.LogEntry(gError, ex.Message + ". Method: CheckItemType", gMyName)
             NewError("ModuleDLL", "CheckItemType", ex.Message)

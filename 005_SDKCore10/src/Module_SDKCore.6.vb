@@ -359,7 +359,7 @@ Partial Module Module_SDKCore
             If gTable.IsTxn Then
                 ' For transaction tables, All sends no date filter and counts every transaction.
                 If gTask.DateMacro <> qbDateMacro.All Then
-                    ' AccountTransaction takes a different date name from the other transaction
+                    ' Transaction takes a different date name from the other transaction
                     ' tables.
                     If gTable.TableNameEnumValue = qbTableName.Transaction Then
                         _reportDateName = "Transaction"

@@ -38,7 +38,7 @@ Partial Module Module_SDKCore
             If gTable.IsTxn Then
                 'Use a date filter for Transactions
                 If gTask.DateMacro <> 1 Then    'only 1 option for testing: "AllDatesAsMacro"
-                    ' Only tnTransaction uses the "Transaction" prefix for its date filter tag;
+                    ' Only Transaction uses the "Transaction" prefix for its date filter tag;
                     ' every other transaction table uses "Txn".
                     If gTable.TableNameEnumValue = qbTableName.Transaction Then _xmlTag = "Transaction" Else _xmlTag = "Txn"
                     If gTask.DateMacro = 0 Then 'Using custom Dates

@@ -161,8 +161,8 @@ Partial Module Module_SDKCore
 
 #Region "Access Database"
 
-    Public oConnAccess As New OleDbConnection
-    Public commandAccess As New OleDbCommand
+    Public oConnAccess As OleDbConnection
+    Public commandAccess As OleDbCommand
     Public dataReaderAccess As OleDbDataReader
     Public dataReaderDataExtRetAccess As OleDbDataReader
 #End Region

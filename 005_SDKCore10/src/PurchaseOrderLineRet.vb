@@ -515,7 +515,7 @@ Public Class PurchaseOrderLineRet
     Public Sub BuildXml_AddRq()
         Try
             ' This default lets Quantity and Rate be written when no ItemRef is given or
-            ' CheckItemType returns another type. Only a qbTable_BASE_Aggregate result suppresses
+            ' CheckItemType returns another type. Only an ItemSalesTax result suppresses
             ' them.
             Dim qbt As qbTableName = qbTableName.None
 
@@ -543,7 +543,7 @@ Public Class PurchaseOrderLineRet
             End If
             If ManufacturerPartNumber <> "" Then tx.CreateElement("ManufacturerPartNumber", ManufacturerPartNumber)
             If Desc <> "" Then tx.CreateElement("Desc", Desc)
-            ' Quantity and Rate are left out when the item resolves to qbTable_BASE_Aggregate; all
+            ' Quantity and Rate are left out when the item resolves to ItemSalesTax; all
             ' other fields are written regardless of item type.
             If qbt <> qbTableName.ItemSalesTax Then
                 If Quantity <> "" Then

@@ -178,7 +178,7 @@ Partial Public Class PurchaseOrders
             Dim oTmp = gTask.DateMacro
             Dim fromDate = gTask.FromDate
             Dim ToDateStr = gTask.ToDate
-            ' CUSTOM and ALL_DATES keep the task's own dates. Any other macro overwrites fromDate
+            ' Custom and All keep the task's own dates. Any other macro overwrites fromDate
             ' and ToDateStr with its computed range.
             If oTmp <> qbReportDateMacro.CUSTOM And oTmp <> qbReportDateMacro.All Then
                 Call FromDataMacroToDateRange(oTmp, fromDate, ToDateStr)

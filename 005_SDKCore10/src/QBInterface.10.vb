@@ -236,7 +236,7 @@ Partial Public Class QBInterface
                         Else
                             ' A known last-modified date turns off the task's date macro and
                             ' clears gAppendData before the table runs. gTask is shared by every
-                            ' table in the loop, so once NoDateFilter is set it stays set for all
+                            ' table in the loop, so once All is set it stays set for all
                             ' later tables too.
                             gTask.DateMacro = qbDateMacro.All
                             gLatestDatetimeFound = True

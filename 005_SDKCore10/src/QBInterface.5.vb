@@ -378,7 +378,7 @@ Partial Public Class QBInterface
                     End If
 
 
-                    ' UpdateAddToQuickBooks and UpdateQuickBooks call the same routines. They
+                    ' RefreshDatabaseAndUpdateQuickBooks and UpdateQuickBooks call the same routines. They
                     ' differ only in gRefreshDatabase, which is True for the first and False for
                     ' the second. ForceUpdateToQuickBooks in the config chooses the forced routine
                     ' for both.

@@ -1096,7 +1096,7 @@ NextRow:
             With gXmlBuilder
                 .OpenAggregateOnly(rootName & "QueryRq", "", "", "")
                 .CreateElement(rootName & "Type", gEnum.GetQBEnumByEnumType(EnumType.qbReportName).GetEnumXMLtagByCode(ReportName))
-                ' FiscalYear is sent only for balance sheet reports.
+                ' FiscalYear is sent only for budget summary reports.
                 If ReportType = qbReportType.BudgetSummaryReport Then
                     .CreateElement("FiscalYear", ReportFilters.FiscalYear)
                 End If
@@ -1258,8 +1258,8 @@ NextRow:
                 End If
                 If AllowsReportAsOf Then
                     Dim ReportAsOfxmlTag As String = ""
-                    ' The as-of element name depends on the report type. Balance sheet, profit and
-                    ' loss and any type not listed leave it empty.
+                    ' The as-of element name depends on the report type. Budget and general summary
+                    ' reports and any type not listed leave it empty.
                     Select Case ReportType
                         Case qbReportType.AgingReport,
                          qbReportType.AgingReport,

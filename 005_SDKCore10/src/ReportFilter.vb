@@ -44,8 +44,8 @@ Public Class ReportFilter
     Public FromReportModifiedDate As String = ""
     Public ToReportModifiedDate As String = ""
     ''' <summary>
-    ''' No initializer, so this starts at the enum's zero value, unlike ReportDateMacro, which
-    ''' starts at FROM_TO.
+    ''' No initializer, so this starts at the enum's zero value, Custom, the value ReportDateMacro
+    ''' is given.
     ''' </summary>
     Public ReportModifiedDateRangeMacro As qbReportDateMacro
     Public FiscalYear As Integer = 0

@@ -371,7 +371,7 @@ Public Class SalesOrderLineRet
                     If ItemRef_ListID <> "" Then
                         .CreateElement("ListID", ItemRef_ListID)
                         ' ItemType comes from whichever reference is actually sent. It decides
-                        ' whether Quantity (Group) and Amount (SalesTaxGroupItem) are left out
+                        ' whether Quantity (ItemSalesTax) and Amount (ItemSubtotal) are left out
                         ' below.
                         ItemType = CheckItemType(ItemRef_ListID, "")
                     End If
@@ -387,7 +387,7 @@ Public Class SalesOrderLineRet
                 If Desc <> "" Then
                     .CreateElement("Desc", Desc)
                 End If
-                ' ItemType stays noTableName when ItemRef is empty, so in that case Quantity and
+                ' ItemType stays None when ItemRef is empty, so in that case Quantity and
                 ' Amount are both still written.
                 If ItemType <> Enumerations.qbTableName.ItemSalesTax Then
                     If Quantity <> "" Then
@@ -488,7 +488,7 @@ Public Class SalesOrderLineRet
     End Sub
     ''' <summary>
     ''' Builds a SalesOrderLineMod. It differs from the add request in these ways: TxnLineID comes
-    ''' first, Quantity is sent even for Group items, Rate is suppressed for SalesOrderGroupItem,
+    ''' first, Quantity is sent even for ItemSalesTax items, Rate is suppressed for ItemSalesTax,
     ''' and an Amount of "0.00" is sent.
     ''' </summary>
     Public Sub BuildXml_ModRq()
@@ -527,7 +527,7 @@ Public Class SalesOrderLineRet
                 If UnitOfMeasure <> "" Then
                     .CreateElement("UnitOfMeasure", UnitOfMeasure)
                 End If
-                ' Only SalesOrderGroupItem suppresses Rate and RatePercent. The add request never
+                ' Only ItemSalesTax suppresses Rate and RatePercent. The add request never
                 ' suppresses them.
                 If ItemType <> Enumerations.qbTableName.ItemSalesTax Then
                     If Rate <> "" Then

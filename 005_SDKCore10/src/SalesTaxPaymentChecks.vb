@@ -187,7 +187,7 @@ Partial Public Class SalesTaxPaymentChecks
             Dim fromDate As String = gTask.FromDate
             Dim toDate As String = gTask.ToDate
 
-            ' A date macro other than qbNull or qbNone replaces the task's FromDate and ToDate.
+            ' A date macro other than Custom replaces the task's FromDate and ToDate.
             If toDateMacro <> Enumerations.qbReportDateMacro.Custom And toDateMacro <> Enumerations.qbReportDateMacro.Custom Then FromDataMacroToDateRange(toDateMacro, fromDate, toDate)
 
             Do While (True)

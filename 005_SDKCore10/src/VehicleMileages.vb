@@ -233,7 +233,7 @@ Public Class VehicleMileages
             Dim nOfDayInChunk As Long = gTask.NumberOfDayInChunk
             Dim DateMacro As Enumerations.qbReportDateMacro = gTask.DateMacro
             Dim DateFrom As String = gTask.FromDate
-            ' ALL_DATES and MACRO_NONE keep FromDate as given, and other macros are resolved to a
+            ' All and Custom keep FromDate as given, and other macros are resolved to a
             ' range here. The loop calls Date.Parse on DateFrom and gTask.ToDate, so both must
             ' hold parseable dates by this point.
             If DateMacro <> Enumerations.qbReportDateMacro.All And DateMacro <> Enumerations.qbReportDateMacro.Custom Then

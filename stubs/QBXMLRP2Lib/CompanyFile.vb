@@ -628,7 +628,9 @@ Namespace QBXMLRP2Lib
         End Function
 
         Private Shared Function IsLine(name As String) As Boolean
-            Return name.EndsWith("LineRet") OrElse name.EndsWith("LineGroupRet") OrElse name.StartsWith("Journal") AndAlso name.EndsWith("Line")
+            ' Transaction lines (InvoiceLineRet, ItemLineGroupRet, JournalDebitLine...), not the ItemGroupLine or
+            ' ItemInventoryAssemblyLine of an item list.
+            Return name.EndsWith("LineRet") OrElse name.EndsWith("LineGroupRet") OrElse name.EndsWith("Line") AndAlso Not name.StartsWith("Item")
         End Function
 
         ''' <summary>The record types a request type covers: Item, Entity, Terms and Transaction stand for several.</summary>
