@@ -2009,7 +2009,7 @@ Public Class QBTables
                        newItem.HasLineItems = False
                        newItem.HasLinkedTxns = False
                        newItem.HasDataExts = False
-                       newItem.ChildTables.Add(Me.GetTableByTableNameDB("componentitemlineret"))
+                       newItem.ChildTables.Add(Me.GetTableByTableNameDB("pricelevelperitemret"))
                        newItem.TableNameQB = "PriceLevel"
                        newItem.TableNameDB = "pricelevel"
                        newItem.InsertAllows = True

@@ -19,8 +19,9 @@ Partial Public Class QcDatabase
     ' The tables hold Unicode text whatever the server's default; with utf8mb4 the longer text
     ' columns may also be kept off the row, so the widest tables fit InnoDB's row size.
     Private Sub CreateTablesForMySQL(ByVal overwriteTable As Boolean, ByVal openConnection As Boolean, ByVal tableNameDBToCreate As String, ByVal connectionString As String)
-        Dim conn As New MySqlConnection(If(openConnection, connectionString, mConnectionString & ";database=" & mDatabaseName))
+        Dim conn As MySqlConnection = Nothing
         Try
+            conn = New MySqlConnection(If(openConnection, connectionString, mConnectionString & ";database=" & mDatabaseName))
             conn.Open()
             For Each table As QBTable In TablesToCreate(tableNameDBToCreate)
                 Try
@@ -36,7 +37,7 @@ Partial Public Class QcDatabase
         Catch ex As Exception
             gLog.LogEntry(gError, "Error description: CreateTablesForMySQL. " & ex.Message, "SDKDB", False)
         Finally
-            conn.Close()
+            If conn IsNot Nothing Then conn.Close()
         End Try
     End Sub
 
@@ -50,8 +51,9 @@ Partial Public Class QcDatabase
     End Sub
 
     Private Sub CreateTablesForSQLServer(ByVal overwriteTable As Boolean, ByVal connectionString As String, ByVal tableNameDBToCreate As String, ByVal methodName As String)
-        Dim conn As New SqlConnection(connectionString)
+        Dim conn As SqlConnection = Nothing
         Try
+            conn = New SqlConnection(connectionString)
             conn.Open()
             For Each table As QBTable In TablesToCreate(tableNameDBToCreate)
                 Try
@@ -68,15 +70,16 @@ Partial Public Class QcDatabase
         Catch ex As Exception
             gLog.LogEntry(gError, "Error description: " & methodName & ". " & ex.Message, "SDKDB", False)
         Finally
-            conn.Close()
+            If conn IsNot Nothing Then conn.Close()
         End Try
     End Sub
 
     ' Oracle names are unquoted, as in SDKCore10's Oracle SQL; the drop ignores ORA-00942 (no such
     ' table) and the create ORA-00955 (name already used).
     Private Sub CreateTablesForOracle(ByVal overwriteTable As Boolean, ByVal openConnection As Boolean, ByVal tableNameDBToCreate As String, ByVal connectionString As String)
-        Dim conn As New OracleConnection(If(openConnection, connectionString, mConnectionString))
+        Dim conn As OracleConnection = Nothing
         Try
+            conn = New OracleConnection(If(openConnection, connectionString, mConnectionString))
             conn.Open()
             For Each table As QBTable In TablesToCreate(tableNameDBToCreate)
                 Try
@@ -92,13 +95,14 @@ Partial Public Class QcDatabase
         Catch ex As Exception
             gLog.LogEntry(gError, "Error description: CreateTablesForOracle. " & ex.Message, "SDKDB", False)
         Finally
-            conn.Close()
+            If conn IsNot Nothing Then conn.Close()
         End Try
     End Sub
 
     Private Sub CreateTablesForAccess(ByVal overwriteTable As Boolean, ByVal openConnection As Boolean, ByVal tableNameDBToCreate As String, ByVal connectionString As String)
-        Dim conn As New OleDb.OleDbConnection(If(openConnection, connectionString, mConnectionString))
+        Dim conn As OleDb.OleDbConnection = Nothing
         Try
+            conn = New OleDb.OleDbConnection(If(openConnection, connectionString, mConnectionString))
             conn.Open()
             For Each table As QBTable In TablesToCreate(tableNameDBToCreate)
                 Try
@@ -118,7 +122,7 @@ Partial Public Class QcDatabase
         Catch ex As Exception
             gLog.LogEntry(gError, "Error description: CreateTablesForAccess. " & ex.Message, "SDKDB", False)
         Finally
-            conn.Close()
+            If conn IsNot Nothing Then conn.Close()
         End Try
     End Sub
 

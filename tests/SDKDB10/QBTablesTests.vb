@@ -20,6 +20,7 @@ Public Class SDKDB10QBTablesTests
         ' The shared child tables come before their parents in the resource, so the parents get them.
         Assert.Equal({"linkedtxnret", "itemlineret", "itemgrouplineret", "expenselineret"}, bill.ChildTables.Select(Function(t) t.TableNameDB).ToArray())
         Assert.Equal({"appliedtotxnret"}, tables.GetTableByTableNameDB("receivepayment").ChildTables.Select(Function(t) t.TableNameDB).ToArray())
+        Assert.Equal({"pricelevelperitemret"}, tables.GetTableByName("Price Level").ChildTables.Select(Function(t) t.TableNameDB).ToArray())
 
         Dim txnId = bill.GetFieldList.First()
         Assert.Equal("TxnID", txnId.FieldName)
