@@ -11,8 +11,9 @@ Imports Oracle.ManagedDataAccess.Client
 ''' openConnection True (SDKCore10's CreateTable calls) it opens connectionString, which already
 ''' names the database. An empty tableNameDBToCreate creates every table of CreateTableStatements,
 ''' a name only that table. overwriteTable drops a table before it is created; without it a table
-''' that exists is left as it is. Tables without fields (Preferences, Host) are skipped. A table
-''' that fails is logged and the next one is tried, so nothing is thrown to the caller.
+''' that exists is left as it is. Tables without fields are skipped: Preferences and Host, and
+''' entity and employeepayrollinforet, whose columns SDKCore10 never names. A table that fails is
+''' logged and the next one is tried, so nothing is thrown to the caller.
 ''' </summary>
 Partial Public Class QcDatabase
 

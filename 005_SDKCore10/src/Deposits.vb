@@ -7,9 +7,10 @@ Imports Oracle.ManagedDataAccess.Client
 Imports Enumerations
 
 ''' <summary>
-''' Keeps the deposit table and its child tables (depositlineret, cashbackinforet) in step with QuickBooks Deposit transactions. Requests,
-''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
-''' so only one operation of this class runs at a time.
+''' Keeps the deposit table and its child tables (depositlineret, cashbackinforet)
+''' in step with QuickBooks Deposit transactions.
+''' Requests, responses and counters travel through the module's globals (gResponse, gStatusCode,
+''' gRetCount ...), so only one operation of this class runs at a time.
 ''' </summary>
 Public Class Deposits
     'list of Deposit records parsed from QuickBooks
@@ -480,8 +481,9 @@ Public Class Deposits
     'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Public Function UpdateQB() As Boolean
-        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (depositlineret, cashbackinforet). A failure on one row is
-        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (depositlineret, cashbackinforet).
+        ' A failure on one row is logged and the next row is tried; only a cancel or an error outside
+        ' the loop returns False.
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. Deposit table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. Deposit table.")

@@ -7,9 +7,10 @@ Imports Oracle.ManagedDataAccess.Client
 Imports Enumerations
 
 ''' <summary>
-''' Keeps the inventoryadjustment table and its child tables (inventoryadjustmentlineret) in step with QuickBooks InventoryAdjustment transactions. Requests,
-''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
-''' so only one operation of this class runs at a time.
+''' Keeps the inventoryadjustment table and its child tables (inventoryadjustmentlineret)
+''' in step with QuickBooks InventoryAdjustment transactions.
+''' Requests, responses and counters travel through the module's globals (gResponse, gStatusCode,
+''' gRetCount ...), so only one operation of this class runs at a time.
 ''' </summary>
 Public Class InventoryAdjustments
     'list of InventoryAdjustment records parsed from QuickBooks
@@ -479,8 +480,9 @@ Public Class InventoryAdjustments
     'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Public Function UpdateQB() As Boolean
-        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (inventoryadjustmentlineret). A failure on one row is
-        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (inventoryadjustmentlineret).
+        ' A failure on one row is logged and the next row is tried; only a cancel or an error outside
+        ' the loop returns False.
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. InventoryAdjustment table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. InventoryAdjustment table.")

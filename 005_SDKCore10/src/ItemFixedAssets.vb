@@ -7,9 +7,11 @@ Imports Oracle.ManagedDataAccess.Client
 Imports Enumerations
 
 ''' <summary>
-''' Keeps the itemfixedasset table in step with QuickBooks ItemFixedAsset records. Each item is also mirrored into the shared items table. Requests,
-''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
-''' so only one operation of this class runs at a time.
+''' Keeps the itemfixedasset table
+''' in step with QuickBooks ItemFixedAsset records.
+''' Each item is also mirrored into the shared items table.
+''' Requests, responses and counters travel through the module's globals (gResponse, gStatusCode,
+''' gRetCount ...), so only one operation of this class runs at a time.
 ''' </summary>
 Public Class ItemFixedAssets
     'list of ItemFixedAsset records parsed from QuickBooks
@@ -371,7 +373,6 @@ Public Class ItemFixedAssets
                 If gDeleteDeletedRecordsFromDatabase Then
                     Dim justlogged As Boolean = True
                     For Each ld As ListDeletedRet In gListDeletedRetList
-
                         DeleteListRecordFromDB("items", ld.ListID, False)
                         DeleteListRecordFromDB(TableNameDB, ld.ListID, justlogged)
                         If justlogged Then
@@ -395,8 +396,9 @@ Public Class ItemFixedAssets
     'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Public Function UpdateQB() As Boolean
-        ' Rows are read in the order refresh, update, add, delete. A failure on one row is
-        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        ' Rows are read in the order refresh, update, add, delete.
+        ' A failure on one row is logged and the next row is tried; only a cancel or an error outside
+        ' the loop returns False.
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. ItemFixedAsset table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. ItemFixedAsset table.")
@@ -1092,7 +1094,6 @@ Public Class ItemFixedAssets
                 If ItemFixedAssetRet.SelectSingleNode("./ExternalGUID") IsNot Nothing Then .ExternalGUID = ItemFixedAssetRet.SelectSingleNode("./ExternalGUID").InnerText
                 If ItemFixedAssetRet.SelectNodes("./DataExtRet") IsNot Nothing Then SetCustomFieldByTableNameQB(TableNameQB, ItemFixedAssetRet.SelectNodes("./DataExtRet"), .CustomField1, .CustomField2, .CustomField3, .CustomField4, .CustomField5, .CustomField6, .CustomField7, .CustomField8, .CustomField9, .CustomField10, .CustomField11, .CustomField12, .CustomField13, .CustomField14, .CustomField15)
             End With
-
             _itemFixedAssetList.Add(_record)
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message, gMyName)

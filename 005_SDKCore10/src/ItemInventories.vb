@@ -7,9 +7,11 @@ Imports Oracle.ManagedDataAccess.Client
 Imports Enumerations
 
 ''' <summary>
-''' Keeps the iteminventory table in step with QuickBooks ItemInventory records. Each item is also mirrored into the shared items table. Requests,
-''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
-''' so only one operation of this class runs at a time.
+''' Keeps the iteminventory table
+''' in step with QuickBooks ItemInventory records.
+''' Each item is also mirrored into the shared items table.
+''' Requests, responses and counters travel through the module's globals (gResponse, gStatusCode,
+''' gRetCount ...), so only one operation of this class runs at a time.
 ''' </summary>
 Public Class ItemInventories
     'list of ItemInventory records parsed from QuickBooks
@@ -371,7 +373,6 @@ Public Class ItemInventories
                 If gDeleteDeletedRecordsFromDatabase Then
                     Dim justlogged As Boolean = True
                     For Each ld As ListDeletedRet In gListDeletedRetList
-
                         DeleteListRecordFromDB("items", ld.ListID, False)
                         DeleteListRecordFromDB(TableNameDB, ld.ListID, justlogged)
                         If justlogged Then
@@ -395,8 +396,9 @@ Public Class ItemInventories
     'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Public Function UpdateQB() As Boolean
-        ' Rows are read in the order refresh, update, add, delete. A failure on one row is
-        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        ' Rows are read in the order refresh, update, add, delete.
+        ' A failure on one row is logged and the next row is tried; only a cancel or an error outside
+        ' the loop returns False.
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. ItemInventory table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. ItemInventory table.")
@@ -1111,7 +1113,6 @@ Public Class ItemInventories
                 If ItemInventoryRet.SelectSingleNode("./ExternalGUID") IsNot Nothing Then .ExternalGUID = ItemInventoryRet.SelectSingleNode("./ExternalGUID").InnerText
                 If ItemInventoryRet.SelectNodes("./DataExtRet") IsNot Nothing Then SetCustomFieldByTableNameQB(TableNameQB, ItemInventoryRet.SelectNodes("./DataExtRet"), .CustomField1, .CustomField2, .CustomField3, .CustomField4, .CustomField5, .CustomField6, .CustomField7, .CustomField8, .CustomField9, .CustomField10, .CustomField11, .CustomField12, .CustomField13, .CustomField14, .CustomField15)
             End With
-
             _itemInventoryList.Add(_record)
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message, gMyName)

@@ -7,9 +7,11 @@ Imports Oracle.ManagedDataAccess.Client
 Imports Enumerations
 
 ''' <summary>
-''' Keeps the itemothercharge table and its child tables (salesorpurchaseret, salesandpurchaseret) in step with QuickBooks ItemOtherCharge records. Each item is also mirrored into the shared items table. Requests,
-''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
-''' so only one operation of this class runs at a time.
+''' Keeps the itemothercharge table and its child tables (salesorpurchaseret, salesandpurchaseret)
+''' in step with QuickBooks ItemOtherCharge records.
+''' Each item is also mirrored into the shared items table.
+''' Requests, responses and counters travel through the module's globals (gResponse, gStatusCode,
+''' gRetCount ...), so only one operation of this class runs at a time.
 ''' </summary>
 Public Class ItemOtherCharges
     'list of ItemOtherCharge records parsed from QuickBooks
@@ -398,8 +400,9 @@ Public Class ItemOtherCharges
     'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Public Function UpdateQB() As Boolean
-        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (salesorpurchaseret, salesandpurchaseret). A failure on one row is
-        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (salesorpurchaseret, salesandpurchaseret).
+        ' A failure on one row is logged and the next row is tried; only a cancel or an error outside
+        ' the loop returns False.
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. ItemOtherCharge table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. ItemOtherCharge table.")

@@ -7,9 +7,10 @@ Imports Oracle.ManagedDataAccess.Client
 Imports Enumerations
 
 ''' <summary>
-''' Keeps the journalentry table and its child tables (journaldebitlineret, journalcreditlineret) in step with QuickBooks JournalEntry transactions. Requests,
-''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
-''' so only one operation of this class runs at a time.
+''' Keeps the journalentry table and its child tables (journaldebitlineret, journalcreditlineret)
+''' in step with QuickBooks JournalEntry transactions.
+''' Requests, responses and counters travel through the module's globals (gResponse, gStatusCode,
+''' gRetCount ...), so only one operation of this class runs at a time.
 ''' </summary>
 Public Class JournalEntries
     'list of JournalEntry records parsed from QuickBooks
@@ -480,8 +481,9 @@ Public Class JournalEntries
     'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Public Function UpdateQB() As Boolean
-        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (journaldebitlineret, journalcreditlineret). A failure on one row is
-        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (journaldebitlineret, journalcreditlineret).
+        ' A failure on one row is logged and the next row is tried; only a cancel or an error outside
+        ' the loop returns False.
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. JournalEntry table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. JournalEntry table.")

@@ -7,9 +7,10 @@ Imports Oracle.ManagedDataAccess.Client
 Imports Enumerations
 
 ''' <summary>
-''' Keeps the vendorcredit table and its child tables (linkedtxnret, expenselineret, itemlineret, itemgrouplineret) in step with QuickBooks VendorCredit transactions. Requests,
-''' responses and counters travel through the module's globals (gResponse, gStatusCode, gRetCount ...),
-''' so only one operation of this class runs at a time.
+''' Keeps the vendorcredit table and its child tables (linkedtxnret, expenselineret, itemlineret, itemgrouplineret)
+''' in step with QuickBooks VendorCredit transactions.
+''' Requests, responses and counters travel through the module's globals (gResponse, gStatusCode,
+''' gRetCount ...), so only one operation of this class runs at a time.
 ''' </summary>
 Public Class VendorCredits
     'list of VendorCredit records parsed from QuickBooks
@@ -482,8 +483,9 @@ Public Class VendorCredits
     'UpdateQB    Sends the rows marked for refresh, update, add or delete to QuickBooks
     '------------------------------------------------------------------------------------------------------------------------------------------------------------------------
     Public Function UpdateQB() As Boolean
-        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (linkedtxnret, expenselineret, itemlineret). A failure on one row is
-        ' logged and the next row is tried; only a cancel or an error outside the loop returns False.
+        ' Rows are read in the order refresh, update, add, delete, and then the child rows of each (linkedtxnret, expenselineret, itemlineret).
+        ' A failure on one row is logged and the next row is tried; only a cancel or an error outside
+        ' the loop returns False.
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. VendorCredit table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. VendorCredit table.")
