@@ -69,7 +69,7 @@ Public Class Account
             If IsDBNull(dr("AccountType")) Then AccountType = "" Else AccountType = dr("AccountType")
             If IsDBNull(dr("AccountNumber")) Then AccountNumber = "" Else AccountNumber = dr("AccountNumber")
             If IsDBNull(dr("BankNumber")) Then BankNumber = "" Else BankNumber = dr("BankNumber")
-            ' Azure and Oracle rows supply the description in a column named Description, while
+            ' MySQL and Oracle rows supply the description in a column named Description, while
             ' the other three engines use Desc. For any other DbType, Desc is not assigned and
             ' keeps its current value.
             Select Case gDatabaseSchema.DbType
@@ -78,9 +78,9 @@ Public Class Account
                 Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.MySql
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case Enumerations.DatabaseType.Azure
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
+                Case Enumerations.DatabaseType.Azure
+                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
             End Select

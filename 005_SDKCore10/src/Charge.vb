@@ -170,7 +170,7 @@ Public Class Charge
                 BalanceRemaining = dr("BalanceRemaining")
             End If
 
-            ' Oracle and PostgreSQL rows carry the description in a column named "Description";
+            ' MySQL, Oracle and PostgreSQL rows carry the description in a column named "Description";
             ' the other database types use "Desc". Any DbType not listed here leaves Desc at its
             ' prior value.
             Select Case gDatabaseSchema.DbType
@@ -187,10 +187,10 @@ Public Class Charge
                         Desc = dr("Desc")
                     End If
                 Case DatabaseType.MySQL
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then

@@ -67,13 +67,13 @@ Public Class ComponentItemLineRet
             End If
             'Desc
             Select Case gDatabaseSchema.DbType
-                ' The description column is Desc here but Description for Azure and Oracle. A
+                ' The description column is Desc here but Description for MySQL and Oracle. A
                 ' database type not listed in this Select leaves Desc unchanged.
                 Case Enumerations.DatabaseType.MYSQL
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case Enumerations.DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then
@@ -88,10 +88,10 @@ Public Class ComponentItemLineRet
                         Desc = dr("Desc")
                     End If
                 Case Enumerations.DatabaseType.Azure
-                    If IsDBNull(dr("Description")) Then
+                    If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Description")
+                        Desc = dr("Desc")
                     End If
                 Case Enumerations.DatabaseType.ORACLE
                     If IsDBNull(dr("Description")) Then

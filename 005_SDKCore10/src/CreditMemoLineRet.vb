@@ -108,14 +108,14 @@ Public Class CreditMemoLineRet
             If IsDBNull(dr("TxnLineID")) Then TxnLineID = "" Else TxnLineID = dr("TxnLineID")
             If IsDBNull(dr("ItemRef_ListID")) Then ItemRef_ListID = "" Else ItemRef_ListID = dr("ItemRef_ListID")
             If IsDBNull(dr("ItemRef_FullName")) Then ItemRef_FullName = "" Else ItemRef_FullName = dr("ItemRef_FullName")
-            ' The description column is "Desc" for SQLServer, MySQL and Azure and "Description" for
-            ' QBFC and QBXML, which no database has. There is no Case Else, so any other DbType leaves Desc holding
+            ' The description column is "Desc" for SQLServer and Azure and "Description" for MySQL,
+            ' QBFC and QBXML (no database has these two). There is no Case Else, so any other DbType leaves Desc holding
             ' whatever it held before this call rather than resetting it to "".
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.MYSQL
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
+                    If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.Azure
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.QBFC

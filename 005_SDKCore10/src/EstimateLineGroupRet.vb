@@ -63,8 +63,8 @@ Public Class EstimateLineGroupRet
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
                 Case Enumerations.DatabaseType.SQLServer : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
-                Case Enumerations.DatabaseType.MySQL : If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
-                ' Oracle databases read the description from the "Description" column, while the
+                Case Enumerations.DatabaseType.MySQL : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
+                ' MySQL and Oracle databases read the description from the "Description" column, while the
                 ' other types use "Desc". For a DbType not listed here, Desc keeps its earlier
                 ' value.
                 Case Enumerations.DatabaseType.Oracle : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")

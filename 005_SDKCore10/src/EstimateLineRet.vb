@@ -129,21 +129,21 @@ Public Class EstimateLineRet
                 ItemRef_FullName = dr.Item("ItemRef_FullName")
             End If
 
-            ' The description column is named "Desc" for MySQL, Oracle and SQL Server, but
-            ' "Description" for Access and PostgreSQL. Any other DbType leaves Desc unchanged.
+            ' The description column is named "Desc" for SQL Server and Access, but
+            ' "Description" for MySQL, Oracle and PostgreSQL. Any other DbType leaves Desc unchanged.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.MySQL
-                    If IsDBNull(dr.Item("Desc")) = True Then
+                    If IsDBNull(dr.Item("Description")) = True Then
                         Desc = ""
                     Else
-                        Desc = dr.Item("Desc")
+                        Desc = dr.Item("Description")
                     End If
 
                 Case Enumerations.DatabaseType.Oracle
-                    If IsDBNull(dr.Item("Desc")) = True Then
+                    If IsDBNull(dr.Item("Description")) = True Then
                         Desc = ""
                     Else
-                        Desc = dr.Item("Desc")
+                        Desc = dr.Item("Description")
                     End If
 
                 Case Enumerations.DatabaseType.SQLServer
@@ -154,10 +154,10 @@ Public Class EstimateLineRet
                     End If
 
                 Case Enumerations.DatabaseType.Access
-                    If IsDBNull(dr.Item("Description")) = True Then
+                    If IsDBNull(dr.Item("Desc")) = True Then
                         Desc = ""
                     Else
-                        Desc = dr.Item("Description")
+                        Desc = dr.Item("Desc")
                     End If
 
                 Case Enumerations.DatabaseType.PostgreSQL

@@ -71,15 +71,15 @@ Public Class InvoiceLineGroupRet
                 ItemGroupRef_FullName = dr("ItemGroupRef_FullName")
             End If
 
-            ' The description column is "Desc" for MySql, SqlServer and ODBC, and "Description"
-            ' for CSV and Oracle. Any other DbType leaves Desc unchanged.
+            ' The description column is "Desc" for SqlServer and ODBC, and "Description"
+            ' for MySql, CSV and Oracle. Any other DbType leaves Desc unchanged.
             With gDatabaseSchema
                 Select Case .DbType
                     Case DatabaseType.MySql
-                        If IsDBNull(dr("Desc")) Then
+                        If IsDBNull(dr("Description")) Then
                             Desc = ""
                         Else
-                            Desc = dr("Desc")
+                            Desc = dr("Description")
                         End If
                     Case DatabaseType.SqlServer
                         If IsDBNull(dr("Desc")) Then

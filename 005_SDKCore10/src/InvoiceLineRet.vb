@@ -134,7 +134,7 @@ Public Class InvoiceLineRet
             If IsDBNull(dr("TxnLineID")) Then TxnLineID = "" Else TxnLineID = dr("TxnLineID")
             If IsDBNull(dr("ItemRef_ListID")) Then ItemRef_ListID = "" Else ItemRef_ListID = dr("ItemRef_ListID")
             If IsDBNull(dr("ItemRef_FullName")) Then ItemRef_FullName = "" Else ItemRef_FullName = dr("ItemRef_FullName")
-            ' QBPOS schemas name the column Description while the others use Desc. Any other
+            ' MySQL and QBPOS schemas name the column Description while the others use Desc. Any other
             ' DbType matches no Case and leaves Desc unchanged.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
@@ -142,7 +142,7 @@ Public Class InvoiceLineRet
                 Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.MySQL
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
+                    If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.QBPOSv3
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.QBPOSv5

@@ -81,17 +81,17 @@ Public Class ItemGroupLineRet
                 Me.ItemGroupRef_FullName = dr("ItemGroupRef_FullName")
             End If
 
-            ' Access and Oracle read the text from "Description"; MySQL and both SQL Server types
+            ' MySQL and Oracle read the text from "Description"; Access and both SQL Server types
             ' read "Desc". Any other DbType leaves Desc unchanged, so a new database type needs
             ' its own case here.
             Select Case gDatabaseSchema.DbType
 
                 Case DatabaseType.MYSQL
 
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Me.Desc = ""
                     Else
-                        Me.Desc = dr("Desc")
+                        Me.Desc = dr("Description")
                     End If
 
                 Case DatabaseType.SQLSERVER
@@ -112,10 +112,10 @@ Public Class ItemGroupLineRet
 
                 Case DatabaseType.Access
 
-                    If IsDBNull(dr("Description")) Then
+                    If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
                     Else
-                        Me.Desc = dr("Description")
+                        Me.Desc = dr("Desc")
                     End If
 
                 Case DatabaseType.ORACLE

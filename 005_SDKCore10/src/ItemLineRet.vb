@@ -79,8 +79,8 @@ Public Class ItemLineRet
             If (IsDBNull(dr("SerialNumber"))) Then SerialNumber = "" Else SerialNumber = dr("SerialNumber")
             If (IsDBNull(dr("LotNumber"))) Then LotNumber = "" Else LotNumber = dr("LotNumber")
 
-            ' The description column has a different name per database type. PostgreSQL, SQLServer and
-            ' Oracle use "Desc", while CSV and MySQL use "Description". Any other DbType leaves
+            ' The description column has a different name per database type. PostgreSQL and SQLServer
+            ' use "Desc", while CSV, MySQL and Oracle use "Description". Any other DbType leaves
             ' Desc unchanged, because there is no Case Else.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.PostgreSQL
@@ -88,7 +88,7 @@ Public Class ItemLineRet
                 Case DatabaseType.SQLServer
                     If (IsDBNull(dr("Desc"))) Then [Desc] = "" Else [Desc] = dr("Desc")
                 Case DatabaseType.Oracle
-                    If (IsDBNull(dr("Desc"))) Then [Desc] = "" Else [Desc] = dr("Desc")
+                    If (IsDBNull(dr("Description"))) Then [Desc] = "" Else [Desc] = dr("Description")
                 Case DatabaseType.CSV
                     If (IsDBNull(dr("Description"))) Then [Desc] = "" Else [Desc] = dr("Description")
                 Case DatabaseType.MySQL

@@ -315,7 +315,8 @@ Partial Module Module_SDKCore
                             oConnMySQL.Open()
                         End If
                     Catch ex As Exception
-
+                        ' A failed open goes on to the handler below, as for the other types.
+                        Throw
                     End Try
                 Case DatabaseType.Oracle
                     oConnOracle = New OracleConnection(gDatabaseSchema.ConnectionString)

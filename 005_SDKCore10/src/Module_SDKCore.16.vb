@@ -34,6 +34,7 @@ Partial Module Module_SDKCore
                 Case DatabaseType.Oracle
                     oConnOracle.Close()
             End Select
+            gConnectionOpen = False
 
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message + ". Method: CloseDatabaseConnection", gMyName, False)

@@ -598,6 +598,8 @@ Partial Module Module_SDKCore
                 Exit Sub
             End If
             glog.LogEntry(gInfo, "Populating error_table to database: " & gTask.DatabaseName, gMyName, False)
+            ' A run that failed before its database was opened (or after it was closed) opens it here.
+            If gConnectionOpen = False Then OpenDatabaseConnection()
 
 
             ' Both SQL Server types share one routine; any other DbType writes nothing.

@@ -215,7 +215,7 @@ Public Class PurchaseOrderLineRet
             Else
                 ManufacturerPartNumber = CType(dr.Item("ManufacturerPartNumber"), String)
             End If
-            ' Oracle and Firebird rows carry the description in a "Description" column and the
+            ' MySQL, Oracle and Firebird rows carry the description in a "Description" column and the
             ' other databases in "Desc"; both land in Desc. If DbType matches none of these cases,
             ' Desc keeps whatever value it held before this call.
             Select Case gDatabaseSchema.DbType
@@ -232,10 +232,10 @@ Public Class PurchaseOrderLineRet
                         Desc = CType(dr.Item("Desc"), String)
                     End If
                 Case DatabaseType.MySQL
-                    If IsDBNull(dr.Item("Desc")) Then
+                    If IsDBNull(dr.Item("Description")) Then
                         Desc = ""
                     Else
-                        Desc = CType(dr.Item("Desc"), String)
+                        Desc = CType(dr.Item("Description"), String)
                     End If
                 Case DatabaseType.Oracle
                     If IsDBNull(dr.Item("Description")) Then

@@ -90,10 +90,10 @@ Partial Public Class QBInterface
             glog.LogEntry(gInfo, "Connected To QuickBooks.", gMyName, False)
             RaiseEvent StatusEvent_StatusEvent("Connected To QuickBooks.", gCancel)
 
-            ' From here on, refresh depends only on the task operation: Refresh turns it on and
-            ' every other operation turns it off. The start-of-task log above read
+            ' From here on, refresh depends only on the task operation: Update and Refresh turns
+            ' it on and every other operation turns it off. The start-of-task log above read
             ' gRefreshDatabase before this assignment.
-            If gTask.Operation = TaskOperation.Refresh Then
+            If gTask.Operation = TaskOperation.RefreshDatabaseAndUpdateQuickBooks Then
                 gRefreshDatabase = True
             Else
                 gRefreshDatabase = False

@@ -112,11 +112,11 @@ Partial Public Class QBInterface
                     ' The instance created before the loop is never added.
                     _record = New ErrorClass
                     ' we now have one record
-                    If IsDBNull(dr("Time_Stamp")) Then
+                    If IsDBNull(dr("TimeCreated")) Then
                         ' Database nulls become empty strings, so none of these fields is Nothing
                         ' because of a null column.
                         _record.TimeCreated = ""
-                    Else : _record.TimeCreated = dr("Time_Stamp")
+                    Else : _record.TimeCreated = dr("TimeCreated")
                     End If
                     If IsDBNull(dr("TableName")) Then
                         _record.TableName = ""
@@ -126,9 +126,9 @@ Partial Public Class QBInterface
                         _record.FunctionFail = ""
                     Else : _record.FunctionFail = dr("FunctionFail")
                     End If
-                    If IsDBNull(dr("Error_Message")) Then
+                    If IsDBNull(dr("ErrorMessage")) Then
                         _record.ErrorMessage = ""
-                    Else : _record.ErrorMessage = dr("Error_Message")
+                    Else : _record.ErrorMessage = dr("ErrorMessage")
                     End If
 
                     _result.Add(_record)

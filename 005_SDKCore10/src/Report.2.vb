@@ -10,16 +10,14 @@ Partial Public Class Report
 
     ''' <summary>
     ''' The names the report table holds, in order: one per entry of columnDescList (named by
-    ''' CreateColDBName), then RowCategory, RowDataType and RowDataValue. gColDBNameList is left
-    ''' holding these names; the standardized inserts put the three row columns in the last three
-    ''' positions of that count. With _standardized the table columns are col1 to colN instead.
+    ''' CreateColDBName), whose last three entries, added by WalkReportRet, are RowCategory,
+    ''' RowDataType and RowDataValue. gColDBNameList is left holding these names; the standardized
+    ''' inserts put the three row columns in the last three positions of that count. With
+    ''' _standardized the table columns are col1 to colN instead.
     ''' </summary>
     Private Function ReportTableColumns(_standardized As Boolean) As List(Of String)
         gColDBNameList = New List(Of String)
         CreateColDBName()
-        gColDBNameList.Add("RowCategory")
-        gColDBNameList.Add("RowDataType")
-        gColDBNameList.Add("RowDataValue")
         Dim columns As New List(Of String)
         For i As Integer = 1 To gColDBNameList.Count
             If _standardized Then

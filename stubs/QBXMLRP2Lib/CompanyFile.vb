@@ -40,6 +40,8 @@ Namespace QBXMLRP2Lib
         Private Shared ReadOnly FullNameTypes As String() = {"Customer", "Account", "Class", "ItemService", "ItemInventory", "ItemInventoryAssembly", "ItemNonInventory", "ItemOtherCharge", "ItemFixedAsset", "ItemDiscount"}
         ' Add/Mod aggregates whose Ret element has no "Ret" suffix.
         Private Shared ReadOnly BareAggregates As String() = {"SalesOrPurchase", "SalesAndPurchase", "EmployeePayrollInfo", "CreditCardTxnInfo", "CreditCardTxnInputInfo", "CreditCardTxnResultInfo"}
+        ' Boolean fields the engine sends as 1/0; QuickBooks keeps and returns them as true/false.
+        Private Shared ReadOnly BoolFields As String() = {"AllowOverride", "AssignEvenIfUsed", "ForceUOMChange", "IsActive", "IsAdjustment", "IsAmountsEnteredInHomeCurrency", "IsAutoApply", "IsBillable", "IsDone", "IsFinanceCharge", "IsHomeCurrencyAdjustment", "IsManuallyClosed", "IsPending", "IsPrintItemsInGroup", "IsSalesTaxAgency", "IsTaxIncluded", "IsTaxOnTax", "IsTaxTrackedOnPurchases", "IsTaxTrackedOnSales", "IsTaxable", "IsToBeEmailed", "IsToBePrinted", "Override", "SameShipAddrOk"}
         ' The header amount QuickBooks computes from the lines of a transaction.
         Private Shared ReadOnly TotalField As New Dictionary(Of String, String) From {
             {"Invoice", "Subtotal"}, {"SalesReceipt", "Subtotal"}, {"CreditMemo", "Subtotal"}, {"Estimate", "Subtotal"}, {"SalesOrder", "Subtotal"},
@@ -403,6 +405,7 @@ Namespace QBXMLRP2Lib
         Private Function Convert(c As XElement, owner As String) As XElement
             Dim n As String = c.Name.LocalName
             If n.EndsWith("Ref") AndAlso c.HasElements Then Return ResolveRef(c, owner)
+            If Not c.HasElements AndAlso BoolFields.Contains(n) AndAlso (c.Value = "1" OrElse c.Value = "0") Then Return New XElement(c.Name, If(c.Value = "1", "true", "false"))
             If Not c.HasElements Then Return New XElement(c.Name, c.Value)
             Dim name As String = RetName(c, owner)
             Dim e As New XElement(name, c.Elements().Where(Function(k) k.Name <> "TxnLineID").Select(Function(k) Convert(k, owner)))

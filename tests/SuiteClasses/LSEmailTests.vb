@@ -11,12 +11,12 @@ Namespace SuiteClasses
 <Collection("SuiteClasses")>
 Public Class LSEmailTests
 
-    Private Shared Function SettingsFile() As String
+    Friend Shared Function SettingsFile() As String
         Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData),
                             "IxlaTra", "IxlaTraDesktop", "EmailSettings.xml")
     End Function
 
-    Private Shared Sub WriteSettings(ByVal port As Integer)
+    Friend Shared Sub WriteSettings(ByVal port As Integer)
         Directory.CreateDirectory(Path.GetDirectoryName(SettingsFile()))
         File.WriteAllText(SettingsFile(), "<EmailSettings><SmtpServer>127.0.0.1</SmtpServer><Port>" & port.ToString &
                           "</Port><EnableSsl>false</EnableSsl><From>ixlatra@example.com</From><To>admin@example.com</To>" &
@@ -24,7 +24,7 @@ Public Class LSEmailTests
     End Sub
 
     ' A tiny SMTP server on 127.0.0.1: answers each session and keeps the DATA of every message it receives.
-    Private Class SmtpListener
+    Friend Class SmtpListener
         Public ReadOnly Listener As New TcpListener(IPAddress.Loopback, 0)
         Public ReadOnly Messages As New List(Of String)
         Private mThread As Thread
