@@ -75,15 +75,15 @@ Public Class PurchaseOrderLineGroupRet
                 ItemGroupRef_FullName = dr("ItemGroupRef_FullName")
             End If
 
-            ' The SQL stores name the column "Desc", while QBFC and API rows name it
+            ' SQL Server and Azure name the column "Desc", while MySQL, QBFC and API rows name it
             ' "Description". A DbType not listed here leaves Desc at its previous value.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.MySql
                     'automatic check for null values
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
 
                 Case DatabaseType.SQLServer

@@ -160,7 +160,10 @@ Partial Public Class QBInterface
                     Try
                         ' Per-table counters and response buffers are reset before each table.
                         ' gRows feeds the refresh-side history row, the TableCompleted events and
-                        ' the task totals. gRecord feeds only the update-side history row.
+                        ' the task totals. gRecord feeds only the update-side history row. The two
+                        ' result flags are reset so a table that takes no branch reports nothing.
+                        gTaskOperationResponse = False
+                        gTaskOperationRefreshWhileUpdating = False
                         gRowsAdded = 0
                         gRowsUpdated = 0
                         gRowsDeleted = 0

@@ -84,10 +84,13 @@ Partial Public Class QBInterface
             gLSConfig = New IxlaTra.IxlaTraConfig
             gLSConfig.Load()
             gDatabaseSchema = gLSConfig.databases.ItemExists(_databaseName)
+            ' Sets gConnectionString to the named database, as ValidateDatabase does.
+            OpenDatabaseConnection()
 
             ' The log is cleared by this CreateTable call on error_table. No delete statement is
             ' issued here.
             gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, "error_table", gConnectionString)
+            CloseDatabaseConnection()
 
             Return True
         Catch ex As Exception

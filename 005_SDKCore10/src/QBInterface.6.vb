@@ -88,13 +88,13 @@ Partial Public Class QBInterface
                     gTaskOperationResponse = gReportToRun.Populate
                     gTaskEndTime = Date.Now
 
-                    If Not gTaskOperationResponse Then
+                    ' Populate also returns False when it stops for a cancel, which goes on to BackPath.
+                    If Not gTaskOperationResponse And Not gCancel Then
 
                         GoTo ErrorPath
                     Else
 
-                        ' Cancellation is only looked at after Populate returns, and a failed
-                        ' Populate goes to ErrorPath even if gCancel is set.
+                        ' Cancellation is only looked at after Populate returns.
                         If gCancel Then ' 20110422
                             ' cancelled during index retrieval or collection, No more processing
                             GoTo BackPath

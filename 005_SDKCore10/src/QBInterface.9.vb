@@ -128,8 +128,10 @@ Partial Public Class QBInterface
                 Try
                     ' These counters and lists are globals shared with the table handlers.
                     ' Resetting them here keeps one table's history row, report line and task
-                    ' totals from carrying the previous table's numbers. gTaskOperationResponse
-                    ' and gTaskOperationRefreshWhileUpdating are not reset here.
+                    ' totals from carrying the previous table's numbers, and resetting the two
+                    ' result flags keeps a table that takes no branch from reporting the last one's.
+                    gTaskOperationResponse = False
+                    gTaskOperationRefreshWhileUpdating = False
                     gRowsAdded = 0
                     gRowsUpdated = 0
                     gRowsDeleted = 0

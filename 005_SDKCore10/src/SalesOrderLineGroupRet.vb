@@ -90,15 +90,15 @@ Public Class SalesOrderLineGroupRet
             Else
                 ItemGroupRef_FullName = dr("ItemGroupRef_FullName")
             End If
-            ' MySQL, SQL Server and Pervasive read Desc, while SQLBase and Oracle read
+            ' SQL Server and Pervasive read Desc, while MySQL, SQLBase and Oracle read
             ' Description. Any other DbType leaves Desc unchanged.
             Select Case gDatabaseSchema.DbType
 
                 Case DatabaseType.MySQL
-                    If IsDBNull(dr("Desc")) = True Then
+                    If IsDBNull(dr("Description")) = True Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) = True Then

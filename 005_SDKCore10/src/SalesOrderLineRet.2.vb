@@ -89,21 +89,21 @@ Public Class SalesOrderLineRet
             Else
                 ItemRef_FullName = dr("ItemRef_FullName")
             End If
-            ' The description column is "Desc" for MySql, Oracle and PostgreSQL but "Description"
-            ' for SQLServer and Azure. A DbType outside these five leaves Desc holding whatever it
+            ' The description column is "Description" for MySql and Oracle but "Desc"
+            ' for PostgreSQL, SQLServer and Azure. A DbType outside these five leaves Desc holding whatever it
             ' held before the call.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.MySql
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case Enumerations.DatabaseType.Oracle
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case Enumerations.DatabaseType.PostgreSQL
                     If IsDBNull(dr("Desc")) Then
@@ -112,16 +112,16 @@ Public Class SalesOrderLineRet
                         Desc = dr("Desc")
                     End If
                 Case Enumerations.DatabaseType.SQLServer
-                    If IsDBNull(dr("Description")) Then
+                    If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Description")
+                        Desc = dr("Desc")
                     End If
                 Case Enumerations.DatabaseType.Azure
-                    If IsDBNull(dr("Description")) Then
+                    If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Description")
+                        Desc = dr("Desc")
                     End If
             End Select
             If IsDBNull(dr("Quantity")) Then

@@ -50,8 +50,8 @@ Public Class SalesOrPurchaseRet
     ''' </summary>
     Public Sub SetDataFromDB(ByRef dr As Object)
         Try
-            ' The description column is "Desc" for Access, MySQL and Oracle but "Description" for
-            ' SQL Server and PostgreSQL; any other DbType leaves Desc unchanged.
+            ' The description column is "Desc" for Access and SQL Server but "Description" for
+            ' MySQL, Oracle and PostgreSQL; any other DbType leaves Desc unchanged.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     If IsDBNull(dr("Desc")) = True Then
@@ -60,22 +60,22 @@ Public Class SalesOrPurchaseRet
                         Me.Desc = CStr(dr("Desc"))
                     End If
                 Case Enumerations.DatabaseType.MYSQL
-                    If IsDBNull(dr("Desc")) = True Then
-                        Me.Desc = ""
-                    Else
-                        Me.Desc = CStr(dr("Desc"))
-                    End If
-                Case Enumerations.DatabaseType.ORACLE
-                    If IsDBNull(dr("Desc")) = True Then
-                        Me.Desc = ""
-                    Else
-                        Me.Desc = CStr(dr("Desc"))
-                    End If
-                Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Description")) = True Then
                         Me.Desc = ""
                     Else
                         Me.Desc = CStr(dr("Description"))
+                    End If
+                Case Enumerations.DatabaseType.ORACLE
+                    If IsDBNull(dr("Description")) = True Then
+                        Me.Desc = ""
+                    Else
+                        Me.Desc = CStr(dr("Description"))
+                    End If
+                Case Enumerations.DatabaseType.SQLServer
+                    If IsDBNull(dr("Desc")) = True Then
+                        Me.Desc = ""
+                    Else
+                        Me.Desc = CStr(dr("Desc"))
                     End If
                 Case Enumerations.DatabaseType.PostgreSQL
                     If IsDBNull(dr("Description")) = True Then

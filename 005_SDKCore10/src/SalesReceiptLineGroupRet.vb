@@ -73,22 +73,22 @@ Public Class SalesReceiptLineGroupRet
                 ItemGroupRef_FullName = dr("ItemGroupRef_FullName")
             End If
 
-            ' The description column name depends on the database: "Desc" for MySQL, Oracle and
-            ' SQL Server, "Description" for Firebird and PostgreSQL. Any other DbType matches no
+            ' The description column name depends on the database: "Desc" for
+            ' SQL Server, "Description" for MySQL, Oracle, Firebird and PostgreSQL. Any other DbType matches no
             ' case, so Desc keeps its previous value, which is "" on a new object. A new database
             ' type needs its own case here.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.MySql
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case Enumerations.DatabaseType.Oracle
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then

@@ -90,19 +90,19 @@ Public Class SalesReceiptLineRet
             If IsDBNull(dr("TxnLineID")) Then TxnLineID = "" Else TxnLineID = dr("TxnLineID")
             If IsDBNull(dr("ItemRef_ListID")) Then ItemRef_ListID = "" Else ItemRef_ListID = dr("ItemRef_ListID")
             If IsDBNull(dr("ItemRef_FullName")) Then ItemRef_FullName = "" Else ItemRef_FullName = dr("ItemRef_FullName")
-            ' The description column is "Desc" for MySql, Oracle and SqlServer, and "Description"
-            ' for Access and Azure. Any other DbType leaves Desc at its previous value.
+            ' The description column is "Desc" for SqlServer, Access and Azure, and "Description"
+            ' for MySql and Oracle. Any other DbType leaves Desc at its previous value.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.MySql
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
+                    If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.Oracle
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
+                    If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.SqlServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.Access
-                    If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
+                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.Azure
-                    If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
+                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
             End Select
             If IsDBNull(dr("Quantity")) Then Quantity = "" Else Quantity = dr("Quantity")
             If IsDBNull(dr("UnitOfMeasure")) Then UnitOfMeasure = "" Else UnitOfMeasure = dr("UnitOfMeasure")

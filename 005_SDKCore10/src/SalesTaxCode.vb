@@ -79,10 +79,10 @@ Public Class SalesTaxCode
                         Desc = dr("Desc")
                     End If
                 Case DatabaseType.MySql
-                    If IsDBNull(dr("Desc")) Then
+                    If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Desc")
+                        Desc = dr("Description")
                     End If
                 Case DatabaseType.PostgreSQL
                     If IsDBNull(dr("Desc")) Then
@@ -91,10 +91,10 @@ Public Class SalesTaxCode
                         Desc = dr("Desc")
                     End If
                 Case DatabaseType.Azure
-                    If IsDBNull(dr("Description")) Then
+                    If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
-                        Desc = dr("Description")
+                        Desc = dr("Desc")
                     End If
                 Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then

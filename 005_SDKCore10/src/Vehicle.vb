@@ -49,16 +49,16 @@ Public Class Vehicle
 
             'Specific QB list fields
             Select Case gDatabaseSchema.DbType
-                ' The description column is Desc for SQLServer, MySQL and Oracle but Description for
-                ' Azure and Xml. A database kind not listed here leaves Desc unchanged.
+                ' The description column is Desc for SQLServer and Azure but Description for
+                ' MySQL, Oracle and Xml. A database kind not listed here leaves Desc unchanged.
                 Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case DatabaseType.MySQL
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.Oracle
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.Azure
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
+                Case DatabaseType.Oracle
+                    If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
+                Case DatabaseType.Azure
+                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case DatabaseType.Xml
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
             End Select

@@ -41,8 +41,8 @@ Public Class WorkersCompCode
                 Case DatabaseType.Azure
                     If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
                 Case DatabaseType.MySQL
-                    If IsDBNull(dr("Desc")) Then [Desc] = "" Else [Desc] = dr("Desc")
-                ' Oracle and Manual schemas name this column Description; the other types use
+                    If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
+                ' MySQL, Oracle and Manual schemas name this column Description; the other types use
                 ' Desc. A DbType not listed here leaves Desc unchanged.
                 Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")

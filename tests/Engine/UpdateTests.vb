@@ -1,0 +1,174 @@
+Imports Xunit
+Imports Enumerations
+
+' UpdateQuickBooks and UpdateAddToQuickBooks runs, each also with ForceUpdateToQuickBooks, on MariaDB
+' through the QuickBooks stand-in: a Populate first, then rows marked in the tables as the engine reads
+' them (Operation 'add' / 'update', child lines by PARENT_IDKEY). Databases start with t_e2e_upd_.
+<Collection("AppDataFiles")>
+Public Class EngineUpdateTests
+
+    Private Const Hinge As String = "8000000D-1760000000"
+    Private Const CashSales As String = "4-1764600000"
+
+    ''' <summary>Populates Item Inventory and Deposit, then marks a new item and a new deposit (one line) for
+    ''' add, and the item Hinge and the deposit Cash sales for update.</summary>
+    Private Shared Function Prepared(db As String) As EngineRun
+        FreshDatabase(db)
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.Populate, 100, "Item Inventory", "Deposit").Run()
+        Assert.Empty(run.Raised("TaskError"))
+        Exec(db, "INSERT INTO iteminventory (ListID, Name, IncomeAccountRef_FullName, COGSAccountRef_FullName, AssetAccountRef_FullName, SalesPrice, Operation) " &
+                 "VALUES ('NEW-1', 'Bracket', 'Sales', 'Cost of Goods Sold', 'Inventory Asset', 3.5, 'add')")
+        Exec(db, "UPDATE iteminventory SET SalesDesc = 'Steel hinge', Operation = 'update' WHERE ListID = @p0", Hinge)
+        Exec(db, "INSERT INTO deposit (TxnID, TxnDate, DepositToAccountRef_FullName, Memo, Operation) VALUES ('NEW-D1', '2026-12-10', 'Checking', 'Walk-in', 'add')")
+        Exec(db, "INSERT INTO depositlineret (PARENT_IDKEY, SeqNum, AccountRef_FullName, Amount, Memo) VALUES ('NEW-D1', 1, 'Sales', 50, 'Till')")
+        Exec(db, "UPDATE deposit SET Memo = 'Cash and card sales', Operation = 'update' WHERE TxnID = @p0", CashSales)
+        run.Task.Operation = TaskOperation.UpdateQuickBooks
+        Return run
+    End Function
+
+    Private Shared Function QBRecord(run As EngineRun, type As String, field As String, value As String) As XElement
+        Return XDocument.Load(run.CompanyPath).Descendants(type & "Ret").SingleOrDefault(Function(r) CStr(r.Element(field)) = value)
+    End Function
+
+    Private Shared Function Cell(run As EngineRun, sql As String, ParamArray values() As Object) As String
+        Dim v = Scalar(run.DbName, sql, values)
+        Return If(v Is Nothing OrElse IsDBNull(v), Nothing, CStr(v))
+    End Function
+
+    ''' <summary>The marked rows reach QuickBooks as Add/Mod requests and in the file it keeps.</summary>
+    Private Shared Sub AssertPushed(run As EngineRun)
+        Assert.Empty(run.Raised("TaskError"))
+        Assert.StartsWith("Completed at", Assert.Single(run.Raised("TaskCompleted")))
+        Dim bracket = QBRecord(run, "ItemInventory", "Name", "Bracket")
+        Assert.Equal("Sales", CStr(bracket.Element("IncomeAccountRef").Element("FullName")))
+        Assert.Equal("Steel hinge", CStr(QBRecord(run, "ItemInventory", "ListID", Hinge).Element("SalesDesc")))
+        Dim walkIn = QBRecord(run, "Deposit", "Memo", "Walk-in")
+        Assert.Equal("50.00", CStr(walkIn.Element("DepositTotal")))
+        Assert.Equal("Till", CStr(walkIn.Element("DepositLineRet").Element("Memo")))
+        Dim cash = QBRecord(run, "Deposit", "TxnID", CashSales)
+        Assert.Equal("Cash and card sales", CStr(cash.Element("Memo")))
+        Assert.Equal({"195.00", "125.00"}, cash.Elements("DepositLineRet").Select(Function(l) CStr(l.Element("Amount"))))
+    End Sub
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub UpdateQuickBooksSendsTheMarkedRowsAndWritesTheResultIntoThem(force As Boolean)
+        Dim run = Prepared("t_e2e_upd_push" & If(force, "_force", ""))
+        run.Config.ForceUpdateToQuickBooks = force
+
+        run.Run()
+
+        AssertPushed(run)
+        ' Without a refresh the rows keep their own keys and take the operation result.
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = 'NEW-1'"))
+        Assert.Equal("Updated", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = @p0", Hinge))
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM deposit WHERE TxnID = 'NEW-D1'"))
+        Assert.Equal("Updated", Cell(run, "SELECT Operation FROM deposit WHERE TxnID = @p0", CashSales))
+    End Sub
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub UpdateAddToQuickBooksBringsBackTheNewIdsAndRefreshesTheTables(force As Boolean)
+        Dim run = Prepared("t_e2e_upd_refresh" & If(force, "_force", ""))
+        run.Config.ForceUpdateToQuickBooks = force
+        run.Task.Operation = TaskOperation.RefreshDatabaseAndUpdateQuickBooks
+        ' An item added in QuickBooks since the Populate.
+        EditCompany(run.CompanyPath, Sub(doc) doc.Descendants("ItemInventoryRet").First().AddAfterSelf(
+            New XElement("ItemInventoryRet", New XElement("ListID", "80000020-1760000000"),
+                         New XElement("TimeCreated", Date.Now.ToString("yyyy-MM-ddTHH:mm:ss")), New XElement("TimeModified", Date.Now.ToString("yyyy-MM-ddTHH:mm:ss")),
+                         New XElement("EditSequence", "1760000001"), New XElement("Name", "Latch"), New XElement("FullName", "Latch"), New XElement("IsActive", "true"))))
+
+        run.Run()
+
+        AssertPushed(run)
+        Dim bracket = QBRecord(run, "ItemInventory", "Name", "Bracket")
+        Assert.Null(Cell(run, "SELECT Name FROM iteminventory WHERE ListID = 'NEW-1'"))
+        Assert.Equal(CStr(bracket.Element("EditSequence")), Cell(run, "SELECT EditSequence FROM iteminventory WHERE ListID = @p0", CStr(bracket.Element("ListID"))))
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = @p0", CStr(bracket.Element("ListID"))))
+        Assert.Equal(CStr(QBRecord(run, "ItemInventory", "ListID", Hinge).Element("EditSequence")), Cell(run, "SELECT EditSequence FROM iteminventory WHERE ListID = @p0", Hinge))
+        Assert.Equal("Updated", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = @p0", Hinge))
+        Dim walkIn = CStr(QBRecord(run, "Deposit", "Memo", "Walk-in").Element("TxnID"))
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM deposit WHERE TxnID = @p0", walkIn))
+        Assert.Equal("Till", Cell(run, "SELECT Memo FROM depositlineret WHERE PARENT_IDKEY = @p0", walkIn))
+        Assert.Equal(0L, CLng(Scalar(run.DbName, "SELECT COUNT(*) FROM depositlineret WHERE PARENT_IDKEY = 'NEW-D1'")))
+        Assert.Equal(CStr(QBRecord(run, "Deposit", "TxnID", CashSales).Element("EditSequence")), Cell(run, "SELECT EditSequence FROM deposit WHERE TxnID = @p0", CashSales))
+        Assert.Equal("Updated", Cell(run, "SELECT Operation FROM deposit WHERE TxnID = @p0", CashSales))
+        ' The table is refreshed from QuickBooks too.
+        Assert.Equal("Latch", Cell(run, "SELECT Name FROM iteminventory WHERE ListID = '80000020-1760000000'"))
+    End Sub
+
+    <Fact>
+    Public Sub RowsRefusedByQuickBooksOrByTheChecksAreMarkedErrorAndTheOthersStillGo()
+        Dim run = Prepared("t_e2e_upd_errors")
+        ' A name QuickBooks already holds, and an item with no name (refused before sending).
+        Exec(run.DbName, "INSERT INTO iteminventory (ListID, Name, Operation) VALUES ('NEW-2', 'Hinge', 'add'), ('NEW-3', NULL, 'add')")
+
+        run.Run()
+
+        Assert.StartsWith("Completed with errors", Assert.Single(run.Raised("TaskCompleted")))
+        Assert.Equal("Error", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = 'NEW-2'"))
+        Assert.Equal("Error", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = 'NEW-3'"))
+        Dim errors = EngineSetup.Rows(run.DbName, "SELECT IDKEY, FunctionFail, ErrorMessage FROM error_table WHERE IDKEY LIKE 'NEW-%' ORDER BY IDKEY").Rows
+        Assert.Equal({"NEW-2|AddRecords|The name ""Hinge"" of the list element is already in use.",
+                      "NEW-3|AddRecords|To add an ItemInventory record, you need to enter a name."},
+                     errors.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+        Assert.Equal({"Hinge", "Bracket"}, XDocument.Load(run.CompanyPath).Descendants("ItemInventoryRet").Select(Function(r) CStr(r.Element("Name"))))
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = 'NEW-1'"))
+    End Sub
+
+    <Fact>
+    Public Sub AModWithAnOutOfDateEditSequenceIsSentAgainWithTheCurrentOne()
+        Dim run = Prepared("t_e2e_upd_editsequence")
+        Exec(run.DbName, "UPDATE iteminventory SET EditSequence = '1' WHERE ListID = @p0", Hinge)
+
+        run.Run()
+
+        AssertPushed(run)
+        Assert.Equal("Updated", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = @p0", Hinge))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutSetOperationFieldToResultThePushedRowsGetAnEmptyOperation()
+        Dim run = Prepared("t_e2e_upd_nullresult")
+        run.Task.Operation = TaskOperation.RefreshDatabaseAndUpdateQuickBooks
+        run.Config.SetOperationFieldToResult = False
+
+        run.Run()
+
+        AssertPushed(run)
+        Assert.Equal(0L, CLng(Scalar(run.DbName, "SELECT COUNT(*) FROM iteminventory WHERE Operation IS NOT NULL")))
+        Assert.Equal(0L, CLng(Scalar(run.DbName, "SELECT COUNT(*) FROM deposit WHERE Operation IS NOT NULL")))
+    End Sub
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub ATableWithNoPopulateHistoryIsPushedButNotReportedAsRefreshed(force As Boolean)
+        Dim db = "t_e2e_upd_nohistory" & If(force, "_force", "")
+        FreshDatabase(db)
+        ' The sample company file holds no vendor credit, so the Populate leaves no history row for it.
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.Populate, 100, "Deposit", "Vendor Credit").Run()
+        Exec(db, "INSERT INTO vendorcredit (TxnID, VendorRef_FullName, TxnDate, RefNumber, Operation) VALUES ('NEW-V1', 'Coastal Fasteners', '2026-12-12', 'VC-1', 'add')")
+        Exec(db, "INSERT INTO expenselineret (PARENT_IDKEY, SeqNum, AccountRef_FullName, Amount, Memo) VALUES ('NEW-V1', 1, 'Cost of Goods Sold', 20, 'Broken')")
+        ' The deposit changes in QuickBooks, so its refresh has a row to bring.
+        EditCompany(run.CompanyPath, Sub(doc)
+                                         Dim cash = doc.Descendants("DepositRet").First()
+                                         cash.Element("Memo").Value = "Cash sales, counted"
+                                         cash.Element("TimeModified").Value = Date.Now.ToString("yyyy-MM-ddTHH:mm:ss")
+                                     End Sub)
+        run.Task.Operation = TaskOperation.RefreshDatabaseAndUpdateQuickBooks
+        run.Config.ForceUpdateToQuickBooks = force
+
+        run.Run()
+
+        Assert.Equal("Cash sales, counted", Cell(run, "SELECT Memo FROM deposit WHERE TxnID = @p0", CashSales))
+        Dim credit = QBRecord(run, "VendorCredit", "RefNumber", "VC-1")
+        Assert.Equal("20.00", CStr(credit.Element("CreditAmount")))
+        Assert.Equal("Broken", Cell(run, "SELECT Memo FROM expenselineret WHERE PARENT_IDKEY = @p0", CStr(credit.Element("TxnID"))))
+        ' Only the push is reported for the vendor credit table: it was neither refreshed nor populated.
+        Assert.Equal({"vendorcredit|Update and Refresh"}, run.Raised("TableCompleted").Where(Function(e) e.StartsWith("vendorcredit|")).Select(Function(e) String.Join("|", e.Split("|"c).Take(2))))
+    End Sub
+
+End Class
