@@ -151,11 +151,11 @@ Partial Public Class QBInterface
                     gTableStartTime = DateTime.Now
 
                     'Run the populate method for a given table. The populate method will call the appropriate function for each entity type populate.
+                    ' Reset per table, so a name with no case below counts as not run instead of
+                    ' keeping the result of the previous table.
+                    gTaskOperationResponse = False
                     Select Case TableName
-                        ' Names must match these strings exactly. gTaskOperationResponse is not
-                        ' reset per table, so a name with no case here keeps the result of the
-                        ' previous table, and the history and TablesNotRun handling below act on
-                        ' that stale value.
+                        ' Names must match these strings exactly.
                         Case "Company"
                             gTaskOperationResponse = [company].Populate
                         Case "Class"

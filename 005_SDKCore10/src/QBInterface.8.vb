@@ -114,7 +114,9 @@ Partial Public Class QBInterface
                 For Each table As String In gTask.Tables
                     Try
                         ' These globals are shared by every table handler, so they are cleared
-                        ' before each table.
+                        ' before each table; so is the result, which a table that takes no branch
+                        ' would otherwise keep from the previous table.
+                        gTaskOperationResponse = False
                         gRowsAdded = 0
                         gRowsUpdated = 0
                         gTraceFileCount = 0

@@ -61,9 +61,10 @@ Public Class EnginePopulateRefreshTests
         FreshDatabase(db)
         Dim company As String = CompanyCopy(db)
         EditCompany(company, Sub(doc) Copy(doc, "Deposit", "4-1764600000", "40-1764600000").Element("Memo").Value = "Second deposit")
-        Dim run = NewRun(db, company, TaskOperation.Populate, 3, "Customer", "Item Inventory", "Deposit")
+        Dim run = NewRun(db, company, TaskOperation.Populate, 3, "Customer", "Item Inventory", "Deposit", "Standard Terms")
         run.Config.SaveXmlRsPopulateTask = True
         run.Config.AppendXmlResponseOnFile = False
+        run.Config.DontUpdateHistoryTable = False
         run.Run()
 
         ' Four customers over pages of three: the count, a Start page and one Continue page.
@@ -84,7 +85,8 @@ Public Class EnginePopulateRefreshTests
         Assert.Equal({"customer|Populate from QuickBooks|4|0|0", "deposit|Populate from QuickBooks|2|0|0", "iteminventory|Populate from QuickBooks|1|0|0"},
                      run.Raised("TableCompleted").OrderBy(Function(e) e))
         Assert.StartsWith("Completed at: ", run.Raised("TaskCompleted").Single())
-        Assert.Equal({"customer|4", "deposit|2", "iteminventory|1", db & " task|7"},
+        ' Standard Terms has no case in Populate: it is not run, so its history row shows nothing added.
+        Assert.Equal({"customer|4", "deposit|2", "iteminventory|1", "standardterms|", db & " task|7"},
                      Column(db, "SELECT TableName, RowsAdded FROM history ORDER BY TableName"))
     End Sub
 
