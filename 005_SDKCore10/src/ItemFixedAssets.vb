@@ -726,13 +726,7 @@ Public Class ItemFixedAssets
                     RaiseEvent CancelEvent()
                     Exit Sub
                 End If
-                DeleteListRecordFromDB("items", _record.ListID, False)
-                WriteRow("items", "", New List(Of String()) From {
-                    New String() {"ListID", "t", _record.ListID},
-                    New String() {"FullName", "t", _record.Name},
-                    New String() {"TableName", "t", TableNameDB},
-                    New String() {"BarCodeValue", "t", _record.BarCodeValue},
-                    New String() {"ExternalGUID", "t", _record.ExternalGUID}}, False)
+                WriteItemsRow(_record.ListID, _record.Name, TableNameDB, _record.BarCodeValue, _record.ExternalGUID)
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating items table. ListID:" & _record.ListID & ". " & ex.Message, gMyName)
                 NewError(TableNameQB, "SendResponseToDatabase", ex.Message)

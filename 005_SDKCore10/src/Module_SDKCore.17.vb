@@ -8,6 +8,17 @@ Imports Enumerations
 ' ({name, type, value}: type t text, d date, n number, i integer, b boolean, k text left as it is in the row when empty).
 Partial Module Module_SDKCore
 
+    'The row of an item in the shared items table, written anew.
+    Friend Sub WriteItemsRow(_listID As String, _fullName As String, _tableNameDB As String, _barCodeValue As String, _externalGUID As String)
+        DeleteListRecordFromDB("items", _listID, False)
+        WriteRow("items", "", New List(Of String()) From {
+            New String() {"ListID", "t", _listID},
+            New String() {"FullName", "t", _fullName},
+            New String() {"TableName", "t", _tableNameDB},
+            New String() {"BarCodeValue", "t", _barCodeValue},
+            New String() {"ExternalGUID", "t", _externalGUID}}, False)
+    End Sub
+
     'QBAdded when the record was never modified after it was created, QBUpdated when it was; "" when the option is off.
     Friend Function LSDataValue(_timeCreated As String, _timeModified As String) As String
         If gSetLSDataQBAddedQBUpdated = False Or _timeCreated = "" Or _timeModified = "" Then Return ""
