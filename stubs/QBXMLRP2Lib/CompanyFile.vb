@@ -424,7 +424,9 @@ Namespace QBXMLRP2Lib
                 If c.Element("TxnLineID") IsNot Nothing Then
                     ' Lines: those named keep their TxnLineID, "-1" adds one, and lines of that kind not named are deleted.
                     Dim name As String = RetName(c, owner)
-                    If Not lineSets.ContainsKey(name) Then lineSets(name) = New List(Of XElement)
+                    ' A journal entry's debit and credit lines form one set, replaced together.
+                    Dim setName As String = If(name.StartsWith("Journal"), "Journal", name)
+                    If Not lineSets.ContainsKey(setName) Then lineSets(setName) = New List(Of XElement)
                     Dim old As XElement = target.Elements().FirstOrDefault(Function(e) IsLine(e.Name.LocalName) AndAlso V(e, "TxnLineID") = V(c, "TxnLineID"))
                     Dim line As XElement
                     If old Is Nothing Then
@@ -434,7 +436,7 @@ Namespace QBXMLRP2Lib
                         ApplyMod(line, c, owner)
                         ComputeLine(line, c.Element("Amount") Is Nothing AndAlso (c.Element("Quantity") IsNot Nothing OrElse c.Element("Rate") IsNot Nothing))
                     End If
-                    lineSets(name).Add(line)
+                    lineSets(setName).Add(line)
                 ElseIf n.EndsWith("Ref") AndAlso c.HasElements Then
                     SetChild(target, ResolveRef(c, owner))
                 ElseIf c.HasElements AndAlso target.Element(RetName(c, owner)) IsNot Nothing Then
