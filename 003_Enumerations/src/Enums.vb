@@ -173,6 +173,7 @@ Public Enum qbTableName
     ST_PriceLevel = 113
     ST_SalesRepRef = 114
     ST_UnitOfMeasureSetRet = 115
+    ST_Customer = 116
 End Enum
 
 ''' <summary>

@@ -576,6 +576,15 @@ Partial Module Module_SDKCore
                 gXmlBuilder.CreateElement("OwnerID", "0")
                 'NO DATA EXTENSIONS AT THE MOMENT
             End If
+            ' Customer refreshes ask for only ListID, FullName and Name. Any other customer field
+            ' is absent from the reply.
+            If gTable.TableNameEnumValue = qbTableName.ST_Customer Then
+                With gXmlBuilder
+                    .CreateElement("IncludeRetElement", "ListID")
+                    .CreateElement("IncludeRetElement", "FullName")
+                    .CreateElement("IncludeRetElement", "Name")
+                End With
+            End If
 
             ' The closing name must match the one opened above for the request to be well formed.
             gXmlBuilder.EndAggregate(_tableName + "QueryRq")

@@ -1105,9 +1105,9 @@ Partial Public Class QBInterface
                         End If
                     End If
 
-                    ' The update-side history row uses the gRecord counts, while the
-                    ' TableCompleted event below is passed the gRows counts. When both this block
-                    ' and the one above fire, one table gets two history rows.
+                    ' The update-side history row and the TableCompleted event below use the
+                    ' gRecord counts. When both this block and the one above fire, one table gets
+                    ' two history rows.
                     If gTaskOperationResponse Then
                         If gRecordAdded <> 0 Or gRecordUpdated <> 0 Or gRecordDeleted <> 0 Then
                             Dim s_CurrentTableNameDB As String = gCurrentTableNameDB
@@ -1119,11 +1119,11 @@ Partial Public Class QBInterface
                             UpdateHistoryTable(s_CurrentTableNameDB, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRecordAdded, gRecordUpdated, gRecordDeleted, s_history_tskResp, gTableStartTime.ToString, gTableEndTime.ToString)
                             Dim s_qbInterface_tskOperation As String = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation)
 
-                            RaiseEvent TableCompleted(s_CurrentTableNameDB, s_qbInterface_tskOperation, gRowsAdded, gRowsUpdated, gRowsDeleted)
+                            RaiseEvent TableCompleted(s_CurrentTableNameDB, s_qbInterface_tskOperation, gRecordAdded, gRecordUpdated, gRecordDeleted)
                         End If
                     End If
                     ' Task totals add up only the gRows counts. The gRecord counts appear only in
-                    ' the per-table update history rows.
+                    ' the per-table update history rows and their TableCompleted events.
                     TotalNewRowsAdded += gRowsAdded
                     TotalRowsUpdated += gRowsUpdated
                     TotalRowsDeleted += gRowsDeleted

@@ -484,10 +484,10 @@ Partial Public Class QBInterface
             End If
             Dim sSqlStmt As String = ""
             Dim sTableName As String = ""
-            ' These names are reserved words and need quoting. Square brackets are the Access and
-            ' SQL Server quoting form.
+            ' These names are reserved words and need quoting: backticks on MySQL, square brackets
+            ' (the Access and SQL Server form) on the others.
             If _tableName = "check" Or _tableName = "transaction" Or _tableName = "currency" Then
-                sTableName = "[" & _tableName & "]"
+                sTableName = If(gDatabaseSchema.DbType = DatabaseType.MySQL, "`" & _tableName & "`", "[" & _tableName & "]")
             Else
                 sTableName = _tableName
             End If

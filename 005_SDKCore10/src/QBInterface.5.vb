@@ -251,6 +251,12 @@ Partial Public Class QBInterface
             gTaskStatus.TaskName = _taskName
             gTask = New Task
             gTask = gLSConfig.tasks.ItemExists(_taskName) 'find task
+            ' Reset each run because this list is attached to the error email below.
+            gTaskReportList = New List(Of String)
+            If gTask Is Nothing Then
+                gStatusMessage = "There is no task with that name."
+
+            Else
             gDatabaseSchema = gLSConfig.databases.ItemExists(gTask.DatabaseName)
             If gDatabaseSchema Is Nothing Then
                 gStatusMessage = "There is no database with that name."
@@ -293,12 +299,6 @@ Partial Public Class QBInterface
                 gIncludeItemsAndLinkedTxns = gLSConfig.IncludeItemsAndLinkedTxns
 
 
-                ' Reset each run because this list is attached to the error email below.
-                gTaskReportList = New List(Of String)
-                If gTask Is Nothing Then
-                    gStatusMessage = "There is no task with that name."
-
-                Else
                     ' Each table found is removed and appended again, so these tables run after
                     ' all the others and in this order: Customer, Estimate, Vendor, Item
                     ' Inventory, Item Non Inventory, Invoice, Purchase Order, Sales Order, Receive

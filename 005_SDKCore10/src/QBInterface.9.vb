@@ -1009,12 +1009,12 @@ Partial Public Class QBInterface
                             _currentTableNameDBqbHistory = "currencies"
                         End If
                         UpdateHistoryTable(_currentTableNameDBqbHistory, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRecordAdded, gRecordUpdated, gRecordDeleted, _status, gTableStartTime.ToString, gTableEndTime.ToString)
-                        RaiseEvent TableCompleted(_currentTableNameDBqbHistory, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted)
+                        RaiseEvent TableCompleted(_currentTableNameDBqbHistory, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRecordAdded, gRecordUpdated, gRecordDeleted)
                     End If
                 End If
 
                 ' Only the gRows counters feed the task totals. The gRecord counters from the push
-                ' go only into each table's own history row.
+                ' go only into each table's own history row and its TableCompleted event.
                 x = x + gRowsAdded
                 y = y + gRowsUpdated
                 z = z + gRowsDeleted

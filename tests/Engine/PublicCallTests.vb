@@ -15,15 +15,19 @@ Public Class EnginePublicCallTests
         Dim db = "t_e2e_misc_explorer"
         FreshDatabase(db)
         Exec(db, "INSERT INTO account (ListID, Name) VALUES ('1-1', 'Bank'), ('1-2', 'Sales')")
+        Exec(db, "INSERT INTO `check` (TxnID) VALUES ('2-1')")
         NewRun(db, CompanyCopy(db), TaskOperation.Populate, 100).Config.Save()
         Dim engine As New QBInterface
 
         engine.OpenDatabaseConnectionForDatabaseExplorer(db)
         Dim table As DataTable = engine.GetTableDataRecordFromDatabaseByTableName("account")
+        ' A reserved name is quoted the way the database kind quotes it.
+        Dim checks As DataTable = engine.GetTableDataRecordFromDatabaseByTableName("check")
         Assert.Null(engine.GetTableDataRecordFromDatabaseByTableName("account; DROP TABLE account"))
         engine.CloseDatabaseConnectionForDatabaseExplorer()
 
         Assert.Equal({"Bank", "Sales"}, table.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Name"))))
+        Assert.Equal("2-1", CStr(Assert.Single(checks.Rows.Cast(Of DataRow)())("TxnID")))
         Assert.Null(engine.GetTableDataRecordFromDatabaseByTableName("account"))
     End Sub
 

@@ -128,6 +128,17 @@ Public Class EngineRunErrorTests
     End Sub
 
     <Fact>
+    Public Sub ATaskNameTheConfigLacksEndsTheRunWithItsOwnMessage()
+        Dim db = "t_e2e_misc_notask"
+        NewRun(db, CompanyCopy(db), TaskOperation.Populate, 100, "Account").Config.Save()
+        Dim run As New EngineRun
+
+        run.Engine.RunTask("No such task", EngineAccessCode, True, False, "")
+
+        Assert.Equal({"TaskError:Error running task: No such task. There is no task with that name."}, run.Events)
+    End Sub
+
+    <Fact>
     Public Sub AWrongAccessCodeIsRefusedBeforeTheTaskStarts()
         Dim db = "t_e2e_misc_code"
         Dim run = NewRun(db, CompanyCopy(db), TaskOperation.Populate, 100, "Account")

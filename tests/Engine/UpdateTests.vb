@@ -60,6 +60,8 @@ Public Class EngineUpdateTests
         run.Run()
 
         AssertPushed(run)
+        ' Each table reports what it sent: one add and one update.
+        Assert.Equal({"deposit|Update to QuickBooks|1|1|0", "iteminventory|Update to QuickBooks|1|1|0"}, run.Raised("TableCompleted").OrderBy(Function(e) e))
         ' Without a refresh the rows keep their own keys and take the operation result.
         Assert.Equal("Added", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = 'NEW-1'"))
         Assert.Equal("Updated", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = @p0", Hinge))
