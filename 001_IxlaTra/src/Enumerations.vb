@@ -63,7 +63,8 @@ Public Class TaskStatuses
     Public Sub Save()
 
         Try
-            Dim _fileName As String = appDataPath & "\IxlaTra\IxlaTraDesktop" & "\LSTaskStatuses.xml"
+            Dim _targetFileName As String = appDataPath & "\IxlaTra\IxlaTraDesktop" & "\LSTaskStatuses.xml"
+            Dim _fileName As String = _targetFileName & ".tmp"
             Dim writer_settings As XmlWriterSettings = New XmlWriterSettings()
             writer_settings.Indent = True
 
@@ -71,8 +72,8 @@ Public Class TaskStatuses
                 IO.Directory.CreateDirectory(appDataPath & "\IxlaTra\IxlaTraDesktop")
             End If
 
-            ' The old file is deleted before the new one is written. If a later step throws, the
-            ' error is only logged and the earlier file is already gone.
+            ' The new file is written under a temporary name and replaces the old one only when
+            ' complete. If a step throws, the error is only logged and the earlier file remains.
             If IO.File.Exists(_fileName) Then IO.File.Delete(_fileName)
 
             ' Create the writer.
@@ -138,6 +139,11 @@ Public Class TaskStatuses
 
                 Next
                 _xmlDoc.Save(_fileName)
+                If IO.File.Exists(_targetFileName) Then
+                    IO.File.Replace(_fileName, _targetFileName, Nothing)
+                Else
+                    IO.File.Move(_fileName, _targetFileName)
+                End If
 
                 _xmlDoc.Clone()
 
