@@ -52,10 +52,12 @@ Module Globals_IxlaTra
             newTime = Split(newTime(1), " ")
             _minutes = newTime(0)
 
-            ' Only PM hours below 12 are shifted, so "12:30 PM" stays 12 and AM hours are kept as
-            ' given.
+            ' Only PM hours below 12 are shifted, so "12:30 PM" stays 12; "12:xx AM" becomes 0 and
+            ' other AM hours are kept as given.
             If newTime(1) = "PM" And (_hour < 12) Then
                 _hour = _hour + 12
+            ElseIf newTime(1) = "AM" And (_hour = 12) Then
+                _hour = 0
             End If
         Catch ex As Exception
 
