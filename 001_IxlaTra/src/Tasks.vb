@@ -68,6 +68,7 @@ Public Class Tasks
         Try
             Dim pTask As New Task
             pTask = ItemExists(_TaskName)
+            If pTask Is Nothing Then Exit Sub
             tasks.Remove(pTask)
             tasks.Insert(_ToPosition, pTask)
         Catch ex As Exception
