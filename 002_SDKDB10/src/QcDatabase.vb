@@ -182,6 +182,7 @@ Partial Public Class QcDatabase
 
         Catch ex As Exception
             gLog.LogEntry(gError, "Error description: DropMySQLDatabase. " & ex.Message, "SDKDB", False)
+            oConnMySQL.Close()
             Return False
         End Try
     End Function
@@ -201,6 +202,7 @@ Partial Public Class QcDatabase
 
         Catch ex As Exception
             gLog.LogEntry(gError, "Error description: DropSQLDatabase. " & ex.Message, "SDKDB", False)
+            oConnSQL.Close()
             Return False
         End Try
     End Function
@@ -356,8 +358,8 @@ EndError:
 
         If mDatabaseType = DatabaseType.SQLServer Then
 
-            ' Only a message containing "exists" is handled. Any other SQL Server error goes
-            ' straight to the final log entry.
+            ' Only a message containing "exists" is handled. Any other SQL Server error closes
+            ' the connection and goes to the final log entry.
             If Err.Description.Contains("exists") Then
                 If Overwrite Then
                     commandSQL = New SqlCommand("DROP DATABASE " + QuoteSQLName(mDatabaseName), oConnSQL)
@@ -378,6 +380,8 @@ EndError:
                 End If
 
 
+            Else
+                oConnSQL.Close()
             End If
         End If
 
