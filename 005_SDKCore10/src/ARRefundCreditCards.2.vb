@@ -253,6 +253,7 @@ Partial Public Class ARRefundCreditCards
             'Second we add the records to be inserted
             dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
             If gCancel Then
+                If Not dataReaderObject Is Nothing Then dataReaderObject.Close()
                 RaiseEvent CancelEvent() 'This event is setup at the collection class 
                 Return False
             End If
