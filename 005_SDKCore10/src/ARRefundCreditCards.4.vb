@@ -707,7 +707,7 @@ Partial Public Class ARRefundCreditCards
                         Try
                             nChildCount += 1
                             ' The total passed here is nRecordChildCount, the sum built in the
-                            ' first loop. It is reset after the first refund's children below.
+                            ' first loop. It is reset only after the last refund's children.
                             RaiseEvent ChildRecordEvent(nChildCount, nRecordChildCount)
                             sSQLFieldList = ""
                             sSQLValueList = ""
@@ -823,12 +823,10 @@ Partial Public Class ARRefundCreditCards
                             NewError("AppliedToTxnRet", "Populating Access", ex.Message, c.TxnID)
                         End Try
                     Next
-                    ' After the reset, only the first refund handled in this pass reports child
-                    ' progress against the summed total. Later refunds pass 0 as the total.
-                    nRecordChildCount = 0
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
+            nRecordChildCount = 0
         End If
     End Sub
 #End Region
