@@ -863,11 +863,11 @@ Partial Public Class ARRefundCreditCards
                             NewError("AppliedToTxnRet", "Populating Sql server", ex.Message, s.TxnID)
                         End Try
                     Next
-                    zcount = 0
                     RaiseEvent ChildTableEvent("")
                 End If
             End If
         Next
+        zcount = 0
 
     End Sub
 #End Region
