@@ -832,12 +832,12 @@ Partial Public Class ARRefundCreditCards
                             NewError("AppliedToTxnRet", "Populating MySQL server", ex.Message, drSub.TxnID)
                         End Try
                     Next
-                    totalSubitems = 0
 
                     RaiseEvent ChildTableEvent("")
                 End If
             End If
         Next
+        totalSubitems = 0
     End Sub
 
 #End Region
