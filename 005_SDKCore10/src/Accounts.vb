@@ -509,6 +509,7 @@ Public Class Accounts
             dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
 
             If gCancel Then
+                If dataReaderObject IsNot Nothing Then dataReaderObject.Close()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -646,6 +647,7 @@ Public Class Accounts
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Account table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
@@ -1492,7 +1494,7 @@ Public Class Accounts
                         If acct.AccountNumber <> "" Then
                             .Parameters.AddWithValue("@AccountNumber", acct.AccountNumber)
                         Else
-                            .Parameters.AddWithValue("@AccountNumber", acct.AccountNumber)
+                            .Parameters.AddWithValue("@AccountNumber", Convert.DBNull)
                         End If
                         UpdateSQL = UpdateSQL & ",AccountNumber=@AccountNumber"
                         If acct.BankNumber <> "" Then
