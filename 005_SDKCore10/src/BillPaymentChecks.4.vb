@@ -64,7 +64,8 @@ Partial Public Class BillPaymentChecks
 
                         .Parameters.Clear()
                         ' This is the first SET fragment and has no leading comma; every later
-                        ' fragment begins with one. Date and numeric fields are left out of the
+                        ' fragment begins with one, and a leading comma left by an empty
+                        ' TimeCreated is removed before the WHERE is added. Date and numeric fields are left out of the
                         ' SET when empty, so the stored value is kept rather than cleared.
                         If _BillPaymentCheck.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_BillPaymentCheck.TimeCreated))
@@ -247,6 +248,7 @@ Partial Public Class BillPaymentChecks
                             strSQLUpdate = strSQLUpdate & ",UserData=@UserData"
                         End If
 
+                        strSQLUpdate = strSQLUpdate.Replace("Set ,", "Set ")
                         ' TxnID is added last because the WHERE placeholder comes last in the
                         ' statement. Positional binding requires this order.
                         If _BillPaymentCheck.TxnID <> "" Then
@@ -689,11 +691,11 @@ Partial Public Class BillPaymentChecks
                     Next
                     ' An empty table name is raised once this payment's children are done.
                     RaiseEvent childTableEvent("")
-                    recChildCount = 0
                 End If
             End If
 
         Next
+        recChildCount = 0
 
 
     End Sub
