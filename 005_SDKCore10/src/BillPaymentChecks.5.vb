@@ -66,9 +66,9 @@ Partial Public Class BillPaymentChecks
                             ' same text can parse differently on another machine. A failed parse
                             ' skips the whole record.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(dr.TimeCreated))
-                            ' Every later SET entry starts with a comma and this one has none, so
-                            ' it must stay first for the SET list to be well formed.
-                            sSqlCmd &= "TimeCreated=@TimeCreated"
+                            ' Every SET entry starts with a comma. The comma before the first
+                            ' entry is removed once the SET list is built.
+                            sSqlCmd &= ",TimeCreated=@TimeCreated"
                         End If
                         If dr.TimeModified <> "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(dr.TimeModified))
@@ -239,6 +239,7 @@ Partial Public Class BillPaymentChecks
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             sSqlCmd &= ",UserData=@UserData"
                         End If
+                        sSqlCmd = sSqlCmd.Replace("Set ,", "Set ")
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
                             sSqlCmd &= " WHERE TxnID=@TxnID"
@@ -604,10 +605,10 @@ Partial Public Class BillPaymentChecks
                     Next
                     ' An empty table name is raised once this parent's children are done.
                     RaiseEvent ChildTableEvent("")
-                    nChildCtr = 0
                 End If
             End If
         Next
+        nChildCtr = 0
 
     End Sub
 
