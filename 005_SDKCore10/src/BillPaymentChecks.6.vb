@@ -49,7 +49,8 @@ Partial Public Class BillPaymentChecks
                 'Update
                 If idKey > 0 Then
                     ' In this SET list only TimeCreated has no leading comma, so it has to stay
-                    ' the first clause. Each later clause starts with ",".
+                    ' the first clause. Each later clause starts with ",", and the comma left
+                    ' first by an empty TimeCreated is removed before the WHERE is added.
                     q = "UPDATE billpaymentcheck Set "
 
                     commandMySQL = New MySqlCommand
@@ -236,6 +237,7 @@ Partial Public Class BillPaymentChecks
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             q = q & ",UserData=@UserData"
                         End If
+                        q = q.Replace("Set ,", "Set ")
 
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
@@ -704,10 +706,10 @@ Partial Public Class BillPaymentChecks
                     Next
                     ' Raised with an empty name after the last line of this check.
                     RaiseEvent ChildTableEvent("")
-                    totalChildrecs = 0
                 End If
             End If
         Next
+        totalChildrecs = 0
 
     End Sub
 
