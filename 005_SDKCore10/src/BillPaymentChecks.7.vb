@@ -187,6 +187,7 @@ Partial Public Class BillPaymentChecks
               .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", rec.UserData))
               commandText += ",UserData=:UserData"
             End If
+            commandText = commandText.Replace(" Set ,", " Set ")
             If rec.TxnID <> "" Then
               .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", rec.TxnID))
               ' Example: with only TimeCreated, Amount and TxnID set, the text becomes "UPDATE
@@ -535,8 +536,6 @@ Partial Public Class BillPaymentChecks
           Next
           ' An empty table name ends the child-table progress display for this payment.
           RaiseEvent ChildTableEvent("")
-          ' The running total is cleared after the first payment whose lines are written.
-          _totalCount = 0
         End If
       End If
 
