@@ -143,7 +143,7 @@ Partial Public Class BillPaymentCreditCards
                             ' for each linked Bill, so one TxnID can be passed more than once.
                             If appliedToTxn.TxnType = "Bill" Then gTxnBillAppliedToTxnIDKEY.Add(appliedToTxn.TxnID)
                             For Each linkedTxnItem As LinkedTxn In appliedToTxn.linkedTxnList
-                                If linkedTxnItem.TxnType = "Bill" Then gTxnBillAppliedToTxnIDKEY.Add(appliedToTxn.TxnID)
+                                If linkedTxnItem.TxnType = "Bill" Then gTxnBillAppliedToTxnIDKEY.Add(linkedTxnItem.TxnID)
                             Next
                         Next
 
