@@ -191,6 +191,7 @@ Partial Public Class BillPaymentCreditCards
                             strSQL = strSQL & ",UserData=@UserData"
                         End If
 
+                        strSQL = strSQL.Replace("Set ,", "Set ")
                         ' TxnID is added last because the WHERE clause is the last placeholder in
                         ' the text, and positional binding needs them in the same order.
                         If dr.TxnID <> "" Then
@@ -538,7 +539,6 @@ Partial Public Class BillPaymentCreditCards
 
                     ' An empty name signals that work on the child table has ended.
                     RaiseEvent ChildTableEvent("")
-                    countAppliedToTxnRet = 0
                 End If
             End If
         Next
