@@ -149,6 +149,7 @@ Partial Public Class BillPaymentCreditCards
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             commandSQLText &= ",UserData=@UserData"
                         End If
+                        commandSQLText = commandSQLText.Replace("Set ,", "Set ")
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
                             commandSQLText &= " WHERE TxnID=@TxnID"
@@ -295,6 +296,7 @@ Partial Public Class BillPaymentCreditCards
                 ' Progress counts only records written without error, so after failures the
                 ' reported count stays below gtotalRecord.
                 RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gtotalRecord)
+                childCount += dr.appliedToTxnRetList.Count
 
 
             Catch ex As Exception
@@ -439,11 +441,11 @@ Partial Public Class BillPaymentCreditCards
                     Next
                     ' Clears the current child-table name once this parent's rows are done.
                     RaiseEvent ChildTableEvent("")
-                    childCount = 0
                 End If
 
             End If
         Next
+        childCount = 0
     End Sub
 #End Region
 End Class
