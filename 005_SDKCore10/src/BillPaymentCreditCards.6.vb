@@ -149,6 +149,7 @@ Partial Public Class BillPaymentCreditCards
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             sSql += ",UserData=@UserData"
                         End If
+                        sSql = sSql.Replace("Set ,", "Set ")
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
                             sSql += " WHERE TxnID=@TxnID"
@@ -444,12 +445,12 @@ Partial Public Class BillPaymentCreditCards
                     ' An empty table name tells listeners that the child table for this payment is
                     ' finished.
                     RaiseEvent ChildTableEvent("")
-                    gChildRecordCount = 0
                 End If
 
             End If
 
         Next dr
+        gChildRecordCount = 0
     End Sub
 
 End Class
