@@ -57,8 +57,9 @@ Partial Public Class BillPaymentCreditCards
                             ' then only logged and recorded as an error.
                             .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(dr.TimeCreated)))
                             ' TimeCreated is the only SET column written without a leading
-                            ' comma. Every column after it is appended as ",Name=:Name", so
-                            ' the SET list assumes TimeCreated is present.
+                            ' comma. Every column after it is appended as ",Name=:Name", and
+                            ' the comma left first when TimeCreated is empty is removed
+                            ' before the WHERE is added.
                             sCmdUpd = sCmdUpd & "TimeCreated=:TimeCreated"
                         End If
                         If dr.TimeModified <> "" Then
@@ -142,6 +143,7 @@ Partial Public Class BillPaymentCreditCards
                             .Parameters.Add(New OracleParameter("UserData", dr.UserData))
                             sCmdUpd = sCmdUpd & ",UserData=:UserData"
                         End If
+                        sCmdUpd = sCmdUpd.Replace("Set ,", "Set ")
                         ' The row is matched by TxnID, the same key the count query used.
                         If dr.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", dr.TxnID))
@@ -436,12 +438,10 @@ Partial Public Class BillPaymentCreditCards
                     Next
                     ' An empty name is raised once this payment's children are done.
                     RaiseEvent ChildTableEvent("")
-                    ' After the first payment that has children, the total passed with
-                    ' ChildRecordEvent is 0.
-                    subTotalPop = 0
                 End If
             End If
         Next
+        subTotalPop = 0
     End Sub
 #End Region
 
