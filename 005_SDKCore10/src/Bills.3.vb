@@ -313,10 +313,18 @@ Partial Public Class Bills
                 If resultCheck = "" Then
                     'BUILD AddRq
                     Call BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                    ' A non-empty result from BuildXml_AddRq ends the add here, after the header
-                    ' is built but before the footer is written, anything is sent, or any request
-                    ' or response is stored.
-                    If _tempBill.BuildXml_AddRq <> "" Then Return
+                    ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                    ' error) marks the row and ends the add here, after the header is built but
+                    ' before the footer is written, anything is sent, or any request or response is
+                    ' stored.
+                    resultCheck = _tempBill.BuildXml_AddRq
+                    If resultCheck <> "" Then
+                        If gSetOperationFieldToResult Then
+                            gOperationResult = "Error"
+                            SetOperationFieldTxnID(TableNameDB, _tempBill.TxnID)
+                        End If
+                        Return
+                    End If
                     Call BuildXmlTableFooterAddRq(TableNameQB)
                     'SEND REQUEST TO QB
                     gResponse = gXmlBuilder.NewSendRequest()
@@ -336,9 +344,8 @@ Partial Public Class Bills
                     gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBill.TxnID, gXmlBuilder.GetXmlRequest()))
                     gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempBill.TxnID, gResponse & gResponseQBError))
 
-                    gRecordAdded = gRecordAdded + 1
-
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                        gRecordAdded = gRecordAdded + 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                         If gRefreshDatabase = True Then
