@@ -38,7 +38,8 @@ Modify:
 
                 ' An empty return means the body was built. Only then are the footer added and the
                 ' request sent.
-                If _tempBill.BuildXml_ModRq() = "" Then
+                _ErrDescription = _tempBill.BuildXml_ModRq()
+                If _ErrDescription = "" Then
                     BuildXmlTableFooterModRq(TableNameQB)
 
                     gResponse = gXmlBuilder.NewSendRequest()
@@ -69,12 +70,10 @@ Modify:
                     ' TxnID.
                     gResponseXmlList.Add(Tuple.Create(_tempBill.TxnID, gResponse & gResponseQBError))
 
-                    ' This counts every bill sent, including ones that fail.
-                    gRecordUpdated = gRecordUpdated + 1
-
                     ' A bill counts as updated only if the severity is not Error and a reply came
                     ' back.
                     If gStatusSeverity <> "Error" And gResponse <> vbNullString Then
+                        gRecordUpdated = gRecordUpdated + 1
                         RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                         gOperationResult = "Updated"
                         If gRefreshDatabase Then
@@ -120,6 +119,12 @@ Modify:
                         RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
 
                     End If
+                Else
+                    If gSetOperationFieldToResult Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempBill.TxnID)
+                    End If
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                 End If
             Else
                 gRequestXmlList.Add(Tuple.Create(_tempBill.TxnID, gXmlBuilder.GetXmlRequest))
