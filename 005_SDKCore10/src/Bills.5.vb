@@ -340,6 +340,8 @@ Partial Public Class Bills
                             sqlStmt = sqlStmt & ",UserData=@UserData"
                         End If
 
+                        sqlStmt = sqlStmt.Replace("UPDATE bill Set ,", "UPDATE bill Set ")
+
                         If _bill.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", _bill.TxnID)
                             ' The row is matched on the same TxnID value the count query looked
@@ -782,9 +784,9 @@ Partial Public Class Bills
                     Next
 
                     RaiseEvent ChildTableEvent("")
-                    LinkedTxnCnt = 0
                 End If
             Next
+            LinkedTxnCnt = 0
 
 
             '3rd expenseLineRetList -----------------------------------------------------------
@@ -1036,10 +1038,10 @@ Partial Public Class Bills
                     Next
 
                     RaiseEvent ChildTableEvent("")
-                    ExpenseLineRetCnt = 0
 
                 End If
             Next
+            ExpenseLineRetCnt = 0
 
 
             '4th itemLineRetList -----------------------------------------------------------
@@ -1374,9 +1376,9 @@ Partial Public Class Bills
                     Next
 
                     RaiseEvent ChildTableEvent("")
-                    ItemLineRetCnt = 0
                 End If
             Next
+            ItemLineRetCnt = 0
 
             '5th Item Group Lines ---------------------------------------------------------------------------------
 
@@ -1919,9 +1921,9 @@ Partial Public Class Bills
                     Next
 
                     RaiseEvent ChildTableEvent("")
-                    ItemGroupLineRetCnt = 0
                 End If
             Next
+            ItemGroupLineRetCnt = 0
         End If
     End Sub
 
