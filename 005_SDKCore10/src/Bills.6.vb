@@ -289,6 +289,7 @@ Partial Public Class Bills
                             .Parameters.AddWithValue("@UserData", billItem.UserData)
                             commandText &= ",UserData=@UserData"
                         End If
+                        commandText = commandText.Replace("UPDATE bill Set ,", "UPDATE bill Set ")
                         ' Keys the update on the same TxnID the count query matched, so only that
                         ' bill's header row is changed.
                         If billItem.TxnID <> "" Then
@@ -689,7 +690,6 @@ Partial Public Class Bills
                     ' An empty name tells listeners that this child table is finished for the
                     ' current bill.
                     RaiseEvent ChildTableEvent("")
-                    lineCounter = 0
 
                 End If
 
@@ -917,7 +917,6 @@ Partial Public Class Bills
 
                     ' An empty name ends this child table for the current bill.
                     RaiseEvent ChildTableEvent("")
-                    lineExpenseCounter = 0
 
                 End If
 
@@ -1213,7 +1212,6 @@ Partial Public Class Bills
                     Next
 
                     RaiseEvent ChildTableEvent("")
-                    lineItemCounter = 0
 
                 End If
 
@@ -1698,7 +1696,6 @@ Partial Public Class Bills
 
                     ' An empty name ends the group table for the current bill.
                     RaiseEvent ChildTableEvent("")
-                    lineGroupCounter = 0
 
                 End If
 
