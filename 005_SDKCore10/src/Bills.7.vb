@@ -343,6 +343,7 @@ Partial Public Class Bills
                                 mysqlcmd_part1 = mysqlcmd_part1 & _
                                     ",UserData=@UserData"
                             End If
+                            mysqlcmd_part1 = mysqlcmd_part1.Replace("UPDATE bill Set ,", "UPDATE bill Set ")
                             ' Appending the WHERE last keeps it after the whole SET list, however
                             ' many optional entries were added before it.
                             If _bill.TxnID <> "" Then
@@ -824,8 +825,8 @@ Partial Public Class Bills
 
                     ' Closes the child progress opened above for this bill.
                     RaiseEvent ChildTableEvent("")
-                    linkedTxnTotalCounter = 0
                 Next
+                linkedTxnTotalCounter = 0
 
                 '------------------------------------------------------------------------------------------------------------
                 'ExpenseLineRetList
@@ -1105,8 +1106,8 @@ Partial Public Class Bills
                     Next
 
                     RaiseEvent ChildTableEvent("")
-                    expenseLineTotalCounter = 0
                 Next
+                expenseLineTotalCounter = 0
 
                 '------------------------------------------------------------------------------------------------------------
                 'ItemLineRetList
@@ -1488,8 +1489,8 @@ Partial Public Class Bills
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    itemLineTotalCounter = 0
                 Next
+                itemLineTotalCounter = 0
 
                 '------------------------------------------------------------------------------------------------------------
                 'ItemGroupLineRetList
@@ -2108,8 +2109,8 @@ Partial Public Class Bills
                     ' Closes the child progress for this bill once all its group lines have been
                     ' tried.
                     RaiseEvent ChildTableEvent("")
-                    itemGroupLineTotalCounter = 0
                 Next
+                itemGroupLineTotalCounter = 0
             End If
         Finally
 
