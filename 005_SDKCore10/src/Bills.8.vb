@@ -43,6 +43,7 @@ Partial Public Class Bills
                 ' when any of them is True, and when none is, no lookup is made for this bill.
                 If gSupportUserDataField = True Or gAppendData = "" Or gTableHasRecords = True Then     'We will insert a record if the table has no records or if its Quickbooks company file does not support user defined fields
                     SQLcmdCount = "SELECT COUNT(*) FROM bill WHERE TxnID = :TxnID"
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     commandOracle = New OracleCommand(SQLcmdCount, oConnOracle)
                     ' If(bill.TxnID, "") keeps a Nothing TxnID from being bound as a null
                     ' reference. The statements below test TxnID with <> "", and VB treats a
@@ -58,6 +59,7 @@ Partial Public Class Bills
                     ' Update row into the database.
                     SQLcmd = "UPDATE bill Set "
 
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     commandOracle = New OracleCommand()
                     ' The UPDATE uses the same positional binding: every SET placeholder is
                     ' preceded by its own Add. For a bill with only TimeCreated, TimeModified and
@@ -234,6 +236,7 @@ Partial Public Class Bills
                             .Parameters.Add(New OracleParameter("UserData", bill.UserData))
                             SQLcmd = SQLcmd & ",UserData=:UserData"
                         End If
+                        SQLcmd = SQLcmd.Replace("UPDATE bill Set ,", "UPDATE bill Set ")
 
                         ' TxnID is bound after all the SET parameters because its placeholder, in
                         ' the WHERE clause, is the last one in the text. TxnID is never part of
@@ -257,6 +260,7 @@ Partial Public Class Bills
                     RIGHTSQLcmd = ""
                     SQLcmd = "INSERT INTO bill ( "
 
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     commandOracle = New OracleCommand()
                     ' Each Parameters.Add is placed right next to the placeholder it fills, and
                     ' the adds run in the same order as the placeholders appear in the text.
@@ -550,6 +554,7 @@ Partial Public Class Bills
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO linkedtxnret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand()
                             With commandOracle
                                 .Parameters.Clear()
@@ -649,6 +654,7 @@ Partial Public Class Bills
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO expenselineret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand()
                             With commandOracle
                                 .Parameters.Clear()
@@ -859,6 +865,7 @@ Partial Public Class Bills
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO itemlineret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand()
                             With commandOracle
                                 .Parameters.Clear()
@@ -1143,6 +1150,7 @@ Partial Public Class Bills
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO itemgrouplineret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand()
                             With commandOracle
                                 .Parameters.Clear()
@@ -1322,6 +1330,7 @@ Partial Public Class Bills
 
                                 ' A new command is created for every item line in the group, so
                                 ' parameters from the group row do not carry over.
+                                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                                 commandOracle = New OracleCommand()
                                 With commandOracle
                                     .Parameters.Clear()
