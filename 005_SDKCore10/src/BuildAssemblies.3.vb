@@ -84,7 +84,8 @@ Partial Public Class BuildAssemblies
             If tempErrorString = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                If _tempBuildAssembly.BuildXml_AddRq() = "" Then
+                tempErrorString = _tempBuildAssembly.BuildXml_AddRq()
+                If tempErrorString = "" Then
                     BuildXmlTableFooterAddRq(TableNameQB)
 
                     gResponse = gXmlBuilder.NewSendRequest
@@ -158,6 +159,12 @@ Partial Public Class BuildAssemblies
                         SetOperationFieldTxnID(TableNameDB, _tempBuildAssembly.TxnID)
                         RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     End If
+                Else
+                    If gSetOperationFieldToResult = True Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempBuildAssembly.TxnID)
+                    End If
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                 End If
             Else
                 ' A validation failure sends nothing to QuickBooks. The validation message is
@@ -199,7 +206,8 @@ Partial Public Class BuildAssemblies
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    If _tempBuildAssembly.BuildXml_ModRq() = "" Then
+                    tempErrorString = _tempBuildAssembly.BuildXml_ModRq()
+                    If tempErrorString = "" Then
                         BuildXmlTableFooterModRq(TableNameQB)
                         gResponse = gXmlBuilder.NewSendRequest
                         GetAttributesFromModRs(TableNameQB)
@@ -223,9 +231,14 @@ Partial Public Class BuildAssemblies
                             Exit Do
                         End If
                     Else
-                        ' If BuildXml_ModRq returns a non-empty string, the method leaves here
-                        ' without logging, without recording the request or response, and without
-                        ' setting the operation field.
+                        ' If BuildXml_ModRq returns a non-empty string (it has logged and recorded
+                        ' the error), the row is marked and the method leaves here without
+                        ' recording the request or response.
+                        If gSetOperationFieldToResult = True Then
+                            gOperationResult = "Error"
+                            SetOperationFieldTxnID(TableNameDB, _tempBuildAssembly.TxnID)
+                        End If
+                        RaiseEvent StatusEvent("Error parsing record from database...")
                         Exit Sub
                     End If
                 Loop
