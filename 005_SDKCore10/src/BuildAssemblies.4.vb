@@ -174,6 +174,7 @@ Partial Public Class BuildAssemblies
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             sSql = sSql & ",UserData=@UserData"
                         End If
+                        sSql = sSql.Replace("UPDATE buildassembly Set ,", "UPDATE buildassembly Set ")
                         ' TxnID is added last because the WHERE clause comes last in the text.
                         ' With positional binding it must stay the final parameter.
                         If dr.TxnID <> "" Then
@@ -449,9 +450,9 @@ Partial Public Class BuildAssemblies
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    iChildCount = 0
                 End If
             Next
+            iChildCount = 0
         End If
     End Sub
 
