@@ -205,6 +205,7 @@ Partial Public Class BuildAssemblies
 
                         ' The WHERE clause is appended last. Any new SET column must be added
                         ' above this block.
+                        sqlUpdt = sqlUpdt.Replace(" Set ,", " Set ")
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
                             sqlUpdt += " WHERE TxnID=@TxnID"
@@ -539,7 +540,6 @@ Partial Public Class BuildAssemblies
                     Next
                     ' An empty name tells the caller this parent's child rows are finished.
                     RaiseEvent ChildTableEvent("")
-                    count = 0
                 End If
 
             Next
