@@ -199,6 +199,7 @@ Partial Public Class BuildAssemblies
                             .Parameters.AddWithValue("@UserData", term.UserData)
                             Update = Update & ",UserData=@UserData"
                         End If
+                        Update = Update.Replace("UPDATE buildassembly Set ,", "UPDATE buildassembly Set ")
 
                         ' The WHERE clause has to be appended after every SET column, because each
                         ' of those is added to the end of the string.
@@ -540,7 +541,6 @@ Partial Public Class BuildAssemblies
 
                     ' The empty name signals that this parent's component lines are finished.
                     RaiseEvent ChildTableEvent("")
-                    ChildAdded = 0
 
                 End If
 
