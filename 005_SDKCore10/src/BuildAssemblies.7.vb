@@ -47,6 +47,7 @@ Partial Public Class BuildAssemblies
                     commandOracle = New OracleCommand(Query, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", swt.TxnID))
                     Count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 '-- Update record if exist change to select command using unique element.
@@ -60,8 +61,8 @@ Partial Public Class BuildAssemblies
                     With commandOracle
                         .Parameters.Clear()
                         ' Only this clause has no leading comma, and every later clause starts
-                        ' with ",". The SET list is well formed only when TimeCreated is present,
-                        ' so keep it first.
+                        ' with ",". When TimeCreated is empty, the comma left after Set is removed
+                        ' before the WHERE is added, so keep it first.
                         If swt.TimeCreated <> "" Then
                             .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(swt.TimeCreated)))
                             Query = Query & "TimeCreated=:TimeCreated"
@@ -154,6 +155,7 @@ Partial Public Class BuildAssemblies
                             .Parameters.Add(New OracleParameter("UserData", swt.UserData))
                             Query = Query & ",UserData=:UserData"
                         End If
+                        Query = Query.Replace("UPDATE buildassembly Set ,", "UPDATE buildassembly Set ")
                         If swt.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", swt.TxnID))
                             Query = Query & " WHERE TxnID=:TxnID"
@@ -163,6 +165,7 @@ Partial Public Class BuildAssemblies
                         .CommandText = Query
                     End With
                     commandOracle.ExecuteNonQuery()
+                    commandOracle.Dispose()
                     ' The counter is raised once ExecuteNonQuery returns, even if the WHERE
                     ' matched no row.
                     gRowsUpdated = gRowsUpdated + 1
@@ -299,6 +302,7 @@ Partial Public Class BuildAssemblies
                         .CommandText = Query
                     End With
                     commandOracle.ExecuteNonQuery()
+                    commandOracle.Dispose()
                     gRowsAdded = gRowsAdded + 1
                 End If
                 ' Progress counts only successful rows, so after any failure the first number
@@ -424,13 +428,13 @@ Partial Public Class BuildAssemblies
                                 .CommandText = Query
                             End With
                             commandOracle.ExecuteNonQuery()
+                            commandOracle.Dispose()
                         Catch ex As Exception
                             glog.LogEntry(gError, "Error Populating Oracle  db. " & "TxnID:" & swt.TxnID & ". " & Query & " " & ex.Message, gMyName, False)
                             NewError("ComponentItemLineRet", "Populating Oracle  db", ex.Message, swt.TxnID)
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    totalRecordChild = 0
                 End If
             Next
         End If
