@@ -40,7 +40,7 @@ Public Class CashBackInfoRet
 
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: SetDataFromDB. CashBackInfoRet", gMyName)
-            NewError(TableNameQB, TableNameQB, ex.Message)
+            NewError(TableNameQB, "SetDataFromDB", ex.Message)
         End Try
 
     End Sub
