@@ -51,9 +51,16 @@ Partial Public Class Charges
 
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result from BuildXml_AddRq leaves the method here, with nothing
-                ' logged, counted or marked on the row.
-                If _tempCharge.BuildXml_AddRq <> "" Then Return
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the error)
+                ' marks the row when gSetOperationFieldToResult is set, before the method leaves.
+                errorMessage = _tempCharge.BuildXml_AddRq
+                If errorMessage <> "" Then
+                    If gSetOperationFieldToResult Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempCharge.TxnID)
+                    End If
+                    Return
+                End If
 
                 BuildXmlTableFooterAddRq(TableNameQB)
 
@@ -193,9 +200,17 @@ Partial Public Class Charges
 
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    ' A non-empty result from BuildXml_ModRq leaves the method here, before any
-                    ' request or response is logged, counted or marked on the row.
-                    If _tempCharge.BuildXml_ModRq <> "" Then Return
+                    ' A non-empty result from BuildXml_ModRq (which has logged and recorded the
+                    ' error) marks the row when gSetOperationFieldToResult is set, before the method
+                    ' leaves.
+                    errorMessage = _tempCharge.BuildXml_ModRq
+                    If errorMessage <> "" Then
+                        If gSetOperationFieldToResult Then
+                            gOperationResult = "Error"
+                            SetOperationFieldTxnID(TableNameDB, _tempCharge.TxnID)
+                        End If
+                        Return
+                    End If
 
                     BuildXmlTableFooterModRq(TableNameQB)
 
