@@ -39,6 +39,7 @@ Partial Public Class Charges
                     ' A null TxnID is sent as an empty string.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(dr.TxnID, ""))
                     Count = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
 
@@ -268,6 +269,7 @@ Partial Public Class Charges
                             sql = sql & ",UserData=@UserData"
                         End If
 
+                        sql = sql.Replace("UPDATE charge Set ,", "UPDATE charge Set ")
 
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
@@ -522,6 +524,8 @@ Partial Public Class Charges
                 ' charge.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & dr.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, dr.TxnID)
+            Finally
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
             End Try
         Next
 
@@ -625,12 +629,13 @@ Partial Public Class Charges
                             ' this charge's list is still inserted.
                             glog.LogEntry(gError, "Error Populating Access db. TxnID:" & lt.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                             NewError("LinkedTxn", "Populating Access", ex.Message, lt.TxnID)
+                        Finally
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         End Try
                     Next
                     ' Raised with an empty name once this charge's linked transactions have all
                     ' been tried.
                     RaiseEvent ChildTableEvent("")
-                    SubTotatalRecord = 0
                 End If
             Next
         End If
