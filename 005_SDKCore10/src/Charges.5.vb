@@ -54,9 +54,11 @@ Partial Public Class Charges
                             ' leaves its row unchanged.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(dr.TimeCreated))
                             ' This is the only SET entry added without a leading comma. Every
-                            ' later entry begins with one, so the statement assumes TimeCreated is
-                            ' present.
+                            ' later entry begins with one, so when TimeCreated is empty the column
+                            ' is set to itself and its stored value is kept.
                             sqlstmt = sqlstmt & "TimeCreated=@TimeCreated"
+                        Else
+                            sqlstmt = sqlstmt & "TimeCreated=TimeCreated"
                         End If
                         If Not dr.TimeModified = "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(dr.TimeModified))
@@ -531,7 +533,6 @@ Partial Public Class Charges
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    chargeLineCount = 0
                 End If
             Next
         End If
