@@ -260,6 +260,7 @@ Partial Public Class Charges
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             sql = sql & ",UserData=@UserData"
                         End If
+                        sql = sql.Replace("UPDATE charge Set ,", "UPDATE charge Set ")
 
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
@@ -646,7 +647,6 @@ Partial Public Class Charges
                     ' Clears the child table name once this charge's linked rows are done.
                     RaiseEvent ChildTableEvent("")
 
-                    ctr3 = 0
                 End If
             Next
         End If
