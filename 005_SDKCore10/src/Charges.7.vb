@@ -55,6 +55,7 @@ Partial Public Class Charges
                     ' COUNT(*) comes back boxed. With Option Strict Off, the "> 0" test below is
                     ' resolved at run time on that boxed value.
                     exists = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' An existing row gets only the non-empty fields written. An empty field leaves
@@ -208,6 +209,7 @@ Partial Public Class Charges
                             .Parameters.Add(New OracleParameter("UserData", row.UserData))
                             strCommand = strCommand & ",UserData=:UserData"
                         End If
+                        strCommand = strCommand.Replace("UPDATE charge Set ,", "UPDATE charge Set ")
 
                         ' TxnID is added last because its placeholder is the last one in the text,
                         ' in the WHERE clause. This keeps the positional binding aligned.
@@ -436,6 +438,7 @@ Partial Public Class Charges
                 ' The error is recorded per record under the charge's TxnID, and the outer loop
                 ' goes on to the next charge.
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, row.TxnID)
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
         Next
 
@@ -541,11 +544,11 @@ Partial Public Class Charges
                             ' The remaining child rows for this charge are still sent.
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & childrow.TxnID & ". " & strCommand & " " & ex.Message, gMyName, False)
                             NewError("LinkedTxn", "Populating Oracle  db", ex.Message, childrow.TxnID)
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         End Try
                     Next
                     ' An empty name marks the end of the LinkedTxn rows for this charge.
                     RaiseEvent ChildTableEvent("")
-                    ChildCount = 0
                 End If
             Next
         End If
