@@ -283,7 +283,16 @@ Partial Public Class Checks
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 'If no error proceed
                 tmpStr = _tempCheck.BuildXml_AddRq()
-                If tmpStr <> "" Then Exit Sub
+                If tmpStr <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCheck.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCheck.TxnID, tmpStr))
+                    If gSetOperationFieldToResult Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempCheck.TxnID)
+                    End If
+                    RaiseEvent StatusEvent("Error parsing record from database...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 response = gXmlBuilder.NewSendRequest()
                 'That information you only see it here...you can use it if you want to store it....
@@ -300,8 +309,8 @@ Partial Public Class Checks
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCheck.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCheck.TxnID, response))
 
-                gRecordAdded += 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     'Deleting the record from the database... if it is asked ...
                     If gRefreshDatabase Then
