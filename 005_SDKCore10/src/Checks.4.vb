@@ -45,11 +45,20 @@ Partial Public Class Checks
                     Call BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
                     'call function to create xml for Check record 
-                    If _tempCheck.BuildXml_ModRq() = "" Then
+                    xmlOut = _tempCheck.BuildXml_ModRq()
+                    If xmlOut = "" Then
                         ' The footer is added only when the record XML built with no error.
-                        ' Otherwise the sub exits with nothing sent, stored or counted.
+                        ' Otherwise (BuildXml_ModRq has logged and recorded the error) the row is
+                        ' marked and the sub exits with nothing sent.
                         Call BuildXmlTableFooterModRq(TableNameQB) '1810586
                     Else
+                        GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempCheck.TxnID, gXmlBuilder.GetXmlRequest()))
+                        GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempCheck.TxnID, xmlOut))
+                        If gSetOperationFieldToResult = True Then
+                            gOperationResult = "Error"
+                            SetOperationFieldTxnID(TableNameDB, _tempCheck.TxnID)
+                        End If
+                        RaiseEvent StatusEvent("Error parsing record from database...")
                         Exit Sub
                     End If
 
