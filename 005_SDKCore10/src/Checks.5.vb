@@ -71,6 +71,7 @@ Partial Public Class Checks
                     ' "" instead of binding a missing value.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(Check.TxnID, ""))
                     recordCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' recordCount is an Object holding the scalar returned by COUNT(*), so the
@@ -606,6 +607,7 @@ Partial Public Class Checks
                 ' The log line carries the check's TxnID and whatever sActionSql holds when the
                 ' exception is thrown. NewError records the failure under TableNameQB, and the
                 ' loop continues with the next check.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & Check.TxnID & ". " & sActionSql & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, Check.TxnID)
             End Try
@@ -728,9 +730,9 @@ Partial Public Class Checks
                     ' the table name and the blank name alternate for each check.
                     RaiseEvent ChildTableEvent("")
 
-                    totalLinkedRecord = 0
                 End If
             Next
+            totalLinkedRecord = 0
 
             '=========================================================================
             ' Now step through the ExpenseLineRet and insert them into the  database
@@ -976,9 +978,9 @@ Partial Public Class Checks
                     Next
                     RaiseEvent ChildTableEvent("")
 
-                    totalExpenseLineRetRecord = 0
                 End If
             Next
+            totalExpenseLineRetRecord = 0
 
             '=========================================================================
             ' Now step through the ItemLineRet and insert them into the  database
@@ -1307,9 +1309,9 @@ Partial Public Class Checks
                     Next
                     RaiseEvent ChildTableEvent("")
 
-                    totalItemLineRetRecord = 0
                 End If
             Next
+            totalItemLineRetRecord = 0
 
             '=========================================================================
             ' Now step through the itemGroupLineRet and insert them into the  database
@@ -1846,9 +1848,9 @@ Partial Public Class Checks
                     ' Raised once per check after all its group lines and their nested lines.
                     RaiseEvent ChildTableEvent("")
 
-                    totalItemGroupLineRetRecord = 0
                 End If
             Next
+            totalItemGroupLineRetRecord = 0
         End If
 
     End Sub
