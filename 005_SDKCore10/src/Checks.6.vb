@@ -681,9 +681,9 @@ Partial Public Class Checks
                     Next
                     ' An empty name tells listeners that no child table is in progress any more.
                     RaiseEvent ChildTableEvent("")
-                    iLinkedTxnCount = 0  '   reset the field value
                 End If
             Next
+            iLinkedTxnCount = 0  '   reset the field value
 
             For Each element As Check In _checkList
                 ' Expense lines follow the same rule as linked transactions. Existing
@@ -918,9 +918,9 @@ Partial Public Class Checks
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    iExpenseLineRetCount = 0  '   reset the field value
                 End If
             Next
+            iExpenseLineRetCount = 0  '   reset the field value
 
             For Each element As Check In _checkList
                 ' Item lines follow the same rule. A cheque's itemlineret rows are cleared only
@@ -1248,9 +1248,9 @@ Partial Public Class Checks
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    iItemLineRetCount = 0  '   reset the field value
                 End If
             Next
+            iItemLineRetCount = 0  '   reset the field value
 
             For Each element As Check In _checkList
                 ' Runs last, after the item line pass. Each group line first gets its own row,
@@ -1783,9 +1783,9 @@ Partial Public Class Checks
                     ' Clears the child table name once every cheque's group lines have been
                     ' processed.
                     RaiseEvent ChildTableEvent("")
-                    iItemGroupLineRetCount = 0  '   reset the field value
                 End If
             Next
+            iItemGroupLineRetCount = 0  '   reset the field value
 
         End If
 
