@@ -757,11 +757,11 @@ Partial Public Class Checks
                     ' An empty name tells listeners that this check's child rows are finished.
                     RaiseEvent ChildTableEvent("")
 
-                    totalLinkedTxn = 0
-
                 End If
 
             Next
+
+            totalLinkedTxn = 0
 
             '=====================expenselineret=====================
             For Each _check In _checkList
@@ -1047,11 +1047,11 @@ Partial Public Class Checks
                     ' An empty name closes the expense line table for this check.
                     RaiseEvent ChildTableEvent("")
 
-                    totalExpenseLineRet = 0
-
                 End If
 
             Next
+
+            totalExpenseLineRet = 0
 
             '=====================itemlineret=====================
             For Each _check In _checkList
@@ -1438,11 +1438,11 @@ Partial Public Class Checks
                     ' An empty name closes the item line table for this check.
                     RaiseEvent ChildTableEvent("")
 
-                    totalItemLineRet = 0
-
                 End If
 
             Next
+
+            totalItemLineRet = 0
 
             '=====================itemgrouplineret=====================
             For Each _check In _checkList
@@ -2075,11 +2075,11 @@ Partial Public Class Checks
                     ' An empty name closes the item group line table for this check.
                     RaiseEvent ChildTableEvent("")
 
-                    totalItemGroupLineRet = 0
-
                 End If
 
             Next
+
+            totalItemGroupLineRet = 0
 
         End If
 
