@@ -41,6 +41,7 @@ Partial Public Class Checks
                     commandOracle = New OracleCommand(sSQLIndex, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", chk.TxnID))
                     check10Count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
                 ' Any count above zero takes the update path. The update's WHERE clause matches
                 ' every row with this TxnID.
@@ -427,6 +428,7 @@ Partial Public Class Checks
                 ' The failure is recorded against TableNameQB and the check's TxnID, alongside the
                 ' log entry above.
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, chk.TxnID)
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
 
         Next
@@ -537,9 +539,9 @@ Partial Public Class Checks
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    linkedTxnCount = 0
                 End If
             Next
+            linkedTxnCount = 0
 
             For Each chk In _checkList
                 ' The same replace rule holds for expense lines: an empty list leaves the stored
@@ -745,9 +747,9 @@ Partial Public Class Checks
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    expenseLineRetCount = 0
                 End If
             Next
+            expenseLineRetCount = 0
 
             For Each chk In _checkList
                 ' Top-level item lines follow the same rule: they are replaced only when the new
@@ -1028,9 +1030,9 @@ Partial Public Class Checks
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    itemLineRetCount = 0
                 End If
             Next
+            itemLineRetCount = 0
 
             For Each chk In _checkList
                 ' Group lines are replaced only when the new list is non-empty, matching the other
@@ -1486,9 +1488,9 @@ Partial Public Class Checks
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    itemGroupLineRetCount = 0
                 End If
             Next
+            itemGroupLineRetCount = 0
         End If
     End Sub
 #End Region
