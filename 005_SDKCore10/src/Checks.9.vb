@@ -937,7 +937,7 @@ Partial Public Class Checks
                                 ' group. Their SeqNum restarts at 1 in every group, since y counts
                                 ' within this group only.
                                 ItemLineRet.PARENT_IDKEY = objCheck.TxnID
-                                ItemLineRet.GroupPARENT_IDKEY = ItemLineRet.TxnLineID
+                                ItemLineRet.GroupPARENT_IDKEY = ItemGroupLineRet.TxnLineID
                                 ItemLineRet.SeqNum = y + 1
                                 ' Grouped lines go to the group's own list, never to
                                 ' objCheck.itemLineRetList, so top-level item lines and grouped
