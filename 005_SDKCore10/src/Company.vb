@@ -1132,6 +1132,8 @@ Public Class Company
             ' gRowsAdded changes only after ExecuteNonQuery returns.
             gRowsAdded += 1
         Catch ex As Exception
+            glog.LogEntry(gError, "Error Populating MySql db. " & sqlstmt & " " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "Populating MySql db", ex.Message, "")
         End Try
     End Sub
 
