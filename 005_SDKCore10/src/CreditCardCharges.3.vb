@@ -114,9 +114,14 @@ Partial Public Class CreditCardCharges
             errorMessage = _tempCreditCardCharge.CheckBeforeSend_AddRq()
             If errorMessage = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from the body builder ends this record with no request sent
-                ' and nothing logged here.
-                If _tempCreditCardCharge.BuildXml_AddRq() <> "" Then
+                ' A non-empty result from the body builder (which has logged and recorded the
+                ' error) ends this record with no request sent and marks the row.
+                errorMessage = _tempCreditCardCharge.BuildXml_AddRq()
+                If errorMessage <> "" Then
+                    If gSetOperationFieldToResult Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempCreditCardCharge.TxnID)
+                    End If
                     Return
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -214,7 +219,12 @@ Partial Public Class CreditCardCharges
 ' comes back.
 Retry:
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                If _tempCreditCardCharge.BuildXml_ModRq() <> "" Then
+                errorMessage = _tempCreditCardCharge.BuildXml_ModRq()
+                If errorMessage <> "" Then
+                    If gSetOperationFieldToResult Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempCreditCardCharge.TxnID)
+                    End If
                     Return
                 End If
                 BuildXmlTableFooterModRq(TableNameQB)
