@@ -603,9 +603,9 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next expenseLineItem
                     RaiseEvent ChildTableEvent("")
-                    expenselineTotal = 0
                 End If
             Next detailRet
+            expenselineTotal = 0
 
             'loop through the list of itemLineRet's
             For Each detailRet In _creditCardChargeList
@@ -631,7 +631,7 @@ Partial Public Class CreditCardCharges
                     For Each itemLineItem In detailRet.itemLineRetList
                         Try
                             recordNumber2 += 1
-                            RaiseEvent RecordEvent(CInt(recordNumber2), itemlineTotal)
+                            RaiseEvent ChildRecordEvent(CInt(recordNumber2), itemlineTotal)
 
                             'always insert record
                             sql_insert_part1 = ""
@@ -886,9 +886,9 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next itemLineItem
                     RaiseEvent ChildTableEvent("")
-                    itemlineTotal = 0
                 End If
             Next detailRet
+            itemlineTotal = 0
 
             'loop through the list of itemGroupLineRet's
             For Each detailRet In _creditCardChargeList
@@ -1343,9 +1343,9 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next itemGroupLineRet
                     RaiseEvent ChildTableEvent("")
-                    itemgrouplineTotal = 0
                 End If
             Next detailRet
+            itemgrouplineTotal = 0
         End If
     End Sub
 
