@@ -57,6 +57,7 @@ Partial Public Class CreditCardCharges
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sSql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", creditCardCharge.TxnID)
                     recCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 ' COUNT(*) comes back from MySQL as a 64-bit integer boxed in an Object, so this
@@ -434,6 +435,7 @@ Partial Public Class CreditCardCharges
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & creditCardCharge.TxnID & ". " & sqlInsert & " " & ex.Message, gMyName, False)
                 ' Record the error in the database
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, creditCardCharge.TxnID)
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             End Try
         Next creditCardCharge
 
@@ -704,9 +706,9 @@ Partial Public Class CreditCardCharges
                     ' An empty name tells listeners that this charge's expense lines are finished.
                     RaiseEvent ChildTableEvent("")
 
-                    totExpenseLine = 0
                 End If
             Next creditCardCharge
+            totExpenseLine = 0
 
             '------------------------------------------------  ItemLineRet
             For Each creditCardCharge As CreditCardCharge In _creditCardChargeList
@@ -1046,9 +1048,9 @@ Partial Public Class CreditCardCharges
 
                     RaiseEvent ChildTableEvent("")
 
-                    totItemLine = 0
                 End If
             Next creditCardCharge
+            totItemLine = 0
 
             '----------------------------    ItemGroupLine
             For Each creditCardCharge As CreditCardCharge In _creditCardChargeList
@@ -1587,9 +1589,9 @@ Partial Public Class CreditCardCharges
 
                     RaiseEvent ChildTableEvent("")
 
-                    totItemGroupLine = 0
                 End If
             Next creditCardCharge
+            totItemGroupLine = 0
         End If
 
         Return
