@@ -51,6 +51,7 @@ Partial Public Class CreditCardCharges
                     ' Any count above zero selects the update path, including a count from
                     ' duplicate TxnID rows.
                     vCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' An update changes only the columns whose incoming value is non-empty. An empty
@@ -211,8 +212,11 @@ Partial Public Class CreditCardCharges
                     End With
                     ' The number of rows affected is not checked. The charge counts as updated
                     ' once the statement runs without error.
-                    commandOracle.ExecuteNonQuery()
-                    commandOracle.Dispose()
+                    Try
+                        commandOracle.ExecuteNonQuery()
+                    Finally
+                        commandOracle.Dispose()
+                    End Try
                     ' gRowsUpdated and gRowsAdded are not reset in this method, so they carry
                     ' totals from earlier calls into the progress figure.
                     gRowsUpdated += 1
@@ -375,8 +379,11 @@ Partial Public Class CreditCardCharges
                         .CommandType = CommandType.Text
                         .CommandText = SQLcmd
                     End With
-                    commandOracle.ExecuteNonQuery()
-                    commandOracle.Dispose()
+                    Try
+                        commandOracle.ExecuteNonQuery()
+                    Finally
+                        commandOracle.Dispose()
+                    End Try
                     ' Counted only after the insert succeeds. A failed insert leaves gRowsAdded
                     ' unchanged.
                     gRowsAdded += 1
@@ -663,7 +670,6 @@ Partial Public Class CreditCardCharges
                     Next
                     ' Clears the child table name once this charge's lines have been sent.
                     RaiseEvent ChildTableEvent("")
-                    intRowExpenseLnRetAdded = 0
                 End If
             Next
 
@@ -995,7 +1001,6 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    intRowItemLnRetAdded = 0
                 End If
             Next
 
@@ -1530,7 +1535,6 @@ Partial Public Class CreditCardCharges
                     Next
                     ' Clears the child table name once this charge's group lines have been sent.
                     RaiseEvent ChildTableEvent("")
-                    intRowItemGrouplnRetAdded = 0
                 End If
             Next
 
