@@ -367,7 +367,7 @@ Partial Public Class CreditCardCharges
                                 ' Here too .TxnID is the charge's TxnID, so lines inside a group
                                 ' point at the charge, not at the group line.
                                 iii.PARENT_IDKEY = .TxnID
-                                iii.GroupPARENT_IDKEY = iii.TxnLineID
+                                iii.GroupPARENT_IDKEY = ii.TxnLineID
                                 ' Numbering restarts at 1 inside each group. The second
                                 ' ItemLineRet in any group gets SeqNum 2.
                                 iii.SeqNum = k + 1
