@@ -87,6 +87,9 @@ Partial Public Class CreditCardCredits
                 ' The count is raised before the batch is walked, so the loop's exit test uses the
                 ' records QuickBooks returned, not the ones written.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 WalkCreditCardCreditQueryRs(creditCardCreditList, "", False, False)
 
                 'Inserts the records to DB
