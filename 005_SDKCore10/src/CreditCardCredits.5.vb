@@ -204,6 +204,8 @@ Partial Public Class CreditCardCredits
                             insertSQL = insertSQL & ",UserData=@UserData"
                         End If
 
+                        insertSQL = insertSQL.Replace("Set ,", "Set ")
+
                         ' The row is matched on TxnID, the same key the count query used. Every
                         ' row counted there is rewritten with these values.
                         If obj.TxnID <> "" Then
@@ -644,7 +646,6 @@ Partial Public Class CreditCardCredits
                         ' The empty table name marks the end of this credit's expense lines.
                         RaiseEvent ChildTableEvent("")
 
-                        totalExpenselineretAdded = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & obj.TxnID & ". " & insertSQL & " " & ex.Message, gMyName, False)
 
@@ -652,6 +653,7 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If '---that if is needed for this module
             Next obj
+            totalExpenselineretAdded = 0
             ' The item line pass follows the same delete-then-insert pattern per credit, with
             ' linked transaction and group parent columns added.
             For Each obj As CreditCardCredit In _CreditCardCreditList
@@ -943,7 +945,6 @@ Partial Public Class CreditCardCredits
 
                         RaiseEvent ChildTableEvent("")
 
-                        totalItemlineretAdded = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & obj.TxnID & ". " & insertSQL & " " & ex.Message, gMyName, False)
 
@@ -951,6 +952,7 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If '---that if is needed for this module
             Next obj
+            totalItemlineretAdded = 0
             ' The group pass writes each group row and then the item lines nested under it.
             For Each obj As CreditCardCredit In _CreditCardCreditList
                 ' A credit with no group lines keeps its stored itemgrouplineret rows.
@@ -1422,7 +1424,6 @@ Partial Public Class CreditCardCredits
                         ' The empty table name marks the end of this credit's group lines.
                         RaiseEvent ChildTableEvent("")
 
-                        totalItemgrouplineretAdded = 0
                     Catch ex As Exception
                         ' A failure in a group row or any of its nested lines abandons the
                         ' remaining group lines of this credit. Rows already written for it stay.
@@ -1432,6 +1433,7 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If '---that if is needed for this module
             Next obj
+            totalItemgrouplineretAdded = 0
         End If '----that if is needed for this module is there is no subtables
     End Sub
 #End Region
