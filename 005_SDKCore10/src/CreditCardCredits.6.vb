@@ -68,9 +68,9 @@ Partial Public Class CreditCardCredits
                 ' Any positive count selects the UPDATE path; 0 selects INSERT.
                 If recCount > 0 Then
                     ' The SET list is built one clause at a time. TimeCreated is the only clause
-                    ' written without a leading comma, and every later clause adds its own. So the
-                    ' UPDATE text is well formed only when TimeCreated is non-empty, because that
-                    ' clause has to open the list.
+                    ' written without a leading comma, and every later clause adds its own. When
+                    ' TimeCreated is empty, the leading comma is removed before the WHERE clause
+                    ' is added.
                     SQLStr = "UPDATE creditcardcredit Set "
 
                     commandMySQL = New MySqlCommand
@@ -196,6 +196,8 @@ Partial Public Class CreditCardCredits
                             .Parameters.AddWithValue("@UserData", _CreditCardCredit.UserData)
                             SQLStr = SQLStr & ",UserData=@UserData"
                         End If
+
+                        SQLStr = SQLStr.Replace("Set ,", "Set ")
 
                         ' This clause must come after every SET clause because it closes the
                         ' statement. It matches on the same TxnID the count query used, so the row
@@ -374,6 +376,7 @@ Partial Public Class CreditCardCredits
                 ' When the count query itself fails, that text still belongs to the previous
                 ' credit's statement. The loop then moves on to the next credit, so one bad record
                 ' does not stop the batch.
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & SQLStr & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -603,7 +606,6 @@ Partial Public Class CreditCardCredits
                         ' Raised with an empty name only after all of this credit's lines were
                         ' written. It is not raised when the Catch is taken.
                         RaiseEvent ChildTableEvent("")
-                        expenseLineCount = 0
                     Catch ex As Exception
                         ' Logs this credit's failure and continues with the next credit in this
                         ' pass.
@@ -612,6 +614,7 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If
             Next
+            expenseLineCount = 0
 
             'ItemLineRet
             For Each _CreditCardCredit As CreditCardCredit In _CreditCardCreditList
@@ -888,13 +891,13 @@ Partial Public Class CreditCardCredits
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        itemLineCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & SQLStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
                 End If
             Next
+            itemLineCount = 0
 
             'ItemGroupLineRet
             For Each _CreditCardCredit As CreditCardCredit In _CreditCardCreditList
@@ -1350,7 +1353,6 @@ Partial Public Class CreditCardCredits
                         ' Raised only after every group and nested line of this credit was
                         ' written.
                         RaiseEvent ChildTableEvent("")
-                        itemGroupLineCount = 0
                     Catch ex As Exception
                         ' The text logged here may be a nested itemlineret statement rather than
                         ' the group statement, since both share SQLStr.
@@ -1359,6 +1361,7 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If
             Next
+            itemGroupLineCount = 0
         End If
     End Sub
 
