@@ -64,6 +64,7 @@ Partial Public Class CreditCardCredits
                         commandOracle = New OracleCommand(sSQLCmd3, oConnOracle)
                         commandOracle.Parameters.Add(New OracleParameter("TxnID", oCreditCardCredit.TxnID))
                         iCount = commandOracle.ExecuteScalar
+                        commandOracle.Dispose()
                     End If
 
                     'This record already exists.-Update
@@ -186,6 +187,7 @@ Partial Public Class CreditCardCredits
                                 .Parameters.Add(New OracleParameter("UserData", oCreditCardCredit.UserData))
                                 sSQLCmd &= ",UserData=:UserData"
                             End If
+                            sSQLCmd = sSQLCmd.Replace("Set ,", "Set ")
                             If oCreditCardCredit.TxnID <> "" Then
                                 ' TxnID is added last because its placeholder is the last one in
                                 ' the text, inside the WHERE clause. This keeps the positional
@@ -201,8 +203,8 @@ Partial Public Class CreditCardCredits
                         End With
 
                         commandOracle.ExecuteNonQuery()
-                        ' The command is disposed only on the success path; a new one is created
-                        ' for every statement.
+                        ' The command is disposed here on success and in the catch below on
+                        ' failure; a new one is created for every statement.
                         commandOracle.Dispose()
                         ' The update counter moves only after ExecuteNonQuery returns, so a failed
                         ' update is not counted. gRowsAdded and gRowsUpdated are not reset in this
@@ -368,6 +370,7 @@ Partial Public Class CreditCardCredits
                     ' being built, the logged statement is partial. No counter moves for a failed
                     ' record.
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oCreditCardCredit.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 End Try
             Next oCreditCardCredit
@@ -606,14 +609,14 @@ Partial Public Class CreditCardCredits
                                 commandOracle.Dispose()
                             Next oExpenseLineRet
                             RaiseEvent ChildTableEvent("")
-                            ' The expense total is reset to 0 after the first record whose expense
-                            ' lines were written. Later records report their progress against 0.
-                            totalexpenseLineRetListCount = 0
+                            ' The expense total is kept across records, so every record reports
+                            ' its progress against the total for all records.
 
                         Catch ex As Exception
                             ' This catch covers the cancel check, the delete and the inserts for
                             ' one record. After logging, the loop continues with the next record.
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oRec.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                         End Try
                     End If
@@ -910,14 +913,13 @@ Partial Public Class CreditCardCredits
                                 commandOracle.Dispose()
                             Next oItemLineRet
                             RaiseEvent ChildTableEvent("")
-                            ' The item total is reset after the first record whose item lines were
-                            ' written, as in the expense pass.
-                            totalitemLineRetListCount = 0
+                            ' The item total is kept across records, as in the expense pass.
 
                         Catch ex As Exception
                             ' A failure anywhere in one record's item lines is logged, and the
                             ' remaining lines of that record are not written.
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oRec.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                         End Try
                     End If
@@ -1393,14 +1395,13 @@ Partial Public Class CreditCardCredits
                             ' The end-of-table event is raised once per record, after all of its
                             ' groups and their nested lines.
                             RaiseEvent ChildTableEvent("")
-                            ' The group total is reset after the first record whose groups were
-                            ' written, as in the other passes.
-                            totalitemGroupLineRetListCount = 0
+                            ' The group total is kept across records, as in the other passes.
 
                         Catch ex As Exception
                             ' Logged with the TxnID of the record and the last statement text
                             ' built, which may belong to a group or to a nested item line.
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oRec.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                         End Try
 
