@@ -454,7 +454,7 @@ Partial Public Class CreditCardCredits
                                 ' line. Items inside a group therefore share the transaction's key
                                 ' as their parent.
                                 ItemLineRet.PARENT_IDKEY = .TxnID
-                                ItemLineRet.GroupPARENT_IDKEY = ItemLineRet.TxnLineID
+                                ItemLineRet.GroupPARENT_IDKEY = ItemGroupLineRet.TxnLineID
                                 ' Numbering restarts at 1 for each group. For example, two groups
                                 ' with three and two items give sequence numbers 1, 2, 3 and then
                                 ' 1, 2.
