@@ -283,7 +283,7 @@ Public Class CreditMemoLineRet
                         If Preferences.IsTrackingSerialOrLotNumber = "SerialNumber" Then
                             If SerialNumber <> "" Then .CreateElement("SerialNumber", SerialNumber)
                         ElseIf Preferences.IsTrackingSerialOrLotNumber = "LotNumber" Then
-                            .CreateElement("LotNumber", LotNumber)
+                            If LotNumber <> "" Then .CreateElement("LotNumber", LotNumber)
                         End If
                     End If
                 End If
@@ -431,7 +431,7 @@ Public Class CreditMemoLineRet
                         If Preferences.IsTrackingSerialOrLotNumber = "SerialNumber" Then
                             If SerialNumber <> "" Then .CreateElement("SerialNumber", SerialNumber)
                         ElseIf Preferences.IsTrackingSerialOrLotNumber = "LotNumber" Then
-                            .CreateElement("LotNumber", LotNumber)
+                            If LotNumber <> "" Then .CreateElement("LotNumber", LotNumber)
                         End If
                     End If
                 End If
