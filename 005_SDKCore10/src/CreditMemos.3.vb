@@ -151,8 +151,12 @@ Partial Public Class CreditMemos
                 'Start Building the Xml Doc
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 ' A non-empty result from BuildXml_AddRq ends the add before anything is sent to
-                ' QuickBooks.
-                If _tempCreditMemo.BuildXml_AddRq() <> "" Then
+                ' QuickBooks, and the record is marked as a failed add.
+                validation = _tempCreditMemo.BuildXml_AddRq()
+                If validation <> "" Then
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempCreditMemo.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -241,9 +245,8 @@ Partial Public Class CreditMemos
                             gRequestXmlList.Add(Tuple.Create(newQBTxnID, gXmlBuilder.GetXmlRequest))
                             gResponseXmlList.Add(Tuple.Create(newQBTxnID, gResponse & gResponseQBError))
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & item, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & gStatusMessage & ". Custom Field: " & item, gMyName, False)
-                            _idKey += 1
+                            NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & item, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & ex.Message & ". Custom Field: " & item, gMyName, False)
                             Continue For
                         End Try
 
