@@ -65,9 +65,15 @@ Partial Public Class CreditMemos
 
                     'Build Section -------------------------------------------------------------------------
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    ' A non-empty result from BuildXml_ModRq ends the method here, before any log
-                    ' entry, error record or operation field is written.
-                    If _tempCreditMemo.BuildXml_ModRq <> "" Then Exit Sub
+                    ' A non-empty result from BuildXml_ModRq ends the method here, and the record
+                    ' is marked as a failed modify.
+                    gResponseError = _tempCreditMemo.BuildXml_ModRq
+                    If gResponseError <> "" Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempCreditMemo.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                        Exit Sub
+                    End If
                     BuildXmlTableFooterModRq(TableNameQB)
 
                     'Send Section ---------------------------------------------------------------------
@@ -126,6 +132,7 @@ Partial Public Class CreditMemos
                     ' use, so the request carries a 1-based field number; the third value is
                     ' compared at index 2 and sent as field 3.
                     For Each customFieldValue As String In gCustomFieldList
+                        Dim fieldStartCount As Integer = customFieldCount
                         Try
                             'LogicEvaluator to get around not sending the same values.
                             If customFieldValue = tempCreditMemoList(customFieldCount) Then
@@ -178,7 +185,7 @@ Partial Public Class CreditMemos
                         Catch ex As Exception
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customFieldValue, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & gStatusMessage & ". Custom Field: " & customFieldValue, gMyName, False)
-                            customFieldCount = customFieldCount + 1
+                            customFieldCount = fieldStartCount + 1
                             Continue For
                         End Try
                     Next
@@ -233,6 +240,7 @@ Partial Public Class CreditMemos
                                 ' Field numbering restarts for each line.
                                 customFieldCount = 0
                                 For Each lineCustomField In gCustomFieldList
+                                    Dim lineFieldStartCount As Integer = customFieldCount
                                     Try
                                         ' A new line has nothing to delete, so a "Null" value only
                                         ' advances the field number.
@@ -311,7 +319,7 @@ Partial Public Class CreditMemos
                                     Catch ex As Exception
                                         NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & lineCustomField, gIDKEYUpdating)
                                         glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & gStatusMessage & ". TxnLineID: " & tempLine.TxnLineID & ". Custom Field: " & lineCustomField, gMyName, False)
-                                        customFieldCount = customFieldCount + 1
+                                        customFieldCount = lineFieldStartCount + 1
                                         Continue For
                                     End Try
                                 Next
