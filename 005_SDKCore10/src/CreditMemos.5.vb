@@ -583,6 +583,8 @@ Partial Public Class CreditMemos
                             SQLcmd = SQLcmd & ",UserData=@UserData"
                         End If
 
+                        ' Without TimeCreated the SET list would start with a comma.
+                        SQLcmd = SQLcmd.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
                         ' Added last so its position matches the placeholder in the WHERE clause,
                         ' which comes after every SET clause.
                         If creditMemoX.TxnID <> "" Then
@@ -1212,7 +1214,6 @@ Partial Public Class CreditMemos
                             commandAccess.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        linkACount = 0
                     Catch ex As Exception
                         'log the error and keep going
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & creditMemoX.TxnID & ". " & SQLcmd & " " & ex.Message, gMyName, False)
@@ -1656,7 +1657,6 @@ Partial Public Class CreditMemos
                             commandAccess.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        lineACount = 0
                     Catch ex As Exception
                         'log the error and keep going
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & creditMemoX.TxnID & ". " & SQLcmd & " " & ex.Message, gMyName, False)
@@ -2293,8 +2293,6 @@ Partial Public Class CreditMemos
                         Next
                         ' Raised only when every group and group line of this memo was written.
                         RaiseEvent ChildTableEvent("")
-
-                        lineGACount = 0
                     Catch ex As Exception
                         'log the error and keep going
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & creditMemoX.TxnID & ". " & SQLcmd & " " & ex.Message, gMyName, False)
