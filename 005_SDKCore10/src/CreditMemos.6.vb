@@ -588,6 +588,8 @@ Partial Class CreditMemos
                                 sSQLIns = sSQLIns & ",UserData=@UserData"
                             End If
 
+                            ' Without TimeCreated the SET list would start with a comma.
+                            sSQLIns = sSQLIns.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
                             ' Added last because the WHERE clause must follow the whole SET list.
                             ' It limits the update to the row with this TxnID.
                             If Not pCreditMemo.TxnID = "" Then
@@ -1252,7 +1254,6 @@ Partial Class CreditMemos
                             ' Clears the child-table name for the caller once this parent's rows
                             ' are in.
                             RaiseEvent ChildTableEvent("")
-                            nTotalLinkedTxnReceived = 0 'reset
                         Catch ex As Exception
                             ' Logs the parent's TxnID, not the child's, together with the
                             ' statement of the child row that failed.
@@ -1261,6 +1262,7 @@ Partial Class CreditMemos
                         End Try
                     End If
                 Next
+                nTotalLinkedTxnReceived = 0 'reset
             Finally
             End Try
 
@@ -1716,13 +1718,13 @@ Partial Class CreditMemos
                             Next
 
                             RaiseEvent ChildTableEvent("")
-                            nTotalCreditMemoLineRetReceived = 0 'reset
                         Catch ex As Exception
                             glog.LogEntry(gError, "Error Populating Sql Server db. TxnID:" & pCreditMemoList.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql Server db", ex.Message, "")
                         End Try
                     End If
                 Next
+                nTotalCreditMemoLineRetReceived = 0 'reset
             Finally
             End Try
 
@@ -2368,7 +2370,6 @@ Partial Class CreditMemos
                             Next
 
                             RaiseEvent ChildTableEvent("")
-                            nTotalCreditMemoLineGroupRetReceived = 0 'reset
                         Catch ex As Exception
                             ' Logs the parent's TxnID and the statement of the group or grouped
                             ' line that failed.
@@ -2377,6 +2378,7 @@ Partial Class CreditMemos
                         End Try
                     End If
                 Next
+                nTotalCreditMemoLineGroupRetReceived = 0 'reset
             Finally
             End Try
 
