@@ -54,6 +54,7 @@ Partial Public Class CreditMemos
                     ' string.
                     commandMySQL.Parameters.AddWithValue("@TxnID", oCreditMemo.TxnID)
                     ctr = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' Any count above zero takes the UPDATE path. If several rows share the TxnID, the
@@ -554,6 +555,8 @@ Partial Public Class CreditMemos
                             ' data.
                             SQLWhere &= ",UserData=@UserData"
                         End If
+                        ' Without TimeCreated the SET list would start with a comma.
+                        SQLWhere = SQLWhere.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
                         If oCreditMemo.TxnID <> "" Then
                             commandMySQL.Parameters.AddWithValue("@TxnID", oCreditMemo.TxnID)
                             ' The WHERE clause has to be the last fragment, after every SET entry,
@@ -1076,6 +1079,7 @@ Partial Public Class CreditMemos
                 glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & oCreditMemo.TxnID & ". " & SQLWhere & " " & ex.Message, gMyName, False)
                 ' One NewError call is made per failed memo, with ex.Message only and no TxnID.
                 NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "")
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             End Try
         Next
 
@@ -1181,7 +1185,6 @@ Partial Public Class CreditMemos
                         Next
                         ' An empty name marks the end of this child table for the current memo.
                         RaiseEvent ChildTableEvent("")
-                        ctrLinkedTxn = 0
 
                     Catch ex As Exception
                         ' Only the rest of this memo's linked rows are lost, and the pass carries
@@ -1191,6 +1194,7 @@ Partial Public Class CreditMemos
                     End Try
                 End If
             Next
+            ctrLinkedTxn = 0
 
             'CreditMemoLineRet
             For Each oCreditMemo In _creditMemoList
@@ -1622,7 +1626,6 @@ Partial Public Class CreditMemos
 
                         Next
                         RaiseEvent ChildTableEvent("")
-                        ctrLines = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & oCreditMemo.TxnID & ". " & SQLWhere & " " & ex.Message, gMyName, False)
@@ -1630,6 +1633,7 @@ Partial Public Class CreditMemos
                     End Try
                 End If
             Next
+            ctrLines = 0
 
             'CreditMemoLineGroupRet
             For Each oCreditMemo In _creditMemoList
@@ -2245,7 +2249,6 @@ Partial Public Class CreditMemos
                         Next
                         ' Raised once, after every group of the memo and their lines are written.
                         RaiseEvent ChildTableEvent("")
-                        ctrLinesGroup = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & oCreditMemo.TxnID & ". " & SQLWhere & " " & ex.Message, gMyName, False)
@@ -2253,6 +2256,7 @@ Partial Public Class CreditMemos
                     End Try
                 End If
             Next
+            ctrLinesGroup = 0
         End If
     End Sub
 
