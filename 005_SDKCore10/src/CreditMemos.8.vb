@@ -67,6 +67,7 @@ Partial Public Class CreditMemos
                     ' TxnID give 2, which still leads to the update branch, and the WHERE TxnID
                     ' clause then updates both rows.
                     cnt = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
                 ' Any positive count means the header already exists and is updated. 0 means it is
                 ' inserted.
@@ -442,6 +443,8 @@ Partial Public Class CreditMemos
                             .Parameters.Add(New OracleParameter("UserData", rec.UserData))
                             SQLstatement &= ",UserData=:UserData"
                         End If
+                        ' Without TimeCreated the SET list would start with a comma.
+                        SQLstatement = SQLstatement.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
                         ' The WHERE clause is appended last, so its parameter is added last to
                         ' keep the positional order. TxnID itself is never part of the SET list.
                         If rec.TxnID <> "" Then
@@ -972,6 +975,7 @@ Partial Public Class CreditMemos
                 Call NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 ' The failed memo is skipped and the loop continues with the next one. Its header
                 ' counters are left unchanged.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 Continue For
             End Try
         Next rec
@@ -1007,7 +1011,7 @@ Partial Public Class CreditMemos
                         recCnt = 0
                         For Each rec2 As LinkedTxn In rec.linkedTxnList
                             recCnt += 1
-                            ' The second value is LineCount as it stands when this row is written.
+                            ' The second value is the LineCount total of the whole list.
                             RaiseEvent ChildRecordEvent(recCnt, LineCount)
                             ' Both lists are cleared for every row. Without this, the previous
                             ' row's columns and placeholders would carry over into this statement.
@@ -1086,10 +1090,10 @@ Partial Public Class CreditMemos
                         ' Raised only after every linked transaction of this memo has been
                         ' written.
                         RaiseEvent ChildTableEvent("")
-                        LineCount = 0
                     Catch ex As Exception
                         ' A failure stops the remaining linked transactions of this memo only. The
                         ' pass then continues with the next memo.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & rec.TxnID & ". " & SQLstatement & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -1114,8 +1118,7 @@ Partial Public Class CreditMemos
                         recCnt = 0
                         For Each rec2 As CreditMemoLineRet In rec.creditMemoLineRetList
                             recCnt += 1
-                            ' The second value is LineRetCount as it stands when this row is
-                            ' written.
+                            ' The second value is the LineRetCount total of the whole list.
                             RaiseEvent ChildRecordEvent(recCnt, LineRetCount)
                             SQLValues = ""
                             SQLInsert = ""
@@ -1520,10 +1523,10 @@ Partial Public Class CreditMemos
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        LineRetCount = 0
                     Catch ex As Exception
                         ' A failure stops the remaining lines of this memo only. The pass
                         ' continues with the next memo.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & rec.TxnID & ". " & SQLstatement & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -2164,11 +2167,11 @@ Partial Public Class CreditMemos
                         ' Raised only after every group of this memo, and all of their nested
                         ' lines, has been written.
                         RaiseEvent ChildTableEvent("")
-                        LineGroupCount = 0
                     Catch ex As Exception
                         ' A failure in a group or in one of its nested lines stops everything left
                         ' for this memo in this pass. Rows already inserted, including the current
                         ' group row, stay in the table.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & rec.TxnID & ". " & SQLstatement & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
