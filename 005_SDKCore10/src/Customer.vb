@@ -367,6 +367,10 @@ Public Class Customer
                 Balance = ""
             Else Balance = dr("Balance")
             End If
+            If IsDBNull(dr("OpenBalanceDate")) Then
+                OpenBalanceDate = ""
+            Else OpenBalanceDate = dr("OpenBalanceDate")
+            End If
             If IsDBNull(dr("TotalBalance")) Then
                 TotalBalance = ""
             Else TotalBalance = dr("TotalBalance")
@@ -770,7 +774,7 @@ Public Class Customer
                 ' through the handler.
                 If Balance <> "" Then .CreateElement("OpenBalance", .QBFormatDecimalTotal(Decimal.Parse(Balance)))
                 If OpenBalanceDate <> "" Then
-                    If .QBFormatDate(OpenBalanceDate) <> "" Then .CreateElement("OpenBalanceDate ", .QBFormatDate(OpenBalanceDate))
+                    If .QBFormatDate(OpenBalanceDate) <> "" Then .CreateElement("OpenBalanceDate", .QBFormatDate(OpenBalanceDate))
 
                 End If
                 If SalesTaxCodeRef_ListID <> "" _
