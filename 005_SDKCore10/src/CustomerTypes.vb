@@ -437,9 +437,13 @@ Public Class CustomerTypes
             _errorString = _tempCustomerType.CheckBeforeSend_AddRq()
             If _errorString = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_AddRq ends the add here. Nothing is sent,
-                ' logged or marked for this record.
-                If _tempCustomerType.BuildXml_AddRq <> "" Then
+                ' A non-empty result from BuildXml_AddRq ends the add here. Nothing is sent, and
+                ' the record is marked as a failed add.
+                _errorString = _tempCustomerType.BuildXml_AddRq
+                If _errorString <> "" Then
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempCustomerType.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
