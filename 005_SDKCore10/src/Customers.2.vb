@@ -20,7 +20,6 @@ Partial Public Class Customers
     Private Function PopulateByListIDMultiThreat() As Object
 
         Dim mResponse As String = ""
-        Dim lRemaining As Integer = gtotalRecord
         mCustomerParsedQueue = New Queue(Of List(Of Customer))
 
         Try
@@ -60,6 +59,7 @@ Partial Public Class Customers
             If Not OpenDatabaseConnection() Then
 
                 glog.LogEntry(gError, "Error PopulateByListIDMultiThreat Customer Table. NO database connection.", gMyName, False)
+                GetRecordsThread.Abort()
                 RaiseEvent CancelEvent()
 
                 Return False
@@ -68,9 +68,11 @@ Partial Public Class Customers
 
 
             ' Polls the parsed queue without waiting. Cancellation is checked on every pass. The
-            ' loop ends only on cancel, when lRemaining is zero or below, or on an exception.
+            ' loop ends on cancel, once the reader thread has finished and the queue is empty, or
+            ' on an exception.
             Do
 
+                Dim readerDone As Boolean = Not GetRecordsThread.IsAlive
                 If (gCancel) Then
 
                     ' Aborting stops the reader from issuing more QuickBooks requests. The reader
@@ -83,6 +85,8 @@ Partial Public Class Customers
                 End If
 
                 If mCustomerParsedQueue.Count = 0 Then
+
+                    If readerDone Then Exit Do
 
                     Continue Do
 
@@ -98,16 +102,12 @@ Partial Public Class Customers
 
                 End If
 
-                customerList = mCustomerParsedQueue.Dequeue()
+                SyncLock mCustomerParsedQueue
+                    customerList = mCustomerParsedQueue.Dequeue()
+                End SyncLock
 
                 SendResponseToDatabase(customerList)
                 customerList = New List(Of Customer)
-
-                If lRemaining <= 0 Then
-
-                    Exit Do
-
-                End If
 
 
             Loop
@@ -169,7 +169,9 @@ Partial Public Class Customers
 
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek.ToString)
                 WalkCustomerQueryRs(customerListTemp, mResponseQueue.Dequeue, False, False, False)
-                mCustomerParsedQueue.Enqueue(customerListTemp)
+                SyncLock mCustomerParsedQueue
+                    mCustomerParsedQueue.Enqueue(customerListTemp)
+                End SyncLock
                 mRecordCount += 1
 
             Loop
@@ -539,6 +541,7 @@ Partial Public Class Customers
             If Not OpenDatabaseConnection() Then
 
                 glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName, False)
+                GetRecordsThread.Abort()
                 RaiseEvent CancelEvent()
 
                 Return False
@@ -560,6 +563,11 @@ Partial Public Class Customers
 
                 If mCustomerParsedQueue.Count = 0 Then
 
+                    ' Once the reader has ended and its last batch is taken, the loop ends.
+                    If Not GetRecordsThread.IsAlive AndAlso mCustomerParsedQueue.Count = 0 Then
+                        Exit Do
+                    End If
+
                     Continue Do
 
                 End If
@@ -578,7 +586,9 @@ Partial Public Class Customers
                 ' Example: a total of 1700 at 500 per query leaves 1200, 700, 200 and then -300,
                 ' so the loop exits after the fourth batch.
                 lRemaining -= gTask.AmountRecordsPerQuery
-                customerList = mCustomerParsedQueue.Dequeue()
+                SyncLock mCustomerParsedQueue
+                    customerList = mCustomerParsedQueue.Dequeue()
+                End SyncLock
 
 
                 SendResponseToDatabase(customerList)
@@ -628,7 +638,9 @@ Partial Public Class Customers
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek.ToString)
             WalkCustomerQueryRs(customerListTemp, mResponseQueue.Dequeue, False, False, False)
-            mCustomerParsedQueue.Enqueue(customerListTemp)
+            SyncLock mCustomerParsedQueue
+                mCustomerParsedQueue.Enqueue(customerListTemp)
+            End SyncLock
             customerListTemp = New List(Of Customer)
 
 
@@ -670,7 +682,9 @@ Partial Public Class Customers
 
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek.ToString)
                 WalkCustomerQueryRs(customerListTemp, mResponseQueue.Dequeue, False, False, False)
-                mCustomerParsedQueue.Enqueue(customerListTemp)
+                SyncLock mCustomerParsedQueue
+                    mCustomerParsedQueue.Enqueue(customerListTemp)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
 
 
