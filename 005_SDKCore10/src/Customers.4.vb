@@ -36,7 +36,8 @@ Partial Public Class Customers
                 'Build the Customer Add Request header. 
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 'If all required are filled then add the required fields to the request. 
-                If _tempCustomer.BuildXml_AddRq() = "" Then
+                check = _tempCustomer.BuildXml_AddRq()
+                If check = "" Then
                     'Build the footer and send the request to QuickBooks. 
                     BuildXmlTableFooterAddRq(TableNameQB)
                     gResponse = gXmlBuilder.NewSendRequest
@@ -115,7 +116,6 @@ Partial Public Class Customers
                                 ' the next field.
                                 NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & customfieldx, gIDKEYUpdating)
                                 glog.LogEntry(gError, "Error modifying record. Table: Customer. " & gStatusMessage & ". Custom Field: " & customfieldx, gMyName, False)
-                                xx += 1
                                 Continue For
                             End Try
                         Next
@@ -151,7 +151,7 @@ Partial Public Class Customers
                         Else
                             ' Matches only this exact message text; any other wording gets just
                             ' the error entry below.
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "Customer is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating  Customer   Table. " & gStatusMessage, gMyName, False)
@@ -167,7 +167,10 @@ Partial Public Class Customers
                         RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     End If
                 Else
-
+                    ' The request could not be built, so the record is marked as a failed add.
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempCustomer.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
                 'If all required fields are not present. Then dont add the request. 
@@ -243,7 +246,8 @@ Partial Public Class Customers
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    If _tempCustomer.BuildXml_ModRq = "" Then
+                    check = _tempCustomer.BuildXml_ModRq
+                    If check = "" Then
                         BuildXmlTableFooterModRq(TableNameQB)
                         gResponse = gXmlBuilder.NewSendRequest
                         'Get the attributes and any error codes from the Response
@@ -261,9 +265,11 @@ Partial Public Class Customers
                             Exit Do
                         End If
                     Else
-                        ' Leaving here skips the result field, the request/response lists, the
-                        ' update counter and the custom fields, so nothing records this record's
-                        ' outcome.
+                        ' The request could not be built, so the record is marked as a failed
+                        ' modify.
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempCustomer.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
 
@@ -300,19 +306,19 @@ Partial Public Class Customers
                     lists3x = New List(Of String)
                     ' lists3x holds the QuickBooks custom fields in the same order as
                     ' gCustomFieldList, so both are read by the same position x. If the earlier
-                    ' read returned nothing, lists2x is empty, First throws, and control goes to
-                    ' the outer Catch with no custom fields sent.
-                    lists3x = CustomFieldsListCopier((From ret In lists2x Select ret.CustomField1).First, (From ret In lists2x Select ret.CustomField2).First, (From ret In lists2x Select ret.CustomField3).First, (From ret In lists2x Select ret.CustomField4).First, (From ret In lists2x Select ret.CustomField5).First, (From ret In lists2x Select ret.CustomField6).First, (From ret In lists2x Select ret.CustomField7).First, (From ret In lists2x Select ret.CustomField8).First, (From ret In lists2x Select ret.CustomField9).First, (From ret In lists2x Select ret.CustomField10).First, (From ret In lists2x Select ret.CustomField11).First, (From ret In lists2x Select ret.CustomField12).First, (From ret In lists2x Select ret.CustomField13).First, (From ret In lists2x Select ret.CustomField14).First, (From ret In lists2x Select ret.CustomField15).First)
+                    ' read returned nothing, lists3x stays empty and every field is sent.
+                    If lists2x.Count > 0 Then
+                        lists3x = CustomFieldsListCopier((From ret In lists2x Select ret.CustomField1).First, (From ret In lists2x Select ret.CustomField2).First, (From ret In lists2x Select ret.CustomField3).First, (From ret In lists2x Select ret.CustomField4).First, (From ret In lists2x Select ret.CustomField5).First, (From ret In lists2x Select ret.CustomField6).First, (From ret In lists2x Select ret.CustomField7).First, (From ret In lists2x Select ret.CustomField8).First, (From ret In lists2x Select ret.CustomField9).First, (From ret In lists2x Select ret.CustomField10).First, (From ret In lists2x Select ret.CustomField11).First, (From ret In lists2x Select ret.CustomField12).First, (From ret In lists2x Select ret.CustomField13).First, (From ret In lists2x Select ret.CustomField14).First, (From ret In lists2x Select ret.CustomField15).First)
+                    End If
                     For Each customfieldx As String In gCustomFieldList
                         Try
                             ' Fields whose value already matches QuickBooks are skipped. x is
-                            ' still advanced, so it stays equal to the 1-based field number used
+                            ' advanced first, so it equals the 1-based field number used
                             ' in the request below.
-                            If customfieldx = lists3x(x) Then
-                                x += 1
+                            x += 1
+                            If x <= lists3x.Count AndAlso customfieldx = lists3x(x - 1) Then
                                 Continue For
                             End If
-                            x += 1
                             'if the database is empty and the value is different than the one from quickbooks you will 
                             'now delete the value in quickbooks
                             If customfieldx = "Null" Then
@@ -350,7 +356,6 @@ Partial Public Class Customers
                             ' still processed.
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customfieldx, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: Customer. " & gStatusMessage & ". Custom Field: " & customfieldx, gMyName, False)
-                            x += 1
                             Continue For
                         End Try
                     Next
