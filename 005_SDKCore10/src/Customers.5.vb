@@ -384,11 +384,10 @@ Partial Public Class Customers
                         End If
                         sql = sql & ",SalesRepRef_FullName=@SalesRepRef_FullName"
                         If cust.Balance <> "" Then
-                            ' Convert.ToDecimal parses with the current culture. Under a culture
-                            ' that uses a comma as the decimal separator, "1234.50" is read
-                            ' differently or rejected, and the same applies to TotalBalance and
-                            ' CreditLimit.
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance))
+                            ' Convert.ToDecimal parses with the invariant culture, so "1234.50" is
+                            ' read as 1234.5 whatever the current culture is. The same applies to
+                            ' TotalBalance and CreditLimit.
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@Balance", Convert.DBNull)
                         End If
@@ -403,7 +402,7 @@ Partial Public Class Customers
                         End If
                         sql = sql & ",OpenBalanceDate=@OpenBalanceDate"
                         If cust.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@TotalBalance", Convert.DBNull)
                         End If
@@ -451,7 +450,7 @@ Partial Public Class Customers
                         End If
                         sql = sql & ",AccountNumber=@AccountNumber"
                         If cust.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@CreditLimit", Convert.DBNull)
                         End If
@@ -1032,7 +1031,7 @@ Partial Public Class Customers
                             sqlCriteria = sqlCriteria & ",@SalesRepRef_FullName"
                         End If
                         If cust.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance, System.Globalization.CultureInfo.InvariantCulture))
                             sqlEqualList = sqlEqualList & ",Balance"
                             sqlCriteria = sqlCriteria & ",@Balance"
                         End If
@@ -1042,7 +1041,7 @@ Partial Public Class Customers
                             sqlCriteria = sqlCriteria & ",@OpenBalanceDate"
                         End If
                         If cust.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance, System.Globalization.CultureInfo.InvariantCulture))
                             sqlEqualList = sqlEqualList & ",TotalBalance"
                             sqlCriteria = sqlCriteria & ",@TotalBalance"
                         End If
@@ -1082,10 +1081,10 @@ Partial Public Class Customers
                             sqlEqualList = sqlEqualList & ",AccountNumber"
                             sqlCriteria = sqlCriteria & ",@AccountNumber"
                         End If
-                        ' Convert.ToDecimal uses the current culture here as well. Text it cannot
-                        ' parse throws and the customer is not inserted.
+                        ' Convert.ToDecimal uses the invariant culture here as well. Text it
+                        ' cannot parse throws and the customer is not inserted.
                         If cust.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                             sqlEqualList = sqlEqualList & ",CreditLimit"
                             sqlCriteria = sqlCriteria & ",@CreditLimit"
                         End If
@@ -1402,7 +1401,7 @@ Partial Public Class Customers
         ' above, so their child rows are still rewritten.
         If gSupportSubTablesPopulate = True Then
 
-            ' Ship-to pass. Only customers with at least one ship-to address are touched.
+            ' Ship-to pass. A customer with no ship-to address only has its stored rows deleted.
             For Each cust In _customerList
                 'ShipToAddressRet
                 If cust.shipToAddressRetList.Count > 0 Then
@@ -1418,8 +1417,8 @@ Partial Public Class Customers
 
                         ' Child rows are replaced, not merged. Every row for this customer's
                         ' ListID is deleted, then the current list is inserted. A customer whose
-                        ' list is empty never reaches this point, so whatever ship-to rows it
-                        ' already had stay untouched.
+                        ' list is empty never reaches this point; its rows are deleted in the Else
+                        ' branch below.
                         DeleteChildRecordFromDB("shiptoaddressret", cust.ListID)
 
                         RaiseEvent ChildTableEvent("ShipToAddress")
@@ -1538,7 +1537,6 @@ Partial Public Class Customers
                         ' An empty name tells listeners the child-table batch for this customer is
                         ' finished.
                         RaiseEvent ChildTableEvent("")
-                        shipToAddressCount = 0
 
                     Catch ex As Exception
                         ' Nothing here runs inside a transaction. If an insert fails partway, the
@@ -1548,6 +1546,8 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & cust.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("shiptoaddressret", cust.ListID)
                 End If
             Next
 
@@ -1616,7 +1616,6 @@ Partial Public Class Customers
                             commandAccess.ExecuteNonQuery()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        additionalContactRefCount = 0
 
                     Catch ex As Exception
                         ' The log entry names the customer's ListID even when the failing row
@@ -1624,6 +1623,8 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & cust.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", cust.ListID)
                 End If
             Next
 
@@ -1789,19 +1790,20 @@ Partial Public Class Customers
                         ' Cleared only after every contact of this customer and all of their
                         ' additional contacts are written.
                         RaiseEvent ChildTableEvent("")
-                        contactsRetCount = 0
                     Catch ex As Exception
                         ' For a nested failure, the statement logged is the additional-contact
                         ' insert, not the contact insert.
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & cust.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", cust.ListID)
                 End If
             Next
 
             For Each cust In _customerList
-                ' Additional-notes pass. As in the other passes, customers with no notes keep
-                ' their existing rows.
+                ' Additional-notes pass. As in the other passes, customers with no notes only
+                ' have their stored rows deleted.
                 If cust.additionalNotesRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1869,13 +1871,14 @@ Partial Public Class Customers
                             commandAccess.ExecuteNonQuery()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        additionalNotesRetCount = 0
                     Catch ex As Exception
                         ' The entry names the customer's ListID and the last note statement built.
                         ' The pass then continues with the next customer.
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & cust.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", cust.ListID)
                 End If
             Next
 
