@@ -35,8 +35,7 @@ Partial Public Class Customers
 
         'counters for records and fields and errors
         Dim shipToAddressAmount As Long = 0
-        ' These are running totals of child entries, used as the total in ChildRecordEvent. Each
-        ' one is set to 0 after the first customer in its pass completes.
+        ' These are running totals of child entries, used as the total in ChildRecordEvent.
         Dim additionalContactAmount As Long = 0
         Dim contactsAmount As Long = 0
         Dim additionalNotesAmount As Long = 0
@@ -459,10 +458,10 @@ Partial Public Class Customers
                         insertMySQL = insertMySQL + ",SalesRepRef_FullName=@SalesRepRef_FullName"
 
                         If CustomerItem.Balance <> "" Then
-                            ' Convert.ToDecimal reads with the current culture, so "1234.50" is
-                            ' read as 1234.50 only where the period is the decimal separator. Text
-                            ' it cannot read throws and fails the record.
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(CustomerItem.Balance))
+                            ' Convert.ToDecimal reads with the invariant culture, so "1234.50" is
+                            ' read as 1234.50 whatever the current culture is. Text it cannot read
+                            ' throws and fails the record.
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(CustomerItem.Balance, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@Balance", Convert.DBNull)
                         End If
@@ -476,7 +475,7 @@ Partial Public Class Customers
                         insertMySQL = insertMySQL + ",OpenBalanceDate=@OpenBalanceDate"
 
                         If CustomerItem.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(CustomerItem.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(CustomerItem.TotalBalance, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@TotalBalance", Convert.DBNull)
                         End If
@@ -532,7 +531,7 @@ Partial Public Class Customers
                         insertMySQL = insertMySQL + ",AccountNumber=@AccountNumber"
 
                         If CustomerItem.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(CustomerItem.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(CustomerItem.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@CreditLimit", Convert.DBNull)
                         End If
@@ -1212,7 +1211,7 @@ Partial Public Class Customers
                         End If
 
                         If CustomerItem.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(CustomerItem.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(CustomerItem.Balance, System.Globalization.CultureInfo.InvariantCulture))
                             insertFieldsMySQL += ",Balance"
                             insertValuesMySQL += ",@Balance"
                         End If
@@ -1224,7 +1223,7 @@ Partial Public Class Customers
                         End If
 
                         If CustomerItem.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(CustomerItem.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(CustomerItem.TotalBalance, System.Globalization.CultureInfo.InvariantCulture))
                             insertFieldsMySQL += ",TotalBalance"
                             insertValuesMySQL += ",@TotalBalance"
                         End If
@@ -1272,7 +1271,7 @@ Partial Public Class Customers
                         End If
 
                         If CustomerItem.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(CustomerItem.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(CustomerItem.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                             insertFieldsMySQL += ",CreditLimit"
                             insertValuesMySQL += ",@CreditLimit"
                         End If
@@ -1643,8 +1642,8 @@ Partial Public Class Customers
 
             For Each customerItem As Customer In _customerList
 
-                ' A customer with no ship-to addresses is skipped entirely, including the delete
-                ' call, so shiptoaddressret is not touched for that customer.
+                ' A customer with no ship-to addresses only has its stored shiptoaddressret rows
+                ' deleted, in the Else branch below.
                 If customerItem.shipToAddressRetList.Count > 0 Then
 
                     Try
@@ -1677,9 +1676,8 @@ Partial Public Class Customers
 
                             shipToAddressCounter += 1
                             ' The counter restarts at 1 for each customer. The total covers all
-                            ' customers and is set to 0 after the first customer's addresses are
-                            ' written. For two customers with 2 and 3 addresses, the events report
-                            ' 1/5 and 2/5, then 1/0, 2/0 and 3/0.
+                            ' customers. For two customers with 2 and 3 addresses, the events report
+                            ' 1/5 and 2/5, then 1/5, 2/5 and 3/5.
                             RaiseEvent ChildRecordEvent(shipToAddressCounter, shipToAddressAmount)
 
                             insertFieldsMySQL = ""
@@ -1800,8 +1798,6 @@ Partial Public Class Customers
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        'reset count so we can output record count to status bar
-                        shipToAddressAmount = 0
 
                     Catch ex As Exception
                         ' The Try wraps the whole address list, so one failed address ends this
@@ -1809,6 +1805,10 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerItem.ListID & ". " & insertMySQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL", ex.Message, "")
                     End Try
+
+                Else
+
+                    DeleteChildRecordFromDB("shiptoaddressret", customerItem.ListID)
 
                 End If
 
@@ -1818,8 +1818,8 @@ Partial Public Class Customers
 
             For Each customerItem As Customer In _customerList
 
-                ' A customer with no additional contacts skips this pass, so its customer-level
-                ' rows are left as they are.
+                ' A customer with no additional contacts only has its customer-level rows
+                ' deleted, in the Else branch below.
                 If customerItem.additionalContactList.Count > 0 Then
 
                     Try
@@ -1901,13 +1901,15 @@ Partial Public Class Customers
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        'reset count so we can output record count to status bar
-                        additionalContactAmount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerItem.ListID & ". " & insertMySQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL", ex.Message, "")
                     End Try
+
+                Else
+
+                    DeleteChildRecordFromDB("additionalcontactret", customerItem.ListID)
 
                 End If
 
@@ -1917,8 +1919,9 @@ Partial Public Class Customers
 
             For Each customerItem As Customer In _customerList
 
-                ' A customer with no contacts skips this pass, and with it the nested deletes and
-                ' inserts for contact-level additional contacts.
+                ' A customer with no contacts only has its contactsret rows deleted, in the Else
+                ' branch below, and skips the nested deletes and inserts for contact-level
+                ' additional contacts.
                 If customerItem.contactsRetList.Count > 0 Then
 
                     Try
@@ -2102,8 +2105,6 @@ Partial Public Class Customers
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        'reset count so we can output record count to status bar
-                        contactsAmount = 0
 
                     Catch ex As Exception
                         ' The logged ListID is the customer's, even when the failing insert was
@@ -2111,6 +2112,10 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerItem.ListID & ". " & insertMySQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL", ex.Message, "")
                     End Try
+
+                Else
+
+                    DeleteChildRecordFromDB("contactsret", customerItem.ListID)
 
                 End If
 
@@ -2120,8 +2125,8 @@ Partial Public Class Customers
 
             For Each customerItem As Customer In _customerList
 
-                ' A customer with no notes skips this pass, so additionalnotesret is not touched
-                ' for that customer.
+                ' A customer with no notes only has its stored additionalnotesret rows deleted, in
+                ' the Else branch below.
                 If customerItem.additionalNotesRetList.Count > 0 Then
 
                     Try
@@ -2133,8 +2138,8 @@ Partial Public Class Customers
                         End If
 
 
-                        ' This is called only for customers that have notes, and before any note
-                        ' is inserted.
+                        ' For customers that have notes, this is called before any note is
+                        ' inserted.
                         DeleteChildRecordFromDB("additionalnotesret", customerItem.ListID)
 
                         RaiseEvent ChildTableEvent("AdditionalNotesRet")
@@ -2210,8 +2215,6 @@ Partial Public Class Customers
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        'reset count so we can output record count to status bar
-                        additionalNotesAmount = 0
 
                     Catch ex As Exception
                         ' insertMySQL shows the last statement built, which can belong to an
@@ -2219,6 +2222,10 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerItem.ListID & ". " & insertMySQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL", ex.Message, "")
                     End Try
+
+                Else
+
+                    DeleteChildRecordFromDB("additionalnotesret", customerItem.ListID)
 
                 End If
 
