@@ -412,11 +412,9 @@ Partial Public Class Customers
 
                         paramName = "Balance"
                         If recCustomer.Balance <> "" Then
-                            ' Convert.ToDecimal uses the current culture's decimal separator. For
-                            ' example, "1234.50" parses as 1234.5 under an invariant-style
-                            ' culture, but is read differently or rejected where the comma is the
-                            ' decimal mark.
-                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.Balance)))
+                            ' Balance is parsed with the invariant culture, so "1234.50" reads as
+                            ' 1234.5 whatever the current culture's decimal mark is.
+                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.Balance, Globalization.CultureInfo.InvariantCulture)))
                             strSQL &= "," & paramName & "=:" & paramName
                         End If
 
@@ -432,7 +430,7 @@ Partial Public Class Customers
                         If recCustomer.TotalBalance <> "" Then
                             ' Parsed like Balance, with the same culture rules for the decimal
                             ' separator.
-                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.TotalBalance)))
+                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.TotalBalance, Globalization.CultureInfo.InvariantCulture)))
                             strSQL &= "," & paramName & "=:" & paramName
                         End If
 
@@ -482,7 +480,7 @@ Partial Public Class Customers
                         If recCustomer.CreditLimit <> "" Then
                             ' Parsed like Balance. An empty CreditLimit is left out of the SET
                             ' list, so the stored limit is kept.
-                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.CreditLimit)))
+                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.CreditLimit, Globalization.CultureInfo.InvariantCulture)))
                             strSQL &= "," & paramName & "=:" & paramName
                         End If
 
@@ -738,12 +736,6 @@ Partial Public Class Customers
                             .Parameters.Add(New OracleParameter(paramName, recCustomer.CustomField15))
                             strSQL &= "," & paramName & "=:" & paramName
                         End If
-
-                        ' LSData is the only column placed in the SET list unconditionally. Oracle
-                        ' treats an empty string as NULL, so this binds NULL.
-                        paramName = "LSData"
-                        .Parameters.Add(New OracleParameter(paramName, ""))
-                        strSQL &= "," & paramName & "=:" & paramName
 
                         paramName = "UserData"
                         If recCustomer.UserData <> "" Then
@@ -1180,9 +1172,9 @@ Partial Public Class Customers
 
                         paramName = "Balance"
                         If recCustomer.Balance <> "" Then
-                            ' Decimal parsing depends on the current culture, as in the update
+                            ' Decimal parsing uses the invariant culture, as in the update
                             ' branch.
-                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.Balance)))
+                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.Balance, Globalization.CultureInfo.InvariantCulture)))
                             strFieldList &= "," & paramName
                             strValueList &= ",:" & paramName
                         End If
@@ -1196,7 +1188,7 @@ Partial Public Class Customers
 
                         paramName = "TotalBalance"
                         If recCustomer.TotalBalance <> "" Then
-                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.TotalBalance)))
+                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.TotalBalance, Globalization.CultureInfo.InvariantCulture)))
                             strFieldList &= "," & paramName
                             strValueList &= ",:" & paramName
                         End If
@@ -1252,7 +1244,7 @@ Partial Public Class Customers
 
                         paramName = "CreditLimit"
                         If recCustomer.CreditLimit <> "" Then
-                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.CreditLimit)))
+                            .Parameters.Add(New OracleParameter(paramName, Convert.ToDecimal(recCustomer.CreditLimit, Globalization.CultureInfo.InvariantCulture)))
                             strFieldList &= "," & paramName
                             strValueList &= ",:" & paramName
                         End If
@@ -1670,7 +1662,8 @@ Partial Public Class Customers
 
                         ' Existing rows are deleted before the new ones are inserted, so the table
                         ' ends up holding exactly this list. A customer with an empty list never
-                        ' reaches this point, and its stored addresses stay as they were.
+                        ' reaches this point; its stored addresses are deleted in the Else branch
+                        ' below.
                         DeleteChildRecordFromDB("shiptoaddressret", recCustomer.ListID)
                         RaiseEvent ChildTableEvent("ShipToAddress")
                         RaiseEvent StatusEvent("Sending to database: ShipToAddress")
@@ -1691,6 +1684,7 @@ Partial Public Class Customers
 
                             strSQL = "INSERT INTO shiptoaddressret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand
                             With commandOracle
                                 Dim paramName As String = ""
@@ -1816,7 +1810,6 @@ Partial Public Class Customers
                         Next recShipToAddress
 
                         RaiseEvent ChildTableEvent("")
-                        shipToAddressCount = 0
 
                     Catch ex As Exception
 
@@ -1825,12 +1818,14 @@ Partial Public Class Customers
 
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("shiptoaddressret", recCustomer.ListID)
                 End If
 
             Next recCustomer
 
-            ' The additional-contact pass follows the same delete-then-insert pattern. It only
-            ' touches customers whose list is non-empty.
+            ' The additional-contact pass follows the same delete-then-insert pattern. A
+            ' customer whose list is empty only has its stored rows deleted.
             For Each recCustomer As Customer In _customerList
                 ' Populate Sub Table AdditionalContactRef
                 If recCustomer.additionalContactList.Count > 0 Then
@@ -1908,7 +1903,6 @@ Partial Public Class Customers
                         Next recAdditionalContactRef
 
                         RaiseEvent ChildTableEvent("")
-                        additionalContactCount = 0
 
                     Catch ex As Exception
 
@@ -1916,6 +1910,8 @@ Partial Public Class Customers
                         NewError(TableNameQB, "Populating Oracle", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", recCustomer.ListID)
                 End If
             Next
 
@@ -2122,19 +2118,20 @@ Partial Public Class Customers
                         Next recContactRet
 
                         RaiseEvent ChildTableEvent("")
-                        contactsRetCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle Server db. ListID:" & recCustomer.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("contactsret", recCustomer.ListID)
                 End If
 
             Next recCustomer
 
-            ' The notes pass follows the same delete-then-insert pattern, and only for customers
-            ' whose notes list is non-empty.
+            ' The notes pass follows the same delete-then-insert pattern. A customer whose notes
+            ' list is empty only has its stored rows deleted.
             For Each recCustomer As Customer In _customerList
                 ' Populate Sub Table AdditionalNotesRet for each Customer
                 If recCustomer.additionalNotesRetList.Count > 0 Then
@@ -2224,7 +2221,6 @@ Partial Public Class Customers
                         Next recAdditionalNotesRet
 
                         RaiseEvent ChildTableEvent("")
-                        additionalNotesCount = 0
 
                     Catch ex As Exception
                         ' The logged ListID is the customer's, even when the failing row was a
@@ -2233,6 +2229,8 @@ Partial Public Class Customers
                         NewError(TableNameQB, "Populating Oracle", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", recCustomer.ListID)
                 End If
             Next recCustomer
         End If
