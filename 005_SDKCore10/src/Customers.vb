@@ -321,9 +321,8 @@ ProceedWithNoFieldDowloaded:
     ''' </summary>
     ''' <returns></returns>
     Private Function RefreshByListIDMultiThreat() As Object
-        ' The count is read once here. If it is zero or less, the loop below ends after the first
-        ' batch is sent; otherwise only cancellation or an exception leaves the loop.
-        Dim totalRecord As Integer = gtotalRecord
+        ' The loop below ends once the reader thread has finished and the queue is empty, or on
+        ' cancellation or an exception.
         mCustomerParsedQueue = New Queue(Of List(Of Customer))
         Try
             mResponseQueue = New Queue(Of String)
@@ -340,10 +339,12 @@ ProceedWithNoFieldDowloaded:
             threadQB.Start()
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error RefreshByListIDMultiThreat Customer Table. NO database connection.", gMyName, False)
+                threadQB.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
             Do
+                Dim readerDone As Boolean = Not threadQB.IsAlive
                 If gCancel Then
                     ' Cancellation aborts the reader thread before returning, so it stops adding
                     ' batches to the queue.
@@ -360,10 +361,13 @@ ProceedWithNoFieldDowloaded:
                     End If
                     ' Each dequeued batch replaces customerList and is then dropped, so no batch
                     ' is sent twice and no two batches mix.
-                    customerList = mCustomerParsedQueue.Dequeue()
+                    SyncLock mCustomerParsedQueue
+                        customerList = mCustomerParsedQueue.Dequeue()
+                    End SyncLock
                     SendResponseToDatabase(customerList)
                     customerList = New List(Of Customer)
-                    If Not (totalRecord > 0) Then Exit Do
+                ElseIf readerDone Then
+                    Exit Do
                 End If
             Loop
             Return True
