@@ -585,7 +585,10 @@ Public Class DataExtDefs
                 commandMySQL.Dispose()
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
-
+                'Save error
+                glog.LogEntry(gError, "Error Populating MySQL db. DataExtID:" & _datatable.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
+                NewError(TableNameQB, "Populating MySQL db", ex.Message, "")
+                Continue For
             End Try
         Next
     End Sub
