@@ -387,14 +387,14 @@ Public Class Employee
                     ADC.BuildXml_AddRq()
                 Next
 
-                ' In VB, And binds tighter than Or. This reads as (primary name and relation) or
+                ' In VB, And binds tighter than Or. This reads as (primary name and value) or
                 ' (secondary name and value), so the aggregate opens when either contact
                 ' qualifies. Example: only a secondary name and value set gives EmergencyContacts
                 ' with just SecondaryContact inside.
-                If EmergContactPrimaryName <> "" And EmergContactPrimaryRelation <> "" Or
+                If EmergContactPrimaryName <> "" And EmergContactPrimaryValue <> "" Or
                     EmergContactSecondaryName <> "" And EmergContactSecondaryValue <> "" Then
                     .OpenAggregateOnly("EmergencyContacts", "", "", "") 'don't forget to put .EndAggregate("")
-                    If EmergContactPrimaryName <> "" And EmergContactPrimaryRelation <> "" Then
+                    If EmergContactPrimaryName <> "" And EmergContactPrimaryValue <> "" Then
                         .OpenAggregateOnly("PrimaryContact", "", "", "")
                         .CreateElement("ContactName", EmergContactPrimaryName)
                         .CreateElement("ContactValue", EmergContactPrimaryValue)
@@ -708,10 +708,10 @@ Public Class Employee
                     ADC.BuildXml_ModRq()
                 Next
 
-                If EmergContactPrimaryName <> "" And EmergContactPrimaryRelation <> "" Or
+                If EmergContactPrimaryName <> "" And EmergContactPrimaryValue <> "" Or
                     EmergContactSecondaryName <> "" And EmergContactSecondaryValue <> "" Then
                     .OpenAggregateOnly("EmergencyContacts", "", "", "") 'don't forget to put .EndAggregate("")
-                    If EmergContactPrimaryName <> "" And EmergContactPrimaryRelation <> "" Then
+                    If EmergContactPrimaryName <> "" And EmergContactPrimaryValue <> "" Then
                         .OpenAggregateOnly("PrimaryContact", "", "", "")
                         .CreateElement("ContactName", EmergContactPrimaryName)
                         .CreateElement("ContactValue", EmergContactPrimaryValue)
