@@ -179,6 +179,7 @@ Partial Public Class Employees
 
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Employee table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
@@ -313,9 +314,12 @@ Partial Public Class Employees
             If _strErrTemp = "" Then 'proceed
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result ends the add before any request is sent, with nothing logged
-                ' or counted.
-                If _tempEmployee.BuildXml_AddRq() <> "" Then
+                ' A non-empty result (BuildXml_AddRq has logged and recorded the error) ends the add
+                ' before any request is sent; the row is marked like a failed add, but not counted.
+                _strErrTemp = _tempEmployee.BuildXml_AddRq()
+                If _strErrTemp <> "" Then
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempEmployee.ListID)
                     Exit Sub
                 Else
                     'Table Footer
