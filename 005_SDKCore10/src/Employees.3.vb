@@ -59,9 +59,13 @@ Partial Public Class Employees
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
                     'Build mod request
-                    If _tempEmployee.BuildXml_ModRq <> "" Then
-                        ' A non-empty build result ends the method with no request sent, nothing
-                        ' logged and the row not marked.
+                    _rms = _tempEmployee.BuildXml_ModRq
+                    If _rms <> "" Then
+                        ' A non-empty build result (BuildXml_ModRq has logged and recorded the
+                        ' error) ends the method with no request sent, and the row is marked like a
+                        ' failed modify.
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempEmployee.ListID)
                         Return
                     End If
 
