@@ -56,6 +56,7 @@ Partial Public Class Employees
 					' in the wrong columns.
 					commandAccess.Parameters.AddWithValue("@ListID", qbrecord.ListID)
 					totalRecord = commandAccess.ExecuteScalar()
+					commandAccess.Dispose()
 				End If
 
 				' Any count above 0 takes the update path, including 2 or more. The WHERE clause
@@ -67,12 +68,15 @@ Partial Public Class Employees
 						.Parameters.Clear()
 
 						' TimeCreated is the only SET item written without a leading comma, and
-						' every later item prepends one, so it has to stay first in the list.
+						' every later item prepends one, so it has to stay first in the list. An
+						' empty TimeCreated is set to itself, so the list still starts correctly.
 						If qbrecord.TimeCreated <> "" Then
 							' Convert.ToDateTime parses using the current thread culture. Text it
 							' cannot read throws FormatException into the Catch below.
 							.Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(qbrecord.TimeCreated))
 							insertSQL = insertSQL & "TimeCreated=@TimeCreated"
+						Else
+							insertSQL = insertSQL & "TimeCreated=TimeCreated"
 						End If
 
 						If qbrecord.TimeModified <> "" Then
@@ -1364,8 +1368,11 @@ Partial Public Class Employees
 						'------------------------------------------
 					End With
 
-					commandAccess.ExecuteNonQuery()
-					commandAccess.Dispose()
+					Try
+						commandAccess.ExecuteNonQuery()
+					Finally
+						commandAccess.Dispose()
+					End Try
 
 					GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
 
@@ -1476,8 +1483,6 @@ Partial Public Class Employees
 						' in. After a failure the event is skipped.
 						RaiseEvent ChildTableEvent("")
 
-						'Reset variables
-						totalAdditionalContactCount = 0
 					Catch ex As Exception
 						' The logged statement is the last one built, which may belong to the
 						' child row that failed rather than to the parent record.
@@ -1486,6 +1491,9 @@ Partial Public Class Employees
 					End Try
 				End If
 			Next
+
+			'Reset variables
+			totalAdditionalContactCount = 0
 
 			'Do Additional Notes-------------------------------------------------------------------
 			For Each qbrecord In _employeeList
@@ -1567,14 +1575,15 @@ Partial Public Class Employees
 
 						RaiseEvent ChildTableEvent("")
 
-						'Reset variables
-						totalAdditionalNotesCount = 0
 					Catch ex As Exception
 						glog.LogEntry(gError, "Error Populating Access db. ListID:" & qbrecord.ListID & ". " & insertSQL & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating Access", ex.Message, "")
 					End Try
 				End If
 			Next
+
+			'Reset variables
+			totalAdditionalNotesCount = 0
 
 			'Do Earnings-------------------------------------------------------------------
 			For Each qbrecord In _employeeList
@@ -1661,14 +1670,15 @@ Partial Public Class Employees
 
 						RaiseEvent ChildTableEvent("")
 
-						'Reset variables
-						totalEarningsCount = 0
 					Catch ex As Exception
 						glog.LogEntry(gError, "Error Populating Access db. ListID:" & qbrecord.ListID & ". " & insertSQL & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating Access", ex.Message, "")
 					End Try
 				End If
 			Next
+
+			'Reset variables
+			totalEarningsCount = 0
 		End If
 	End Sub
 End Class
