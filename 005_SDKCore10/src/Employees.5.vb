@@ -92,7 +92,7 @@ Partial Public Class Employees
                             ' FormatException on text it cannot read. The Catch then skips this
                             ' employee, and no part of its row is changed.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(employee.TimeCreated))
-                            vsql = vsql & "TimeCreated=@TimeCreated"
+                            vsql = vsql & ",TimeCreated=@TimeCreated"
                         End If
                         If employee.TimeModified <> "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(employee.TimeModified))
@@ -639,6 +639,8 @@ Partial Public Class Employees
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
                         vsql = vsql & ",CustomField15=@CustomField15"
+
+                        vsql = vsql.Replace("UPDATE employee Set ,", "UPDATE employee Set ")
 
                         ' The WHERE clause must be appended after the whole SET list, so this
                         ' block stays last.
@@ -1311,7 +1313,6 @@ Partial Public Class Employees
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totaladditionalContactRetRecords = 0
 
                     Catch ex As Exception
                         ' vsql holds the child INSERT that failed. If DeleteChildRecordFromDB
@@ -1322,6 +1323,7 @@ Partial Public Class Employees
                     End Try
                 End If
             Next
+            totaladditionalContactRetRecords = 0
             ' loop thru employeeList
             For Each employee As Employee In _employeeList
                 ' Notes follow the same rule as contacts. An empty list skips the
@@ -1397,7 +1399,6 @@ Partial Public Class Employees
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totaladditionalNotesRetRecords = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & employee.ListID & ". " & vsql & " " & ex.Message, gMyName, False)
@@ -1405,6 +1406,7 @@ Partial Public Class Employees
                     End Try
                 End If
             Next
+            totaladditionalNotesRetRecords = 0
             ' loop thru employeeList
             For Each employee As Employee In _employeeList
                 ' Earnings follow the same rule. An empty list skips the DeleteChildRecordFromDB
@@ -1487,7 +1489,6 @@ Partial Public Class Employees
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalEarningsRecords = 0
 
                     Catch ex As Exception
                         ' As in the other passes, the log gets the ListID and the last statement
@@ -1497,6 +1498,7 @@ Partial Public Class Employees
                     End Try
                 End If
             Next
+            totalEarningsRecords = 0
         End If
     End Sub
 #End Region
