@@ -62,6 +62,7 @@ Partial Public Class Employees
                     ' This is the first column of the first row, the COUNT for this ListID. The
                     ' lookup command is separate from the one that writes the row.
                     count = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' count is an Object, so this comparison is resolved at run time against whatever
@@ -88,11 +89,14 @@ Partial Public Class Employees
                             .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(emp.TimeCreated)))
                             ' This is the only SET clause written without a leading comma, and
                             ' every clause after it begins with one. TimeCreated therefore has to
-                            ' be present and stay first for the list to start correctly. Example:
+                            ' stay first for the list to start correctly (when empty it is set to
+                            ' itself, below). Example:
                             ' with TimeCreated and Name set, the text becomes "UPDATE employee Set
                             ' TimeCreated=:TimeCreated,Name=:Name,LSData=:LSData WHERE
                             ' ListID=:ListID".
                             RowID = RowID & "TimeCreated=:TimeCreated"
+                        Else
+                            RowID = RowID & "TimeCreated=TimeCreated"
                         End If
 
                         If emp.TimeModified <> "" Then
@@ -1277,6 +1281,7 @@ Partial Public Class Employees
                 AdditionalNotesCount = AdditionalNotesCount + emp.AdditionalNotesRetList.Count
                 earningsCount = earningsCount + emp.earningsList.Count
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' Each employee has its own Try, so a failed lookup, conversion or statement is
                 ' logged and the loop continues with the next employee. The logged text contains
                 ' placeholders such as :SSN, not the bound values.
@@ -1318,7 +1323,7 @@ Partial Public Class Employees
                         For Each contact In emp.additionalContactList
                             childCount = childCount + 1
                             ' The second argument is the running contact total gathered in the
-                            ' first loop, which the later reset lowers.
+                            ' first loop.
                             RaiseEvent ChildRecordEvent(childCount, additionalContactCount)
                             sqlFields = ""
                             sqlValues = ""
@@ -1376,8 +1381,8 @@ Partial Public Class Employees
                         ' If one insert throws, the Catch logs it, the remaining contacts of this
                         ' employee are not written, and this event is skipped.
                         RaiseEvent ChildTableEvent("")
-                        additionalContactCount = 0
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' RowID holds the last statement text built. That is the failing insert
                         ' when an insert throws. If the failure comes before the first insert,
                         ' RowID still holds text left over from an earlier statement.
@@ -1462,8 +1467,8 @@ Partial Public Class Employees
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        AdditionalNotesCount = 0
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & emp.ListID & ". " & RowID & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -1553,8 +1558,8 @@ Partial Public Class Employees
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        earningsCount = 0
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & emp.ListID & ". " & RowID & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
