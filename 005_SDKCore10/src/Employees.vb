@@ -93,6 +93,7 @@ Partial Public Class Employees
         Catch ex As Exception
             glog.LogEntry(gError, "Error GetEmployeeNamesFromQb Employee  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "GetEmployeeNamesFromQb", ex.Message, "")
+            Return employeeList
         End Try
     End Function
     ''' <summary>
