@@ -91,6 +91,7 @@ Partial Public Class Employees
                             ' the error and no statement is run for this employee.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_emp.TimeCreated))
                             sqlExec &= "TimeCreated=@TimeCreated"
+                        Else : sqlExec &= "TimeCreated=TimeCreated"
                         End If
                         ' A field written only when non-empty, like this one, keeps its stored
                         ' value when the source leaves it blank. A field given Convert.DBNull in
@@ -1252,7 +1253,6 @@ Partial Public Class Employees
                         ' An empty name tells listeners that this employee's contacts are
                         ' finished. It is not raised when the Catch is taken.
                         RaiseEvent ChildTableEvent("")
-                        additionalContactCount = 0
                     Catch ex As Exception
                         ' sqlExec holds the last statement built. If the delete step fails before
                         ' any insert for this employee, that statement belongs to an earlier
@@ -1344,7 +1344,6 @@ Partial Public Class Employees
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        additionalNoteRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _emp.ListID & ". " & sqlExec & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "")
@@ -1441,7 +1440,6 @@ Partial Public Class Employees
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        earningCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _emp.ListID & ". " & sqlExec & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "")
