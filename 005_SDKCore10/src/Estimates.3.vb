@@ -38,9 +38,13 @@ Partial Public Class Estimates
 
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result leaves before anything is sent, so no counter, log entry,
-                ' error record or operation field is updated for this estimate.
-                If _tempEstimate.BuildXml_AddRq() <> "" Then
+                ' A non-empty result is error text, which BuildXml_AddRq has logged and recorded;
+                ' the row is marked like a failed add, and the sub leaves before anything is sent
+                ' for this estimate.
+                Dim buildResult As String = _tempEstimate.BuildXml_AddRq()
+                If buildResult <> "" Then
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempEstimate.TxnID)
                     Exit Sub
                 End If
 
