@@ -72,9 +72,13 @@ Partial Public Class Estimates
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    ' A non-empty result from BuildXml_ModRq leaves the method before anything is
-                    ' logged or counted.
-                    If _tempEstimate.BuildXml_ModRq() <> "" Then
+                    ' A non-empty result from BuildXml_ModRq (which has logged and recorded the
+                    ' error) marks the row like a failed modify, and leaves the method before
+                    ' anything is counted.
+                    Dim buildMessage As String = _tempEstimate.BuildXml_ModRq()
+                    If buildMessage <> "" Then
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempEstimate.TxnID)
                         Exit Sub
                     Else
                         BuildXmlTableFooterModRq(TableNameQB)
@@ -122,6 +126,7 @@ Partial Public Class Estimates
                     customFieldListCopy = CustomFieldsListCopier(estimateListEXL.First.customField1, estimateListEXL.First.customField2, estimateListEXL.First.customField3, estimateListEXL.First.customField4, estimateListEXL.First.customField5, estimateListEXL.First.customField6, estimateListEXL.First.customField7, estimateListEXL.First.customField8, estimateListEXL.First.customField9, estimateListEXL.First.customField10, estimateListEXL.First.customField11, estimateListEXL.First.customField12, estimateListEXL.First.customField13, estimateListEXL.First.customField14, estimateListEXL.First.customField15)
 
                     For Each newCF As String In gCustomFieldList
+                        Dim counterBefore As Integer = counter
                         Try
                             ' Compares by position with a counter that becomes 1-based before use.
                             ' For example, if only the third value changed, one DataExt request
@@ -166,7 +171,7 @@ Partial Public Class Estimates
                             glog.LogEntry(gError, "Error modifying record. Table: Estimate. " + gStatusMessage + ". Custom Field: " + newCF, gMyName, False)
                             ' Keeps the position aligned with gCustomFieldList when a comparison
                             ' or send throws, for example when the old list is shorter.
-                            counter += 1
+                            counter = counterBefore + 1
                         End Try
                     Next
 
@@ -212,6 +217,7 @@ Partial Public Class Estimates
                                 Dim counterLine As Integer = 0
 
                                 For Each nLCF As String In gCustomFieldList
+                                    Dim counterLineBefore As Integer = counterLine
                                     Try
                                         ' A new line has nothing to delete, so "Null" values are
                                         ' skipped. Other values are sent as a modify without
@@ -289,7 +295,7 @@ Partial Public Class Estimates
                                         glog.LogEntry(gError, "Error modifying record. Table: Estimate. " + gStatusMessage + ". TxnLineID: " + tempLine.TxnLineID + ". Custom Field: " + nLCF, gMyName, False)
                                         ' Advances the position so later fields still line up
                                         ' after an exception.
-                                        counterLine += 1
+                                        counterLine = counterLineBefore + 1
                                     End Try
                                 Next
 
@@ -339,7 +345,7 @@ Partial Public Class Estimates
             Else
                 ' The pre-send check failed, so nothing was sent. The check message is logged in
                 ' place of a response.
-                gRequestXmlList.Add(Tuple.Create(_tempEstimate.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempEstimate.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempEstimate.TxnID, checkString))
                 glog.LogEntry(gError, "Estimate table. TxnID: " + _tempEstimate.TxnID + ". Error . " + checkString, gMyName, False)
                 If gSetOperationFieldToResult = True Then
