@@ -1088,7 +1088,6 @@ Partial Public Class Estimates
                         ' An empty name tells listeners that this estimate's child table is
                         ' finished.
                         RaiseEvent ChildTableEvent("")
-                        subCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & est.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
@@ -1400,7 +1399,6 @@ Partial Public Class Estimates
 
                         Next
                         RaiseEvent ChildTableEvent("")
-                        subLineCount = 0
                     Catch ex As Exception
                         ' A failure here ends this estimate's line pass, and the loop moves on to
                         ' the next estimate's lines.
@@ -1642,7 +1640,6 @@ Partial Public Class Estimates
                             ' previous pass. A column added there must be added here too for group
                             ' lines to carry it.
                             For Each lineRet In groupRet.estimateLineRetList
-                                groupCount = groupCount + 1
                                 strSQL = ""
                                 strInsert = ""
                                 strValue = ""
@@ -1924,7 +1921,6 @@ Partial Public Class Estimates
                         ' Signals that this estimate's group table, including the lines inside
                         ' each group, is finished.
                         RaiseEvent ChildTableEvent("")
-                        subLineGroupCount = 0
                     Catch ex As Exception
                         ' A failure in a group row or in any of its lines ends this estimate's
                         ' group pass. Groups after the failing one are not written for this
