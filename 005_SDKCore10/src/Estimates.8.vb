@@ -1373,10 +1373,6 @@ Partial Public Class Estimates
                     RaiseEvent ChildTableEvent("")
 
 
-                    'Reset ChildCount
-                    linkedTxnCount = 0
-
-
                 Catch ex As Exception
                     ' A child-table failure is logged with the estimate's TxnID and the statement
                     ' text. Processing moves to the next estimate. Children already written for
@@ -1390,6 +1386,9 @@ Partial Public Class Estimates
                 End Try
             End If
         Next
+
+        'Reset ChildCount
+        linkedTxnCount = 0
 
 
         '-----------------------------------------------------------------------
@@ -1790,10 +1789,6 @@ Partial Public Class Estimates
                     RaiseEvent ChildTableEvent("")
 
 
-                    'Reset ChildCount
-                    estimateLineRetCount = 0
-
-
                 Catch ex As Exception
                     ' The Catch works as in the other passes: the partial statement is logged, and
                     ' later estimates' lines are still processed.
@@ -1806,6 +1801,9 @@ Partial Public Class Estimates
                 End Try
             End If
         Next
+
+        'Reset ChildCount
+        estimateLineRetCount = 0
 
 
         '-------------------------------------------------------------------------------------------
@@ -2111,11 +2109,6 @@ Partial Public Class Estimates
                         ' lines will differ.
                         For Each lineItemData2 As EstimateLineRet In lineItemData.estimateLineRetList
 
-                            ' lineCount also counts nested lines, but no ChildRecordEvent is
-                            ' raised for them. The next group's reported position therefore
-                            ' includes the nested lines before it. Example: group 1 holds 3 lines,
-                            ' so lineCount is 4 after it and group 2 reports 5.
-                            lineCount += 1
                             s = ""
                             sValues = ""
                             sSql = "INSERT INTO estimatelineret ( "
@@ -2478,9 +2471,6 @@ Partial Public Class Estimates
                     ' written.
                     RaiseEvent ChildTableEvent("")
 
-                    'Reset ChildCount
-                    estimateLineGroupRetCount = 0
-
                 Catch ex As Exception
                     ' This Catch also covers nested line inserts, so a logged INSERT INTO
                     ' estimatelineret here may come from a line inside a group.
@@ -2493,6 +2483,9 @@ Partial Public Class Estimates
                 End Try
             End If
         Next
+
+        'Reset ChildCount
+        estimateLineGroupRetCount = 0
 
 
     End Sub
