@@ -73,6 +73,7 @@ Module Host
             If gStatusCode = "0" Then
                 TracePopulateSave(TableNameQB, "")
                 WalkHostQueryRs()
+                Return True
             Else
                 ' This exact message is logged as a warning rather than an error, because some
                 ' versions return no Host object. Both branches return False.
