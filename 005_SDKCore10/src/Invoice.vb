@@ -1339,6 +1339,7 @@ Public Class Invoice
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: BuildXml_ModRq. Invoice: " & gIDKEYUpdating, gMyName)
             NewError("Invoice", "BuildXml_ModRq", ex.Message, gIDKEYUpdating)
+            Return ex.Message
         End Try
 
     End Function
