@@ -263,11 +263,11 @@ Public Class InvoiceLineRet
             gXmlBuilder.OpenAggregateOnly("InvoiceLineAdd", "", "", "")
 
             'Testsave
-            If LinkToTxn_TxnID = "" And LinkToTxn_TxnLineID = "" Then 'Testsave
+            If LinkToTxn_TxnID = "" Or LinkToTxn_TxnLineID = "" Then 'Testsave
                 'Mandatory if this is a service item
                 If (ItemRef_ListID <> "" Or ItemRef_FullName <> "") Then
-                    ' Reached only when both LinkToTxn fields are empty. If either is set, ItemRef
-                    ' is left out, while the LinkToTxn block further down needs both.
+                    ' Reached unless both LinkToTxn fields are set. Only then is ItemRef left
+                    ' out, since the LinkToTxn block further down is written.
                     gXmlBuilder.OpenAggregateOnly("ItemRef", "", "", "")
                     If ItemRef_ListID <> "" Then
                         gXmlBuilder.CreateElement("ListID", ItemRef_ListID)
