@@ -106,6 +106,10 @@ Partial Public Class Invoices
                     Return False
                 End If
 
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
+
                 ' The page count is added before its records are walked. The loop condition
                 ' compares this running sum with the total computed from the first page.
                 mRecordCount += Integer.Parse(gRetCount)
