@@ -25,6 +25,7 @@ Public Class Databases
         Try
             Dim objDatabaseMoved As New Database
             objDatabaseMoved = ItemExists(_DatabaseName)
+            If objDatabaseMoved Is Nothing Then Exit Sub
             databases.Remove(objDatabaseMoved)
             databases.Insert(_ToPosition, objDatabaseMoved)
         Catch ex As Exception
