@@ -26,6 +26,8 @@ Public Class IxlaTraListTests
         Assert.Same(list.tasks(1), list.ItemExists("B"))
         Assert.Null(list.ItemExists("Z"))
         list.MoveTaskPosition("A", 2)
+        ' A name not in the list leaves the list as it is.
+        list.MoveTaskPosition("Z", 0)
         Assert.Equal({"B", "C", "A"}, list.tasks.Select(Function(t) t.Name))
     End Sub
 
@@ -111,6 +113,7 @@ Public Class IxlaTraListTests
         Assert.Equal("B", list.ItemExists("B").Name)
         Assert.Null(list.ItemExists("Z"))
         list.MoveDatabasePosition("C", 0)
+        list.MoveDatabasePosition("Z", 0)
         Assert.Equal({"C", "A", "B"}, list.databases.Select(Function(d) d.Name))
         Dim changed As New Database With {.Name = "A", .DbName = "new"}
         list.UpdateDatabase(changed)

@@ -11,10 +11,12 @@ Public Class IxlaTraTaskAndDatabaseTests
 
     ' TimeSplitter is reached through CalculateNextTimeRun, which reads StartTime with it.
     <Fact>
-    Public Sub TimeSplitterReadsPmTimesAndFallsBackToNow()
+    Public Sub TimeSplitterReadsAmPmTimesAndFallsBackToNow()
         Dim tomorrow As Date = Date.Today.AddDays(1)
         Dim daily As New Task With {.RunTaskEvery = 3, .StartDate = tomorrow.ToString, .StartTime = "3:45 PM"}
         Assert.Equal(tomorrow.AddHours(15).AddMinutes(45), NextRun(daily))
+        daily.StartTime = "12:30 AM"
+        Assert.Equal(tomorrow.AddMinutes(30), NextRun(daily))
 
         Dim before As Date = Date.Now
         daily.StartTime = "15:45"
