@@ -163,6 +163,12 @@ Public Class SDKDB10QcDatabaseTests
         Assert.True(qc.DropMySQLDatabase(db, Server))
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM information_schema.schemata WHERE schema_name='" & db & "'")))
         Assert.False(qc.DropMySQLDatabase(db, Server))
+
+        ' A failed drop hands its connection back: with a pool of one, the next drop still connects.
+        Dim onePool As String = Server & ";Max Pool Size=1;Connection Timeout=3"
+        Assert.False(qc.DropMySQLDatabase(db, onePool))
+        Exec("CREATE DATABASE `" & db & "`")
+        Assert.True(qc.DropMySQLDatabase(db, onePool))
     End Sub
 
     <Fact>
