@@ -803,8 +803,6 @@ Partial Public Class ARRefundCreditCards
                         End Try
 
                     Next
-                    ' Cleared once this parent's children have been sent.
-                    total = 0
 
                     RaiseEvent ChildTableEvent("")
                 End If
@@ -813,6 +811,8 @@ Partial Public Class ARRefundCreditCards
 
 
         Next
+        ' Cleared once every parent's children have been sent.
+        total = 0
     End Sub
 
 
