@@ -598,9 +598,9 @@ Partial Public Class CreditCardCharges
                     ' An empty table name marks the end of this charge's expense lines for
                     ' listeners of ChildTableEvent.
                     RaiseEvent ChildTableEvent("")
-                    expenselinelinecounter = 0
                 End If
             Next
+            expenselinelinecounter = 0
 
             'itemLineRetList
             For Each rs As CreditCardCharge In _creditCardChargeList
@@ -885,9 +885,9 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next
                     RaiseEvent ChildTableEvent("")
-                    itemlinelinecounter = 0
                 End If
             Next
+            itemlinelinecounter = 0
 
             'itemGroupLineRetList
             For Each rs As CreditCardCharge In _creditCardChargeList
@@ -1351,9 +1351,9 @@ Partial Public Class CreditCardCharges
                     Next
                     ' An empty table name marks the end of this charge's group lines.
                     RaiseEvent ChildTableEvent("")
-                    itemgrouplinelinecounter = 0
                 End If
             Next
+            itemgrouplinelinecounter = 0
         End If
 
     End Sub
