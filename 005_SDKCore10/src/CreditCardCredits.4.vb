@@ -194,6 +194,7 @@ Partial Public Class CreditCardCredits
                             .Parameters.AddWithValue("@UserData", elem.UserData)
                             Insertstr &= ",UserData=@UserData"
                         End If
+                        Insertstr = Insertstr.Replace("Set ,", "Set ")
                         ' TxnID must be the last parameter added, because WHERE is the last
                         ' placeholder in the text.
                         If elem.TxnID <> "" Then
@@ -604,10 +605,6 @@ Partial Public Class CreditCardCredits
 
                         RaiseEvent ChildTableEvent("")
 
-                        ' Set to 0 once the first credit with expense lines has finished. Every
-                        ' later credit therefore reports its lines against 0.
-                        expenseLineRetCounter = 0
-
                     Catch ex As Exception
                         ' A failure stops the remaining lines of this credit only. Rows already
                         ' deleted and inserted for it are not rolled back.
@@ -901,10 +898,6 @@ Partial Public Class CreditCardCredits
                         Next
 
                         RaiseEvent ChildTableEvent("")
-
-                        ' Reset to 0 after the first credit with item lines, the same as the
-                        ' expense total.
-                        itemLineRetCounter = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & elem.TxnID & ". " & Insertstr & " " & ex.Message, gMyName, False)
@@ -1368,10 +1361,6 @@ Partial Public Class CreditCardCredits
                         ' Marks that this credit's groups are done. It is only reached when every
                         ' group and every line inside them was written.
                         RaiseEvent ChildTableEvent("")
-
-                        ' Reset to 0 after the first credit with groups, the same as the other two
-                        ' totals.
-                        itemGroupLineRetCounter = 0
 
                     Catch ex As Exception
                         ' Insertstr holds the last statement built, which can be a group insert or
