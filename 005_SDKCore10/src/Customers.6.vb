@@ -444,11 +444,11 @@ Partial Public Class Customers
                         sql += ",SalesRepRef_FullName=@SalesRepRef_FullName"
 
 
-                        ' Convert.ToDecimal follows the current culture's number format. Under a
-                        ' culture with "." as decimal separator, "1234.50" becomes 1234.5. An
-                        ' empty balance is written as NULL, replacing any stored balance.
+                        ' Convert.ToDecimal uses the invariant culture, so "1234.50" becomes
+                        ' 1234.5 whatever the current culture is. An empty balance is written as
+                        ' NULL, replacing any stored balance.
                         If oCustomer.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(oCustomer.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(oCustomer.Balance, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@Balance", Convert.DBNull)
                         End If
@@ -464,7 +464,7 @@ Partial Public Class Customers
                         sql += ",OpenBalanceDate=@OpenBalanceDate"
 
                         If oCustomer.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(oCustomer.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(oCustomer.TotalBalance, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@TotalBalance", Convert.DBNull)
                         End If
@@ -520,7 +520,7 @@ Partial Public Class Customers
                         sql += ",AccountNumber=@AccountNumber"
 
                         If oCustomer.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(oCustomer.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(oCustomer.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                         Else
                             .Parameters.AddWithValue("@CreditLimit", Convert.DBNull)
                         End If
@@ -1184,7 +1184,7 @@ Partial Public Class Customers
 
 
                         If oCustomer.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(oCustomer.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(oCustomer.Balance, System.Globalization.CultureInfo.InvariantCulture))
                             strSQLFields = strSQLFields & ",Balance"
                             strSQLValues = strSQLValues & ",@Balance"
                         End If
@@ -1196,7 +1196,7 @@ Partial Public Class Customers
                         End If
 
                         If oCustomer.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(oCustomer.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(oCustomer.TotalBalance, System.Globalization.CultureInfo.InvariantCulture))
                             strSQLFields = strSQLFields & ",TotalBalance"
                             strSQLValues = strSQLValues & ",@TotalBalance"
                         End If
@@ -1244,7 +1244,7 @@ Partial Public Class Customers
                         End If
 
                         If oCustomer.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(oCustomer.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(oCustomer.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                             strSQLFields = strSQLFields & ",CreditLimit"
                             strSQLValues = strSQLValues & ",@CreditLimit"
                         End If
@@ -1592,8 +1592,8 @@ Partial Public Class Customers
         ' contacts, notes.
         If gSupportSubTablesPopulate = True Then
             For Each oc In _customerList
-                ' A customer with an empty ship-to list is skipped entirely, including the delete.
-                ' Any rows already stored for it in shiptoaddressret therefore stay as they are.
+                ' A customer with an empty ship-to list only has its stored shiptoaddressret rows
+                ' deleted.
                 If oc.shipToAddressRetList.Count > 0 Then ' We have a list of SubTable Recods in this ShipToAddress, now Add them to SubTable table in the database
                     Try
                         ' Cancellation is checked before this customer's rows are deleted. A
@@ -1614,10 +1614,8 @@ Partial Public Class Customers
                         Dim shipToAddressRecordCnt As Int64 = 0
                         For Each obj In oc.shipToAddressRetList
                             shipToAddressRecordCnt += 1
-                            ' shipToAddressCnt is the sum over all successfully written customers
-                            ' only until the first customer's set completes without error. After
-                            ' that it is set to 0, so later customers in this pass report their
-                            ' running count against a total of 0.
+                            ' shipToAddressCnt is the sum over all successfully written
+                            ' customers.
                             RaiseEvent ChildRecordEvent(shipToAddressRecordCnt, shipToAddressCnt)
                             strSQLFields = ""
                             strSQLValues = ""
@@ -1729,21 +1727,20 @@ Partial Public Class Customers
                         ' Raised only when every row for this customer was written. A failure
                         ' jumps to the Catch and skips it.
                         RaiseEvent ChildTableEvent("")
-                        ' Reached only after a full, successful set. If the first customer's set
-                        ' fails, the total is kept for the next customer.
-                        shipToAddressCnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & oc.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("shiptoaddressret", oc.ListID)
                 End If
             Next
 
             ' Second pass: the additional contacts held directly on each customer. The contacts
             ' pass that follows writes to the same additionalcontactret table for each contact.
             For Each oc In _customerList
-                ' A customer whose additionalContactList is empty is skipped, so its stored rows
-                ' in additionalcontactret are left in place.
+                ' A customer whose additionalContactList is empty only has its stored rows in
+                ' additionalcontactret deleted.
                 If oc.additionalContactList.Count > 0 Then ' We have a list of SubTable Recods in this AdditionalContactRef, now Add them to SubTable table in the database
                     Try
                         If gCancel = True Then
@@ -1758,9 +1755,7 @@ Partial Public Class Customers
                         Dim additionalContactRecordCnt As Int64 = 0
                         For Each obj In oc.additionalContactList
                             additionalContactRecordCnt += 1
-                            ' additionalContactCnt follows the same rule as the ship-to total: it
-                            ' is the full sum only until the first customer's set completes, then
-                            ' 0.
+                            ' additionalContactCnt follows the same rule as the ship-to total.
                             RaiseEvent ChildRecordEvent(additionalContactRecordCnt, additionalContactCnt)
                             strSQLFields = ""
                             strSQLValues = ""
@@ -1803,19 +1798,18 @@ Partial Public Class Customers
                             commandSQL.ExecuteNonQuery()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        ' Reset only after a complete, successful set for this customer.
-                        additionalContactCnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & oc.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", oc.ListID)
                 End If
             Next
 
             ' Third pass: contacts, each followed by that contact's own additional contacts.
             For Each oc In _customerList
-                ' A customer with no contacts is skipped, including the delete. Its stored
-                ' contactsret rows remain.
+                ' A customer with no contacts only has its stored contactsret rows deleted.
                 If oc.contactsRetList.Count > 0 Then ' We have a list of SubTable Recods in this ContactsRet, now Add them to SubTable table in the database
                     Try
                         If gCancel = True Then
@@ -1830,8 +1824,7 @@ Partial Public Class Customers
                         Dim contactsRetRecordCnt As Int64 = 0
                         For Each obj In oc.contactsRetList
                             contactsRetRecordCnt += 1
-                            ' contactsRetCnt follows the same rule as the other totals: it is the
-                            ' full sum until the first customer's set completes, then 0.
+                            ' contactsRetCnt follows the same rule as the other totals.
                             RaiseEvent ChildRecordEvent(contactsRetRecordCnt, contactsRetCnt)
                             strSQLFields = ""
                             strSQLValues = ""
@@ -1974,18 +1967,16 @@ Partial Public Class Customers
                             Next
                         Next
                         RaiseEvent ChildTableEvent("")
-                        ' Reset only after every contact and nested row for this customer was
-                        ' written.
-                        contactsRetCnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & oc.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", oc.ListID)
                 End If
             Next
 
-            ' Fourth pass: notes. A customer with no notes is skipped, including the delete, so
-            ' its stored notes remain.
+            ' Fourth pass: notes. A customer with no notes only has its stored notes deleted.
             For Each oc In _customerList
                 If oc.additionalNotesRetList.Count > 0 Then ' We have a list of SubTable Recods in this AdditionalNotesRet, now Add them to SubTable table in the database
                     Try
@@ -2001,8 +1992,7 @@ Partial Public Class Customers
                         Dim additionalNotesRetRecordCnt As Int64 = 0
                         For Each obj In oc.additionalNotesRetList
                             additionalNotesRetRecordCnt += 1
-                            ' additionalNotesRetCnt is the full sum only until the first
-                            ' customer's notes complete, and is 0 after that.
+                            ' additionalNotesRetCnt is the full sum over the list.
                             RaiseEvent ChildRecordEvent(additionalNotesRetRecordCnt, additionalNotesRetCnt)
                             strSQLFields = ""
                             strSQLValues = ""
@@ -2057,7 +2047,6 @@ Partial Public Class Customers
                             commandSQL.ExecuteNonQuery()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        additionalNotesRetCnt = 0
                     Catch ex As Exception
                         ' sql holds the last INSERT assembled for this customer. A failure in the
                         ' delete happens before any INSERT is assembled, so the logged text then
@@ -2065,6 +2054,8 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & oc.ListID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", oc.ListID)
                 End If
             Next
 
