@@ -1107,7 +1107,6 @@ Partial Public Class Estimates
                             commandAccess.Dispose()
                         Next ilinkedTxnList
                         RaiseEvent ChildTableEvent("")
-                        LinkgLinkedTxnCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & iEst.TxnID & ". " & strSQLUpdate & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
@@ -1405,7 +1404,6 @@ Partial Public Class Estimates
                             commandAccess.Dispose()
                         Next iestimateLineRetList
                         RaiseEvent ChildTableEvent("")
-                        EstimateLineRetgEstimateLineRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & iEst.TxnID & ". " & strSQLUpdate & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
@@ -1637,12 +1635,6 @@ Partial Public Class Estimates
                             ' standalone lines. Each is built with the same column list and
                             ' positional order as the standalone line insert.
                             For Each iestimateLineRetList In iestimateLineGroupRetList.estimateLineRetList
-                                ' iC is shared with the group loop. Each nested line advances it
-                                ' but raises no ChildRecordEvent, so the next group reports a
-                                ' number that includes the nested lines. For example, a first
-                                ' group with three nested lines leaves iC at 4, and the second
-                                ' group then reports 5.
-                                iC += 1
                                 strFields = ""
                                 strValues = ""
                                 ' Reuses strSQLUpdate for the nested line, so the log shows the
@@ -1905,7 +1897,6 @@ Partial Public Class Estimates
                         ' Raised after every group and nested line of this estimate has been
                         ' written, mirroring the end of the other two passes.
                         RaiseEvent ChildTableEvent("")
-                        EstimateLineGroupRetgEstimateLineGroupRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & iEst.TxnID & ". " & strSQLUpdate & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
