@@ -1319,12 +1319,6 @@ Partial Public Class Estimates
                         ' failure above skips this call.
                         RaiseEvent ChildTableEvent("")
 
-                        ' Set to 0 after the first estimate in this pass finishes its rows. Every
-                        ' later estimate in the same pass then reports its progress against a
-                        ' total of 0. If this estimate throws before reaching this line, the total
-                        ' is left unchanged for the next one.
-                        linkedTxnTotalCount = 0
-
                     Catch ex As Exception
                         ' Logs the failing estimate's TxnID together with the last statement
                         ' built, which may be a statement that had already run for an earlier
@@ -1698,10 +1692,6 @@ Partial Public Class Estimates
 
                         RaiseEvent ChildTableEvent("")
 
-                        ' Zeroed after the first estimate's lines. Later estimates in this pass
-                        ' report against 0.
-                        lineItemTotalCount = 0
-
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & item.TxnID & ". " & sSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
@@ -1744,8 +1734,6 @@ Partial Public Class Estimates
 
                         For Each lineItem In item.estimateLineGroupRetList
                             Index += 1
-                            ' The index also advances for nested lines below, so the values
-                            ' reported here can jump between groups.
                             RaiseEvent ChildRecordEvent(Index, lineItemGroupTotalCount)
 
                             sSQLFields = ""
@@ -1981,12 +1969,6 @@ Partial Public Class Estimates
 
                             'Add new child lines
                             For Each lineItemLine In lineItem.estimateLineRetList
-                                ' Index is shared with the group loop above but raises no event
-                                ' for these lines. The next group's ChildRecordEvent therefore
-                                ' jumps past them. Example: group 1 has 3 lines, so it reports 1,
-                                ' Index reaches 4, and group 2 reports 5.
-                                Index += 1
-
                                 sSQLFields = ""
                                 sSQLValues = ""
                                 ' The nested lines go into estimatelineret, the same table and the
@@ -2302,10 +2284,6 @@ Partial Public Class Estimates
 
                         ' Not raised when a group or one of its lines failed above.
                         RaiseEvent ChildTableEvent("")
-
-                        ' Zeroed after the first estimate with groups; later estimates report
-                        ' their group progress against 0.
-                        lineItemGroupTotalCount = 0
 
                     Catch ex As Exception
                         ' The logged statement is the last one built. That may be a nested line
