@@ -255,6 +255,8 @@ Partial Public Class Invoices
                     Return False
                 End If
                 ' An empty queue just polls again, and cancellation is checked on every pass.
+                ' Once the reader thread has ended and its last batch is taken, the loop ends.
+                If Not tThreadGetRecord.IsAlive AndAlso mInvoiceParsedQueue.Count = 0 Then Exit Do
                 If mInvoiceParsedQueue.Count = 0 Then
                     Continue Do
                 Else
@@ -343,8 +345,9 @@ Partial Public Class Invoices
                 WalkInvoiceQueryRs(tInvoiceList, mResponseQueue.Dequeue, False, False)
                 mInvoiceParsedQueue.Enqueue(tInvoiceList)
                 ' The loop ends once the returned counts add up to the total from the first
-                ' response.
+                ' response, or when a page comes back empty.
                 mRecordCount = mRecordCount + Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
             Loop
         Catch ex As Exception
             ' Aborting from the send loop on cancel lands here, and so does cancellation itself.
