@@ -589,9 +589,10 @@ Partial Public Class QBInterface
       _hour = _utime(0)
       _ahead = Split(_utime(1), " ")
       _minutes = _ahead(0)
-      ' "3:15 PM" gives hour 15 and minutes 15; "12:40 PM" stays 12 because of the < 12 test, and
-      ' AM hours pass through unchanged.
+      ' "3:15 PM" gives hour 15 and minutes 15; "12:40 PM" stays 12 because of the < 12 test,
+      ' "12:40 AM" gives 0, and other AM hours pass through unchanged.
       If _ahead(1) = "PM" And _hour < 12 Then _hour += 12
+      If _ahead(1) = "AM" And _hour = 12 Then _hour = 0
     Catch ex As Exception
       glog.LogEntry(gError, ex.Message & ". Method: TimeSplitter", gMyName, False)
       ' Input without a space and suffix, such as "15:30", or with non-numeric parts throws above
