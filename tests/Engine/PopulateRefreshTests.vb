@@ -3,7 +3,8 @@ Imports Xunit
 Imports Enumerations
 
 ' PopulateDatabase and RefreshDatabase runs (RunTask as the console starts it) on MariaDB through the QuickBooks
-' stand-in, over a paged list (Customer), ItemInventory and Deposit; databases start with t_e2e_pop_.
+' stand-in, over a paged list (Customer), ItemInventory, Deposit, a card refund and a check; databases start with
+' t_e2e_pop_.
 <Collection("AppDataFiles")>
 Public Class EnginePopulateRefreshTests
 
@@ -93,10 +94,17 @@ Public Class EnginePopulateRefreshTests
     <Fact>
     Public Sub RefreshBringsChangedAddedAndDeletedListsAndTransactions()
         Dim db As String = "t_e2e_pop_refresh"
-        Dim company As String = Populated(db, "Customer", "Item Inventory", "Deposit")
+        FreshDatabase(db)
+        Dim company As String = CompanyCopy(db)
+        EditCompany(company, Sub(doc) Record(doc, "Customer", "80000008-1760000000").Element("JobStatus").AddBeforeSelf(
+                                 <ShipToAddress><Name>Back door</Name><Addr1>3 Elm Lane</Addr1><City>Bath</City><DefaultShipTo>true</DefaultShipTo></ShipToAddress>))
+        NewRun(db, company, TaskOperation.Populate, 100, "Customer", "Item Inventory", "Deposit").Run()
+        Assert.Equal({"80000008-1760000000|Back door"}, Column(db, "SELECT PARENT_IDKEY, Name FROM shiptoaddressret"))
+        ' Birch Cafe changes and has no ship-to address any more.
         EditCompany(company, Sub(doc)
                                  Dim birch = Record(doc, "Customer", "80000008-1760000000")
                                  birch.Element("Phone").Value = "207-555-0199"
+                                 birch.Element("ShipToAddress").Remove()
                                  birch.Element("TimeModified").Value = Stamp()
                                  Delete(doc, "Customer", "80000007-1760000000")
                                  Dim latch = Copy(doc, "ItemInventory", "8000000D-1760000000", "80000020-1760000000")
@@ -110,6 +118,7 @@ Public Class EnginePopulateRefreshTests
         Dim run = NewRun(db, company, TaskOperation.Refresh, 100, "Customer", "Item Inventory", "Deposit").Run()
 
         Assert.Equal({"Abbot Hardware|207-555-0141", "Birch Cafe|207-555-0199"}, Column(db, "SELECT Name, Phone FROM customer ORDER BY Name"))
+        Assert.Empty(Column(db, "SELECT Name FROM shiptoaddressret"))
         Assert.Equal({"Hinge", "Latch"}, Column(db, "SELECT Name FROM iteminventory ORDER BY Name"))
         Assert.Equal({"30-1764600000"}, Column(db, "SELECT TxnID FROM deposit"))
         Assert.Equal({"30-1764600000|30-1764600000-1|195.00000"}, Column(db, "SELECT PARENT_IDKEY, TxnLineID, Amount FROM depositlineret"))
@@ -139,6 +148,56 @@ Public Class EnginePopulateRefreshTests
         Assert.Equal({"Hinge", "Latch"}, Column(db, "SELECT Name FROM iteminventory ORDER BY Name"))
         Assert.Equal({"4-1764600000|2", "40-1764600000|2"}, Column(db, "SELECT PARENT_IDKEY, COUNT(*) FROM depositlineret GROUP BY PARENT_IDKEY ORDER BY PARENT_IDKEY"))
         Assert.Equal({"deposit|Populate from QuickBooks|2|0|0", "iteminventory|Populate from QuickBooks|2|0|0"}, run.Raised("TableCompleted").OrderBy(Function(e) e))
+    End Sub
+
+    ' A refund's card details sit in CreditCardTxnInfo; a line of an item group names the group line.
+    <Fact>
+    Public Sub PopulateBringsTheCardDetailsOfRefundsAndTheGroupOfGroupedCheckLines()
+        Dim db As String = "t_e2e_pop_refundcheck"
+        FreshDatabase(db)
+        Dim company As String = CompanyCopy(db)
+        EditCompany(company, Sub(doc) Record(doc, "Deposit", "4-1764600000").AddAfterSelf(
+            <ARRefundCreditCardRet>
+                <TxnID>50-1764600000</TxnID>
+                <TimeCreated>2026-12-02T10:00:00-05:00</TimeCreated>
+                <TimeModified>2026-12-02T10:00:00-05:00</TimeModified>
+                <EditSequence>1764687600</EditSequence>
+                <CustomerRef><ListID>80000008-1760000000</ListID><FullName>Birch Cafe</FullName></CustomerRef>
+                <RefundFromAccountRef><ListID>80000001-1760000000</ListID><FullName>Checking</FullName></RefundFromAccountRef>
+                <TxnDate>2026-12-02</TxnDate>
+                <TotalAmount>25.00</TotalAmount>
+                <CreditCardTxnInfo>
+                    <CreditCardTxnInputInfo><CreditCardNumber>xxxxxxxxxxxx1111</CreditCardNumber><NameOnCard>Ann Lee</NameOnCard></CreditCardTxnInputInfo>
+                    <CreditCardTxnResultInfo><ResultCode>0</ResultCode><ResultMessage>APPROVED</ResultMessage></CreditCardTxnResultInfo>
+                </CreditCardTxnInfo>
+            </ARRefundCreditCardRet>,
+            <CheckRet>
+                <TxnID>51-1764600000</TxnID>
+                <TimeCreated>2026-12-03T10:00:00-05:00</TimeCreated>
+                <TimeModified>2026-12-03T10:00:00-05:00</TimeModified>
+                <EditSequence>1764774000</EditSequence>
+                <AccountRef><ListID>80000001-1760000000</ListID><FullName>Checking</FullName></AccountRef>
+                <PayeeEntityRef><ListID>8000000A-1760000000</ListID><FullName>Coastal Fasteners</FullName></PayeeEntityRef>
+                <TxnDate>2026-12-03</TxnDate>
+                <Amount>60.00</Amount>
+                <ItemGroupLineRet>
+                    <TxnLineID>52-1764600000</TxnLineID>
+                    <ItemGroupRef><FullName>Door kit</FullName></ItemGroupRef>
+                    <TotalAmount>60.00</TotalAmount>
+                    <ItemLineRet>
+                        <TxnLineID>53-1764600000</TxnLineID>
+                        <ItemRef><ListID>8000000D-1760000000</ListID><FullName>Hinge</FullName></ItemRef>
+                        <Quantity>10</Quantity>
+                        <Amount>60.00</Amount>
+                    </ItemLineRet>
+                </ItemGroupLineRet>
+            </CheckRet>))
+        NewRun(db, company, TaskOperation.Populate, 100, "AR Refund Credit Card", "Check").Run()
+
+        Assert.Equal({"50-1764600000|xxxxxxxxxxxx1111|Ann Lee|0|APPROVED"},
+                     Column(db, "SELECT TxnID, CCTII_CreditCardNumber, CCTII_NameOnCard, CCTRI_ResultCode, CCTRI_ResultMessage FROM arrefundcreditcard"))
+        Assert.Equal({"53-1764600000|51-1764600000|52-1764600000|Hinge"},
+                     Column(db, "SELECT TxnLineID, PARENT_IDKEY, GroupPARENT_IDKEY, ItemRef_FullName FROM itemlineret"))
     End Sub
 
     ' Append keeps rows QuickBooks does not hold and updates the rest; otherwise the table is written anew.

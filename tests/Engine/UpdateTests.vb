@@ -106,6 +106,10 @@ Public Class EngineUpdateTests
         Dim run = Prepared("t_e2e_upd_errors")
         ' A name QuickBooks already holds, and an item with no name (refused before sending).
         Exec(run.DbName, "INSERT INTO iteminventory (ListID, Name, Operation) VALUES ('NEW-2', 'Hinge', 'add'), ('NEW-3', NULL, 'add')")
+        ' Two new bills, one for a vendor QuickBooks lacks.
+        run.Task.Tables.Add("Bill")
+        Exec(run.DbName, "INSERT INTO bill (TxnID, VendorRef_FullName, TxnDate, Operation) VALUES ('BILL-1', 'Nobody', '2026-12-10', 'add'), ('BILL-2', 'Coastal Fasteners', '2026-12-10', 'add')")
+        Exec(run.DbName, "INSERT INTO expenselineret (PARENT_IDKEY, SeqNum, AccountRef_FullName, Amount) VALUES ('BILL-1', 1, 'Sales', 10), ('BILL-2', 1, 'Sales', 12)")
 
         run.Run()
 
@@ -118,6 +122,25 @@ Public Class EngineUpdateTests
                      errors.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
         Assert.Equal({"Hinge", "Bracket"}, XDocument.Load(run.CompanyPath).Descendants("ItemInventoryRet").Select(Function(r) CStr(r.Element("Name"))))
         Assert.Equal("Added", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = 'NEW-1'"))
+        ' Only the bill QuickBooks took is counted as added.
+        Assert.Equal("Error", Cell(run, "SELECT Operation FROM bill WHERE TxnID = 'BILL-1'"))
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM bill WHERE TxnID = 'BILL-2'"))
+        Assert.Contains("bill|Update to QuickBooks|1|0|0", run.Raised("TableCompleted"))
+    End Sub
+
+    <Fact>
+    Public Sub ANewCustomerReachesQuickBooksWithItsOpeningBalanceAndItsDate()
+        Dim db As String = "t_e2e_upd_openbalance"
+        FreshDatabase(db)
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.UpdateQuickBooks, 100, "Customer")
+        Exec(db, "INSERT INTO customer (ListID, Name, Balance, OpenBalanceDate, Operation) VALUES ('NEW-C1', 'Delta Diner', 50, '2026-01-15', 'add')")
+
+        run.Run()
+
+        Dim delta = QBRecord(run, "Customer", "Name", "Delta Diner")
+        Assert.Equal("50.00", CStr(delta.Element("OpenBalance")))
+        Assert.Equal("2026-01-15", CStr(delta.Element("OpenBalanceDate")))
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM customer WHERE ListID = 'NEW-C1'"))
     End Sub
 
     <Fact>
