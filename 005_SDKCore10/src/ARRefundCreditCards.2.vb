@@ -72,9 +72,12 @@ Partial Public Class ARRefundCreditCards
 
                 End If
                 ' The count grows by each block's return count before the block is walked. The
-                ' loop only ends once these increments add up to the total set after the first
-                ' block.
+                ' loop ends once these increments add up to the total set after the first
+                ' block, or when a block comes back empty.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, "")
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
