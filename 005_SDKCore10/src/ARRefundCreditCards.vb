@@ -279,6 +279,8 @@ Partial Public Class ARRefundCreditCards
             'Database, the procedure ends.
             Do
                 If gCancel Then GetRecordsFromQBThread.Abort() : RaiseEvent CancelEvent() : Return False
+                ' Once the reader thread has ended and its last batch is taken, the loop ends.
+                If Not GetRecordsFromQBThread.IsAlive AndAlso mARRefundCreditCardParsedQueue.Count = 0 Then Exit Do
                 ' An empty queue goes straight back to the loop condition. TotalRecord only falls
                 ' when a batch is dequeued, so the loop waits here until the reader supplies one.
                 If mARRefundCreditCardParsedQueue.Count = 0 Then
@@ -323,8 +325,8 @@ Partial Public Class ARRefundCreditCards
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then RaiseEvent CancelEvent() : Return
             ' The reader keeps fetching until the records read reach the first batch's count plus
-            ' the remaining count. For example, 1,000 returned with 1,500 remaining gives a target
-            ' of 2,500.
+            ' the remaining count, or a batch comes back empty. For example, 1,000 returned with
+            ' 1,500 remaining gives a target of 2,500.
             While mRecordCount < gtotalRecord
                 If gCancel Then Return
                 ' Fetching waits, polling every 100 ms, while more than 10 raw responses are
@@ -342,6 +344,7 @@ Partial Public Class ARRefundCreditCards
                 WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, mResponseQueue.Dequeue, False)
                 mARRefundCreditCardParsedQueue.Enqueue(aRRefundCreditCardList)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
 
             End While
 
