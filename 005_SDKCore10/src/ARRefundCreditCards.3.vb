@@ -83,9 +83,18 @@ Partial Public Class ARRefundCreditCards
             _myErrors = _tempARRefundCreditCard.CheckBeforeSend_AddRq()
             If _myErrors = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_AddRq ends the add here, before the footer is
-                ' built and before any request, log entry or error record.
-                If _tempARRefundCreditCard.BuildXml_AddRq <> "" Then Exit Sub
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) marks the row as a failed add and ends the add here, before the footer
+                ' is built and before any request is sent.
+                _myErrors = _tempARRefundCreditCard.BuildXml_AddRq
+                If _myErrors <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempARRefundCreditCard.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempARRefundCreditCard.TxnID, _myErrors))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempARRefundCreditCard.TxnID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 gResponse = gXmlBuilder.NewSendRequest
                 GetAttributesFromAddRs(TableNameQB)
@@ -97,11 +106,9 @@ Partial Public Class ARRefundCreditCards
                 End If
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempARRefundCreditCard.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempARRefundCreditCard.TxnID, gResponse))
-                ' Counted for every request sent, before the result is checked, so gRecordAdded
-                ' includes failed adds even though RecordEvent is raised only on success.
-                gRecordAdded = gRecordAdded + 1
                 ' Both conditions must hold, so an empty response counts as a failed add.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The database row and its child rows are removed first so they can be
