@@ -58,8 +58,8 @@ Partial Public Class ARRefundCreditCards
                     With commandAccess
                         .Parameters.Clear()
                         ' TimeCreated is the only SET clause written without a leading comma, and
-                        ' every later clause starts with one. The SET list depends on this clause
-                        ' being emitted first.
+                        ' every later clause starts with one. When it is empty, the leading comma
+                        ' of the first later clause is removed before the WHERE is appended.
                         If dr.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses using the current culture. Text it cannot
                             ' read throws, and this refund then goes to the Catch with nothing
@@ -340,6 +340,7 @@ Partial Public Class ARRefundCreditCards
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             sSQLString += ",UserData=@UserData"
                         End If
+                        sSQLString = sSQLString.Replace("UPDATE arrefundcreditcard Set ,", "UPDATE arrefundcreditcard Set ")
                         If dr.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dr.TxnID)
                             sSQLString += " WHERE TxnID=@TxnID"
