@@ -67,7 +67,8 @@ Partial Public Class ARRefundCreditCards
                         .Parameters.Clear()
 
                         ' TimeCreated opens the SET list without a leading comma, and every later
-                        ' entry supplies its own. It must stay the first column added here.
+                        ' entry supplies its own. It must stay the first column added here. When it
+                        ' is empty, the leading comma of the next entry is removed before the WHERE.
                         If dr.TimeCreated <> Nothing Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(dr.TimeCreated))
                             sqlInsert = sqlInsert & "TimeCreated=@TimeCreated"
@@ -392,6 +393,7 @@ Partial Public Class ARRefundCreditCards
                             .Parameters.AddWithValue("@UserData", (dr.UserData))
                             sqlInsert = sqlInsert & ",UserData=@UserData"
                         End If
+                        sqlInsert = sqlInsert.Replace("UPDATE arrefundcreditcard Set ,", "UPDATE arrefundcreditcard Set ")
 
                         'WHERE
                         If dr.TxnID <> Nothing Then
