@@ -60,7 +60,8 @@ Partial Public Class ARRefundCreditCards
                             ' and skipped.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(dr.TimeCreated))
                             ' This is the only SET clause without a leading comma; each clause
-                            ' appended after it brings its own.
+                            ' appended after it brings its own. When it is empty, the leading
+                            ' comma of the next clause is removed before the WHERE is appended.
                             queryInsertInto1 = queryInsertInto1 & "TimeCreated=@TimeCreated"
                         End If
                         If dr.TimeModified <> "" Then
@@ -341,6 +342,7 @@ Partial Public Class ARRefundCreditCards
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             queryInsertInto1 = queryInsertInto1 & ",UserData=@UserData"
                         End If
+                        queryInsertInto1 = queryInsertInto1.Replace("UPDATE arrefundcreditcard Set ,", "UPDATE arrefundcreditcard Set ")
                         ' The WHERE clause is the last text appended, so any new SET clause has to
                         ' be added above this block.
                         If dr.TxnID <> "" Then
