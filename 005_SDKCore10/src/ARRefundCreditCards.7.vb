@@ -53,10 +53,10 @@ Partial Public Class ARRefundCreditCards
                         .Parameters.Clear()
 
                         ' TimeCreated is the only SET clause written without a leading comma, and
-                        ' every later clause starts with one. A well-formed statement therefore
-                        ' needs TimeCreated to be present and to stay first. An empty field is
-                        ' left out of the SET list, so the stored column keeps its value rather
-                        ' than being cleared. LSData is the one exception.
+                        ' every later clause starts with one, so it has to stay first. When it is
+                        ' empty, the leading comma of the next clause is removed before the WHERE
+                        ' is appended. An empty field is left out of the SET list, so the stored
+                        ' column keeps its value rather than being cleared.
                         If dr.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. Text it cannot
                             ' read throws, the Catch below logs it, and the whole row is skipped
@@ -282,15 +282,11 @@ Partial Public Class ARRefundCreditCards
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExternalGUID", dr.ExternalGUID))
                             cmd = cmd & ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is written on every update with an empty string, which Oracle
-                        ' stores as NULL. The insert path never lists this column, so new rows
-                        ' take whatever the column defaults to.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        cmd = cmd & ",LSData=:LSData"
                         If dr.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", dr.UserData))
                             cmd = cmd & ",UserData=:UserData"
                         End If
+                        cmd = cmd.Replace("UPDATE arrefundcreditcard Set ,", "UPDATE arrefundcreditcard Set ")
 
                         ' The WHERE clause is appended only when TxnID is non-empty. The update
                         ' branch depends on TxnID being set, because without this clause the
