@@ -788,9 +788,16 @@ Public Class Accounts
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
                 'Do the Fields in the db have data? If so generate the xml
-                If _tempAccount.BuildXml_AddRq() <> "" Then
-                    ' A non-empty result from BuildXml_AddRq ends the add here. Nothing is sent,
-                    ' no error is logged, and the row's Operation field stays as it was.
+                errorMsg = _tempAccount.BuildXml_AddRq()
+                If errorMsg <> "" Then
+                    ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                    ' error) ends the add here. Nothing is sent, and the row is marked as a failed
+                    ' add.
+                    gRequestXmlList.Add(Tuple.Create(_tempAccount.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempAccount.ListID, errorMsg))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempAccount.ListID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
 
@@ -813,11 +820,9 @@ Public Class Accounts
                 gRequestXmlList.Add(Tuple.Create(_tempAccount.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempAccount.ListID, gResponse & gResponseQBError))
 
-                ' Counts every add request sent, accepted or not. RecordEvent below reports only
-                ' the accepted ones.
-                gRecordAdded = gRecordAdded + 1
                 'Only for the Records that are successfuly created by QuickBooks
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase = True Then
                         'First, Deleting the record to be added to avoid inexistent Primary Key error in the next statment 
@@ -908,7 +913,15 @@ Public Class Accounts
                 ' EditSequence taken from the previous reply.
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempAccount.BuildXml_ModRq() <> "" Then
+                    errorMsg = _tempAccount.BuildXml_ModRq()
+                    If errorMsg <> "" Then
+                        ' BuildXml_ModRq has logged and recorded the error; the row is marked as
+                        ' a failed modify and nothing is sent.
+                        gRequestXmlList.Add(Tuple.Create(_tempAccount.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempAccount.ListID, errorMsg))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempAccount.ListID)
+                        RaiseEvent StatusEvent("Error parsing record from database...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -941,10 +954,9 @@ Public Class Accounts
                 gRequestXmlList.Add(Tuple.Create(_tempAccount.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempAccount.ListID, gResponse & gResponseQBError))
 
-                'Count the modify requests sent to QuickBooks
-                gRecordUpdated = gRecordUpdated + 1
-
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    'Count the modify requests QuickBooks accepted
+                    gRecordUpdated = gRecordUpdated + 1
                     If gRefreshDatabase = True Then
                         'Running Modified Records From QuickBooks to Local Database
                         accountList = New List(Of Account)
@@ -1088,7 +1100,8 @@ Public Class Accounts
                             ' cannot parse throws, and only this row is skipped.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(acct.TimeCreated))
                             ' TimeCreated is the first assignment in the SET list and has no
-                            ' leading comma. Every later assignment starts with one.
+                            ' leading comma. Every later assignment starts with one; when
+                            ' TimeCreated is empty, that comma is removed before the WHERE.
                             UpdateSQL = UpdateSQL & "TimeCreated =@TimeCreated"
                         End If
                         If acct.TimeModified <> "" Then
@@ -1220,6 +1233,7 @@ Public Class Accounts
                             .Parameters.AddWithValue("@UserData", acct.UserData)
                             UpdateSQL = UpdateSQL & ",UserData=@UserData"
                         End If
+                        UpdateSQL = UpdateSQL.Replace("UPDATE account Set ,", "UPDATE account Set ")
                         If acct.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", acct.ListID)
                             UpdateSQL = UpdateSQL & " WHERE ListID=@ListID"
@@ -1563,6 +1577,7 @@ Public Class Accounts
                             .Parameters.AddWithValue("@UserData", acct.UserData)
                             UpdateSQL = UpdateSQL & ",UserData=@UserData"
                         End If
+                        UpdateSQL = UpdateSQL.Replace("UPDATE account Set ,", "UPDATE account Set ")
                         If acct.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", acct.ListID)
                             UpdateSQL = UpdateSQL & " WHERE ListID=@ListID"
@@ -1901,6 +1916,7 @@ Public Class Accounts
                             .Parameters.AddWithValue("@UserData", acct.UserData)
                             UpdateSQL = UpdateSQL & ",UserData=@UserData"
                         End If
+                        UpdateSQL = UpdateSQL.Replace("UPDATE account Set ,", "UPDATE account Set ")
                         If acct.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", acct.ListID)
                             UpdateSQL = UpdateSQL & " WHERE ListID=@ListID"
@@ -2109,7 +2125,7 @@ Public Class Accounts
 
                     ' OracleCommand binds by position unless BindByName is set, and it is not set
                     ' here. Parameters are therefore added in exactly the order their placeholders
-                    ' appear in UpdateSQL, including LSData and the closing ListID.
+                    ' appear in UpdateSQL, including the closing ListID.
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                     With commandOracle
                         .Parameters.Clear()
@@ -2215,14 +2231,11 @@ Public Class Accounts
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CurrencyRef_FullName", acct.CurrencyRef_FullName))
                             UpdateSQL = UpdateSQL & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
-                        ' Every Oracle update sets LSData to an empty string, whatever it held
-                        ' before. This happens only in the Oracle writer.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        UpdateSQL = UpdateSQL & ",LSData=:LSData"
                         If acct.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", acct.UserData))
                             UpdateSQL = UpdateSQL & ",UserData=:UserData"
                         End If
+                        UpdateSQL = UpdateSQL.Replace("UPDATE account Set ,", "UPDATE account Set ")
                         If acct.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", acct.ListID))
                             UpdateSQL = UpdateSQL & " WHERE ListID=:ListID"
