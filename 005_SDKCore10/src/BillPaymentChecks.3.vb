@@ -85,8 +85,15 @@ Partial Public Class BillPaymentChecks
             returnedValue = _tempBillPaymentCheck.CheckBeforeSend_AddRq
             If returnedValue = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result ends the add here, before any request is sent or recorded.
-                If _tempBillPaymentCheck.BuildXml_AddRq <> "" Then
+                ' A non-empty result (the builder has logged and recorded the error) ends the add
+                ' here, before any request is sent, and marks the row as a failed add.
+                returnedValue = _tempBillPaymentCheck.BuildXml_AddRq
+                If returnedValue <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, returnedValue))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempBillPaymentCheck.TxnID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
 
@@ -103,12 +110,10 @@ Partial Public Class BillPaymentChecks
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, gResponse))
 
-                ' The counter goes up before the outcome is checked, so failed responses are
-                ' counted too.
-                gRecordAdded += 1
                 ' Success needs a non-Error severity and a non-empty response. Both sides are
                 ' evaluated.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The local row and its child rows are removed first so that
@@ -191,8 +196,15 @@ Partial Public Class BillPaymentChecks
             If returnedValueMod = "" Then
 ModifyRecord:
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                ' A non-empty result ends the modify here, before any request is sent or recorded.
-                If _tempBillPaymentCheck.BuildXml_ModRq <> "" Then
+                ' A non-empty result (the builder has logged and recorded the error) ends the
+                ' modify here, before any request is sent, and marks the row as a failed modify.
+                returnedValue = _tempBillPaymentCheck.BuildXml_ModRq
+                If returnedValue <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, returnedValue))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempBillPaymentCheck.TxnID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterModRq(TableNameQB)
@@ -219,8 +231,8 @@ ModifyRecord:
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempBillPaymentCheck.TxnID, gResponse))
 
-                gRecordUpdated += 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' The result is marked Updated before the database refresh, so a failure while
                     ' refreshing still leaves Updated.
