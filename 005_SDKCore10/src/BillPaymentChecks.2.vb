@@ -76,8 +76,11 @@ Partial Public Class BillPaymentChecks
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If Not gCancel Then
                     ' gRetCount here is the count from this batch's query, so it is added before
-                    ' the batch is walked.
+                    ' the batch is walked. An empty batch ends the loop.
                     mRecordCount += Integer.Parse(gRetCount)
+                    If Integer.Parse(gRetCount) = 0 Then
+                        Exit Do
+                    End If
                     WalkBillPaymentCheckQueryRs(billPaymentCheckList, "", False, False)
                 Else
                     RaiseEvent CancelEvent()
