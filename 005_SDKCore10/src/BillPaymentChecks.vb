@@ -291,6 +291,8 @@ Partial Public Class BillPaymentChecks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
+                ' Once the reader thread has ended and its last page is taken, the loop ends.
+                If Not queryExecuter.IsAlive AndAlso mBillPaymentCheckParsedQueue.Count = 0 Then Exit Do
                 ' An empty queue goes straight to the loop condition, which stays true because the
                 ' counter is unchanged, so the queue is polled again.
                 If mBillPaymentCheckParsedQueue.Count = 0 Then Continue Do
@@ -343,7 +345,7 @@ Partial Public Class BillPaymentChecks
             End If
 
             ' Pages are fetched until the returned counts add up to the total set from the first
-            ' response.
+            ' response, or a page comes back empty.
             While mRecordCount < gtotalRecord
                 If gCancel Then
                     Return
@@ -362,6 +364,7 @@ Partial Public Class BillPaymentChecks
                 WalkBillPaymentCheckQueryRs(billPaymentCheckListThreat, mResponseQueue.Dequeue(), False, False)
                 mBillPaymentCheckParsedQueue.Enqueue(billPaymentCheckListThreat)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' Aborts from the cancel path, and any failure after cancelling, end the reader
