@@ -179,10 +179,6 @@ Partial Public Class BillPaymentChecks
               .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExternalGUID", rec.ExternalGUID))
               commandText += ",ExternalGUID=:ExternalGUID"
             End If
-            ' LSData is always included and set to an empty string, so every update clears it.
-            ' Inserts never write this column.
-            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-            commandText += ",LSData=:LSData"
             If rec.UserData <> "" Then
               .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", rec.UserData))
               commandText += ",UserData=:UserData"
@@ -191,8 +187,7 @@ Partial Public Class BillPaymentChecks
             If rec.TxnID <> "" Then
               .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", rec.TxnID))
               ' Example: with only TimeCreated, Amount and TxnID set, the text becomes "UPDATE
-              ' billpaymentcheck Set TimeCreated=:TimeCreated,Amount=:Amount,LSData=:LSData WHERE
-              ' TxnID=:TxnID".
+              ' billpaymentcheck Set TimeCreated=:TimeCreated,Amount=:Amount WHERE TxnID=:TxnID".
               commandText += " WHERE TxnID=:TxnID"
             End If
             .Connection = oConnOracle
