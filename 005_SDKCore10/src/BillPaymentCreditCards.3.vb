@@ -93,10 +93,18 @@ Partial Public Class BillPaymentCreditCards
 
             If response1 = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_AddRq ends the add here. This happens before
-                ' the footer is written or any request is sent, with no log entry, counter change
-                ' or error record.
-                If _tempBillPaymentCreditCard.BuildXml_AddRq <> "" Then Exit Sub
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the add here and marks the row as a failed add. This happens before
+                ' the footer is written or any request is sent, with no counter change.
+                response1 = _tempBillPaymentCreditCard.BuildXml_AddRq
+                If response1 <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempBillPaymentCreditCard.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempBillPaymentCreditCard.TxnID, response1))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempBillPaymentCreditCard.TxnID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 gResponse = gXmlBuilder.NewSendRequest() 'add record xml response
                 GetAttributesFromAddRs(TableNameQB)
@@ -109,11 +117,9 @@ Partial Public Class BillPaymentCreditCards
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempBillPaymentCreditCard.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempBillPaymentCreditCard.TxnID, gResponse))
-                ' This counts before the success check, so gRecordAdded includes requests that
-                ' QuickBooks answered with an error.
-                gRecordAdded += 1
 
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
 
@@ -163,8 +169,8 @@ Partial Public Class BillPaymentCreditCards
                     NewError(TableNameQB, "AddRecords", gStatusMessage, gIDKEYUpdating)
                     glog.LogEntry(gError, "Error adding record. Table: BillPaymentCreditCard. " & gStatusMessage, gMyName)
                     gOperationResult = "Error"
-                    ' Unlike the other error paths, this one sets the operation field whether or
-                    ' not gSetOperationFieldToResult is on.
+                    ' Unlike the precheck error path, this one sets the operation field whether
+                    ' or not gSetOperationFieldToResult is on.
                     SetOperationFieldTxnID(TableNameDB, _tempBillPaymentCreditCard.TxnID)
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
