@@ -67,7 +67,8 @@ Partial Public Class BillPaymentCreditCards
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
             ' Each pass continues the same iterator and adds its block size to mRecordCount. The
-            ' loop ends once the running count reaches the total fixed after the first block.
+            ' loop ends once the running count reaches the total fixed after the first block, or
+            ' when a block comes back empty.
             Do While mRecordCount < gtotalRecord
                 billPaymentCreditCardList = New List(Of BillPaymentCreditCard)
 
@@ -92,6 +93,9 @@ Partial Public Class BillPaymentCreditCards
                 ' The block is counted before it is walked and sent, so the trace saved below
                 ' includes this block.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit Do
+                End If
 
                 'Do not filter by date when populating. ZERO parameter needs to be pass.
                 WalkBillPaymentCreditCardQueryRs(billPaymentCreditCardList, "", False)
