@@ -259,6 +259,8 @@ getRecord8:
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' Once the fetch thread has ended and its last page is taken, the loop ends.
+            If Not GQBT.IsAlive AndAlso mBillPaymentCreditCardParsedQueue.Count = 0 Then Return True
             ' Waits until the fetch thread has parsed at least one page.
             If mBillPaymentCreditCardParsedQueue.Count = 0 Then
                 GoTo getRecord8
@@ -318,7 +320,8 @@ getRecord8:
             If gCancel Then
                 Exit Sub
             End If
-            ' mRecordCount grows by each reply's returned count until it reaches the total.
+            ' mRecordCount grows by each reply's returned count until it reaches the total, or
+            ' a reply comes back empty.
             While mRecordCount < gtotalRecord
                 If gCancel Then
                     Exit Sub
@@ -339,6 +342,7 @@ getRecord8:
                 WalkBillPaymentCreditCardQueryRs(billPaymentCreditCardList, mResponseQueue.Dequeue, False)
                 mBillPaymentCreditCardParsedQueue.Enqueue(billPaymentCreditCardList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' An abort or cancel ends the thread quietly; only other errors are logged.
