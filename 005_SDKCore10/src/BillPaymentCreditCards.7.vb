@@ -50,7 +50,7 @@ Partial Public Class BillPaymentCreditCards
                     With commandOracle
                         .Parameters.Clear()
                         ' An empty source field adds no SET column, so the stored value is
-                        ' kept rather than cleared. Only LSData is always overwritten.
+                        ' kept rather than cleared.
                         If dr.TimeCreated <> "" Then
                             ' Convert.ToDateTime and Convert.ToDecimal parse with the current
                             ' culture. Text that cannot be parsed throws here, and the row is
@@ -134,11 +134,6 @@ Partial Public Class BillPaymentCreditCards
                             .Parameters.Add(New OracleParameter("ExternalGUID", dr.ExternalGUID))
                             sCmdUpd = sCmdUpd & ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is always written on update, even though it is never part of
-                        ' the insert column list. Oracle stores an empty string as NULL, so
-                        ' every updated row ends up with LSData NULL.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sCmdUpd = sCmdUpd & ",LSData=:LSData"
                         If dr.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", dr.UserData))
                             sCmdUpd = sCmdUpd & ",UserData=:UserData"
