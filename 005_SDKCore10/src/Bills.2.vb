@@ -56,7 +56,8 @@ Partial Public Class Bills
             Call SDKCore10.TracePopulateSave(Bills.TableNameQB, mRecordCount.ToString())
             ' The total is fixed from the first batch as returned plus remaining. For example, 500
             ' returned and 1,200 remaining gives 1,700, and later batches continue the same
-            ' iterator by gIteratorID until the running count reaches that total.
+            ' iterator by gIteratorID until the running count reaches that total, or a batch
+            ' comes back empty.
             While mRecordCount < gtotalRecord
                 billList = New List(Of Bill)()
 
@@ -75,6 +76,9 @@ Partial Public Class Bills
                 ' In later batches the count is advanced before the batch is walked and sent, so a
                 ' cancel after this point leaves it ahead of what was saved.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
 
                 Call WalkBillQueryRs(billList, SDKCore10.gResponse, False, False)
                 RaiseEvent StatusEvent("Sending records to database")
