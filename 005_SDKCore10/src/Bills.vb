@@ -394,6 +394,8 @@ Partial Public Class Bills
                     RaiseEvent CancelEvent()
                     Return False
                 End If
+                ' Once the download thread has ended and its last page is taken, the loop ends.
+                If Not t.IsAlive AndAlso mBillParsedQueue.Count = 0 Then Exit While
                 ''if the bill queue is there no need to send records to the database.
                 If mBillParsedQueue.Count = 0 Then Continue While
 
@@ -485,6 +487,8 @@ Partial Public Class Bills
                 mBillParsedQueue.Enqueue(parsedBillList)
                 'How many bills are left
                 mRecordCount += Integer.Parse(gRetCount)
+                ' An empty page ends the download.
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
 
 
