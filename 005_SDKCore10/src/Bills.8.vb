@@ -64,8 +64,8 @@ Partial Public Class Bills
                     ' The UPDATE uses the same positional binding: every SET placeholder is
                     ' preceded by its own Add. For a bill with only TimeCreated, TimeModified and
                     ' TxnID filled in, the text is "UPDATE bill Set TimeCreated
-                    ' =:TimeCreated,TimeModified=:TimeModified,LSData=:LSData WHERE TxnID=:TxnID",
-                    ' and the four parameters are bound in that same order.
+                    ' =:TimeCreated,TimeModified=:TimeModified WHERE TxnID=:TxnID", and the three
+                    ' parameters are bound in that same order.
                     With commandOracle
                         .Parameters.Clear()
                         ' A column is written only when its source string is not empty, and VB
@@ -228,10 +228,6 @@ Partial Public Class Bills
                             .Parameters.Add(New OracleParameter("ExternalGUID", bill.ExternalGUID))
                             SQLcmd = SQLcmd & ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is written as an empty string on every update, whatever the bill
-                        ' holds. The insert path never names this column.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        SQLcmd = SQLcmd & ",LSData=:LSData"
                         If bill.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", bill.UserData))
                             SQLcmd = SQLcmd & ",UserData=:UserData"
