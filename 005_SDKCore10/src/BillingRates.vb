@@ -412,10 +412,16 @@ Public Class BillingRates
 			' text is the reason it isn't, and nothing is sent.
 			If CheckBeforeSend = "" Then
 				BuildXmlTableHeaderAddRq(TableNameQB, _requestID) 'This just builds the first line and the table.
-				' A non-empty result ends this record here, before the footer is built and before
-				' anything is sent.
+				' A non-empty result (the builder has logged and recorded the error) ends this
+				' record here, before the footer is built and before anything is sent, and marks
+				' the row as a failed add.
 				Dim result = _tempBillingRate.BuildXml_AddRq
 				If result <> "" Then
+					gRequestXmlList.Add(Tuple.Create(_tempBillingRate.ListID, gXmlBuilder.GetXmlRequest))
+					gResponseXmlList.Add(Tuple.Create(_tempBillingRate.ListID, result))
+					gOperationResult = "Error"
+					SetOperationFieldListID(TableNameDB, _tempBillingRate.ListID)
+					RaiseEvent StatusEvent("Error parsing record from database...")
 					Return
 				End If
 				BuildXmlTableFooterAddRq(TableNameQB)
@@ -432,10 +438,9 @@ Public Class BillingRates
 				End If
 				gRequestXmlList.Add(Tuple.Create(_tempBillingRate.ListID, gXmlBuilder.GetXmlRequest))
 				gResponseXmlList.Add(Tuple.Create(_tempBillingRate.ListID, gResponse))
-				' Counted for every request sent, whether QuickBooks accepted it or not.
-				gRecordAdded = gRecordAdded + 1
 				If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+					gRecordAdded = gRecordAdded + 1
 					RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 					'If RefreshDatabase Then add new ListID
 					If gRefreshDatabase Then
@@ -604,8 +609,8 @@ Public Class BillingRates
 					commandAccess = New OleDb.OleDbCommand
 					With commandAccess
 						.Parameters.Clear()
-						' Only the first SET column is written without a leading comma. The
-						' statement is valid only when TimeCreated is non-empty.
+						' Only the first SET column is written without a leading comma. When
+						' TimeCreated is empty, the comma left in front is removed before the WHERE.
 						If rec.TimeCreated <> "" Then
 							.Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(rec.TimeCreated))
 							SQL = SQL & "TimeCreated =@TimeCreated"
@@ -637,6 +642,7 @@ Public Class BillingRates
 							.Parameters.AddWithValue("@UserData", rec.UserData)
 							SQL = SQL & ",UserData=@UserData"
 						End If
+						SQL = SQL.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
 						' OleDb binds parameters by position, not by name. They must be added in
 						' the order the placeholders appear, and ListID comes last to match the
 						' trailing WHERE clause.
@@ -803,7 +809,6 @@ Public Class BillingRates
 					Next
 
 					RaiseEvent ChildTableEvent("")
-					lChildTotal = 0
 				End If
 			End If
 		Next
@@ -873,6 +878,7 @@ Public Class BillingRates
 							.Parameters.AddWithValue("@UserData", rec.UserData)
 							SQL = SQL & ",UserData=@UserData"
 						End If
+						SQL = SQL.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
 						If rec.ListID <> "" Then
 							.Parameters.AddWithValue("@ListID", rec.ListID)
 							SQL = SQL & " WHERE ListID=@ListID"
@@ -1021,7 +1027,6 @@ Public Class BillingRates
 					Next
 
 					RaiseEvent ChildTableEvent("")
-					lChildTotal = 0
 				End If
 			End If
 		Next
@@ -1091,6 +1096,7 @@ Public Class BillingRates
 							.Parameters.AddWithValue("@UserData", rec.UserData)
 							SQL = SQL & ",UserData=@UserData"
 						End If
+						SQL = SQL.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
 						If rec.ListID <> "" Then
 							.Parameters.AddWithValue("@ListID", rec.ListID)
 							SQL = SQL & " WHERE ListID=@ListID"
@@ -1239,7 +1245,6 @@ Public Class BillingRates
 					Next
 
 					RaiseEvent ChildTableEvent("")
-					lChildTotal = 0
 				End If
 			End If
 		Next
@@ -1247,8 +1252,7 @@ Public Class BillingRates
 	End Sub
 
 	''' <summary>
-	''' Same flow as AccessPopulate with :name placeholders. Parameters bind by position, and
-	''' updates also clear LSData.
+	''' Same flow as AccessPopulate with :name placeholders. Parameters bind by position.
 	''' </summary>
 	Private Sub OraclePopulate()
 		Dim SQLCOUNT As String = ""
@@ -1313,14 +1317,11 @@ Public Class BillingRates
 							.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("FixedBillingRate", Convert.ToDecimal(rec.FixedBillingRate)))
 							SQL = SQL & ",FixedBillingRate=:FixedBillingRate"
 						End If
-						' Every Oracle update sets LSData to an empty string, which Oracle stores
-						' as NULL. Oracle inserts and the other providers never write LSData.
-						.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-						SQL = SQL & ",LSData=:LSData"
 						If rec.UserData <> "" Then
 							.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", rec.UserData))
 							SQL = SQL & ",UserData=:UserData"
 						End If
+						SQL = SQL.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
 						If rec.ListID <> "" Then
 							.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", rec.ListID))
 							SQL = SQL & " WHERE ListID=:ListID"
@@ -1468,7 +1469,6 @@ Public Class BillingRates
 					Next
 
 					RaiseEvent ChildTableEvent("")
-					lChildTotal = 0
 				End If
 			End If
 		Next
