@@ -102,12 +102,10 @@ Partial Public Class BuildAssemblies
                     gRequestXmlList.Add(Tuple.Create(_tempBuildAssembly.TxnID, gXmlBuilder.GetXmlRequest()))
                     gResponseXmlList.Add(Tuple.Create(_tempBuildAssembly.TxnID, gResponse))
 
-                    ' This counts every request that was sent, including ones QuickBooks rejected.
-                    gRecordAdded = gRecordAdded + 1
-
                     ' Success needs both a non-Error severity and a non-empty response, because
                     ' the refresh below parses gResponse.
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                        gRecordAdded = gRecordAdded + 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                         If gRefreshDatabase = True Then
                             ' The existing row and its componentitemlineret child rows are deleted
@@ -254,13 +252,10 @@ Partial Public Class BuildAssemblies
                 gRequestXmlList.Add(Tuple.Create(_tempBuildAssembly.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempBuildAssembly.TxnID, gResponse))
 
-                ' This counts every request that finished the retry loop, including ones
-                ' QuickBooks rejected.
-                gRecordUpdated = gRecordUpdated + 1
-
                 ' Success needs both a non-Error severity and a non-empty response, because the
                 ' refresh below parses gResponse.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
                     ' The result is set to Updated before the branch so the refresh path's
