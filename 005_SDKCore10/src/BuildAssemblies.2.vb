@@ -65,7 +65,7 @@ Partial Public Class BuildAssemblies
             SendResponseToDatabase(buildAssemblyList)
             ' The total is fixed from the first response only: records returned plus records still
             ' remaining. For example, 500 returned with 1200 remaining gives 1700, so the loop
-            ' keeps fetching batches until mRecordCount reaches 1700.
+            ' keeps fetching batches until mRecordCount reaches 1700, or a batch comes back empty.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             Me.mRecordCount += Integer.Parse(gRetCount)
             Call TracePopulateSave(TableNameQB, Me.mRecordCount.ToString)
@@ -84,6 +84,9 @@ Partial Public Class BuildAssemblies
                     Return False
                 End If
                 Me.mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 WalkBuildAssemblyQueryRs(
                    buildAssemblyList,
                    "",
