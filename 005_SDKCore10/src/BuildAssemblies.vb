@@ -386,6 +386,9 @@ Partial Public Class BuildAssemblies
                     Return False
                 End If
 
+                ' Once the worker thread has ended and its last page is taken, the loop ends.
+                If Not t.IsAlive AndAlso mBuildAssemblyParsedQueue.Count = 0 Then Exit While
+
                 If Not mBuildAssemblyParsedQueue.Count = 0 Then
 
                     RaiseEvent StatusEvent("Sending records to database")
@@ -460,7 +463,7 @@ Partial Public Class BuildAssemblies
 
 
             ' Stops once the running count of returned records reaches the total from the first
-            ' response.
+            ' response, or a page comes back empty.
             While (mRecordCount < gtotalRecord)
 
 
@@ -482,6 +485,7 @@ Partial Public Class BuildAssemblies
                 WalkBuildAssemblyQueryRs(buildAssemblyQueue, mResponseQueue.Dequeue)
                 mBuildAssemblyParsedQueue.Enqueue(buildAssemblyQueue)
                 mRecordCount += Int32.Parse(gRetCount)
+                If Int32.Parse(gRetCount) = 0 Then Exit While
             End While
 
 
