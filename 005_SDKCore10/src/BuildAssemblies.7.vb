@@ -147,10 +147,6 @@ Partial Public Class BuildAssemblies
                             .Parameters.Add(New OracleParameter("ExternalGUID", swt.ExternalGUID))
                             Query = Query & ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is always written as an empty string, so every update clears that
-                        ' column. The INSERT branch never sets it.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        Query = Query & ",LSData=:LSData"
                         If swt.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", swt.UserData))
                             Query = Query & ",UserData=:UserData"
