@@ -84,12 +84,10 @@ Partial Public Class Charges
 
                 gResponseXmlList.Add(Tuple.Create(_tempCharge.TxnID, gResponse))
 
-                ' This counts every send that reached this point, including ones that failed.
-                gRecordAdded += 1
-
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
                     'Record Added
 
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase Then
@@ -250,10 +248,9 @@ Partial Public Class Charges
 
                 gResponseXmlList.Add(Tuple.Create(_tempCharge.TxnID, gResponse))
 
-                gRecordUpdated += 1
-
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
                     ' This overwrites the severity-based result set above. It reaches the row only
