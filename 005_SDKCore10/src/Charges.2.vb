@@ -48,7 +48,8 @@ Partial Public Class Charges
             SendResponseToDatabase(chargeList)
             ' The total is fixed after the first block as returned plus remaining. For example,
             ' 500 returned and 1200 remaining gives 1700, so the loop runs until the summed
-            ' gRetCount values reach 1700. Non-numeric counts throw and end in the Catch.
+            ' gRetCount values reach 1700, or a block comes back empty. Non-numeric counts throw
+            ' and end in the Catch.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             mRecordCount += Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
@@ -69,6 +70,9 @@ Partial Public Class Charges
                 ' The count is taken from the iterator's reported gRetCount, not from how many
                 ' records the walk or the send handled.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit Do
+                End If
                 WalkChargeQueryRs(chargeList, "", False, False)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
