@@ -307,8 +307,9 @@ Partial Public Class Charges
                     Return False
                 End If
 
-                ' Spins until the worker thread has queued a parsed batch. The cancel check above
-                ' is the only other way out of the loop.
+                ' Once the worker thread has ended and its last batch is taken, the loop ends.
+                If Not myThread.IsAlive AndAlso mChargeParsedQueue.Count = 0 Then Exit While
+                ' Spins until the worker thread has queued a parsed batch.
                 If mChargeParsedQueue.Count = 0 Then
                     Continue While
                 End If
@@ -354,7 +355,7 @@ Partial Public Class Charges
             mResponseQueue.Enqueue(gResponse)
             ' The expected total is this page's count plus the iterator's remaining count. For
             ' example, 1000 returned and 1500 remaining give 2500, and the loop below runs until
-            ' mRecordCount reaches it.
+            ' mRecordCount reaches it, or a page comes back empty.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
@@ -382,6 +383,7 @@ Partial Public Class Charges
                 WalkChargeQueryRs(tempChargeList, mResponseQueue.Dequeue, False, False)
                 mChargeParsedQueue.Enqueue(tempChargeList)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
 
             End While
         Catch ex As Exception
