@@ -71,8 +71,7 @@ Partial Public Class Charges
                         ' TimeCreated opens the SET list with no comma, and every later column
                         ' adds its own leading comma. With only TimeCreated and Amount set, the
                         ' text becomes "UPDATE charge Set
-                        ' TimeCreated=:TimeCreated,Amount=:Amount,LSData=:LSData WHERE
-                        ' TxnID=:TxnID".
+                        ' TimeCreated=:TimeCreated,Amount=:Amount WHERE TxnID=:TxnID".
                         If row.TimeCreated <> "" Then
                             ' Convert.ToDateTime and Convert.ToDecimal parse with the current
                             ' culture. Text they cannot parse throws, and the Catch below logs the
@@ -198,12 +197,6 @@ Partial Public Class Charges
                             .Parameters.Add(New OracleParameter("ExternalGUID", row.ExternalGUID))
                             strCommand = strCommand & ",ExternalGUID=:ExternalGUID"
                         End If
-
-                        ' LSData is written on every update regardless of the row, and Oracle
-                        ' stores a zero-length string as NULL. The insert branch never sets this
-                        ' column.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        strCommand = strCommand & ",LSData=:LSData"
 
                         If row.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", row.UserData))
