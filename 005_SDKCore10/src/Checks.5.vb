@@ -91,8 +91,9 @@ Partial Public Class Checks
                         .Parameters.Clear()
 
                         ' This is the only SET clause without a leading comma, and every clause
-                        ' after it begins with one. The statement text is well formed only when
-                        ' TimeCreated is non-empty and this clause stays first.
+                        ' after it begins with one, so this clause stays first. When TimeCreated
+                        ' is empty, the leading comma of the next clause is removed before the
+                        ' WHERE is appended.
                         If Check.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. Text it cannot
                             ' read throws FormatException, the Catch below logs it, and this check
@@ -337,6 +338,7 @@ Partial Public Class Checks
                             .Parameters.AddWithValue("@UserData", Check.UserData)
                             sActionSql = sActionSql & ",UserData=@UserData"
                         End If
+                        sActionSql = sActionSql.Replace("UPDATE [check] Set ,", "UPDATE [check] Set ")
 
                         ' The WHERE clause and its parameter are appended after every SET clause
                         ' and its parameter, keeping @TxnID last both in the text and in the
