@@ -66,6 +66,7 @@ Partial Public Class Checks
 
                         ' TimeCreated is the only SET item written without a leading comma. Every
                         ' later item starts with ",", so this one has to stay first in the list.
+                        ' When it is empty, that comma is removed before the WHERE is appended.
                         If element.TimeCreated <> "" Then
                             ' Convert.ToDateTime reads the text with the current culture. Text it
                             ' cannot parse raises FormatException, which the Catch below turns
@@ -281,6 +282,7 @@ Partial Public Class Checks
                             .Parameters.AddWithValue("@UserData", element.UserData)
                             sSql &= ",UserData=@UserData"
                         End If
+                        sSql = sSql.Replace("UPDATE [check] Set ,", "UPDATE [check] Set ")
 
 
                         ' The row is matched on TxnID, the same key the COUNT query above used to
