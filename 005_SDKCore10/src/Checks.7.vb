@@ -317,6 +317,7 @@ Partial Public Class Checks
 
                             sSQLCmdInsert = sSQLCmdInsert & ",UserData=@UserData"
                         End If
+                        sSQLCmdInsert = sSQLCmdInsert.Replace("UPDATE `check` Set ,", "UPDATE `check` Set ")
 
                         ' The WHERE clause must follow every SET fragment, so this block has to
                         ' stay last in the UPDATE.
