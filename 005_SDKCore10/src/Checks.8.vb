@@ -53,7 +53,8 @@ Partial Public Class Checks
                     With commandOracle
                         .Parameters.Clear()
                         ' The first SET item carries no leading comma and every later one does.
-                        ' The statement is well-formed only when TimeCreated is non-empty.
+                        ' When TimeCreated is empty, the comma left in front is removed before the
+                        ' WHERE is appended.
                         If chk.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture and throws
                             ' FormatException on text it cannot read. The Catch below then skips
@@ -186,16 +187,11 @@ Partial Public Class Checks
                             .Parameters.Add(New OracleParameter("ExternalGUID", chk.ExternalGUID))
                             sSQLCmd = sSQLCmd & ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is always part of the SET list, whatever the check holds, and is
-                        ' always bound to an empty string. Oracle stores a zero-length string as
-                        ' NULL, so every update leaves LSData NULL. The insert path never names
-                        ' LSData.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sSQLCmd = sSQLCmd & ",LSData=:LSData"
                         If chk.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", chk.UserData))
                             sSQLCmd = sSQLCmd & ",UserData=:UserData"
                         End If
+                        sSQLCmd = sSQLCmd.Replace("UPDATE checks Set ,", "UPDATE checks Set ")
                         ' ODP.NET binds parameters by position unless BindByName is set, and this
                         ' command never sets it. The Add order must therefore follow the order of
                         ' the placeholders in the SQL text. TxnID is added last because its WHERE
