@@ -89,12 +89,10 @@ Partial Public Class Checks
                 GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempCheck.TxnID, gXmlBuilder.GetXmlRequest()))
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempCheck.TxnID, gResponse))
 
-                ' This runs for failed sends as well as successful ones, so it counts attempts.
-                GlobalVariable.gRecordUpdated = GlobalVariable.gRecordUpdated + 1
-
                 ' Success needs both a severity other than Error and a non-empty response.
                 If (gStatusSeverity <> "Error") And (gResponse <> "") Then
 
+                    GlobalVariable.gRecordUpdated = GlobalVariable.gRecordUpdated + 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordUpdated, GlobalVariable.gRecordUpdateCount)
 
                     gOperationResult = "Updated"
