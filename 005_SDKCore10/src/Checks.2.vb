@@ -67,7 +67,8 @@ Partial Public Class Checks
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
             ' Pages are fetched by iterator until the running count reaches the total from the
-            ' first page. In the example, pages are read until 1700 records have been counted.
+            ' first page, or a page comes back empty. In the example, pages are read until 1700
+            ' records have been counted.
             While (mRecordCount < gtotalRecord)
 
                 ' A fresh list per page means checkList holds only the last page once the load
@@ -91,6 +92,9 @@ Partial Public Class Checks
                 ' The count is added before the records are walked, so the loop condition already
                 ' reflects this page.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
 
                 WalkCheckQueryRs(checkList, "", False, False)
 
