@@ -288,6 +288,8 @@ Partial Public Class Checks
                     Return False
                 End If
 
+                ' Once the worker thread has ended and its last batch is taken, the loop ends.
+                If Not aGetRecordsFromQbThread.IsAlive AndAlso mCheckParsedQueue.Count = 0 Then Exit While
                 ' The loop polls until the worker has enqueued a parsed batch.
                 If mCheckParsedQueue.Count = 0 Then
                     Continue While
@@ -378,7 +380,9 @@ Partial Public Class Checks
                 mCheckParsedQueue.Enqueue(ParsedList)
 
                 ' gRetCount is overwritten by every request, so it holds only this page's count.
+                ' An empty page ends the retrieval.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' An abort from the consumer loop or a cancellation ends the worker without logging an
