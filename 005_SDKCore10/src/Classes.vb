@@ -490,9 +490,16 @@ Public Class Classes
                 ' Header, row body and footer are built in this order before NewSendRequest sends
                 ' the request.
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty return from BuildXml_AddRq ends the row here, before anything is
-                ' sent, logged or written back.
-                If _tempQBClass.BuildXml_AddRq <> "" Then
+                ' A non-empty return from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the row here, before anything is sent, and marks it as a failed
+                ' add.
+                _ErrorString = _tempQBClass.BuildXml_AddRq
+                If _ErrorString <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempQBClass.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempQBClass.ListID, _ErrorString))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempQBClass.ListID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -507,10 +514,10 @@ Public Class Classes
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempQBClass.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempQBClass.ListID, gResponse))
-                ' gRecordAdded counts every request sent, failed or not, and is the count sent in
+                ' gRecordAdded counts the requests QuickBooks accepted, and is the count sent in
                 ' RecordEvent.
-                gRecordAdded += 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The row returned by QuickBooks may carry a different ListID than the
@@ -603,7 +610,15 @@ Public Class Classes
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    If _tempQBClass.BuildXml_ModRq <> "" Then
+                    _ErrorString = _tempQBClass.BuildXml_ModRq
+                    If _ErrorString <> "" Then
+                        ' BuildXml_ModRq has logged and recorded the error; the row is marked as
+                        ' a failed modify and nothing is sent.
+                        gRequestXmlList.Add(Tuple.Create(_tempQBClass.ListID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(_tempQBClass.ListID, _ErrorString))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempQBClass.ListID)
+                        RaiseEvent StatusEvent("Error parsing record from database...")
                         Exit Sub
                     End If
 
@@ -629,10 +644,10 @@ Public Class Classes
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempQBClass.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempQBClass.ListID, gResponse))
-                ' gRecordUpdated counts every request sent, failed or not, and is the count sent
+                ' gRecordUpdated counts the requests QuickBooks accepted, and is the count sent
                 ' in RecordEvent.
-                gRecordUpdated += 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' Set before the gRefreshDatabase check, so both branches record Updated.
                     gOperationResult = "Updated"
@@ -744,7 +759,8 @@ Public Class Classes
                         ' Fields with an empty value are left out of the statement, so an empty
                         ' value never clears a column; the row keeps its old value. The first
                         ' assignment has no leading comma and every later one starts with one, so
-                        ' TimeCreated must stay first.
+                        ' TimeCreated must stay first. When it is empty, the comma left in front is
+                        ' removed before the WHERE.
                         If qbo.TimeCreated <> "" Then
                             ' Convert.ToDateTime, Convert.ToBoolean and Integer.Parse throw on
                             ' text they cannot read. The Catch at the end of the loop body then
@@ -788,6 +804,7 @@ Public Class Classes
                             .Parameters.AddWithValue("@UserData", qbo.UserData)
                             strSQLValues = strSQLValues & ",UserData=@UserData"
                         End If
+                        strSQLValues = strSQLValues.Replace("UPDATE class Set ,", "UPDATE class Set ")
 
                         If qbo.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", qbo.ListID)
@@ -961,6 +978,7 @@ Public Class Classes
                             .Parameters.AddWithValue("@UserData", qbo.UserData)
                             strSQLValues = strSQLValues & ",UserData=@UserData"
                         End If
+                        strSQLValues = strSQLValues.Replace("UPDATE class Set ,", "UPDATE class Set ")
 
                         If qbo.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", qbo.ListID)
@@ -1129,6 +1147,7 @@ Public Class Classes
                             .Parameters.AddWithValue("@UserData", qbo.UserData)
                             strSQLValues = strSQLValues & ",UserData=@UserData"
                         End If
+                        strSQLValues = strSQLValues.Replace("UPDATE class Set ,", "UPDATE class Set ")
 
                         If qbo.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", qbo.ListID)
@@ -1256,8 +1275,7 @@ Public Class Classes
                     strSQLValues = "UPDATE class Set "
                     ' ODP.NET binds parameters by position unless BindByName is set. Each
                     ' Parameters.Add must therefore stay in the same order as its placeholder in
-                    ' the SQL text: LSData sits between Sublevel and UserData, and ListID comes
-                    ' last for the WHERE clause.
+                    ' the SQL text, and ListID comes last for the WHERE clause.
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand()
                     With commandOracle
                         .Parameters.Clear()
@@ -1298,15 +1316,11 @@ Public Class Classes
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Sublevel", qbo.Sublevel))
                             strSQLValues = strSQLValues & ",Sublevel=:Sublevel"
                         End If
-                        ' This UPDATE always binds LSData to an empty string, which Oracle stores
-                        ' as NULL, so every Oracle update clears LSData. No other writer touches
-                        ' that column, and neither does the Oracle INSERT.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        strSQLValues = strSQLValues & ",LSData=:LSData"
                         If qbo.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", qbo.UserData))
                             strSQLValues = strSQLValues & ",UserData=:UserData"
                         End If
+                        strSQLValues = strSQLValues.Replace("UPDATE class Set ,", "UPDATE class Set ")
 
                         If qbo.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", qbo.ListID))
