@@ -474,7 +474,15 @@ Public Class Currencies
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
                 'Handle the error if when building QBXML
-                If _tempCurrency.BuildXml_AddRq <> "" Then
+                ' BuildXml_AddRq has logged and recorded the error; the row is marked as a failed
+                ' add and nothing is sent.
+                _bizRuleException = _tempCurrency.BuildXml_AddRq
+                If _bizRuleException <> "" Then
+                    gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, _bizRuleException))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempCurrency.ListID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
 
@@ -497,11 +505,9 @@ Public Class Currencies
                 gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, gResponse))
 
-                ' gRecordAdded counts every request sent, including ones QuickBooks rejected.
-                gRecordAdded = gRecordAdded + 1
-
                 'Handle the error
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     'Refresh the record on the database from QuickBooks
@@ -590,7 +596,15 @@ Public Class Currencies
                 'Handle the error when building QBXML
 10:             BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                If _tempCurrency.BuildXml_ModRq <> "" Then
+                ' BuildXml_ModRq has logged and recorded the error; the row is marked as a failed
+                ' modify and nothing is sent.
+                _bizRuleException = _tempCurrency.BuildXml_ModRq
+                If _bizRuleException <> "" Then
+                    gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, _bizRuleException))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempCurrency.ListID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
 
@@ -622,11 +636,9 @@ Public Class Currencies
                 gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCurrency.ListID, gResponse))
 
-                ' gRecordUpdated counts every modify request sent, including rejected ones.
-                gRecordUpdated = gRecordUpdated + 1
-
                 'Handle the error
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' "Updated" is set before the refresh branch so that SetOperationFieldListID
                     ' records it on both paths.
@@ -752,7 +764,8 @@ Public Class Currencies
                         .Parameters.Clear()
 
                         ' Every later SET item begins with a comma and this one does not, so it
-                        ' has to stay first in the list.
+                        ' has to stay first in the list. When it is empty, the comma left in front
+                        ' is removed before the WHERE.
                         If _curnc.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_curnc.TimeCreated))
                             sqlString = sqlString & "TimeCreated=@TimeCreated"
@@ -823,6 +836,7 @@ Public Class Currencies
                             sqlString = sqlString & ",UserData=@UserData"
                         End If
 
+                        sqlString = sqlString.Replace("UPDATE [currency] Set ,", "UPDATE [currency] Set ")
                         If _curnc.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _curnc.ListID)
                             sqlString = sqlString & " WHERE ListID=@ListID"
@@ -1074,6 +1088,7 @@ Public Class Currencies
                             sqlString = sqlString & ",UserData=@UserData"
                         End If
 
+                        sqlString = sqlString.Replace("UPDATE currency Set ,", "UPDATE currency Set ")
                         If _curnc.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _curnc.ListID)
                             sqlString = sqlString & " WHERE ListID=@ListID"
@@ -1319,6 +1334,7 @@ Public Class Currencies
                             sqlString = sqlString & ",UserData=@UserData"
                         End If
 
+                        sqlString = sqlString.Replace("UPDATE `currency` Set ,", "UPDATE `currency` Set ")
                         If _curnc.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _curnc.ListID)
                             sqlString = sqlString & " WHERE ListID=@ListID"
@@ -1565,16 +1581,12 @@ Public Class Currencies
                             sqlString = sqlString & ",AsOfDate=:AsOfDate"
                         End If
 
-                        ' Every Oracle update writes LSData as an empty string, whatever the
-                        ' record holds. The other providers leave that column out.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlString = sqlString & ",LSData=:LSData"
-
                         If _curnc.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _curnc.UserData))
                             sqlString = sqlString & ",UserData=:UserData"
                         End If
 
+                        sqlString = sqlString.Replace("UPDATE currency Set ,", "UPDATE currency Set ")
                         If _curnc.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", _curnc.ListID))
                             sqlString = sqlString & " WHERE ListID=:ListID"
