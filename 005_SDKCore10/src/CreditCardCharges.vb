@@ -288,6 +288,8 @@ Partial Public Class CreditCardCharges
                     Return (False)
                 End If
 
+                ' Once the reader thread has ended and its last batch is taken, the loop ends.
+                If Not dataReciver.IsAlive AndAlso mCreditCardChargeParsedQueue.Count = 0 Then Exit While
                 ' No parsed batch is ready yet; poll again.
                 If mCreditCardChargeParsedQueue.Count = 0 Then
                     Continue While
@@ -323,7 +325,7 @@ Partial Public Class CreditCardCharges
 
     ''' <summary>
     ''' Reader thread: requests pages through the iterator until the fetched count reaches the
-    ''' total, queuing each parsed page for the writer.
+    ''' total or a page comes back empty, queuing each parsed page for the writer.
     ''' </summary>
     Private Sub GetRecordsFromQb()
         Dim creditCardChargeParsedList As New List(Of CreditCardCharge)
@@ -365,6 +367,7 @@ Partial Public Class CreditCardCharges
                 WalkCreditCardChargeQueryRs(creditCardChargeParsedList, mResponseQueue.Dequeue, False, False)
                 mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' Aborting the reader from the writer thread arrives here as an exception; that and
