@@ -73,8 +73,8 @@ Partial Public Class CreditCardCharges
 
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
-            ' The loop ends only when the running count reaches the total. A batch that reports
-            ' zero records would leave the count unchanged and keep the loop fetching.
+            ' The loop ends when the running count reaches the total, or when a batch comes back
+            ' empty (records deleted meanwhile), since the count would not grow any more.
             While mRecordCount < gtotalRecord
 
                 creditCardChargeList = New List(Of CreditCardCharge)
@@ -96,6 +96,9 @@ Partial Public Class CreditCardCharges
                 End If
 
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
 
                 Call WalkCreditCardChargeQueryRs(creditCardChargeList, "", False, False)
 
