@@ -136,13 +136,11 @@ Partial Public Class CreditCardCharges
 
                 gRequestXmlList.Add(Tuple.Create(_tempCreditCardCharge.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempCreditCardCharge.TxnID, gResponse))
-                ' Counts every add attempt that reached the accounting package, failed or not.
-                ' Deletes are counted only on success.
-                gRecordAdded += 1
 
                 ' Both parts are always evaluated; an empty response counts as a failure even
-                ' without an error severity.
+                ' without an error severity. Like deletes, adds are counted only on success.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'this one sends commands to the database
@@ -247,9 +245,9 @@ Retry:
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempCreditCardCharge.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempCreditCardCharge.TxnID, gResponse))
-                gRecordUpdated += 1
 
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' Set before the refresh so both database branches report "Updated".
                     gOperationResult = "Updated"
