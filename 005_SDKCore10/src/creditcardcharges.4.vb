@@ -187,6 +187,7 @@ Partial Public Class CreditCardCharges
                             .Parameters.AddWithValue("@UserData", rs.UserData)
                             SQL &= ",UserData=@UserData"
                         End If
+                        SQL = SQL.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
                         ' @TxnID is added last because its placeholder comes last in the text, in
                         ' the WHERE clause. Any new SET field has to be added above this block so
                         ' the WHERE value stays in the final position.
