@@ -197,6 +197,7 @@ Partial Public Class CreditCardCharges
                             .Parameters.AddWithValue("@UserData", detailRet.UserData)
                             sql_string += ",UserData=@UserData"
                         End If
+                        sql_string = sql_string.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
 
                         If detailRet.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", detailRet.TxnID)
