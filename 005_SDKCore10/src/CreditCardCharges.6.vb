@@ -222,6 +222,7 @@ Partial Public Class CreditCardCharges
                             .Parameters.AddWithValue("@UserData", creditCardCharge.UserData)
                             sqlInsert = sqlInsert & ",UserData=@UserData"
                         End If
+                        sqlInsert = sqlInsert.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
 
                         If creditCardCharge.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", creditCardCharge.TxnID)
