@@ -69,8 +69,8 @@ Partial Public Class CreditCardCharges
                         .Parameters.Clear()
 
                         ' TimeCreated is the only SET item written without a leading comma, and
-                        ' every later item starts with one. The SET list is therefore well-formed
-                        ' only when TimeCreated is non-empty.
+                        ' every later item starts with one. Without TimeCreated, the comma after
+                        ' "Set" is removed before the WHERE is appended.
                         If creditcardcharge.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. Text it cannot
                             ' read throws, and the charge is then logged as failed and skipped.
@@ -183,23 +183,17 @@ Partial Public Class CreditCardCharges
                             .Parameters.Add(New OracleParameter("ExternalGUID", creditcardcharge.ExternalGUID))
                             SQLcmd += ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is written on every update, whatever the charge holds. Any stored
-                        ' value is replaced with the empty string, which Oracle stores as NULL.
-                        ' LSData is not part of the insert column list.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        SQLcmd += ",LSData=:LSData"
 
-                        ' UserData follows LSData in the text, so its parameter must also be added
-                        ' after LSData's.
                         If creditcardcharge.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", creditcardcharge.UserData))
                             SQLcmd += ",UserData=:UserData"
                         End If
+                        SQLcmd = SQLcmd.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
 
                         ' TxnID is added last because its placeholder sits in the WHERE clause at
                         ' the end of the text. For example, with only TimeCreated and Memo filled,
                         ' the text is "UPDATE creditcardcharge Set
-                        ' TimeCreated=:TimeCreated,Memo=:Memo,LSData=:LSData WHERE TxnID=:TxnID",
+                        ' TimeCreated=:TimeCreated,Memo=:Memo WHERE TxnID=:TxnID",
                         ' with the parameters added in that same order.
                         If creditcardcharge.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", creditcardcharge.TxnID))
@@ -362,7 +356,7 @@ Partial Public Class CreditCardCharges
                             strValues += ",:ExternalGUID"
                         End If
 
-                        ' UserData is the last column. Unlike the update, the insert writes no
+                        ' UserData is the last column. Like the update, the insert writes no
                         ' LSData column.
                         If creditcardcharge.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", creditcardcharge.UserData))
