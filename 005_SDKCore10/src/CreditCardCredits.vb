@@ -266,8 +266,8 @@ Partial Public Class CreditCardCredits
     ''' Producer and consumer: GetRecordsFromQb fills mCreditCardCreditParsedQueue on a background
     ''' thread while this loop sends each batch to the database. totalRec starts at the record count
     ''' and drops by AmountRecordsPerQuery for each batch sent. The loop ends once it reaches zero
-    ''' or below. For example, 2500 records at 1000 per query go 2500, 1500, 500, -500, so three
-    ''' batches are sent.
+    ''' or below, or once the fetch thread has ended and the queue is empty. For example, 2500
+    ''' records at 1000 per query go 2500, 1500, 500, -500, so three batches are sent.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim dateMacro As String = ""
@@ -311,6 +311,8 @@ Partial Public Class CreditCardCredits
                     Return False
                 End If
 
+                ' Once the fetch thread has ended and its last batch is taken, the loop ends.
+                If Not GetRecords.IsAlive AndAlso mCreditCardCreditParsedQueue.Count = 0 Then GoTo Out
                 ' No parsed batch is ready yet, so the loop polls again without touching the
                 ' database.
                 If mCreditCardCreditParsedQueue.Count = 0 Then
@@ -363,7 +365,7 @@ Out:
 
             ' The total is recalculated from the first reply as returned plus remaining. For
             ' example, 1000 returned and 1500 remaining gives 2500, and the loop below runs until
-            ' mRecordCount reaches it.
+            ' mRecordCount reaches it or a page comes back empty.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             mRecordCount = Integer.Parse(gRetCount)
             ' trace
@@ -393,6 +395,7 @@ Out:
                 WalkCreditCardCreditQueryRs(lCustomerParsedQueue, mResponseQueue.Dequeue, False, False)
                 mCreditCardCreditParsedQueue.Enqueue(lCustomerParsedQueue)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
 
         Catch ex As Exception
