@@ -147,7 +147,14 @@ Partial Public Class CreditCardCredits
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 _body = _tempCreditCardCredit.BuildXml_AddRq()
 
+                ' A non-empty result means the builder failed (it has logged and recorded the
+                ' error), so the row is marked as a failed add and nothing is sent.
                 If _body <> "" Then
+                    gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, _body))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempCreditCardCredit.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     GoTo out
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -164,11 +171,10 @@ Partial Public Class CreditCardCredits
                 End If
                 gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, gResponse))
-                ' This counts every attempt that got a response, but RecordEvent is raised only on
-                ' success.
-                gRecordAdded = gRecordAdded + 1
 
+                ' Only a successful add is counted and raises RecordEvent.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase = True Then
                         ' The old rows under this TxnID are removed from the parent and child
@@ -253,7 +259,14 @@ ReQuery:
                 'ADD THE ROWS TO BODY XML
                 _body = _tempCreditCardCredit.BuildXml_ModRq()
 
+                ' A non-empty result means the builder failed (it has logged and recorded the
+                ' error), so the row is marked as a failed modify and nothing is sent.
                 If _body <> "" Then
+                    gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, _body))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempCreditCardCredit.TxnID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     GoTo out
                 End If
 
@@ -280,9 +293,9 @@ ReQuery:
                 End If
                 gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempCreditCardCredit.TxnID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
 
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' Set before the branch, so the SetOperationFieldTxnID call on the refresh
                     ' path writes "Updated".
