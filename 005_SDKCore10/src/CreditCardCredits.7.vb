@@ -176,11 +176,6 @@ Partial Public Class CreditCardCredits
                                 .Parameters.Add(New OracleParameter("ExternalGUID", oCreditCardCredit.ExternalGUID))
                                 sSQLCmd &= ",ExternalGUID=:ExternalGUID"
                             End If
-                            ' LSData is added on every update, whatever the source holds. Oracle
-                            ' stores an empty string as NULL, so each update clears this column.
-                            ' The insert branch never lists LSData.
-                            .Parameters.Add(New OracleParameter("LSData", ""))
-                            sSQLCmd &= ",LSData=:LSData"
                             ' UserData is written only when non-empty. An empty value leaves the
                             ' stored UserData unchanged on update.
                             If oCreditCardCredit.UserData <> "" Then
