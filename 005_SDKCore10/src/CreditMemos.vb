@@ -352,6 +352,8 @@ Partial Public Class CreditMemos
 
 
 
+                ' Once the fetch thread has ended and its last page is taken, the loop ends.
+                If Not myObjThread.IsAlive AndAlso mCreditMemoParsedQueue.Count = 0 Then Exit Do
                 ' Continue Do still evaluates the Loop While condition, so an empty queue just
                 ' polls again until a parsed page arrives.
                 If mCreditMemoParsedQueue.Count = 0 Then
@@ -437,8 +439,9 @@ Partial Public Class CreditMemos
                 mCreditMemoParsedQueue.Enqueue(creditMemoParsed)
 
                 ' Each page's returned count is added until the running count reaches the
-                ' total.
+                ' total, or until a page comes back empty.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
 
         Catch ex As Exception
