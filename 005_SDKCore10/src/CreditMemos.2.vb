@@ -97,9 +97,9 @@ Partial Public Class CreditMemos
 
             'checks to see that every record from gtotalRecord has been reported/looped thru
             While mRecordCount < gtotalRecord
-                ' Each pass fetches one more batch until mRecordCount reaches the total. With 500
-                ' per batch and 1700 in all, this runs three more times, reaching 1000, 1500 and
-                ' then 1700 when the last batch returns 200.
+                ' Each pass fetches one more batch until mRecordCount reaches the total, or until a
+                ' batch comes back empty. With 500 per batch and 1700 in all, this runs three more
+                ' times, reaching 1000, 1500 and then 1700 when the last batch returns 200.
                 creditMemoList = New List(Of CreditMemo)
 
                 RaiseEvent StatusEvent("Querying QuickBooks")
@@ -122,6 +122,9 @@ Partial Public Class CreditMemos
                 ' The count is added before the batch is parsed and sent, so the trace save below
                 ' records what QuickBooks returned, not what was written.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 'Parse returning XML data  from QuickBooks and  send to CreditMemoList
                 WalkCreditMemoQueryRs(creditMemoList, "", False, False)
 
