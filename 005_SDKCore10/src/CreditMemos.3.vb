@@ -174,10 +174,9 @@ Partial Public Class CreditMemos
                 gRequestXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, gResponse))
 
-                ' This counter rises before the response is checked, so it counts every add that
-                ' reached QuickBooks, failed ones included. Only successes raise RecordEvent.
-                gRecordAdded += 1
+                ' Only a successful add is counted and raises RecordEvent.
                 If Not (gStatusSeverity = "Error") And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase Then
