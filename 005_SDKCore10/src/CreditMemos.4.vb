@@ -107,11 +107,10 @@ Partial Public Class CreditMemos
                 '************************************************************************************
                 'Record Response and status, all other processing should occur before these lines.
                 '************************************************************************************
-                GlobalVariable.gRecordUpdated += 1
-                ' Events, custom fields and line processing run only when the mod returned a
-                ' response without an Error severity. The update counter above is increased either
-                ' way.
+                ' The update count, events, custom fields and line processing run only when the
+                ' mod returned a response without an Error severity.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    GlobalVariable.gRecordUpdated += 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordUpdated, GlobalVariable.gRecordUpdateCount)
                     creditMemoList = New List(Of CreditMemo)
                     WalkCreditMemoQueryRs(creditMemoList, gResponse, False, True)
