@@ -89,8 +89,8 @@ Partial Public Class CreditMemos
                         ' TimeCreated opens the SET list without a leading comma, and every later
                         ' clause brings its own. Example: a memo with TimeCreated, TxnNumber and
                         ' TxnID filled and everything else empty gives "UPDATE creditmemo Set
-                        ' TimeCreated=:TimeCreated,TxnNumber=:TxnNumber,LSData=:LSData WHERE
-                        ' TxnID=:TxnID". It carries four parameters, added in exactly that order.
+                        ' TimeCreated=:TimeCreated,TxnNumber=:TxnNumber WHERE TxnID=:TxnID". It
+                        ' carries three parameters, added in exactly that order.
                         If rec.TimeCreated <> "" Then
                             ' Convert.ToDateTime reads the text with the current culture. Text it
                             ' cannot read throws FormatException, which the Catch below logs;
@@ -431,12 +431,6 @@ Partial Public Class CreditMemos
                             .Parameters.Add(New OracleParameter("CustomField15", rec.CustomField15))
                             SQLstatement &= ",CustomField15=:CustomField15"
                         End If
-                        ' LSData is always part of the update and is bound to an empty string,
-                        ' which Oracle stores as NULL. Every update therefore clears LSData. The
-                        ' insert branch never lists this column at all.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        SQLstatement &= ",LSData=:LSData"
-
                         ' UserData is written only when present. An empty value leaves the stored
                         ' UserData unchanged on update and leaves the column out on insert.
                         If rec.UserData <> "" Then
