@@ -460,8 +460,13 @@ Partial Public Class Customers
 
                 End If
                 ' Counted before parsing, so an exception while walking still leaves this page
-                ' counted.
+                ' counted. An empty page (records deleted meanwhile) ends the loop.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+
+                    Exit Do
+
+                End If
                 WalkCustomerQueryRs(customerList, gResponse, False, False, False)
 
                 RaiseEvent StatusEvent("Sending records to database")
@@ -686,6 +691,8 @@ Partial Public Class Customers
                     mCustomerParsedQueue.Enqueue(customerListTemp)
                 End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
+                ' An empty page (records deleted meanwhile) ends the reader.
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
 
 
             Loop
