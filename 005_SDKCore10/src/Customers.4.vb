@@ -53,13 +53,11 @@ Partial Public Class Customers
                     End If
                     gRequestXmlList.Add(Tuple.Create(_tempCustomer.ListID, gXmlBuilder.GetXmlRequest))
                     gResponseXmlList.Add(Tuple.Create(_tempCustomer.ListID, gResponse + gResponseQBError))
-                    ' Counted for every request sent, whether or not it succeeded. RecordEvent is
-                    ' raised only on success.
-                    gRecordAdded = gRecordAdded + 1
 
                     ' Continues only when the severity is not Error and a response actually came
-                    ' back.
+                    ' back. Only then is the add counted.
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                        gRecordAdded = gRecordAdded + 1
                         'Record Event Changed 
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                         'If the global variable is true update the database with the AddRs data. 
@@ -283,10 +281,9 @@ Partial Public Class Customers
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempCustomer.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempCustomer.ListID, gResponse + gResponseQBError))
-                gRecordUpdated = gRecordUpdated + 1
-                ' The update counter above counts every attempt; RecordEvent is raised only when
-                ' the modify succeeded.
+                ' The update is counted and RecordEvent raised only when the modify succeeded.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     'Record Event Changed 
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
