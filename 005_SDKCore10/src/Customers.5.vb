@@ -727,6 +727,7 @@ Partial Public Class Customers
                                 End If
                             End If
                         End If
+                        sql = sql.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
                         ' @ListID is added after every SET parameter because the WHERE placeholder
                         ' comes last in the text. With positional binding it must also be the last
                         ' parameter in the collection.
