@@ -68,9 +68,9 @@ Partial Public Class Customers
                     commandSQL = New SqlClient.SqlCommand()
                     With commandSQL
                         ' TimeCreated is the only SET item written without a leading comma, and
-                        ' every later item begins with ",". The SET list is well formed only when
-                        ' TimeCreated is non-empty, giving for example "UPDATE customer Set
+                        ' every later item begins with ",", giving for example "UPDATE customer Set
                         ' TimeCreated=@TimeCreated,TimeModified=@TimeModified,Name=@Name ...".
+                        ' Without TimeCreated, the comma after "Set" is removed before the WHERE.
                         If oCustomer.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. Text it cannot
                             ' read throws, and the outer Catch logs the customer and skips it. In
@@ -828,6 +828,7 @@ Partial Public Class Customers
                             End If
                         End If
 
+                        sql = sql.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
                         ' The row is matched on ListID. The clause is appended last so that it
                         ' follows every SET item, and @ListID is used only here, never in the SET
                         ' list.
