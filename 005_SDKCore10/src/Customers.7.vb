@@ -843,6 +843,7 @@ Partial Public Class Customers
                             End If
                         End If
 
+                        insertMySQL = insertMySQL.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
                         ' ListID is the only thing that narrows this UPDATE to one customer. The
                         ' WHERE clause is added only when ListID has text, so a record on this
                         ' path must carry one. When several stored rows share the ListID, all of
