@@ -753,6 +753,7 @@ Partial Public Class Customers
                             End If
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
                         ' The WHERE clause is appended only when ListID is non-empty, and it comes
                         ' after every SET assignment so that :ListID is the last positional
                         ' parameter.
