@@ -459,10 +459,10 @@ Public Class CustomerTypes
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempCustomerType.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempCustomerType.ListID, gResponse + gResponseQBError))
-                ' gRecordAdded counts every add that was sent, successful or not. RecordEvent is
-                ' raised only for the successful ones.
-                gRecordAdded += 1
+                ' gRecordAdded counts only the adds that succeeded, and RecordEvent is raised
+                ' only for them.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     ' Delete the record locally and replace it with the one we just got from QB.
                     If gRefreshDatabase Then
@@ -632,6 +632,7 @@ Public Class CustomerTypes
                             .Parameters.AddWithValue("@UserData", _item.UserData)
                             _insertQuery = _insertQuery & ",UserData=@UserData"
                         End If
+                        _insertQuery = _insertQuery.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
 
                         If _item.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _item.ListID)
@@ -803,6 +804,7 @@ Public Class CustomerTypes
                             .Parameters.AddWithValue("@UserData", _item.UserData)
                             _insertQuery = _insertQuery & ",UserData=@UserData"
                         End If
+                        _insertQuery = _insertQuery.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
 
                         If _item.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _item.ListID)
@@ -967,6 +969,7 @@ Public Class CustomerTypes
                             .Parameters.AddWithValue("@UserData", _item.UserData)
                             _insertQuery = _insertQuery & ",UserData=@UserData"
                         End If
+                        _insertQuery = _insertQuery.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
 
                         If _item.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _item.ListID)
@@ -1133,14 +1136,11 @@ Public Class CustomerTypes
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Sublevel", _item.Sublevel))
                             _insertQuery = _insertQuery & ",Sublevel=:Sublevel"
                         End If
-                        ' On Oracle, every update also writes an empty string to LSData. The
-                        ' Oracle insert and the other database paths never touch that column.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        _insertQuery = _insertQuery & ",LSData=:LSData"
                         If _item.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", _item.UserData))
                             _insertQuery = _insertQuery & ",UserData=:UserData"
                         End If
+                        _insertQuery = _insertQuery.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
 
                         If _item.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", _item.ListID))
