@@ -575,7 +575,8 @@ Public Class CustomerMsgs
 
                 'This function builds each record added. Objects from each table. customerList, itemlist etc.
                 'The idea is to build one instance at a time and then call the subsequential functions to build each elements.
-                If _tempCustomerMsg.BuildXml_AddRq() = "" Then
+                err = _tempCustomerMsg.BuildXml_AddRq()
+                If err = "" Then
 
                     'Close wrapper
                     BuildXmlTableFooterAddRq(TableNameQB)
@@ -598,11 +599,10 @@ Public Class CustomerMsgs
                     gRequestXmlList.Add(Tuple.Create(_tempCustomerMsg.ListID, gXmlBuilder.GetXmlRequest()))
                     gResponseXmlList.Add(Tuple.Create(_tempCustomerMsg.ListID, gResponse & gResponseQBError))
 
-                    ' The counter goes up for every request sent, whether or not it succeeded.
-                    ' RecordEvent is raised only on success, with that count against
-                    ' gRecordAddCount.
-                    gRecordAdded += 1 'Increment global counter               
+                    ' The counter goes up only for a successful add, and RecordEvent is raised
+                    ' with that count against gRecordAddCount.
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                        gRecordAdded += 1 'Increment global counter               
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                         'After the record has been successfully added to QuickBooks, get the response and populate or refresh local db record
@@ -657,6 +657,13 @@ Public Class CustomerMsgs
                         RaiseEvent StatusEvent("Error adding record from QuickBooks...")
 
                     End If
+                Else
+                    'The body could not be built; BuildXml_AddRq has logged and recorded the error.
+                    gRequestXmlList.Add(Tuple.Create(_tempCustomerMsg.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempCustomerMsg.ListID, err))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempCustomerMsg.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
                 'We have errors from parsing. Log we need to return
@@ -776,6 +783,7 @@ Public Class CustomerMsgs
                             .Parameters.AddWithValue("@UserData", record.UserData)
                             sql &= ",UserData=@UserData"
                         End If
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
                         If record.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", record.ListID)
                             ' OleDb binds parameters by position, not by name, so the order of the
@@ -911,6 +919,7 @@ Public Class CustomerMsgs
                             .Parameters.AddWithValue("@UserData", record.UserData)
                             sql &= ",UserData=@UserData"
                         End If
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
                         If record.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", record.ListID)
                             sql &= " WHERE ListID=@ListID"
@@ -1039,6 +1048,7 @@ Public Class CustomerMsgs
                             .Parameters.AddWithValue("@UserData", record.UserData)
                             sql &= ",UserData=@UserData"
                         End If
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
                         If record.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", record.ListID)
                             sql &= " WHERE ListID=@ListID"
@@ -1117,8 +1127,7 @@ Public Class CustomerMsgs
         Dim values As String = ""
         Dim recordCount As Object = 0
 
-        ' This is the same upsert as the other providers, apart from how IsActive is bound and the
-        ' LSData column.
+        ' This is the same upsert as the other providers, apart from how IsActive is bound.
         For Each record As CustomerMsg In customerMsgList
             Try
                 If gCancel Then
@@ -1168,14 +1177,11 @@ Public Class CustomerMsgs
                             .Parameters.Add(New OracleParameter("IsActive", record.IsActive))
                             sql &= ",IsActive=:IsActive"
                         End If
-                        ' Every Oracle update writes LSData as an empty string, which Oracle
-                        ' stores as NULL. The other three providers never touch this column.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sql &= ",LSData=:LSData"
                         If record.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", record.UserData))
                             sql &= ",UserData=:UserData"
                         End If
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
                         If record.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", record.ListID))
                             sql &= " WHERE ListID=:ListID"
