@@ -300,6 +300,7 @@ Public Class Deposits
                 WalkDepositQueryRs(_blockList, mResponseQueue.Dequeue)
                 mDepositParsedQueue.Enqueue(_blockList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through here on purpose and are not reported.
@@ -366,6 +367,7 @@ Public Class Deposits
                     Return False
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
                 WalkDepositQueryRs(depositList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -678,7 +680,12 @@ Public Class Deposits
             Dim _checkBeforeSend As String = _tempDeposit.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempDeposit.BuildXml_AddRq() <> "" Then
+                _checkBeforeSend = _tempDeposit.BuildXml_AddRq()
+                If _checkBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempDeposit.TxnID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempDeposit.TxnID)
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -691,8 +698,8 @@ Public Class Deposits
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gResponse))
-                gRecordAdded = gRecordAdded + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'the row stored under the database's TxnID is replaced by the record of the add response
@@ -745,7 +752,12 @@ Public Class Deposits
             If _checkBeforeSend = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempDeposit.BuildXml_ModRq() <> "" Then
+                    _checkBeforeSend = _tempDeposit.BuildXml_ModRq()
+                    If _checkBeforeSend <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempDeposit.TxnID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempDeposit.TxnID)
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -765,8 +777,8 @@ Public Class Deposits
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
