@@ -300,6 +300,7 @@ Public Class InventoryAdjustments
                 WalkInventoryAdjustmentQueryRs(_blockList, mResponseQueue.Dequeue)
                 mInventoryAdjustmentParsedQueue.Enqueue(_blockList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through here on purpose and are not reported.
@@ -366,6 +367,7 @@ Public Class InventoryAdjustments
                     Return False
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
                 WalkInventoryAdjustmentQueryRs(inventoryAdjustmentList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -667,7 +669,12 @@ Public Class InventoryAdjustments
             Dim _checkBeforeSend As String = _tempInventoryAdjustment.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempInventoryAdjustment.BuildXml_AddRq() <> "" Then
+                _checkBeforeSend = _tempInventoryAdjustment.BuildXml_AddRq()
+                If _checkBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempInventoryAdjustment.TxnID)
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -680,8 +687,8 @@ Public Class InventoryAdjustments
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, gResponse))
-                gRecordAdded = gRecordAdded + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'the row stored under the database's TxnID is replaced by the record of the add response
@@ -734,7 +741,12 @@ Public Class InventoryAdjustments
             If _checkBeforeSend = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempInventoryAdjustment.BuildXml_ModRq() <> "" Then
+                    _checkBeforeSend = _tempInventoryAdjustment.BuildXml_ModRq()
+                    If _checkBeforeSend <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempInventoryAdjustment.TxnID)
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -754,8 +766,8 @@ Public Class InventoryAdjustments
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempInventoryAdjustment.TxnID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
