@@ -441,7 +441,8 @@ Public Class InventorySites
                 _statusMessage = _tempInventorySite.CheckBeforeSend_AddRq()
                 If _statusMessage = "" Then
                     BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                    If _tempInventorySite.BuildXml_AddRq() = "" Then
+                    _statusMessage = _tempInventorySite.BuildXml_AddRq()
+                    If _statusMessage = "" Then
                         BuildXmlTableFooterAddRq(TableNameQB)
                         'append closing tags
                         gResponse = gXmlBuilder.NewSendRequest
@@ -455,10 +456,10 @@ Public Class InventorySites
                         End If
                         gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gXmlBuilder.GetXmlRequest))
                         gResponseXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gResponse))
-                        ' Every add sent is counted, including ones QuickBooks rejects, so
-                        ' progress runs over attempts and not over successes.
-                        gRecordAdded += 1
+                        ' Only adds QuickBooks accepts are counted, so progress runs over
+                        ' successes.
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
+                            gRecordAdded += 1
                             RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                             If gRefreshDatabase Then
                                 ' The row is deleted under its local ListID and then rewritten
@@ -489,6 +490,11 @@ Public Class InventorySites
                             SetOperationFieldListID(TableNameDB, _tempInventorySite.ListID)
                             RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                         End If
+                    Else
+                        gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(_tempInventorySite.ListID, _statusMessage))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempInventorySite.ListID)
                     End If
                 Else
                     ' The response slot holds the check message instead of response XML, so
@@ -530,7 +536,8 @@ Public Class InventorySites
                 If _lastStatusMessage = "" Then
 RestartModRecords:
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempInventorySite.BuildXml_ModRq() = "" Then
+                    _statusMessage = _tempInventorySite.BuildXml_ModRq()
+                    If _statusMessage = "" Then
                         BuildXmlTableFooterModRq(TableNameQB)
                         'append closing tags
                         gResponse = gXmlBuilder.NewSendRequest
@@ -555,10 +562,10 @@ RestartModRecords:
                         End If
                         gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gXmlBuilder.GetXmlRequest))
                         gResponseXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gResponse))
-                        ' Every modify sent is counted, rejected ones included. This count
-                        ' drives the RecordEvent progress below.
-                        gRecordUpdated += 1
+                        ' Only modifies QuickBooks accepts are counted. This count drives
+                        ' the RecordEvent progress below.
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
+                            gRecordUpdated += 1
                             RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                             ' Updated is set before the refresh branch, so the
                             ' SetOperationFieldListID call in that branch records Updated and
@@ -587,6 +594,11 @@ RestartModRecords:
                             SetOperationFieldListID(TableNameDB, _tempInventorySite.ListID)
                             RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         End If
+                    Else
+                        gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(_tempInventorySite.ListID, _statusMessage))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempInventorySite.ListID)
                     End If
                 Else
                     gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gXmlBuilder.GetXmlRequest))
@@ -840,6 +852,7 @@ RestartModRecords:
                                 .Parameters.AddWithValue("@UserData", _tempInventorySite.UserData)
                                 _insertCommand = _insertCommand & ",UserData=@UserData"
                             End If
+                            _insertCommand = _insertCommand.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                             If _tempInventorySite.ListID <> "" Then
                                 .Parameters.AddWithValue("@ListID", _tempInventorySite.ListID)
                                 _insertCommand = _insertCommand & " WHERE ListID=@ListID"
@@ -1217,6 +1230,7 @@ RestartModRecords:
                                 .Parameters.AddWithValue("@UserData", _tempInventorySite.UserData)
                                 _insertCommand = _insertCommand & ",UserData=@UserData"
                             End If
+                            _insertCommand = _insertCommand.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                             If _tempInventorySite.ListID <> "" Then
                                 .Parameters.AddWithValue("@ListID", _tempInventorySite.ListID)
                                 _insertCommand = _insertCommand & " WHERE ListID=@ListID"
@@ -1589,6 +1603,7 @@ RestartModRecords:
                                 .Parameters.AddWithValue("@UserData", _tempInventorySite.UserData)
                                 _insertCommand = _insertCommand & ",UserData=@UserData"
                             End If
+                            _insertCommand = _insertCommand.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                             If _tempInventorySite.ListID <> "" Then
                                 .Parameters.AddWithValue("@ListID", _tempInventorySite.ListID)
                                 _insertCommand = _insertCommand & " WHERE ListID=@ListID"
@@ -1772,8 +1787,7 @@ RestartModRecords:
         Next
     End Sub
     ''' <summary>
-    ''' Same flow for Oracle, with :name placeholders. The UPDATE also sets LSData to an empty
-    ''' string.
+    ''' Same flow for Oracle, with :name placeholders.
     ''' </summary>
     Private Sub OraclePopulate()
         Dim _command As String = ""
@@ -1923,12 +1937,11 @@ RestartModRecords:
                                 .Parameters.Add(New OracleParameter("SiteAddressBlock_Addr5", _tempInventorySite.SiteAddressBlock_Addr5))
                                 _insertCommand = _insertCommand & ",SiteAddressBlock_Addr5=:SiteAddressBlock_Addr5"
                             End If
-                            .Parameters.Add(New OracleParameter("LSData", ""))
-                            _insertCommand = _insertCommand & ",LSData=:LSData"
                             If _tempInventorySite.UserData <> "" Then
                                 .Parameters.Add(New OracleParameter("UserData", _tempInventorySite.UserData))
                                 _insertCommand = _insertCommand & ",UserData=:UserData"
                             End If
+                            _insertCommand = _insertCommand.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                             If _tempInventorySite.ListID <> "" Then
                                 .Parameters.Add(New OracleParameter("ListID", _tempInventorySite.ListID))
                                 _insertCommand = _insertCommand & " WHERE ListID=:ListID"
