@@ -209,9 +209,14 @@ Partial Public Class Invoices
             requestError = _tempInvoice.CheckBeforeSend_AddRq()
             If requestError = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from the body builder drops the record. No request is sent,
-                ' nothing is logged and no operation result is written.
-                If _tempInvoice.BuildXml_AddRq() <> "" Then
+                ' A non-empty result from the body builder (which has logged and recorded the
+                ' error) marks the record as a failed add. No request is sent.
+                requestError = _tempInvoice.BuildXml_AddRq()
+                If requestError <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, requestError))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempInvoice.TxnID)
                     Return
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -227,10 +232,9 @@ Partial Public Class Invoices
                 ' returns.
                 gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gResponse))
-                ' Counted even when the add failed. RecordEvent fires only on success, so reported
-                ' progress can skip numbers.
-                gRecordAdded = gRecordAdded + 1
+                ' Counted only when the add succeeded, just before RecordEvent reports it.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     ' Local rows for the local TxnID are removed because the refreshed copy is
                     ' stored again under the TxnID in the response. Group lines are keyed by the
@@ -279,9 +283,6 @@ Partial Public Class Invoices
                         Catch ex As Exception
                             NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & fieldName, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & gStatusMessage & ". Custom Field: " & fieldName, gMyName, False)
-                            ' The count advances again after an exception, so the next field's ID
-                            ' skips one. If field 2 throws, the next field sends ID 4.
-                            iCustomFieldCount = iCustomFieldCount + 1
                         End Try
 
                     Next
