@@ -72,7 +72,8 @@ Partial Public Class Invoices
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                     'Adds all details of the record to the XMl Aggregate
-                    If _tempInvoice.BuildXml_ModRq = "" Then
+                    ErrorMessage = _tempInvoice.BuildXml_ModRq
+                    If ErrorMessage = "" Then
                         'Close ModRq Aggregate
                         BuildXmlTableFooterModRq(TableNameQB)
                         'Send request to the QuickBooks
@@ -105,6 +106,12 @@ Partial Public Class Invoices
                             Exit Do
                         End If
                     Else
+                        ' The builder has logged and recorded the error; the record is marked
+                        ' as a failed modify.
+                        gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, ErrorMessage))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempInvoice.TxnID)
                         Exit Sub
                     End If
                 Loop
@@ -121,12 +128,10 @@ Partial Public Class Invoices
                 gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gResponse))
 
-                ' The counter is raised before the severity is checked, so error responses
-                ' also advance the progress count.
-                gRecordUpdated += 1
-
-
+                ' The counter is raised only after the severity check, so error responses
+                ' do not advance the progress count.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     'building the event messaging back to the client.
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
@@ -147,6 +152,7 @@ Partial Public Class Invoices
                     CustomFieldList = CustomFieldsListCopier(tempInvoiceList.First.CustomField1, tempInvoiceList.First.CustomField2, tempInvoiceList.First.CustomField3, tempInvoiceList.First.CustomField4, tempInvoiceList.First.CustomField5, tempInvoiceList.First.CustomField6, tempInvoiceList.First.CustomField7, tempInvoiceList.First.CustomField8, tempInvoiceList.First.CustomField9, tempInvoiceList.First.CustomField10, tempInvoiceList.First.CustomField11, tempInvoiceList.First.CustomField12, tempInvoiceList.First.CustomField13, tempInvoiceList.First.CustomField14, tempInvoiceList.First.CustomField15)
 
                     For Each dataExtName In gCustomFieldList
+                        Dim count1Before As Integer = count1
 
                         ' A failed field is logged and the loop goes on with the next field
                         ' rather than giving up on the record.
@@ -209,7 +215,7 @@ Partial Public Class Invoices
                         Catch ex As Exception
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & dataExtName, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & gStatusMessage & ". Custom Field: " & dataExtName, gMyName, False)
-                            count1 += 1
+                            count1 = count1Before + 1
                         End Try
 
                     Next
@@ -261,6 +267,7 @@ Partial Public Class Invoices
                                 ' Positions restart at the first field for every line.
                                 count1 = 0
                                 For Each dataExtName In gCustomFieldList
+                                    Dim count1LineBefore As Integer = count1
                                     Try
                                         ' On a new line there is nothing to remove, so "Null"
                                         ' fields are skipped. Every other field is sent as a
@@ -357,7 +364,7 @@ Partial Public Class Invoices
                                     Catch ex As Exception
                                         NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & dataExtName, gIDKEYUpdating)
                                         glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & gStatusMessage & ". TxnLineID: " & InvoiceLine.TxnLineID & ". Custom Field: " & dataExtName, gMyName, False)
-                                        count1 += 1
+                                        count1 = count1LineBefore + 1
                                     End Try
                                 Next
                             Next
