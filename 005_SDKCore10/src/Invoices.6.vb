@@ -729,6 +729,7 @@ Partial Public Class Invoices
                                 strSQLcmdUpdate = strSQLcmdUpdate & ",LSData=@LSData"
                             End If
                         End If
+                        strSQLcmdUpdate = strSQLcmdUpdate.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
 
                         If QBInvoice.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", QBInvoice.TxnID)
@@ -1540,8 +1541,6 @@ Partial Public Class Invoices
                         ' failure skips it and leaves the child table name from above in place.
                         RaiseEvent ChildTableEvent("")
 
-                        '-- Reset this variable so the proper counts are done for the group table that is to follow.
-                        lLinkedTxnCount = 0
                     Catch ex As Exception
                         ' The error is logged under the parent invoice's TxnID, and the pass
                         ' continues with the next invoice.
@@ -1930,8 +1929,6 @@ Partial Public Class Invoices
 
                         RaiseEvent ChildTableEvent("")
 
-                        '-- Reset this variable so the proper counts are done for the next table.
-                        lInvoiceLineRetCount = 0
                     Catch ex As Exception
                         ' The error is logged under the parent invoice's TxnID, and the pass moves
                         ' on to the next invoice.
@@ -2544,8 +2541,6 @@ Partial Public Class Invoices
                         ' was written.
                         RaiseEvent ChildTableEvent("")
 
-                        '-- Reset this variable so the proper counts are done for the next table.
-                        lInvoiceLineGroupRetCount = 0
                     Catch ex As Exception
                         ' The error is logged with the parent invoice TxnID. Groups and lines
                         ' written before the failure remain in their tables.
