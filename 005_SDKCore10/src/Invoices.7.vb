@@ -72,9 +72,9 @@ Partial Public Class Invoices
                             ' skipped.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(typeOfListQB.TimeCreated))
                             ' TimeCreated is the only SET item written without a leading comma,
-                            ' and every later item starts with one. The statement is only well
-                            ' formed while this item is present and stays first, so any column
-                            ' added before it must follow the same comma rule.
+                            ' and every later item starts with one. When it is absent, the comma
+                            ' left at the start of the list is removed before the WHERE is added.
+                            ' Any column added before it must follow the same comma rule.
                             sqlQuery &= "TimeCreated =@TimeCreated"
                         End If
 
@@ -672,6 +672,7 @@ Partial Public Class Invoices
                                 sqlQuery &= ",LSData=@LSData"
                             End If
                         End If
+                        sqlQuery = sqlQuery.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
 
                         ' TxnID is bound last, after all SET items, so the WHERE clause closes the
                         ' statement.
@@ -1456,10 +1457,6 @@ Partial Public Class Invoices
 
                         ' An empty name signals that this invoice's child rows are finished.
                         RaiseEvent ChildTableEvent("")
-                        ' The total is cleared only when an invoice's child rows all went in. If
-                        ' the catch is taken instead, this line is skipped and the total keeps its
-                        ' value.
-                        totalLinkedTxn = 0
 
                     Catch ex As Exception
                         ' A failure here stops the remaining linked transactions for this invoice
@@ -1847,7 +1844,6 @@ Partial Public Class Invoices
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalInvoiceLineRet = 0
 
                     Catch ex As Exception
                         ' A failure here stops the remaining line items for this invoice only.
@@ -2454,7 +2450,6 @@ Partial Public Class Invoices
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalInvoiceLineGroupRet = 0
 
                     Catch ex As Exception
                         ' A failure in a group or any of its nested lines stops every remaining
