@@ -623,6 +623,7 @@ Partial Public Class Invoices
                                 sqlStatement = sqlStatement + ",LSData=@LSData"
                             End If
                         End If
+                        sqlStatement = sqlStatement.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
                         'This code is for MySQL
                         If entity.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", entity.TxnID)
@@ -1275,7 +1276,6 @@ Partial Public Class Invoices
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        linkedTxnCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" + entity.TxnID + ". " + ex.Message, gMyName, False)
@@ -1604,7 +1604,6 @@ Partial Public Class Invoices
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        invoiceLineRetCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" + entity.TxnID + ". " + ex.Message, gMyName, False)
@@ -2123,7 +2122,6 @@ Partial Public Class Invoices
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        invoiceLineGroupRetCount = 0
 
                     Catch ex As Exception
                         ' A failure anywhere in this invoice's groups or their lines ends up here.
