@@ -456,10 +456,6 @@ Partial Public Class Invoices
                             sqlLine &= ",CustomField15=:CustomField15"
                         End If
 
-                        ' Advanced Settings
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlLine &= ",LSData=:LSData"
-
                         ' UserData is set only when the record carries some. A blank value keeps
                         ' what is already stored.
                         If rec.UserData <> "" Then
@@ -485,6 +481,7 @@ Partial Public Class Invoices
                                 sqlLine &= ",LSData=:LSData"
                             End If
                         End If
+                        sqlLine = sqlLine.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
 
                         ' TxnID is bound last because its placeholder comes last in the text,
                         ' after every SET item.
@@ -1177,8 +1174,6 @@ Partial Public Class Invoices
                         Next
 
                         RaiseEvent ChildTableEvent("")
-
-                        linkedtxnCount = 0
                     Catch ex As Exception
                         ' A failure stops only the remaining linked transactions of this invoice.
                         ' The pass goes on to the next invoice.
@@ -1524,8 +1519,6 @@ Partial Public Class Invoices
                         Next
 
                         RaiseEvent ChildTableEvent("")
-
-                        invoiceLineRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & rec.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
@@ -2072,8 +2065,6 @@ Partial Public Class Invoices
                         ' This marks the end of the group table for this invoice, after all its
                         ' groups and their lines are written.
                         RaiseEvent ChildTableEvent("")
-
-                        invoiceLineGroupRetCount = 0
                     Catch ex As Exception
                         ' A failure here can land between a group insert and its line items. That
                         ' leaves the group row with some or none of its lines, and any later
