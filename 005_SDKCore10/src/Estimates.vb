@@ -343,7 +343,9 @@ EarlyExit:
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' Polls the queue until the worker has parsed a page.
+                ' Polls the queue until the worker has parsed a page. Once the worker has ended
+                ' and its last page is taken, the loop ends.
+                If Not workThread.IsAlive AndAlso mEstimateParsedQueue.Count = 0 Then Exit While
                 If mEstimateParsedQueue.Count = 0 Then Continue While
 
 
@@ -419,6 +421,7 @@ EarlyExit:
                 mEstimateParsedQueue.Enqueue(data)
 
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
 
         Catch ex As Exception
