@@ -71,7 +71,8 @@ Partial Public Class Estimates
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
             ' Each pass continues the iterator opened by the first query through gIteratorID. The
-            ' loop ends only when the summed block counts reach the total.
+            ' loop ends when the summed block counts reach the total, or when a block comes back
+            ' empty.
             Do While mRecordCount < gtotalRecord
 
                 estimateList = New List(Of Estimate)
@@ -95,6 +96,7 @@ Partial Public Class Estimates
                 ' The count is added before the walk, so a cancel after this point leaves
                 ' mRecordCount including a block that was never sent.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
 
                 WalkEstimateQueryRs(estimateList)
 
