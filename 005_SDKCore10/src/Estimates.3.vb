@@ -64,12 +64,10 @@ Partial Public Class Estimates
                 gRequestXmlList.Add(Tuple.Create(_tempEstimate.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempEstimate.TxnID, gResponse))
 
-                ' Counts every add that was sent, including failed ones; RecordEvent below is
-                ' raised only on success.
-                gRecordAdded = gRecordAdded + 1
-
+                ' Counts only adds that succeeded, just before RecordEvent reports them.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase Then
@@ -105,8 +103,8 @@ Partial Public Class Estimates
                                 _tempEstimate.CustomField10, _tempEstimate.CustomField11, _tempEstimate.CustomField12,
                                 _tempEstimate.CustomField13, _tempEstimate.CustomField14, _tempEstimate.CustomField15)
 
-                    ' Local counter, so DataExt request IDs restart at 1 for each estimate. The
-                    ' Catch also increments it: if request 2 throws, the next field uses 4.
+                    ' Local counter, so DataExt request IDs restart at 1 for each estimate. It is
+                    ' also the custom field position, advanced once per field.
                     Dim gRequestID As Integer = 0
 
                     For Each custom As String In gCustomFieldList
@@ -137,7 +135,6 @@ Partial Public Class Estimates
                         Catch ex As Exception
                             NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & custom, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: Estimate. " & gStatusMessage & ". Custom Field: " & custom, gMyName, False)
-                            gRequestID = gRequestID + 1
                             Continue For
                         End Try
 
