@@ -105,11 +105,10 @@ Partial Public Class Estimates
                 ' Logged after the loop, so only the last attempt's request and response are kept.
                 gRequestXmlList.Add(Tuple.Create(_tempEstimate.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempEstimate.TxnID, gResponse))
-                ' Counts every attempt, but progress is raised only when the modify succeeded.
-                gRecordUpdated += 1
-
+                ' Counts only modifies that succeeded, just before RecordEvent reports them.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     estimateList = New List(Of Estimate)
                     WalkEstimateQueryRs(estimateList, gResponse, False, True)
