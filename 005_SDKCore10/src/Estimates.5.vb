@@ -509,6 +509,7 @@ Partial Public Class Estimates
                             .Parameters.AddWithValue("@UserData", iESt.UserData)
                             strSQLUpdate = strSQLUpdate & ",UserData=@UserData"
                         End If
+                        strSQLUpdate = strSQLUpdate.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
                         ' @TxnID is added last because its placeholder sits in the WHERE clause,
                         ' after every SET placeholder. Under positional binding, adding it
                         ' anywhere earlier would bind the id to a SET column and leave the WHERE
