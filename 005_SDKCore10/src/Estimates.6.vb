@@ -496,6 +496,7 @@ Partial Public Class Estimates
                             .Parameters.AddWithValue("@UserData", est.UserData)
                             strSQL = strSQL & ",UserData=@UserData"
                         End If
+                        strSQL = strSQL.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
                         'Where TxnID
                         If est.TxnID <> "" Then
                             ' Every row whose TxnID equals this value is updated. This is the same
