@@ -84,10 +84,8 @@ Partial Public Class Estimates
                         .Parameters.Clear()
 
                         ' This is the only SET entry written without a leading comma, and every
-                        ' later entry starts with one. The statement therefore parses only when
-                        ' TimeCreated is non-empty. Otherwise the text becomes "UPDATE estimate
-                        ' Set ,TimeModified=...", the command throws, and the Catch logs this
-                        ' estimate and skips it.
+                        ' later entry starts with one. When TimeCreated is empty, the comma left
+                        ' at the start of the list is removed before the WHERE is added.
                         If item.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current thread culture. A value
                             ' the culture cannot read throws a FormatException, and the whole
@@ -595,6 +593,7 @@ Partial Public Class Estimates
                             .Parameters.AddWithValue("@UserData", item.UserData)
                             sSQLString = sSQLString & ",UserData=@UserData"
                         End If
+                        sSQLString = sSQLString.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
 
                         ' TxnID is bound last and used only in the WHERE clause, after the whole
                         ' SET list. Example: "UPDATE estimate Set
