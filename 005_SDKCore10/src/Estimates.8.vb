@@ -97,8 +97,8 @@ Partial Public Class Estimates
                             ' written for it.
                             .Parameters.Add(New OracleClient.OracleParameter("TimeCreated", Convert.ToDateTime(oEstimate.TimeCreated)))
                             ' This is the only SET item written without a leading comma, and every
-                            ' later item starts with one. The statement text therefore assumes
-                            ' TimeCreated is present and comes first.
+                            ' later item starts with one. When TimeCreated is empty, the comma left
+                            ' at the start of the list is removed before the WHERE is added.
                             sSql &= "TimeCreated=:TimeCreated"
                         End If
 
@@ -541,17 +541,12 @@ Partial Public Class Estimates
                             sSql &= ",CustomField15=:CustomField15"
                         End If
 
-                        ' LSData is written on every update, whatever the source holds. Oracle
-                        ' stores an empty string as NULL, so each update clears this column. The
-                        ' insert branch never lists LSData.
-                        .Parameters.Add(New OracleClient.OracleParameter("LSData", ""))
-                        sSql &= ",LSData=:LSData"
-
                         If oEstimate.UserData = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("UserData", oEstimate.UserData))
                             sSql &= ",UserData=:UserData"
                         End If
+                        sSql = sSql.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
 
                         If oEstimate.TxnID = "" Then
                         Else
