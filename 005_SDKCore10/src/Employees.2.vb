@@ -346,8 +346,8 @@ Partial Public Class Employees
                     gResponseXmlList.Add(Tuple.Create(_tempEmployee.ListID, gResponse & gResponseQBError))
 
 
-                    gRecordAdded += 1
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                        gRecordAdded += 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                         'Delete only when Refresh = true
@@ -377,9 +377,8 @@ Partial Public Class Employees
                         'Iterate that list to add custom field with 1 request message for each CF added
 
                         Dim _tempCustomFieldLines = 0
-                        ' The request ID starts at 1 and goes up once per field. A field that
-                        ' throws adds one more, so after a failure on field 2 the next field is
-                        ' sent as 4.
+                        ' The request ID starts at 1 and goes up once per field. It is also the
+                        ' field's position, so a field that throws does not shift the next one.
                         For Each CustomFieldItem In gCustomFieldList
 
 
@@ -419,7 +418,6 @@ Partial Public Class Employees
                             Catch ex As Exception
                                 NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & CustomFieldItem, gIDKEYUpdating)
                                 glog.LogEntry(gError, "Error modifying record. Table: Employee. " & gStatusMessage & ". Custom Field: " & CustomFieldItem, gMyName, False)
-                                _tempCustomFieldLines = _tempCustomFieldLines + 1
                                 'Continue on error
                             End Try
                         Next
