@@ -99,12 +99,10 @@ Partial Public Class Employees
                 gRequestXmlList.Add(Tuple.Create(_tempEmployee.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempEmployee.ListID, gResponse & gResponseQBError))
 
-                ' The counter grows whether or not the modify succeeded.
-                gRecordUpdated += 1
-
-
+                ' The counter grows only when the modify succeeded.
                 'Record Event - update progress - RecordUpdated
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     employeeList = New List(Of Employee)
                     WalkEmployeeQueryRs(employeeList, gResponse, False, True)
@@ -128,6 +126,7 @@ Partial Public Class Employees
                     ' sends request 3. Matching fields send nothing, and "Null" sends a delete
                     ' instead of a modify.
                     For Each CustomFieldName As String In gCustomFieldList
+                        Dim _maxCountBefore As Integer = _maxCount
                         Try
                             If CustomFieldName = _myEmployeeList(_maxCount) Then
                                 _maxCount += 1
@@ -166,9 +165,10 @@ Partial Public Class Employees
                         Catch ex As Exception
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & CustomFieldName, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: Employee. " & gStatusMessage & ". Custom Field: " & CustomFieldName, gMyName, False)
-                            ' This keeps the position advancing when a comparison throws, for
-                            ' example when _myEmployeeList is shorter than gCustomFieldList.
-                            _maxCount += 1
+                            ' This keeps the position advancing once when a comparison or send
+                            ' throws, for example when _myEmployeeList is shorter than
+                            ' gCustomFieldList.
+                            _maxCount = _maxCountBefore + 1
                         End Try
                     Next
 
