@@ -1402,8 +1402,8 @@ Partial Public Class Employees
 		If gSupportSubTablesPopulate = True Then
 			'Do Additional Contact -------------------------------------------------------------------
 			For Each qbrecord In _employeeList
-				' Only employees with at least one entry reach DeleteChildRecordFromDB. An
-				' employee whose list is empty gets no call for this table at all.
+				' An employee whose list is empty only has its stored rows for this table
+				' deleted, in the Else branch below.
 				If qbrecord.additionalContactList.Count > 0 Then
 					Try
 						' Cancellation is checked per employee, not per child row. Rows of the
@@ -1489,6 +1489,8 @@ Partial Public Class Employees
 						glog.LogEntry(gError, "Error Populating Access db. ListID:" & qbrecord.ListID & ". " & insertSQL & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating Access", ex.Message, "")
 					End Try
+				Else
+					DeleteChildRecordFromDB("additionalcontactret", qbrecord.ListID)
 				End If
 			Next
 
@@ -1497,8 +1499,8 @@ Partial Public Class Employees
 
 			'Do Additional Notes-------------------------------------------------------------------
 			For Each qbrecord In _employeeList
-				' As with contacts, only employees with notes reach DeleteChildRecordFromDB for
-				' this table.
+				' As with contacts, an employee without notes only has its stored rows for this
+				' table deleted, in the Else branch below.
 				If qbrecord.AdditionalNotesRetList.Count > 0 Then
 					Try
 						If gCancel = True Then
@@ -1579,6 +1581,8 @@ Partial Public Class Employees
 						glog.LogEntry(gError, "Error Populating Access db. ListID:" & qbrecord.ListID & ". " & insertSQL & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating Access", ex.Message, "")
 					End Try
+				Else
+					DeleteChildRecordFromDB("additionalnotesret", qbrecord.ListID)
 				End If
 			Next
 
