@@ -1234,9 +1234,8 @@ Partial Public Class Employees
         If gSupportSubTablesPopulate = True Then
             ' loop thru employeeList
             For Each employee As Employee In _employeeList
-                ' An employee with an empty contact list is skipped entirely, including the
-                ' DeleteChildRecordFromDB call, so any contact rows already stored for that
-                ' employee stay in place.
+                ' An employee with an empty contact list only has its stored contact rows
+                ' deleted, in the Else branch below.
                 If employee.additionalContactList.Count > 0 Then
                     Try
                         ' Cancellation is checked only for employees that have contacts, once per
@@ -1321,13 +1320,15 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & employee.ListID & ". " & vsql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", employee.ListID)
                 End If
             Next
             totaladditionalContactRetRecords = 0
             ' loop thru employeeList
             For Each employee As Employee In _employeeList
-                ' Notes follow the same rule as contacts. An empty list skips the
-                ' DeleteChildRecordFromDB call, and stored notes for that employee stay in place.
+                ' Notes follow the same rule as contacts. An empty list only has the stored
+                ' notes for that employee deleted, in the Else branch below.
                 If employee.AdditionalNotesRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1404,6 +1405,8 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & employee.ListID & ". " & vsql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", employee.ListID)
                 End If
             Next
             totaladditionalNotesRetRecords = 0
