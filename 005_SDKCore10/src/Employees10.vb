@@ -1170,8 +1170,8 @@ Partial Public Class Employees
         If gSupportSubTablesPopulate = True Then
             ' AdditionalContactRef
             For Each _emp As Employee In _employeeList
-                ' An employee with no contacts is skipped entirely. DeleteChildRecordFromDB is not
-                ' called for it, so any rows already stored for it in additionalcontactret remain.
+                ' An employee with no contacts only has the rows already stored for it in
+                ' additionalcontactret deleted, in the Else branch below.
                 If _emp.additionalContactList.Count > 0 Then
                     Try
                         'Check for Cancel button during Populating database.
@@ -1260,14 +1260,16 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _emp.ListID & ". " & sqlExec & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", _emp.ListID)
                 End If
             Next
 
 
             ' AdditionalNotesRet
             For Each _emp As Employee In _employeeList
-                ' Same rule as for contacts: an employee with no notes is skipped, and its stored
-                ' additionalnotesret rows are not touched.
+                ' Same rule as for contacts: an employee with no notes only has its stored
+                ' additionalnotesret rows deleted, in the Else branch below.
                 If _emp.AdditionalNotesRetList.Count > 0 Then
                     Try
                         'Check for Cancel button during Populating database.
@@ -1348,6 +1350,8 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _emp.ListID & ". " & sqlExec & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", _emp.ListID)
                 End If
             Next
 
