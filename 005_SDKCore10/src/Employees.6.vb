@@ -92,8 +92,7 @@ Partial Public Class Employees
                             ' stay first for the list to start correctly (when empty it is set to
                             ' itself, below). Example:
                             ' with TimeCreated and Name set, the text becomes "UPDATE employee Set
-                            ' TimeCreated=:TimeCreated,Name=:Name,LSData=:LSData WHERE
-                            ' ListID=:ListID".
+                            ' TimeCreated=:TimeCreated,Name=:Name WHERE ListID=:ListID".
                             RowID = RowID & "TimeCreated=:TimeCreated"
                         Else
                             RowID = RowID & "TimeCreated=TimeCreated"
@@ -570,12 +569,6 @@ Partial Public Class Employees
                             .Parameters.Add(New OracleParameter("CustomField15", emp.CustomField15))
                             RowID = RowID & ",CustomField15=:CustomField15"
                         End If
-
-                        ' LSData is bound to "" on every update, whatever the incoming record
-                        ' holds, so this column is rewritten each time a row is updated. The
-                        ' insert branch does not write LSData at all.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        RowID = RowID & ",LSData=:LSData"
 
 
                         If emp.UserData <> "" Then
@@ -1297,8 +1290,8 @@ Partial Public Class Employees
         If gSupportSubTablesPopulate Then
             ' additional contact
             For Each emp In _employeeList
-                ' An employee with no contacts is skipped entirely, so contact rows already stored
-                ' for it are neither removed nor replaced.
+                ' An employee with no contacts only has the contact rows already stored for it
+                ' removed, in the Else branch below.
                 If emp.additionalContactList.Count > 0 Then
                     Try
                         ' This is checked once per employee in each pass. Cancelling here keeps
@@ -1389,14 +1382,16 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & emp.ListID & ". " & RowID & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", emp.ListID)
                 End If
             Next
 
 
             ' additional notes
             For Each emp In _employeeList
-                ' Employees without notes are skipped, and any note rows already stored for them
-                ' stay as they are.
+                ' Employees without notes only have the note rows already stored for them
+                ' removed, in the Else branch below.
                 If emp.AdditionalNotesRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1472,6 +1467,8 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & emp.ListID & ". " & RowID & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", emp.ListID)
                 End If
             Next
 
