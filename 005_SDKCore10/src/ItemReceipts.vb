@@ -247,6 +247,8 @@ Partial Public Class ItemReceipts
             Do Until False
                 ' On cancel, the producer thread is aborted before CancelEvent is raised.
                 If gCancel Then getRecordThread.Abort() : RaiseEvent CancelEvent() : Return False
+                ' Once the reader thread has ended and its last batch is taken, the loop ends.
+                If Not getRecordThread.IsAlive AndAlso mItemReceiptParsedQueue.Count = 0 Then Exit Do
                 If mItemReceiptParsedQueue.Count = 0 Then
                     Continue Do
                 End If
@@ -271,7 +273,7 @@ Partial Public Class ItemReceipts
 
     ''' <summary>
     ''' The first call starts a QuickBooks iterator. Later calls continue it through gIteratorID
-    ''' until the running count reaches the total.
+    ''' until the running count reaches the total or a page comes back empty.
     ''' </summary>
     Private Sub GetRecordsFromQb()
         Dim tempList As List(Of ItemReceipt) = New List(Of ItemReceipt)
@@ -304,6 +306,7 @@ Partial Public Class ItemReceipts
                 WalkItemReceiptQueryRs(tempList, mResponseQueue.Dequeue, False, False)
                 mItemReceiptParsedQueue.Enqueue(tempList)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' An abort caused by cancellation ends the thread quietly and is not logged as an
