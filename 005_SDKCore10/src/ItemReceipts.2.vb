@@ -101,7 +101,11 @@ Partial Public Class ItemReceipts
                 End If
 
                 ' The count is advanced as soon as the page arrives, before it is walked or sent.
+                ' An empty page ends the loop.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
 
                 WalkItemReceiptQueryRs(itemReceiptList, "", False, False)
 
