@@ -25,9 +25,16 @@ Partial Public Class ItemReceipts
             vCheckAddError = _tempItemReceipt.CheckBeforeSend_AddRq()
             If vCheckAddError = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty return from BuildXml_AddRq ends the add here: nothing is sent,
-                ' logged, counted or written to the operation field.
-                If _tempItemReceipt.BuildXml_AddRq <> "" Then
+                ' A non-empty return from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the add here: nothing is sent or counted, and the record is marked
+                ' as a failed add.
+                vCheckAddError = _tempItemReceipt.BuildXml_AddRq
+                If vCheckAddError <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempItemReceipt.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemReceipt.TxnID, vCheckAddError))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempItemReceipt.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -47,10 +54,9 @@ Partial Public Class ItemReceipts
                 gResponseXmlList.Add(Tuple.Create(_tempItemReceipt.TxnID, gResponse))
 
 
-                ' This counts every add that was sent, including failed ones, so progress can run
-                ' ahead of the records actually added.
-                gRecordAdded = gRecordAdded + 1
+                ' Only adds that succeed are counted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     'update record added count
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
@@ -79,8 +85,8 @@ Partial Public Class ItemReceipts
                     Dim vRowID As Integer = 0
                     For Each vCustomField As String In gCustomFieldList
                         Try
-                            ' Each DataExt request gets its own request ID. The Catch adds one
-                            ' more, so after a failure on row 2 the next field is sent as row 4.
+                            ' Each DataExt request gets its own request ID, which is also the
+                            ' position of the custom field sent.
                             vRowID = vRowID + 1
                             BuildXmlTableHeaderModRq("DataExt", vRowID)
                             ' When BuildDataExtAdd returns False the field is skipped and nothing
@@ -102,7 +108,6 @@ Partial Public Class ItemReceipts
                         Catch ex As Exception
                             NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & vCustomField, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: ItemReceipt. " & gStatusMessage & ". Custom Field: " & vCustomField, gMyName, False)
-                            vRowID = vRowID + 1
                         End Try
                     Next
                     If gRefreshDatabase Then
