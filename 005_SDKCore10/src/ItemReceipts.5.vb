@@ -39,7 +39,16 @@ Partial Public Class ItemReceipts
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                     Dim _errMod As String = _tempItemReceipt.BuildXml_ModRq()
-                    If _errMod <> "" Then Exit Sub
+                    ' BuildXml_ModRq has logged and recorded its error. The record is marked as a
+                    ' failed modify.
+                    If _errMod <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemReceipt.TxnID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemReceipt.TxnID, _errMod))
+                        gOperationResult = "Error"
+                        Call SetOperationFieldTxnID(TableNameDB, _tempItemReceipt.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                        Exit Sub
+                    End If
                     BuildXmlTableFooterModRq(TableNameQB)
 
                     gResponse = gXmlBuilder.NewSendRequest()
@@ -62,10 +71,9 @@ Partial Public Class ItemReceipts
                 ' The request and reply are logged whether or not the modify succeeded.
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemReceipt.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemReceipt.TxnID, gResponse))
-                ' The counter goes up even when the reply was an error, so progress counts
-                ' attempts.
-                gRecordUpdated += 1
+                ' Only modifies that succeed are counted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     itemReceiptList = New List(Of ItemReceipt)
                     Call WalkItemReceiptQueryRs(itemReceiptList, gResponse, False, True)
@@ -84,6 +92,7 @@ Partial Public Class ItemReceipts
                     ' Walks the wanted values and the current QuickBooks values by position. A
                     ' matching pair sends nothing.
                     For Each _listCustomFieldData As String In gCustomFieldList
+                        Dim _CustomFieldStart As Integer = _CustomField
                         Try
                             If _listCustomFieldData = _customFields(_CustomField) Then
                                 _CustomField += 1
@@ -126,7 +135,7 @@ Partial Public Class ItemReceipts
                         Catch ex As Exception
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _listCustomFieldData, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: " & "ItemReceipt" & ". " & gStatusMessage & ". Custom Field: " & _listCustomFieldData, gMyName, False)
-                            _CustomField += 1
+                            _CustomField = _CustomFieldStart + 1
                         End Try
                     Next
 
