@@ -379,6 +379,9 @@ Partial Public Class ItemReceipts
                             End If
                         End If
 
+                        ' Without TimeCreated the SET list would start with a comma.
+                        DoesExist = DoesExist.Replace("UPDATE itemreceipt Set ,", "UPDATE itemreceipt Set ")
+
                         ' Added after every SET parameter because WHERE is the final placeholder,
                         ' and positional binding requires the last parameter to be TxnID.
                         If receipt.TxnID <> "" Then
@@ -874,7 +877,6 @@ Partial Public Class ItemReceipts
                         ' Signals the end of this receipt's lines for the table. This line is
                         ' skipped when an exception jumps to the catch.
                         RaiseEvent ChildTableEvent("")
-                        linkedTxnCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + receipt.TxnID + ". " + DoesExist + " " + ex.Message, gMyName, False)
@@ -1152,7 +1154,6 @@ Partial Public Class ItemReceipts
 
                         Next
                         RaiseEvent ChildTableEvent("")
-                        expenseLineCount = 0
 
                     Catch ex As Exception
                         ' A failure stops only this receipt's remaining expense lines. Lines
@@ -1509,7 +1510,6 @@ Partial Public Class ItemReceipts
 
                         Next
                         RaiseEvent ChildTableEvent("")
-                        itemLineCount = 0
 
                     Catch ex As Exception
                         ' A failure stops the remaining item lines of this receipt only.
@@ -2094,7 +2094,6 @@ Partial Public Class ItemReceipts
                         ' Reached only when every group line and nested line of this receipt was
                         ' written.
                         RaiseEvent ChildTableEvent("")
-                        itemGroupLineCount = 0
 
                     Catch ex As Exception
                         ' A failure in any group line or nested line abandons the rest of this
