@@ -76,8 +76,8 @@ Partial Public Class ItemReceipts
                             .Parameters.Clear()
 
                             ' The SET list starts with TimeCreated, and every later assignment
-                            ' carries a leading comma. The statement is well formed only when
-                            ' TimeCreated is non-empty.
+                            ' carries a leading comma. Without TimeCreated that comma is removed
+                            ' before the WHERE is added.
                             If (itemReceip.TimeCreated <> "") Then
                                 ' Convert.ToDateTime reads the text using the current culture's
                                 ' date format.
@@ -356,6 +356,9 @@ Partial Public Class ItemReceipts
                                     sql = sql & ",LSData=@LSData"
                                 End If
                             End If
+
+                            ' Without TimeCreated the SET list would start with a comma.
+                            sql = sql.Replace("UPDATE itemreceipt Set ,", "UPDATE itemreceipt Set ")
 
                             ' The update is keyed on the same TxnID column that the count lookup
                             ' matched.
@@ -833,8 +836,6 @@ Partial Public Class ItemReceipts
                             ' An empty name tells listeners that this receipt's child table is
                             ' done.
                             RaiseEvent ChildTableEvent("")
-
-                            linkedTxnCount = 0
                         Catch ex As Exception
                             ' sql holds the last INSERT text built. Lines inserted before the
                             ' failure stay in linkedtxnret.
@@ -1115,8 +1116,6 @@ Partial Public Class ItemReceipts
                             Next
 
                             RaiseEvent ChildTableEvent("")
-
-                            expenseLineRetCount = 0
                         Catch ex As Exception
                             ' Only this receipt's expense lines are affected. The delete and any
                             ' lines inserted before the failure remain.
@@ -1472,8 +1471,6 @@ Partial Public Class ItemReceipts
                             Next
 
                             RaiseEvent ChildTableEvent("")
-
-                            itemLineRetCount = 0
                         Catch ex As Exception
                             ' A failure stops the remaining item lines of this receipt only.
                             ' Earlier inserts stay.
@@ -2048,8 +2045,6 @@ Partial Public Class ItemReceipts
                             Next
 
                             RaiseEvent ChildTableEvent("")
-
-                            itemGroupLineRetCount = 0
                         Catch ex As Exception
                             ' sql may hold either a group INSERT or a component INSERT, whichever
                             ' was built last.
