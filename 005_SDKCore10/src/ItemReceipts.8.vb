@@ -78,8 +78,8 @@ Partial Public Class ItemReceipts
                 ' the update branch, and 0 takes the insert branch.
                 If cmd1 > 0 Then
                     ' Only TimeCreated is appended without a leading comma, and every later SET
-                    ' item starts with ",". The SET list is therefore well formed only when
-                    ' TimeCreated is non-empty. Keep TimeCreated first and give any column added
+                    ' item starts with ",". Without TimeCreated the leading comma is removed
+                    ' before the WHERE is added. Keep TimeCreated first and give any column added
                     ' after it a comma prefix. Example with TimeCreated and TimeModified present
                     ' and EditSequence and TxnNumber empty: "UPDATE itemreceipt Set
                     ' TimeCreated=@TimeCreated,TimeModified=@TimeModified,VendorRef_ListID=@VendorRef_ListID,VendorRef_FullName=@VendorRef_FullName,..."
@@ -332,6 +332,7 @@ Partial Public Class ItemReceipts
                                 updateCmd = updateCmd & ",LSData=@LSData"
                             End If
                         End If
+                        updateCmd = updateCmd.Replace("UPDATE itemreceipt Set ,", "UPDATE itemreceipt Set ")
                         ' The WHERE clause must come after every SET item, so nothing may be
                         ' appended to updateCmd after this.
                         If oItemReceipt.TxnID <> "" Then
@@ -777,7 +778,6 @@ Partial Public Class ItemReceipts
                         ' The empty name marks the end of this record's lines for listeners. It is
                         ' raised only when every line was inserted.
                         RaiseEvent ChildTableEvent("")
-                        LinkedTxnRetCount = 0
                     Catch ex As Exception
                         ' updateCmd holds the last SQL text built, not necessarily the statement
                         ' that failed. For example, if the delete throws before a new insert is
@@ -1037,7 +1037,6 @@ Partial Public Class ItemReceipts
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        ExpenseLineRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oItemReceipt.TxnID & ". " & updateCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
@@ -1358,7 +1357,6 @@ Partial Public Class ItemReceipts
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        ItemLineRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oItemReceipt.TxnID & ". " & updateCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
@@ -1889,7 +1887,6 @@ Partial Public Class ItemReceipts
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        ItemGroupLineRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oItemReceipt.TxnID & ". " & updateCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
