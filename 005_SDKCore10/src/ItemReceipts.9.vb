@@ -254,11 +254,6 @@ Partial Public Class ItemReceipts
                             sSQLCmd1 = sSQLCmd1 & ",CustomField15=:CustomField15"
                         End If
 
-                        ' LSData is placed in the SET list on every update, whether or not the
-                        ' flag below is on.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sSQLCmd1 = sSQLCmd1 & ",LSData=:LSData"
-
                         If itemreceip.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", itemreceip.UserData))
                             sSQLCmd1 = sSQLCmd1 & ",UserData=:UserData"
@@ -283,6 +278,9 @@ Partial Public Class ItemReceipts
                             End If
                         End If
 
+
+                        ' Without TimeCreated the SET list would start with a comma.
+                        sSQLCmd1 = sSQLCmd1.Replace("UPDATE itemreceipt Set ,", "UPDATE itemreceipt Set ")
 
                         ' The TxnID parameter is added last, matching its place at the end of the
                         ' statement, as positional binding requires.
@@ -788,10 +786,6 @@ Partial Public Class ItemReceipts
                         ' current child table are finished.
                         RaiseEvent ChildTableEvent("")
 
-                        ' The total is set to zero once this receipt's linked transactions have
-                        ' all been written.
-                        linkedTxnCount = 0
-
                     Catch ex As Exception
                         ' The log entry names the receipt and quotes the last statement built for
                         ' it.
@@ -1081,10 +1075,6 @@ Partial Public Class ItemReceipts
                         Next
 
                         RaiseEvent ChildTableEvent("")
-
-                        ' The total is set to zero once this receipt's expense lines have all been
-                        ' written.
-                        expenseLineRetCount = 0
 
                     Catch ex As Exception
                         ' The log entry names the receipt and quotes the last expense statement
@@ -1457,10 +1447,6 @@ Partial Public Class ItemReceipts
                         Next
 
                         RaiseEvent ChildTableEvent("")
-
-                        ' The total is set to zero once this receipt's item lines have all been
-                        ' written.
-                        itemLineRetCount = 0
                     Catch ex As Exception
                         ' The log entry names the receipt and quotes the last item-line statement
                         ' built.
@@ -2056,10 +2042,6 @@ Partial Public Class ItemReceipts
                         ' Marks the end of the group table for this receipt. It is raised only
                         ' when every group line and nested line succeeded.
                         RaiseEvent ChildTableEvent("")
-
-                        ' The total is set to zero once this receipt's group lines have all been
-                        ' written.
-                        itemGroupLineRetCount = 0
                     Catch ex As Exception
                         ' The quoted statement may be a group insert or a nested item-line insert,
                         ' whichever was built last.
