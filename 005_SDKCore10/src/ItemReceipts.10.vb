@@ -567,7 +567,7 @@ Partial Public Class ItemReceipts
                                 ' PARENT_IDKEY is still the receipt's TxnID, because .TxnID
                                 ' resolves against the outer With.
                                 aItemLineRet.PARENT_IDKEY = .TxnID
-                                aItemLineRet.GroupPARENT_IDKEY = aItemLineRet.TxnLineID
+                                aItemLineRet.GroupPARENT_IDKEY = aItemGroupLineRet.TxnLineID
                                 ' SeqNum restarts at 1 inside each group, so a group holding two
                                 ' lines numbers them 1 and 2 even if an earlier group already used
                                 ' those numbers.
