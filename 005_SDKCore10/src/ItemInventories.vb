@@ -219,6 +219,9 @@ Public Class ItemInventories
                 WalkItemInventoryQueryRs(_blockList, mResponseQueue.Dequeue)
                 mItemInventoryParsedQueue.Enqueue(_blockList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then
+                    Exit While
+                End If
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through here on purpose and are not reported.
@@ -285,6 +288,9 @@ Public Class ItemInventories
                     Return False
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit Do
+                End If
                 WalkItemInventoryQueryRs(itemInventoryList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -568,7 +574,13 @@ Public Class ItemInventories
             Dim _checkBeforeSend As String = _tempItemInventory.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempItemInventory.BuildXml_AddRq() <> "" Then
+                _checkBeforeSend = _tempItemInventory.BuildXml_AddRq()
+                If _checkBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempItemInventory.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemInventory.ListID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemInventory.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -581,8 +593,8 @@ Public Class ItemInventories
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempItemInventory.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemInventory.ListID, gResponse))
-                gRecordAdded = gRecordAdded + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'the row stored under the database's ListID is replaced by the record of the add response
@@ -635,7 +647,13 @@ Public Class ItemInventories
             If _checkBeforeSend = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempItemInventory.BuildXml_ModRq() <> "" Then
+                    _checkBeforeSend = _tempItemInventory.BuildXml_ModRq()
+                    If _checkBeforeSend <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempItemInventory.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempItemInventory.ListID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempItemInventory.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -655,8 +673,8 @@ Public Class ItemInventories
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempItemInventory.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemInventory.ListID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
