@@ -221,6 +221,9 @@ Public Class ItemInventoryAssemblies
                 WalkItemInventoryAssemblyQueryRs(_blockList, mResponseQueue.Dequeue)
                 mItemInventoryAssemblyParsedQueue.Enqueue(_blockList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then
+                    Exit While
+                End If
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through here on purpose and are not reported.
@@ -287,6 +290,9 @@ Public Class ItemInventoryAssemblies
                     Return False
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit Do
+                End If
                 WalkItemInventoryAssemblyQueryRs(itemInventoryAssemblyList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -587,7 +593,13 @@ Public Class ItemInventoryAssemblies
             Dim _checkBeforeSend As String = _tempItemInventoryAssembly.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempItemInventoryAssembly.BuildXml_AddRq() <> "" Then
+                _checkBeforeSend = _tempItemInventoryAssembly.BuildXml_AddRq()
+                If _checkBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemInventoryAssembly.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -600,8 +612,8 @@ Public Class ItemInventoryAssemblies
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, gResponse))
-                gRecordAdded = gRecordAdded + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'the row stored under the database's ListID is replaced by the record of the add response
@@ -654,7 +666,13 @@ Public Class ItemInventoryAssemblies
             If _checkBeforeSend = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempItemInventoryAssembly.BuildXml_ModRq() <> "" Then
+                    _checkBeforeSend = _tempItemInventoryAssembly.BuildXml_ModRq()
+                    If _checkBeforeSend <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempItemInventoryAssembly.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -674,8 +692,8 @@ Public Class ItemInventoryAssemblies
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemInventoryAssembly.ListID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
