@@ -221,6 +221,9 @@ Public Class ItemServices
                 WalkItemServiceQueryRs(_blockList, mResponseQueue.Dequeue)
                 mItemServiceParsedQueue.Enqueue(_blockList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then
+                    Exit While
+                End If
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through here on purpose and are not reported.
@@ -287,6 +290,9 @@ Public Class ItemServices
                     Return False
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit Do
+                End If
                 WalkItemServiceQueryRs(itemServiceList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -598,7 +604,13 @@ Public Class ItemServices
             Dim _checkBeforeSend As String = _tempItemService.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempItemService.BuildXml_AddRq() <> "" Then
+                _checkBeforeSend = _tempItemService.BuildXml_AddRq()
+                If _checkBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempItemService.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemService.ListID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemService.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -611,8 +623,8 @@ Public Class ItemServices
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempItemService.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemService.ListID, gResponse))
-                gRecordAdded = gRecordAdded + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'the row stored under the database's ListID is replaced by the record of the add response
@@ -665,7 +677,13 @@ Public Class ItemServices
             If _checkBeforeSend = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempItemService.BuildXml_ModRq() <> "" Then
+                    _checkBeforeSend = _tempItemService.BuildXml_ModRq()
+                    If _checkBeforeSend <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempItemService.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempItemService.ListID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempItemService.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -685,8 +703,8 @@ Public Class ItemServices
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempItemService.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemService.ListID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
