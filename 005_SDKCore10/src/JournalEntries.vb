@@ -300,6 +300,9 @@ Public Class JournalEntries
                 WalkJournalEntryQueryRs(_blockList, mResponseQueue.Dequeue)
                 mJournalEntryParsedQueue.Enqueue(_blockList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then
+                    Exit While
+                End If
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through here on purpose and are not reported.
@@ -366,6 +369,9 @@ Public Class JournalEntries
                     Return False
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit Do
+                End If
                 WalkJournalEntryQueryRs(journalEntryList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -678,7 +684,13 @@ Public Class JournalEntries
             Dim _checkBeforeSend As String = _tempJournalEntry.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempJournalEntry.BuildXml_AddRq() <> "" Then
+                _checkBeforeSend = _tempJournalEntry.BuildXml_AddRq()
+                If _checkBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempJournalEntry.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -691,8 +703,8 @@ Public Class JournalEntries
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, gResponse))
-                gRecordAdded = gRecordAdded + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'the row stored under the database's TxnID is replaced by the record of the add response
@@ -745,7 +757,13 @@ Public Class JournalEntries
             If _checkBeforeSend = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempJournalEntry.BuildXml_ModRq() <> "" Then
+                    _checkBeforeSend = _tempJournalEntry.BuildXml_ModRq()
+                    If _checkBeforeSend <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempJournalEntry.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -765,8 +783,8 @@ Public Class JournalEntries
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempJournalEntry.TxnID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
