@@ -357,6 +357,8 @@ Partial Public Class ItemPayments
 
                 ' This loop repeats without sleeping until the fetcher has queued a parsed
                 ' page. gCancel is checked on every pass, so a cancel still ends the wait.
+                ' Once the fetch thread has ended and its last page is taken, the loop ends.
+                If Not thdSendRequestToQb.IsAlive AndAlso mItemPaymentParsedQueue.Count = 0 Then Exit While
                 If mItemPaymentParsedQueue.Count = 0 Then
                     Continue While
                 End If
@@ -390,7 +392,7 @@ Partial Public Class ItemPayments
 
     ''' <summary>
     ''' Runs on its own thread. It opens an iterator query and queues one parsed list per page
-    ''' until the expected total has been fetched.
+    ''' until the expected total has been fetched or a page comes back empty.
     ''' </summary>
     Private Sub GetRecordsFromQb()
         Dim itemPaymentTemp As New List(Of ItemPayment)
@@ -434,6 +436,7 @@ Partial Public Class ItemPayments
                 mItemPaymentParsedQueue.Enqueue(itemPaymentTemp)
 
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
 
         Catch ex As Exception
