@@ -108,10 +108,12 @@ Partial Public Class ItemPayments
                     Return False
                 End If
 
-                ' The running count is the loop's only exit condition. A block that reports zero
-                ' returned records while the running count is still below the total would not move
-                ' it forward.
+                ' The loop ends once the running count reaches the total, or when a block
+                ' returns zero records.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
 
                 ''''''''''''''''''''''''''''''''''''''''''''''''
                 ' Walk the response from the SDK query
