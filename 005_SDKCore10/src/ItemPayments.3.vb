@@ -27,9 +27,15 @@ Partial Public Class ItemPayments
             If result = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty build result ends the method before anything is sent. No counter,
-                ' log entry or operation field is updated.
-                If _tempItemPayment.BuildXml_AddRq() <> "" Then
+                ' A non-empty build result (the builder has logged and recorded the error) ends
+                ' the method before anything is sent, and the record is marked as a failed add.
+                result = _tempItemPayment.BuildXml_AddRq()
+                If result <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemPayment.ListID, result))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemPayment.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -45,10 +51,9 @@ Partial Public Class ItemPayments
                 gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gResponse))
 
-                ' Counts every attempt, failed ones included. RecordEvent reports it against
-                ' gRecordAddCount only on success.
-                gRecordAdded += 1
+                ' Counts successful adds only. RecordEvent reports it against gRecordAddCount.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' In refresh mode the local row is deleted here, and the row QuickBooks
@@ -91,7 +96,6 @@ Partial Public Class ItemPayments
                         Catch ex As Exception
                             NewError("ItemPayment", "AddRecords", gStatusMessage & ". Custom Field: " & customField, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: ItemPayment. " & gStatusMessage & ". Custom Field: " & customField, gMyName, False)
-                            customFieldRequestCounter += 1
                         End Try
                     Next
                     If gRefreshDatabase Then
@@ -182,7 +186,18 @@ Partial Public Class ItemPayments
                 ' the current record.
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempItemPayment.BuildXml_ModRq() <> "" Then Exit Sub
+                    ' A non-empty build result (the builder has logged and recorded the error)
+                    ' ends the method before anything is sent, and the record is marked as a
+                    ' failed modify.
+                    result = _tempItemPayment.BuildXml_ModRq()
+                    If result <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempItemPayment.ListID, result))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempItemPayment.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                        Exit Sub
+                    End If
                     BuildXmlTableFooterModRq(TableNameQB)
 
                     gResponse = gXmlBuilder.NewSendRequest()
@@ -200,8 +215,8 @@ Partial Public Class ItemPayments
                 gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gResponse))
 
-                gRecordUpdated += 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
                     ' The ListID is taken from the modify response and used as the key for the
@@ -218,6 +233,7 @@ Partial Public Class ItemPayments
                     tempList = CustomFieldsListCopier(TempCustomer.First().CustomField1, TempCustomer.First().CustomField2, TempCustomer.First().CustomField3, TempCustomer.First().CustomField4, TempCustomer.First().CustomField5, TempCustomer.First().CustomField6, TempCustomer.First().CustomField7, TempCustomer.First().CustomField8, TempCustomer.First().CustomField9, TempCustomer.First().CustomField10, TempCustomer.First().CustomField11, TempCustomer.First().CustomField12, TempCustomer.First().CustomField13, TempCustomer.First().CustomField14, TempCustomer.First().CustomField15)
 
                     For Each customField In gCustomFieldList
+                        Dim customFieldStartCounter As Integer = customFieldRequestCounter
                         Try
                             ' An unchanged field sends no request, but the counter still advances
                             ' so later fields stay aligned with tempList.
@@ -252,7 +268,7 @@ Partial Public Class ItemPayments
                         Catch ex As Exception
                             NewError("ItemPayment", "ModRecords", gStatusMessage & ". Custom Field: " & customField, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: ItemPayment. " & gStatusMessage & ". Custom Field: " & customField, gMyName, False)
-                            customFieldRequestCounter += 1
+                            customFieldRequestCounter = customFieldStartCounter + 1
                         End Try
                     Next
                     ' The record is always queried again after a change. It is written to the
