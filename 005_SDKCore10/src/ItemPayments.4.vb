@@ -249,6 +249,8 @@ Partial Public Class ItemPayments
                             End If
                         End If
 
+                        ' Without TimeCreated the SET list would start with a comma.
+                        mycmd = mycmd.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If myItemPayment.ListID <> "" Then
                             ' @ListID is added after every SET parameter because its marker closes
                             ' the statement in the WHERE clause, and positional binding needs it
