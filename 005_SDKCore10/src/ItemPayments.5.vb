@@ -322,6 +322,9 @@ Partial Public Class ItemPayments
                             End If
                         End If
 
+                        ' Without TimeCreated the SET list would start with a comma.
+                        SQLBuilder = SQLBuilder.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
+
                         ' ListID goes last because its WHERE clause must follow the whole SET
                         ' list.
                         If rec.ListID <> "" Then
