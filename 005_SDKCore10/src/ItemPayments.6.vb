@@ -54,7 +54,8 @@ Partial Public Class ItemPayments
                     With commandMySQL
                         .Parameters.Clear()
                         ' TimeCreated is the only SET item written without a leading comma. Every
-                        ' later item prepends one, so this must stay first in the list.
+                        ' later item prepends one, so this must stay first in the list. Without
+                        ' TimeCreated the leading comma is removed before the WHERE is added.
                         If oItemPayment.TimeCreated <> "" Then
                             ' Convert.ToDateTime throws a FormatException on text it cannot parse.
                             ' The Catch below then skips this record.
@@ -248,6 +249,7 @@ Partial Public Class ItemPayments
                                 sql &= ",LSData=@LSData"
                             End If
                         End If
+                        sql = sql.Replace("UPDATE itempayment Set ,", "UPDATE itempayment Set ")
                         ' The row is matched by ListID, the same key the existence lookup counted
                         ' on.
                         If oItemPayment.ListID <> "" Then
