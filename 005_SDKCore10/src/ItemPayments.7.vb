@@ -73,8 +73,8 @@ Partial Public Class ItemPayments
 						.Parameters.Clear()
 
 						' TimeCreated opens the SET list without a comma, and every later field
-						' brings its own leading comma. The statement is well formed only when
-						' TimeCreated is present.
+						' brings its own leading comma. Without TimeCreated that comma is removed
+						' before the WHERE is added.
 						If _ItemPayment.TimeCreated <> "" Then
 							' Convert.ToDateTime parses the text with the current culture.
 							' Unreadable text throws, and the record is handled by the catch.
@@ -224,11 +224,6 @@ Partial Public Class ItemPayments
 							Sql &= ",CustomField15=:CustomField15"
 						End If
 
-						' Oracle stores an empty string as NULL, so every update clears LSData
-						' unless a value is bound for it below.
-						.Parameters.Add(New OracleParameter("LSData", ""))
-						Sql &= ",LSData=:LSData"
-
 						If _ItemPayment.UserData <> "" Then
 							.Parameters.Add(New OracleParameter("UserData", _ItemPayment.UserData))
 							Sql &= ",UserData=:UserData"
@@ -249,6 +244,7 @@ Partial Public Class ItemPayments
 							End If
 						End If
 
+						Sql = Sql.Replace("UPDATE itempayment Set ,", "UPDATE itempayment Set ")
 						' ListID is bound last because its placeholder ends the statement in the
 						' WHERE clause.
 						If _ItemPayment.ListID <> "" Then
