@@ -298,7 +298,8 @@ Public Class ItemSalesTaxes
             End If
 
             ' The queue is polled without waiting. An empty queue goes straight back to the cancel
-            ' check, so a cancel is seen even before any page arrives.
+            ' check, so a cancel is seen even before any page arrives. Once the producer has ended
+            ' and its last page is taken, the loop ends.
             Do While True
 
                 If gCancel Then
@@ -309,6 +310,7 @@ Public Class ItemSalesTaxes
                     Return False
                 End If
 
+                If Not SQLThread.IsAlive AndAlso mItemSalesTaxParsedQueue.Count = 0 Then Exit Do
                 If mItemSalesTaxParsedQueue.Count = 0 Then
                     Continue Do
                 End If
@@ -398,8 +400,9 @@ Public Class ItemSalesTaxes
                 mItemSalesTaxParsedQueue.Enqueue(itemSalesTaxLists1)
 
                 ' The count grows by each page's size. Paging stops once it reaches the total
-                ' taken from the first page.
+                ' taken from the first page, or when a page comes back empty.
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit Do
 
             Loop
 
@@ -502,8 +505,11 @@ Public Class ItemSalesTaxes
                 End If
 
                 ' The count advances before parsing, so a page that fails to parse still counts as
-                ' received and the loop moves on to the next one.
+                ' received and the loop moves on to the next one. An empty page ends the loop.
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then
+                    Exit Do
+                End If
 
                 WalkItemSalesTaxQueryRs(itemSalesTaxList)
 
@@ -941,9 +947,16 @@ Public Class ItemSalesTaxes
             If CheckBeforeSend = "" Then
 
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_AddRq ends this row before the footer and the
-                ' send. Nothing is logged or counted for it here.
-                If _tempItemSalesTax.BuildXml_AddRq() <> "" Then
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends this row before the footer and the send, and marks it as a failed
+                ' add.
+                CheckBeforeSend = _tempItemSalesTax.BuildXml_AddRq()
+                If CheckBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, CheckBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemSalesTax.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -964,10 +977,9 @@ Public Class ItemSalesTaxes
                 gRequestXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, gResponse))
 
-                ' gRecordAdded counts every request sent, whether it succeeded or not. RecordEvent
-                ' fires only for successes.
-                gRecordAdded = gRecordAdded + 1
+                ' gRecordAdded counts only successful adds, and RecordEvent fires only for them.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase Then
@@ -1055,7 +1067,15 @@ Public Class ItemSalesTaxes
 Retry:
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                If _tempItemSalesTax.BuildXml_ModRq() <> "" Then
+                ' A non-empty result from BuildXml_ModRq (which has logged and recorded the
+                ' error) ends this row before the send, and marks it as a failed modify.
+                CheckBeforeSend = _tempItemSalesTax.BuildXml_ModRq()
+                If CheckBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, CheckBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemSalesTax.ListID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -1084,11 +1104,11 @@ Retry:
 
                 gRequestXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempItemSalesTax.ListID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
 
                 ' Success sets "Updated" before the refresh branch, so the SetOperationFieldListID
-                ' call inside it records that value.
+                ' call inside it records that value. Only successful modifies are counted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
 
@@ -1217,8 +1237,8 @@ Retry:
 
                     ' Example with every field filled and LSData off: "UPDATE itemsalestax Set
                     ' TimeCreated=@TimeCreated,TimeModified=@TimeModified,EditSequence=@EditSequence,...,UserData=@UserData
-                    ' WHERE ListID=@ListID". Every later fragment starts with a comma, so the
-                    ' statement is only well formed when TimeCreated is present.
+                    ' WHERE ListID=@ListID". Every later fragment starts with a comma, so without
+                    ' TimeCreated the leading comma is removed before the WHERE is added.
                     sqlStatement = "UPDATE " & TableNameDB & " Set "
 
                     ' The Access OLE DB provider binds parameters by position, not by name. Each
@@ -1365,6 +1385,7 @@ Retry:
 
                         End If
 
+                        sqlStatement = sqlStatement.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         ' ListID is bound last to match its position at the end of the text, which
                         ' OLE DB's positional binding requires.
                         If tempItemSalesTax.ListID <> "" Then
@@ -1796,6 +1817,7 @@ Retry:
 
                         End If
 
+                        sqlStatement = sqlStatement.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If tempItemSalesTax.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempItemSalesTax.ListID)
                             sqlStatement = sqlStatement & " WHERE ListID=@ListID"
@@ -2205,6 +2227,7 @@ Retry:
 
                         End If
 
+                        sqlStatement = sqlStatement.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If tempItemSalesTax.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempItemSalesTax.ListID)
                             sqlStatement = sqlStatement & " WHERE ListID=@ListID"
@@ -2593,9 +2616,6 @@ Retry:
                             sqlStatement = sqlStatement & ",ExternalGUID=:ExternalGUID"
                         End If
 
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        sqlStatement = sqlStatement & ",LSData=:LSData"
-
                         If tempItemSalesTax.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", tempItemSalesTax.UserData))
                             sqlStatement = sqlStatement & ",UserData=:UserData"
@@ -2612,6 +2632,7 @@ Retry:
 
                         End If
 
+                        sqlStatement = sqlStatement.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If tempItemSalesTax.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", tempItemSalesTax.ListID))
                             sqlStatement = sqlStatement & " WHERE ListID=:ListID"
