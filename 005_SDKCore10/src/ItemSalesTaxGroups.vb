@@ -310,7 +310,8 @@ Public Class ItemSalesTaxGroups
                     Return False
                 End If
                 ' Nothing has been parsed yet; the loop polls again until the other thread queues
-                ' a chunk.
+                ' a chunk. Once that thread has ended and its last chunk is taken, the loop ends.
+                If Not Thread1.IsAlive AndAlso mItemSalesTaxGroupParsedQueue.Count = 0 Then Exit Do
                 If mItemSalesTaxGroupParsedQueue.Count = 0 Then Continue Do
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -368,7 +369,7 @@ Public Class ItemSalesTaxGroups
             If gCancel Then Exit Sub
             ' Each pass asks the same iterator for its next chunk and adds that chunk's count to
             ' mRecordCount. The loop ends once the counts returned add up to the total from the
-            ' first reply.
+            ' first reply, or when a chunk comes back empty.
             Do While mRecordCount < gtotalRecord
                 If gCancel Then Exit Sub
                 ' Holds back while more than ten raw replies are waiting, checking again every 100
@@ -387,6 +388,7 @@ Public Class ItemSalesTaxGroups
                 mItemSalesTaxGroupParsedQueue.Enqueue(RecordList)
                 ' gRetCount here is the count of the chunk just fetched.
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit Do
             Loop
         Catch ex As Exception
             ' An abort raised from the consumer loop, or a cancel, ends the thread quietly.
@@ -457,7 +459,7 @@ Public Class ItemSalesTaxGroups
             TracePopulateSave(TableNameQB, mRecordCount.ToString())
 
             ' mRecordCount grows by the size of each page, and the loop stops when it reaches the
-            ' total from the first reply.
+            ' total from the first reply, or when a page comes back empty.
             Do While mRecordCount < gtotalRecord
                 ' A fresh list per page keeps records from the previous page from being written
                 ' again.
@@ -478,6 +480,7 @@ Public Class ItemSalesTaxGroups
                 End If
 
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit Do
 
                 WalkItemSalesTaxGroupQueryRs(itemSalesTaxGroupList)
                 RaiseEvent StatusEvent("Sending records to database")
@@ -926,9 +929,16 @@ Public Class ItemSalesTaxGroups
             gErrString = _tempItemSalesTaxGroup.CheckBeforeSend_AddRq()
             If gErrString = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty return from the body builder ends the method before anything is
-                ' sent, logged or added to the request lists.
-                If _tempItemSalesTaxGroup.BuildXml_AddRq() <> "" Then
+                ' A non-empty return from the body builder (which has logged and recorded the
+                ' error) ends the method before anything is sent, and marks the record as a failed
+                ' add.
+                gErrString = _tempItemSalesTaxGroup.BuildXml_AddRq()
+                If gErrString <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gErrString))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -949,10 +959,9 @@ Public Class ItemSalesTaxGroups
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gResponse))
 
-                ' gRecordAdded counts every request sent, successful or not; only successes raise
-                ' the progress event.
-                gRecordAdded += 1
+                ' gRecordAdded counts successful adds only, and only they raise the progress event.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
 
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
@@ -1037,7 +1046,16 @@ Public Class ItemSalesTaxGroups
                 Do
                     ' The header is rebuilt on each pass with the same request ID.
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempItemSalesTaxGroup.BuildXml_ModRq() <> "" Then
+                    ' A non-empty return from the body builder (which has logged and recorded
+                    ' the error) ends the method before anything is sent, and marks the record as
+                    ' a failed modify.
+                    gErrString = _tempItemSalesTaxGroup.BuildXml_ModRq()
+                    If gErrString <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gErrString))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -1059,9 +1077,10 @@ Public Class ItemSalesTaxGroups
                 End If
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gResponse))
-                gRecordUpdated += 1
-                ' Success needs both a non-error severity and a non-empty reply.
+                ' Success needs both a non-error severity and a non-empty reply. Only successful
+                ' modifies are counted.
                 If (gStatusSeverity <> "Error" And gResponse <> "") Then
+                    gRecordUpdated += 1
 
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
@@ -1190,8 +1209,8 @@ Public Class ItemSalesTaxGroups
                     commandAccess = New OleDbCommand
                     With commandAccess
                         .Parameters.Clear()
-                        ' Every later column starts with a comma, so TimeCreated has to be present
-                        ' to open the SET list.
+                        ' Every later column starts with a comma. Without TimeCreated the leading
+                        ' comma is removed before the WHERE is added.
                         If dr.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(dr.TimeCreated))
                             sqlUpdateString = sqlUpdateString & "TimeCreated=@TimeCreated"
@@ -1248,6 +1267,7 @@ Public Class ItemSalesTaxGroups
                                 sqlUpdateString = sqlUpdateString & ",LSData=@LSData"
                             End If
                         End If
+                        sqlUpdateString = sqlUpdateString.Replace("UPDATE itemsalestaxgroup Set ,", "UPDATE itemsalestaxgroup Set ")
                         If dr.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", dr.ListID)
                             sqlUpdateString = sqlUpdateString & " WHERE ListID=@ListID"
@@ -1418,7 +1438,6 @@ Public Class ItemSalesTaxGroups
                             commandAccess.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("ItemSalesTaxRef")
-                        queryCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & dr.ListID & ". " & sqlUpdateString & " " & ex.Message, gMyName, False)
@@ -1592,6 +1611,7 @@ Public Class ItemSalesTaxGroups
                                 sqlUpdateString = sqlUpdateString & ",LSData=@LSData"
                             End If
                         End If
+                        sqlUpdateString = sqlUpdateString.Replace("UPDATE itemsalestaxgroup Set ,", "UPDATE itemsalestaxgroup Set ")
                         If dr.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", dr.ListID)
                             sqlUpdateString = sqlUpdateString & " WHERE ListID=@ListID"
@@ -1755,7 +1775,6 @@ Public Class ItemSalesTaxGroups
                             commandSQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        queryCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & dr.ListID & ". " & sqlUpdateString & " " & ex.Message, gMyName, False)
@@ -1923,6 +1942,7 @@ Public Class ItemSalesTaxGroups
                                 sqlUpdateString = sqlUpdateString & ",LSData=@LSData"
                             End If
                         End If
+                        sqlUpdateString = sqlUpdateString.Replace("UPDATE itemsalestaxgroup Set ,", "UPDATE itemsalestaxgroup Set ")
                         If dr.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", dr.ListID)
                             sqlUpdateString = sqlUpdateString & " WHERE ListID=@ListID"
@@ -2086,7 +2106,6 @@ Public Class ItemSalesTaxGroups
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        queryCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & dr.ListID & ". " & sqlUpdateString & " " & ex.Message, gMyName, False)
@@ -2250,8 +2269,6 @@ Public Class ItemSalesTaxGroups
                             .Parameters.Add(New OracleParameter("ExternalGUID", dr.ExternalGUID))
                             sqlUpdateString = sqlUpdateString & ",ExternalGUID=:ExternalGUID"
                         End If
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlUpdateString = sqlUpdateString & ",LSData=:LSData"
                         If dr.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", dr.UserData))
                             sqlUpdateString = sqlUpdateString & ",UserData=:UserData"
@@ -2270,6 +2287,7 @@ Public Class ItemSalesTaxGroups
                             End If
                         End If
 
+                        sqlUpdateString = sqlUpdateString.Replace("UPDATE itemsalestaxgroup Set ,", "UPDATE itemsalestaxgroup Set ")
                         If dr.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", dr.ListID))
                             sqlUpdateString = sqlUpdateString & " WHERE ListID=:ListID"
@@ -2461,7 +2479,6 @@ Public Class ItemSalesTaxGroups
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        queryCount = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & dr.ListID & ". " & sqlUpdateString & " " & ex.Message, gMyName, False)
