@@ -265,7 +265,9 @@ Public Class ItemSubtotals
                     Return False
                 End If
 
-                ' Nothing has been parsed yet, so poll again without writing anything.
+                ' Nothing has been parsed yet, so poll again without writing anything. Once the
+                ' retrieval thread has ended and its last block is taken, the loop ends.
+                If Not QbRecordRetrieval.IsAlive AndAlso mItemSubtotalParsedQueue.Count = 0 Then Exit While
                 If mItemSubtotalParsedQueue.Count = 0 Then
                     Continue While
                 End If
@@ -323,7 +325,7 @@ Public Class ItemSubtotals
                 Return
             End If
             ' Each continuation adds its gRetCount, so the loop stops once the returned counts
-            ' reach the total from the first call.
+            ' reach the total from the first call, or when a block comes back empty.
             While mRecordCount < gtotalRecord
                 'Go out the for look is cancel is true
                 If gCancel = True Then
@@ -340,6 +342,7 @@ Public Class ItemSubtotals
                 WalkItemSubtotalQueryRs(itemSubtotalList, mResponseQueue.Dequeue)
                 mItemSubtotalParsedQueue.Enqueue(itemSubtotalList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through this handler on purpose, so they are not
@@ -424,6 +427,7 @@ Public Class ItemSubtotals
                     Return False
                 End If
                 mRecordCount += CInt(gRetCount)              'add to total number of records already got
+                If CInt(gRetCount) = 0 Then Exit While        'an empty block ends the loop
 
                 WalkItemSubtotalQueryRs(itemSubtotalList)  'fill in the item subtotal collection with the next block of items
                 'send new records to database send the table data to the database. 
@@ -784,8 +788,16 @@ Public Class ItemSubtotals
                 'build table header
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 'call function to create the xml file
-                If _tempItemSubtotal.BuildXml_AddRq() <> "" Then
-                    ' A non-empty result from BuildXml_AddRq ends the add before anything is sent.
+                errormessage = _tempItemSubtotal.BuildXml_AddRq()
+                If errormessage <> "" Then
+                    ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                    ' error) ends the add before anything is sent, and marks the row as a failed
+                    ' add.
+                    GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, gXmlBuilder.GetXmlRequest))
+                    GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, errormessage))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemSubtotal.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Return
                 End If
                 'build table footer
@@ -803,10 +815,10 @@ Public Class ItemSubtotals
                 'add request and response for the database
                 GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, gXmlBuilder.GetXmlRequest))
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, gResponse))
-                ' The count grows for every request sent, whether QuickBooks accepted it or not.
-                GlobalVariable.gRecordAdded = GlobalVariable.gRecordAdded + 1
                 'Check the status on the response. Specially look for a status Code other than 0
+                ' The count grows only for adds QuickBooks accepted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    GlobalVariable.gRecordAdded = GlobalVariable.gRecordAdded + 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordAdded, GlobalVariable.gRecordAddCount)
 
                     If GlobalVariable.gRefreshDatabase = True Then
@@ -874,7 +886,15 @@ Public Class ItemSubtotals
                 'build table header
 MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                 'call function to create the xml file
-                If _tempItemSubtotal.BuildXml_ModRq() <> "" Then
+                errormessage = _tempItemSubtotal.BuildXml_ModRq()
+                If errormessage <> "" Then
+                    ' BuildXml_ModRq has logged and recorded the error. The row is marked as a
+                    ' failed modify.
+                    GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, gXmlBuilder.GetXmlRequest))
+                    GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, errormessage))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempItemSubtotal.ListID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     Return
                 End If
                 'build table footer
@@ -908,10 +928,10 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                 'add request and response for the database
                 GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, gXmlBuilder.GetXmlRequest))
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSubtotal.ListID, gResponse))
-                ' The count grows for every request sent, including rejected ones.
-                GlobalVariable.gRecordUpdated = GlobalVariable.gRecordUpdated + 1
                 'Check the status on the response. Specially look for a status Code other than 0
+                ' The count grows only for modifies QuickBooks accepted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    GlobalVariable.gRecordUpdated = GlobalVariable.gRecordUpdated + 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordUpdated, GlobalVariable.gRecordUpdateCount)
                     ' This is set before the refresh so SetOperationFieldListID below records
                     ' "Updated".
@@ -1021,7 +1041,8 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                     With commandAccess
                         .Parameters.Clear()
                         ' TimeCreated is the only SET term without a leading comma, so it must
-                        ' stay first. For example: "UPDATE itemsubtotal Set
+                        ' stay first; without it the leading comma is removed before the WHERE is
+                        ' added. For example: "UPDATE itemsubtotal Set
                         ' TimeCreated=@TimeCreated,TimeModified=@TimeModified,... WHERE
                         ' ListID=@ListID".
                         If itemSubtotal.TimeCreated <> "" Then
@@ -1086,6 +1107,7 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                                 SQLUpdateString = SQLUpdateString & ",LSData=@LSData"
                             End If
                         End If
+                        SQLUpdateString = SQLUpdateString.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         ' OleDb binds parameters by position, not by name. Each AddWithValue must
                         ' therefore come in the same order as its placeholder in the SQL text, and
                         ' ListID is added last because WHERE ListID=@ListID is the last
@@ -1337,6 +1359,7 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                                 SQLUpdateString = SQLUpdateString & ",LSData=@LSData"
                             End If
                         End If
+                        SQLUpdateString = SQLUpdateString.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         If itemSubtotal.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", itemSubtotal.ListID)
                             SQLUpdateString = SQLUpdateString & " WHERE ListID=@ListID"
@@ -1576,6 +1599,7 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                                 SQLUpdateString = SQLUpdateString & ",LSData=@LSData"
                             End If
                         End If
+                        SQLUpdateString = SQLUpdateString.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         If itemSubtotal.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", itemSubtotal.ListID)
                             SQLUpdateString = SQLUpdateString & " WHERE ListID=@ListID"
@@ -1800,9 +1824,6 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExternalGUID", itemSubtotal.ExternalGUID))
                             SQLUpdateString = SQLUpdateString & ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' Oracle stores an empty string as NULL.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        SQLUpdateString = SQLUpdateString & ",LSData=:LSData"
                         If itemSubtotal.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", itemSubtotal.UserData))
                             SQLUpdateString = SQLUpdateString & ",UserData=:UserData"
@@ -1816,6 +1837,7 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                                 SQLUpdateString = SQLUpdateString & ",LSData=:LSData"
                             End If
                         End If
+                        SQLUpdateString = SQLUpdateString.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         ' OracleCommand binds by position unless BindByName is set, so parameters
                         ' go in the order their placeholders appear, with ListID last to match the
                         ' WHERE clause.
