@@ -260,6 +260,8 @@ Public Class ItemSitess
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    ' Once the fetch thread has ended and its last block is taken, the load ends.
+                    If Not dataThread.IsAlive AndAlso mItemSitesParsedQueue.Count = 0 Then Return True
                 Loop While mItemSitesParsedQueue.Count = 0
 
                 RaiseEvent StatusEvent("Sending records to database")
@@ -338,7 +340,7 @@ Public Class ItemSitess
             If gCancel = True Then Exit Sub
 
             ' Runs while fewer records have been received than the iterator's total. A block that
-            ' reports zero records leaves mRecordCount unchanged, and another request is made.
+            ' reports zero records ends the loop.
             While mRecordCount < gtotalRecord
                 If gCancel = True Then Exit Sub
 
@@ -360,6 +362,7 @@ Public Class ItemSitess
                 ' Added after parsing, so the loop condition only counts blocks that are already
                 ' queued for writing.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
 
         Catch ex As Exception
@@ -461,8 +464,11 @@ Public Class ItemSitess
                 End If
 
                 ' Counted before parsing, so a block whose parsing fails still moves the loop
-                ' towards its end.
+                ' towards its end. An empty block ends the loop.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 WalkItemSitesQueryRs(itemSitesList, gResponse)
 
                 RaiseEvent StatusEvent("Sending records to database")
@@ -655,9 +661,10 @@ Public Class ItemSitess
                     With commandAccess
                         .Parameters.Clear()
 
-                        ' Only TimeCreated is appended without a leading comma, so the SET list is
-                        ' well-formed when TimeCreated is present. Empty fields are left out of
-                        ' the statement, so those columns keep their current values in the row.
+                        ' Only TimeCreated is appended without a leading comma; without it the
+                        ' leading comma is removed before the WHERE is added. Empty fields are left
+                        ' out of the statement, so those columns keep their current values in the
+                        ' row.
                         If sitem.TimeCreated <> "" Then
                             ' Convert.ToDateTime and Convert.ToDecimal parse with the current
                             ' culture. Text that does not parse throws, and the whole record is
@@ -759,6 +766,7 @@ Public Class ItemSitess
                             End If
                         End If
 
+                        accessUpdateString = accessUpdateString.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
                         If sitem.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", sitem.ListID)
                             accessUpdateString &= " WHERE ListID=@ListID"
@@ -1032,8 +1040,8 @@ Public Class ItemSitess
                     With commandSQL
                         .Parameters.Clear()
 
-                        ' TimeCreated is the only SET entry without a leading comma, so the
-                        ' statement is well-formed when it is present. Empty fields are not
+                        ' TimeCreated is the only SET entry without a leading comma; without it the
+                        ' leading comma is removed before the WHERE is added. Empty fields are not
                         ' written and keep their stored values.
                         If sitem.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(sitem.TimeCreated))
@@ -1130,6 +1138,7 @@ Public Class ItemSitess
                             End If
                         End If
 
+                        SQLUpdateString = SQLUpdateString.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
                         If sitem.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", sitem.ListID)
                             SQLUpdateString &= " WHERE ListID=@ListID"
@@ -1487,6 +1496,7 @@ Public Class ItemSitess
                             End If
                         End If
 
+                        SQLUpdateString = SQLUpdateString.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
                         If sitem.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", sitem.ListID)
                             SQLUpdateString &= " WHERE ListID=@ListID"
@@ -1831,15 +1841,6 @@ Public Class ItemSitess
                             .Parameters.Add(New OracleParameter("AssemblyBuildPoint", Convert.ToDecimal(sitem.AssemblyBuildPoint)))
                             SQLUpdateString &= ",AssemblyBuildPoint=:AssemblyBuildPoint"
                         End If
-                        ' Unlike the other writers, an Oracle UPDATE sets LSData even when the
-                        ' option is off, and sets it to an empty string. Oracle stores an empty
-                        ' string as NULL, so the column ends up NULL. In this case LSData comes
-                        ' before UserData, matching where its placeholder sits in the text.
-                        If gSetLSDataQBAddedQBUpdated = False Then
-                            .Parameters.Add(New OracleParameter("LSData", ""))
-                            SQLUpdateString &= ",LSData=:LSData"
-                        End If
-
                         If sitem.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", sitem.UserData))
                             SQLUpdateString &= ",UserData=:UserData"
@@ -1859,6 +1860,7 @@ Public Class ItemSitess
                             End If
                         End If
 
+                        SQLUpdateString = SQLUpdateString.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
                         ' ListID binds last, matching the WHERE clause at the end of the text.
                         If sitem.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", sitem.ListID))
