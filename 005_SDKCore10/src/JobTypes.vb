@@ -530,9 +530,17 @@ Public Class JobTypes
 
             If _ErrorList = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_AddRq ends the add here, without sending and
-                ' without recording an error or a request/response pair.
-                If _tempJobType.BuildXml_AddRq <> "" Then Exit Sub
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the add here without sending, and marks the record as a failed add.
+                _ErrorList = _tempJobType.BuildXml_AddRq
+                If _ErrorList <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempJobType.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempJobType.ListID, _ErrorList))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempJobType.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 gResponse = gXmlBuilder.NewSendRequest
                 GetAttributesFromAddRs(TableNameQB)
@@ -544,10 +552,10 @@ Public Class JobTypes
 
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempJobType.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempJobType.ListID, gResponse & gResponseQBError))
-                ' gRecordAdded counts every add that reached QuickBooks, successful or not.
-                ' RecordEvent is raised only on success.
-                gRecordAdded = gRecordAdded + 1
+                ' gRecordAdded counts only successful adds, and RecordEvent is raised only for
+                ' them.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase Then
@@ -740,6 +748,7 @@ Public Class JobTypes
                             _sqlStmt = _sqlStmt & ",UserData=@UserData"
                         End If
 
+                        _sqlStmt = _sqlStmt.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         ' The WHERE clause is added only when ListID is non-empty.
                         If _data.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _data.ListID)
@@ -944,6 +953,7 @@ Public Class JobTypes
                             _sqlStmt = _sqlStmt & ",UserData=@UserData"
                         End If
 
+                        _sqlStmt = _sqlStmt.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         If _data.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _data.ListID)
                             _sqlStmt = _sqlStmt & " WHERE ListID=@ListID"
@@ -1140,6 +1150,7 @@ Public Class JobTypes
                             _sqlStmt = _sqlStmt & ",UserData=@UserData"
                         End If
 
+                        _sqlStmt = _sqlStmt.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         If _data.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _data.ListID)
                             _sqlStmt = _sqlStmt & " WHERE ListID=@ListID"
@@ -1340,16 +1351,12 @@ Public Class JobTypes
                             _sqlStmt = _sqlStmt & ",Sublevel=:Sublevel"
                         End If
 
-                        ' Every Oracle update writes LSData, unconditionally. No other provider
-                        ' touches that column, and the Oracle insert does not include it.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        _sqlStmt = _sqlStmt & ",LSData=:LSData"
-
                         If _data.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _data.UserData))
                             _sqlStmt = _sqlStmt & ",UserData=:UserData"
                         End If
 
+                        _sqlStmt = _sqlStmt.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         If _data.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", _data.ListID))
                             _sqlStmt = _sqlStmt & " WHERE ListID=:ListID"
