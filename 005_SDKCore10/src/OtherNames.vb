@@ -649,10 +649,9 @@ Public Class OtherNames
                     gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, gResponse & gResponseQBError))
 
 
-                    ' Counted for every add sent, successful or not. RecordEvent is raised only
-                    ' for successes, so the count can run ahead of the reported progress.
-                    gRecordAdded += 1
+                    ' Counted only for adds that succeeded, before RecordEvent reports it.
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                        gRecordAdded += 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                         If gRefreshDatabase Then
                             ' The database row was stored under the ListID the add started with.
@@ -696,6 +695,13 @@ Public Class OtherNames
                     End If
 
 
+                Else
+                    ' The builder has logged and recorded its error. The row is marked like a
+                    ' failed add, and the builder's message is stored as the response.
+                    gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, whatToPopulate))
+                    gOperationResult = "Error" : SetOperationFieldListID(TableNameDB, _tempOtherName.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
 
             Else
@@ -783,11 +789,11 @@ RetryOtherNameMod:
                     gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, gXmlBuilder.GetXmlRequest))
                     gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, gResponse & gResponseQBError))
 
-                    ' Counted once per modify reply that got past the 3200 retry, whether it
-                    ' succeeded or failed. RecordEvent below is raised only on success.
-                    gRecordUpdated += 1
+                    ' Counted once per modify that succeeded after the 3200 retry, before
+                    ' RecordEvent reports it.
                     'at this point I have to set _listID
                     If (gStatusSeverity <> "Error" And gResponse <> "") Then
+                        gRecordUpdated += 1
                         RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                         otherNameList = New List(Of OtherName)
                         ' The ModRs reply is used only to learn the ListID. The row written to the
@@ -849,6 +855,13 @@ RetryOtherNameMod:
                         gOperationResult = "Error" : SetOperationFieldListID(TableNameDB, _tempOtherName.ListID)
                         RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     End If
+                Else
+                    ' The builder has logged and recorded its error. The row is marked like a
+                    ' failed modify, and the builder's message is stored as the response.
+                    gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, whatToPopulate))
+                    gOperationResult = "Error" : SetOperationFieldListID(TableNameDB, _tempOtherName.ListID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
 
             Else
@@ -941,9 +954,9 @@ RetryOtherNameMod:
                     ' matching SQL fragment binds values to the wrong columns.
                     With commandAccess
                         .Parameters.Clear()
-                        ' TimeCreated is the only SET entry written without a leading comma. The
-                        ' statement is well formed only when TimeCreated is present, since every
-                        ' later entry assumes something came before it.
+                        ' TimeCreated is the only SET entry written without a leading comma. When
+                        ' it is absent, the comma left at the start of the list is removed before
+                        ' the WHERE is appended.
                         If lOtherName.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses the time text kept from the QuickBooks
                             ' reply. A value it cannot parse throws, and the record is logged and
@@ -1222,6 +1235,7 @@ RetryOtherNameMod:
                             sSQLCmd1 &= ",UserData=@UserData"
                         End If
 
+                        sSQLCmd1 = sSQLCmd1.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
                         If lOtherName.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", lOtherName.ListID)
                             sSQLCmd1 &= " WHERE ListID=@ListID"
@@ -1493,8 +1507,8 @@ RetryOtherNameMod:
 
                     With commandSQL
                         .Parameters.Clear()
-                        ' As in the Access path, the SET list is well formed only when TimeCreated
-                        ' is present, the one entry with no leading comma.
+                        ' As in the Access path, TimeCreated is the one entry with no leading
+                        ' comma, and a leading comma left without it is removed before the WHERE.
                         If lOtherName.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", System.Convert.ToDateTime(lOtherName.TimeCreated))
                             sSQLCmd1 &= "TimeCreated=@TimeCreated"
@@ -1764,6 +1778,7 @@ RetryOtherNameMod:
                             sSQLCmd1 &= ",UserData=@UserData"
                         End If
 
+                        sSQLCmd1 = sSQLCmd1.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
                         If lOtherName.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", lOtherName.ListID)
                             sSQLCmd1 &= " WHERE ListID=@ListID"
@@ -2024,8 +2039,8 @@ RetryOtherNameMod:
 
                     With commandMySQL
                         .Parameters.Clear()
-                        ' The SET list is well formed only when TimeCreated is present, the one
-                        ' entry with no leading comma.
+                        ' TimeCreated is the one entry with no leading comma. A leading comma left
+                        ' without it is removed before the WHERE.
                         If lOtherName.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", System.Convert.ToDateTime(lOtherName.TimeCreated))
                             sSQLCmd1 &= "TimeCreated=@TimeCreated"
@@ -2295,6 +2310,7 @@ RetryOtherNameMod:
                             sSQLCmd1 &= ",UserData=@UserData"
                         End If
 
+                        sSQLCmd1 = sSQLCmd1.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
                         If lOtherName.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", lOtherName.ListID)
                             sSQLCmd1 &= " WHERE ListID=@ListID"
@@ -2519,8 +2535,8 @@ RetryOtherNameMod:
     End Sub
     ''' <summary>
     ''' Oracle counterpart of the populate routines, using :name placeholders. Unlike the other
-    ''' backends, its update skips empty optional fields instead of writing NULL. It always sets
-    ''' LSData and passes IsActive as text.
+    ''' backends, its update skips empty optional fields instead of writing NULL. It passes
+    ''' IsActive as text.
     ''' </summary>
     Private Sub OraclePopulate()
 
@@ -2749,16 +2765,11 @@ RetryOtherNameMod:
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExternalGUID", lOtherName.ExternalGUID))
                             sSQLCmd1 &= ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is set on every update, placed before UserData and ListID so that
-                        ' positional binding still lines up. Oracle stores an empty string as
-                        ' NULL.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        sSQLCmd1 &= ",LSData=:LSData"
-
                         If lOtherName.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", lOtherName.UserData))
                             sSQLCmd1 &= ",UserData=:UserData"
                         End If
+                        sSQLCmd1 = sSQLCmd1.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
                         ' ListID is added last to match the WHERE placeholder at the end of the
                         ' statement.
                         If lOtherName.ListID <> "" Then
