@@ -618,8 +618,13 @@ Public Class PaymentMethods
 
                 'exits if building the xml returned any text
                 If _tempXml <> "" Then
-                    ' Any text from BuildXml_AddRq ends the add here. No request is sent, nothing
-                    ' is logged, and the Operation field is left as it was.
+                    ' Any text from BuildXml_AddRq (which has logged and recorded the error) ends
+                    ' the add here. No request is sent, and the row is marked like a rejected add.
+                    gRequestXmlList.Add(Tuple.Create(_tempPaymentMethod.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempPaymentMethod.ListID, _tempXml))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempPaymentMethod.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Return
                 End If
 
@@ -645,12 +650,11 @@ Public Class PaymentMethods
                 gRequestXmlList.Add(Tuple.Create(_tempPaymentMethod.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempPaymentMethod.ListID, gResponse & gResponseQBError))
 
-                ' This counts every add that was sent, including ones that failed.
-                gRecordAdded = gRecordAdded + 1
-
                 ' A usable add reply needs a severity other than "Error" and a non-empty response.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then ', Populates the Database with the data sent back from QuickBooks
 
+                    ' This counts only the adds that succeeded.
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     ' The local row is deleted first, by the ListID it was stored under, because
                     ' QuickBooks gives the new record its own ListID. The record parsed from the
@@ -830,6 +834,7 @@ Public Class PaymentMethods
                             .Parameters.AddWithValue("@UserData", _tempPaymentMethod.UserData)
                             _queryString += ",UserData=@UserData"
                         End If
+                        _queryString = _queryString.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         If _tempPaymentMethod.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _tempPaymentMethod.ListID)
                             _queryString += " WHERE ListID=@ListID"
@@ -980,6 +985,7 @@ Public Class PaymentMethods
                             .Parameters.AddWithValue("@UserData", _tempPaymentMethod.UserData)
                             _queryString += ",UserData=@UserData"
                         End If
+                        _queryString = _queryString.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         If _tempPaymentMethod.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _tempPaymentMethod.ListID)
                             _queryString += " WHERE ListID=@ListID"
@@ -1126,6 +1132,7 @@ Public Class PaymentMethods
                             .Parameters.AddWithValue("@UserData", _tempPaymentMethod.UserData)
                             _queryString += ",UserData=@UserData"
                         End If
+                        _queryString = _queryString.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         If _tempPaymentMethod.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _tempPaymentMethod.ListID)
                             _queryString += " WHERE ListID=@ListID"
@@ -1273,14 +1280,11 @@ Public Class PaymentMethods
                             .Parameters.Add(New OracleParameter("PaymentMethodType", _tempPaymentMethod.PaymentMethodType))
                             _queryString += ",PaymentMethodType=:PaymentMethodType"
                         End If
-                        ' Only the Oracle update writes LSData, and it always sets it to an empty
-                        ' string. The other engines and the Oracle insert leave that column alone.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        _queryString += ",LSData=:LSData"
                         If _tempPaymentMethod.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _tempPaymentMethod.UserData))
                             _queryString += ",UserData=:UserData"
                         End If
+                        _queryString = _queryString.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         If _tempPaymentMethod.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", _tempPaymentMethod.ListID))
                             _queryString += " WHERE ListID=:ListID"
