@@ -453,9 +453,15 @@ Public Class PayrollItemWages
             temp = _tempPayrollItemWage.CheckBeforeSend_AddRq()
             If temp = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result here ends the add. No request is sent, and nothing is logged,
-                ' counted or written back for this record.
-                If _tempPayrollItemWage.BuildXml_AddRq() <> "" Then
+                ' A non-empty result here (the builder has logged and recorded the error) ends
+                ' the add. No request is sent, and the row is marked like a rejected add.
+                temp = _tempPayrollItemWage.BuildXml_AddRq()
+                If temp <> "" Then
+                    gRequestXmlList.Add(System.Tuple.Create(_tempPayrollItemWage.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(System.Tuple.Create(_tempPayrollItemWage.ListID, temp))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempPayrollItemWage.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Return
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -475,11 +481,9 @@ Public Class PayrollItemWages
 
                 gRequestXmlList.Add(System.Tuple.Create(_tempPayrollItemWage.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(System.Tuple.Create(_tempPayrollItemWage.ListID, gResponse + gResponseQBError))
-                ' gRecordAdded counts every add that reached QuickBooks, failed or not, but
-                ' RecordEvent is raised only on success. After one failure, the next success
-                ' therefore reports 2 as its first number.
-                gRecordAdded += 1
+                ' gRecordAdded counts only the adds that succeeded, before RecordEvent reports it.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The local row is deleted by its own ListID and replaced with the record
@@ -600,8 +604,8 @@ Public Class PayrollItemWages
                     With commandAccess
                         .Parameters.Clear()
                         ' Only TimeCreated is appended without a leading comma, and every later
-                        ' field brings its own. The SET list is therefore well formed only when
-                        ' TimeCreated is present on the record.
+                        ' field brings its own. When TimeCreated is absent, the comma left at the
+                        ' start of the SET list is removed before the WHERE is appended.
                         If tempPayrollItemWage.TimeCreated <> "" Then
                             ' Convert.ToDateTime throws on text it cannot parse, and
                             ' Convert.ToBoolean accepts only true or false in any case. Either
@@ -642,6 +646,7 @@ Public Class PayrollItemWages
                             .Parameters.AddWithValue("@UserData", tempPayrollItemWage.UserData)
                             insertCommand = insertCommand & ",UserData=@UserData"
                         End If
+                        insertCommand = insertCommand.Replace("UPDATE payrollitemwage Set ,", "UPDATE payrollitemwage Set ")
                         If tempPayrollItemWage.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempPayrollItemWage.ListID)
                             insertCommand = insertCommand & " WHERE ListID=@ListID"
@@ -796,6 +801,7 @@ Public Class PayrollItemWages
                             .Parameters.AddWithValue("@UserData", tempPayrollItemWage.UserData)
                             insertCommand = insertCommand & ",UserData=@UserData"
                         End If
+                        insertCommand = insertCommand.Replace("UPDATE payrollitemwage Set ,", "UPDATE payrollitemwage Set ")
                         If tempPayrollItemWage.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempPayrollItemWage.ListID)
                             insertCommand = insertCommand & " WHERE ListID=@ListID"
@@ -946,6 +952,7 @@ Public Class PayrollItemWages
                             .Parameters.AddWithValue("@UserData", tempPayrollItemWage.UserData)
                             insertCommand = insertCommand & ",UserData=@UserData"
                         End If
+                        insertCommand = insertCommand.Replace("UPDATE payrollitemwage Set ,", "UPDATE payrollitemwage Set ")
                         If tempPayrollItemWage.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempPayrollItemWage.ListID)
                             insertCommand = insertCommand & " WHERE ListID=@ListID"
@@ -1100,14 +1107,11 @@ Public Class PayrollItemWages
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExpenseAccountRef_FullName", tempPayrollItemWage.ExpenseAccountRef_FullName))
                             insertCommand = insertCommand & ",ExpenseAccountRef_FullName=:ExpenseAccountRef_FullName"
                         End If
-                        ' LSData is set on every Oracle update, even when no other optional field
-                        ' is present. The other writers never touch this column.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        insertCommand = insertCommand & ",LSData=:LSData"
                         If tempPayrollItemWage.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", tempPayrollItemWage.UserData))
                             insertCommand = insertCommand & ",UserData=:UserData"
                         End If
+                        insertCommand = insertCommand.Replace("UPDATE payrollitemwage Set ,", "UPDATE payrollitemwage Set ")
                         If tempPayrollItemWage.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", tempPayrollItemWage.ListID))
                             insertCommand = insertCommand & " WHERE ListID=:ListID"
