@@ -405,6 +405,8 @@ Public Class PayrollItemNonWages
 							prefixSQL = prefixSQL & ",UserData=@UserData"
 						End If
 
+						prefixSQL = prefixSQL.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
+
 						' OleDb binds parameters by position, not by name. @ListID has to be added
 						' last so it lines up with the WHERE clause that closes the statement.
 						' Reordering the Add calls above would shift values into the wrong
@@ -624,6 +626,7 @@ Public Class PayrollItemNonWages
 							prefixSQL = prefixSQL & ",UserData=@UserData"
 						End If
 
+						prefixSQL = prefixSQL.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
 						If (payrollItemNonWage.ListID <> "") Then
 							.Parameters.AddWithValue("@ListID", payrollItemNonWage.ListID)
 							prefixSQL = prefixSQL & " WHERE ListID=@ListID"
@@ -836,6 +839,7 @@ Public Class PayrollItemNonWages
 							prefixSQL = prefixSQL & ",UserData=@UserData"
 						End If
 
+						prefixSQL = prefixSQL.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
 						If (payrollItemNonWage.ListID <> "") Then
 							.Parameters.AddWithValue("@ListID", payrollItemNonWage.ListID)
 							prefixSQL = prefixSQL & " WHERE ListID=@ListID"
@@ -1045,16 +1049,12 @@ Public Class PayrollItemNonWages
 							prefixSQL = prefixSQL & ",LiabilityAccountRef_FullName=:LiabilityAccountRef_FullName"
 						End If
 
-						' Oracle stores an empty string as NULL, so every update clears LSData. A
-						' new OracleCommand binds by position, so this parameter sits between the
-						' account fields and UserData in both the text and the parameter list.
-						.Parameters.Add(New OracleParameter("LSData", ""))
-						prefixSQL = prefixSQL & ",LSData=:LSData"
-
 						If (payrollItemNonWage.UserData <> "") Then
 							.Parameters.Add(New OracleParameter("UserData", payrollItemNonWage.UserData))
 							prefixSQL = prefixSQL & ",UserData=:UserData"
 						End If
+
+						prefixSQL = prefixSQL.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
 
 						' Added last to match the trailing WHERE clause, because this
 						' OracleCommand binds parameters by position.
