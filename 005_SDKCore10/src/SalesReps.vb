@@ -522,9 +522,18 @@ Public Class SalesReps
             If _tempResponse = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result from BuildXml_AddRq ends the add here: nothing is sent,
-                ' logged, counted or written to the operation field.
-                If _tempSalesRep.BuildXml_AddRq <> "" Then Return
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the add here: nothing is sent or counted, and the row is marked
+                ' like a rejected add.
+                _tempResponse = _tempSalesRep.BuildXml_AddRq
+                If _tempResponse <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempSalesRep.ListID, _tempResponse))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempSalesRep.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                    Return
+                End If
 
                 BuildXmlTableFooterAddRq(TableNameQB)
 
@@ -543,10 +552,9 @@ Public Class SalesReps
                 'Store the ListID & xmlString value to our global collection so we can access it outside the class/dll
                 gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gResponse + gResponseQBError))
-                ' Counts every sent add, successful or not. RecordEvent below fires only on
-                ' success but reports this count.
-                gRecordAdded = gRecordAdded + 1
+                ' Counts only the adds that succeeded, before RecordEvent reports it.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The add response carries the ListID that QuickBooks assigned, which need
@@ -617,7 +625,17 @@ Public Class SalesReps
 ' after its EditSequence has changed.
 Letsgoagain:
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                If _tempSalesRep.BuildXml_ModRq <> "" Then Return
+                ' A builder error (logged and recorded by the builder) marks the row like a
+                ' rejected mod.
+                _tempResponse = _tempSalesRep.BuildXml_ModRq
+                If _tempResponse <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempSalesRep.ListID, _tempResponse))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempSalesRep.ListID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                    Return
+                End If
                 BuildXmlTableFooterModRq(TableNameQB)
 
                 'Send SalesRep ModRq to QuickBooks
@@ -645,9 +663,9 @@ Letsgoagain:
                 'Store the ListID & xmlString value to our global collection so we can access it outside the class/dll
                 gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gResponse + gResponseQBError))
-                ' Counts every sent mod, successful or not.
-                gRecordUpdated = gRecordUpdated + 1
+                ' Counts only the mods that succeeded.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' Set before the branch, so both the refresh and non-refresh paths report
                     ' "Updated".
@@ -769,9 +787,9 @@ Letsgoagain:
                         ' the same place.
                         .Parameters.Clear()
                         ' The SET list starts with TimeCreated and every later field starts with a
-                        ' comma, so the statement is valid only when TimeCreated is non-empty. The
-                        ' same holds for ListID at the head of every INSERT column list, in all
-                        ' four providers.
+                        ' comma. When TimeCreated is empty, that leading comma is removed before the
+                        ' WHERE is appended. ListID at the head of every INSERT column list, in all
+                        ' four providers, must be non-empty for the same reason.
                         If _tempSalesRep.TimeCreated <> "" Then
                             ' Convert.ToDateTime throws on text it cannot parse, and
                             ' Convert.ToBoolean below accepts only "True" or "False" in any letter
@@ -807,6 +825,7 @@ Letsgoagain:
                             .Parameters.AddWithValue("@UserData", _tempSalesRep.UserData)
                             _sql = _sql & ",UserData=@UserData"
                         End If
+                        _sql = _sql.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
                         If _tempSalesRep.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _tempSalesRep.ListID)
                             _sql = _sql & " WHERE ListID=@ListID"
@@ -963,6 +982,7 @@ Letsgoagain:
                             .Parameters.AddWithValue("@UserData", _tempSalesRep.UserData)
                             _sql = _sql & ",UserData=@UserData"
                         End If
+                        _sql = _sql.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
                         If _tempSalesRep.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _tempSalesRep.ListID)
                             _sql = _sql & " WHERE ListID=@ListID"
@@ -1117,6 +1137,7 @@ Letsgoagain:
                             .Parameters.AddWithValue("@UserData", _tempSalesRep.UserData)
                             _sql = _sql & ",UserData=@UserData"
                         End If
+                        _sql = _sql.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
                         If _tempSalesRep.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _tempSalesRep.ListID)
                             _sql = _sql & " WHERE ListID=@ListID"
@@ -1203,7 +1224,7 @@ Letsgoagain:
 
     ''' <summary>
     ''' Same steps as AccessPopulate, through Oracle.ManagedDataAccess. It uses :name placeholders
-    ''' and the Initials column, passes IsActive as text, and clears LSData on update.
+    ''' and the Initials column, and passes IsActive as text.
     ''' </summary>
     Private Sub OraclePopulate()
         Dim _sqlF As String = ""
@@ -1279,15 +1300,11 @@ Letsgoagain:
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesRepEntityRef_FullName", _tempSalesRep.SalesRepEntityRef_FullName))
                             _sql = _sql & ",SalesRepEntityRef_FullName=:SalesRepEntityRef_FullName"
                         End If
-                        ' The Oracle UPDATE always sets LSData to an empty string on every
-                        ' refreshed row, whatever the record holds. No other provider touches
-                        ' LSData, and the Oracle INSERT does not set it.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        _sql = _sql & ",LSData=:LSData"
                         If _tempSalesRep.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", _tempSalesRep.UserData))
                             _sql = _sql & ",UserData=:UserData"
                         End If
+                        _sql = _sql.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
                         If _tempSalesRep.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", _tempSalesRep.ListID))
                             _sql = _sql & " WHERE ListID=:ListID"
