@@ -479,8 +479,7 @@ Public Class SalesTaxCodes
 
     ''' <summary>
     ''' Adds one record. CheckBeforeSend_AddRq returns "" when the record can be sent, or a message
-    ''' otherwise. A record that passes is sent once. gRecordAdded counts sent requests, successful
-    ''' or not.
+    ''' otherwise. A record that passes is sent once. gRecordAdded counts successful adds only.
     ''' </summary>
     Private Sub AddRecords(_tempSalesTaxCode As SalesTaxCode, _requestID As Integer)
         Try
@@ -496,7 +495,15 @@ Public Class SalesTaxCodes
             _msg = _tempSalesTaxCode.CheckBeforeSend_AddRq()
             If _msg = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempSalesTaxCode.BuildXml_AddRq() <> "" Then
+                ' A builder error (logged and recorded by the builder) marks the row like a
+                ' rejected add.
+                _msg = _tempSalesTaxCode.BuildXml_AddRq()
+                If _msg <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, _msg))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempSalesTaxCode.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Return
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -510,9 +517,9 @@ Public Class SalesTaxCodes
                 End If
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gResponse & gResponseQBError))
-                gRecordAdded += 1
                 'Stores Elements from file into the SalesTaxCode object
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     ' The returned record can carry a different ListID from the database row that
                     ' requested the add. So the old row is removed by its own ListID, the returned
@@ -566,7 +573,7 @@ Public Class SalesTaxCodes
 
     Private Sub ModRecords(_tempSalesTaxCode As SalesTaxCode, _requestID As Integer)
         ' Modifies one record. The same request ID is reused on each retry. gRecordUpdated counts
-        ' finished requests, successful or not.
+        ' successful requests only.
         Try
             'Create mod rq
             'Parse object
@@ -585,7 +592,15 @@ Public Class SalesTaxCodes
             If _msgnotsupported = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempSalesTaxCode.BuildXml_ModRq() <> "" Then
+                    ' A builder error (logged and recorded by the builder) marks the row like a
+                    ' rejected modify.
+                    _msg = _tempSalesTaxCode.BuildXml_ModRq()
+                    If _msg <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, _msg))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempSalesTaxCode.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Return
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -612,9 +627,9 @@ Public Class SalesTaxCodes
                 End If
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gResponse & gResponseQBError))
-                gRecordUpdated += 1
                 'Stores Elements from file into the SalesTaxCode object
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' Set before the refresh branch so the written row is marked "Updated". No row
                     ' is deleted first: the returned record goes through the usual
@@ -807,6 +822,7 @@ Public Class SalesTaxCodes
                             .Parameters.AddWithValue("@UserData", taxCode.UserData)
                             sqlCommand = sqlCommand & ",UserData=@UserData"
                         End If
+                        sqlCommand = sqlCommand.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                         If taxCode.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", taxCode.ListID)
                             sqlCommand = sqlCommand & " WHERE ListID=@ListID"
@@ -1002,6 +1018,7 @@ Public Class SalesTaxCodes
                             .Parameters.AddWithValue("@UserData", taxCode.UserData)
                             sqlCommand = sqlCommand & ",UserData=@UserData"
                         End If
+                        sqlCommand = sqlCommand.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                         If taxCode.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", taxCode.ListID)
                             sqlCommand = sqlCommand & " WHERE ListID=@ListID"
@@ -1196,6 +1213,7 @@ Public Class SalesTaxCodes
                             .Parameters.AddWithValue("@UserData", taxCode.UserData)
                             sqlCommand = sqlCommand & ",UserData=@UserData"
                         End If
+                        sqlCommand = sqlCommand.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                         If taxCode.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", taxCode.ListID)
                             sqlCommand = sqlCommand & " WHERE ListID=@ListID"
@@ -1329,8 +1347,7 @@ Public Class SalesTaxCodes
                     sqlCommand = "UPDATE salestaxcode Set "
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                     ' Oracle commands bind by position unless BindByName is set. The Add calls
-                    ' must follow the placeholder order in the statement: LSData sits between the
-                    ' tax references and UserData, and ListID comes last.
+                    ' must follow the placeholder order in the statement, and ListID comes last.
                     With commandOracle
                         .Parameters.Clear()
                         If taxCode.TimeCreated <> "" Then
@@ -1382,15 +1399,11 @@ Public Class SalesTaxCodes
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ItemSalesTaxRef_FullName", taxCode.ItemSalesTaxRef_FullName))
                             sqlCommand = sqlCommand & ",ItemSalesTaxRef_FullName=:ItemSalesTaxRef_FullName"
                         End If
-                        ' LSData is set on every Oracle update and never on insert. Oracle stores
-                        ' an empty string as NULL, so this clears the column each time a row is
-                        ' updated.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        sqlCommand = sqlCommand & ",LSData=:LSData"
                         If taxCode.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", taxCode.UserData))
                             sqlCommand = sqlCommand & ",UserData=:UserData"
                         End If
+                        sqlCommand = sqlCommand.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                         If taxCode.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", taxCode.ListID))
                             sqlCommand = sqlCommand & " WHERE ListID=:ListID"
