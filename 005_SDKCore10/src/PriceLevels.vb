@@ -507,9 +507,16 @@ Public Class PriceLevels
             If errorOnReq = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' As in ModRecords, a non-empty build result ends the method with nothing sent,
-                ' counted or recorded.
-                If _tempPriceLevel.BuildXml_AddRq <> "" Then
+                ' As in ModRecords, a non-empty build result (the builder has logged and
+                ' recorded the error) ends the method with nothing sent or counted, and the row
+                ' is marked like a failed add.
+                errorOnReq = _tempPriceLevel.BuildXml_AddRq
+                If errorOnReq <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, errorOnReq))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempPriceLevel.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -519,10 +526,10 @@ Public Class PriceLevels
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, gResponse + gResponseQBError))
 
-                ' The added counter goes up even when the add fails below, so RecordEvent totals
-                ' count attempts, not successes.
-                gRecordAdded = gRecordAdded + 1
+                ' The added counter goes up only when the add succeeded, so RecordEvent totals
+                ' count successes.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase = True Then
                         ' The row is removed by the database's ListID before the row from the add
@@ -591,9 +598,16 @@ Public Class PriceLevels
             If errorOnReq = "" Then
 RedoIfError:
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_ModRq ends the method before anything is sent,
-                ' counted or written to the request and response lists.
-                If _tempPriceLevel.BuildXml_ModRq() <> "" Then
+                ' A non-empty result from BuildXml_ModRq (the builder has logged and recorded
+                ' the error) ends the method before anything is sent or counted, and the row is
+                ' marked like a failed modify.
+                errorOnReq = _tempPriceLevel.BuildXml_ModRq()
+                If errorOnReq <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, errorOnReq))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempPriceLevel.ListID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterModRq(TableNameQB)
@@ -621,10 +635,9 @@ RedoIfError:
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempPriceLevel.ListID, gResponse + gResponseQBError))
 
-                ' Like gRecordAdded, this counts attempts, including modifies that end in the
-                ' error branch.
-                gRecordUpdated = gRecordUpdated + 1
+                ' Like gRecordAdded, this counts only the modifies that succeeded.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase = True Then
@@ -732,8 +745,8 @@ RedoIfError:
                     With commandAccess
                         'UPDATE - Processing
                         .Parameters.Clear()
-                        ' Only TimeCreated is appended without a leading comma, so the SET list is
-                        ' valid only when TimeCreated is present.
+                        ' Only TimeCreated is appended without a leading comma. Without it, the
+                        ' comma left at the start of the SET list is removed before the WHERE.
                         If pl.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture, so the text
                             ' produced by the walker must be readable in that culture or the
@@ -800,6 +813,7 @@ RedoIfError:
                             End If
                         End If
 
+                        sqlAction = sqlAction.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
                         If pl.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", pl.ListID)
                             sqlAction = sqlAction & " WHERE ListID=@ListID"
@@ -1015,7 +1029,6 @@ RedoIfError:
                             commandAccess.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        cLI = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & pl.ListID & ". " & sqlAction & " " & ex.Message, gMyName, False)
@@ -1066,8 +1079,8 @@ RedoIfError:
                     commandSQL = New SqlCommand
                     With commandSQL
                         .Parameters.Clear()
-                        ' TimeCreated opens the SET list without a comma, so it must be present
-                        ' for the statement to be valid.
+                        ' TimeCreated opens the SET list without a comma. Without it, the leading
+                        ' comma is removed before the WHERE is appended.
                         If pl.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(pl.TimeCreated))
                             sqlAction = sqlAction & "TimeCreated=@TimeCreated"
@@ -1125,6 +1138,7 @@ RedoIfError:
                             End If
                         End If
 
+                        sqlAction = sqlAction.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
                         If pl.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", pl.ListID)
                             sqlAction = sqlAction & " WHERE ListID=@ListID"
@@ -1330,7 +1344,6 @@ RedoIfError:
                             commandSQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("PriceLevelPerItemRet")
-                        cLI = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & pl.ListID & ". " & sqlAction & " " & ex.Message, gMyName, False)
@@ -1438,6 +1451,7 @@ RedoIfError:
                             End If
                         End If
 
+                        sqlAction = sqlAction.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
                         If pl.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", pl.ListID)
                             sqlAction = sqlAction & " WHERE ListID=@ListID"
@@ -1640,7 +1654,6 @@ RedoIfError:
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        cLI = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & pl.ListID & ". " & sqlAction & " " & ex.Message, gMyName, False)
@@ -1652,8 +1665,8 @@ RedoIfError:
 
     End Sub
     ''' <summary>
-    ''' Same upsert and child rewrite, with :name placeholders; IsActive and LSData are handled
-    ''' differently from the other providers.
+    ''' Same upsert and child rewrite, with :name placeholders; IsActive is handled differently
+    ''' from the other providers.
     ''' </summary>
     Private Sub OraclePopulate()
         Dim sqlSelect As String = ""
@@ -1738,11 +1751,6 @@ RedoIfError:
                             sqlAction = sqlAction & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
 
-                        ' On Oracle every update clears LSData, while the other providers leave
-                        ' LSData untouched unless gSetLSDataQBAddedQBUpdated is on.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlAction = sqlAction & ",LSData=:LSData"
-
                         If pl.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", pl.UserData))
                             sqlAction = sqlAction & ",UserData=:UserData"
@@ -1758,6 +1766,7 @@ RedoIfError:
                             End If
                         End If
 
+                        sqlAction = sqlAction.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
                         If pl.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", pl.ListID))
                             sqlAction = sqlAction & " WHERE ListID=:ListID"
@@ -1964,7 +1973,6 @@ RedoIfError:
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        cLI = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & pl.ListID & ". " & sqlAction & " " & ex.Message, gMyName, False)
