@@ -30,9 +30,15 @@ Partial Public Class ReceivePayments
 
             If _response = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result ends the call here, before anything is sent, logged or
-                ' recorded in the XML lists.
-                If _tempReceivePayment.BuildXml_AddRq <> "" Then
+                ' A non-empty result (the builder has logged and recorded the error) ends the
+                ' call here, before anything is sent, and the row is marked like a failed add.
+                _response = _tempReceivePayment.BuildXml_AddRq
+                If _response <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, _response))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempReceivePayment.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -55,10 +61,10 @@ Partial Public Class ReceivePayments
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, gResponse))
 
                 'Refreshing database
-                gRecordAdded += 1
-                ' The counter above also counts failed sends, so RecordEvent reports attempts so
-                ' far out of gRecordAddCount.
+                ' Only accepted sends are counted, so RecordEvent reports successes so far out of
+                ' gRecordAddCount.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         receivePaymentList = New List(Of ReceivePayment)
@@ -137,9 +143,15 @@ Partial Public Class ReceivePayments
             If _response = "" Then
 DoLoop:
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                ' A non-empty result ends the call here, before anything is sent, logged or
-                ' recorded in the XML lists.
-                If _tempReceivePayment.BuildXml_ModRq() <> "" Then
+                ' A non-empty result (the builder has logged and recorded the error) ends the
+                ' call here, before anything is sent, and the row is marked like a failed modify.
+                _response = _tempReceivePayment.BuildXml_ModRq()
+                If _response <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, _response))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempReceivePayment.TxnID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -171,10 +183,10 @@ DoLoop:
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, gResponse))
 
                 'Refreshing database
-                gRecordUpdated += 1
-                ' The counter above also counts failed sends, so RecordEvent reports attempts so
-                ' far out of gRecordUpdateCount.
+                ' Only accepted sends are counted, so RecordEvent reports successes so far out of
+                ' gRecordUpdateCount.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' This is set before the refresh so both branches write "Updated" to the
                     ' operation field.
