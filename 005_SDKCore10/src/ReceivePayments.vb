@@ -281,7 +281,9 @@ Partial Public Class ReceivePayments
                     Return False
                 End If
                 ' This loop checks the queue over and over without sleeping until enough
-                ' batches have been written.
+                ' batches have been written, or until the worker has ended and its last batch
+                ' has been taken.
+                If Not getRecordsFromQbWorker.IsAlive AndAlso mReceivePaymentParsedQueue.Count = 0 Then Exit While
                 If Not mReceivePaymentParsedQueue.Count = 0 Then
                     RaiseEvent StatusEvent("Sending records to database")
                     If gCancel Then
@@ -353,8 +355,9 @@ Partial Public Class ReceivePayments
                     WalkReceivePaymentQueryRs(tempReceivePaymentList, mResponseQueue.Dequeue(), False, False)
                     mReceivePaymentParsedQueue.Enqueue(tempReceivePaymentList)
                     ' This relies on gRetCount holding this batch's count. A batch that
-                    ' returns 0 leaves mRecordCount unchanged, so the loop requests again.
+                    ' returns 0 ends the loop.
                     mRecordCount += Integer.Parse(gRetCount)
+                    If Integer.Parse(gRetCount) = 0 Then Exit While
                 End If
             End While
         Catch ex As System.Exception
