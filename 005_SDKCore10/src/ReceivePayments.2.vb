@@ -82,8 +82,11 @@ Partial Public Class ReceivePayments
                 End If
 
                 ' The count is added before the block is walked and sent, so the saved trace
-                ' includes this block.
+                ' includes this block. An empty block ends the loop.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
 
                 WalkReceivePaymentQueryRs(receivePaymentList)
 
