@@ -385,6 +385,7 @@ Partial Public Class ReceivePayments
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             sSql &= ",UserData=@UserData"
                         End If
+                        sSql = sSql.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
                         If dr.TxnID <> "" Then
                             ' TxnID is added last because its placeholder sits in the WHERE clause
                             ' at the end of the statement. With positional binding, it has to come
@@ -952,7 +953,6 @@ Partial Public Class ReceivePayments
 
                         ' An empty name signals that the child table is finished.
                         RaiseEvent ChildTableEvent("")
-                        totalAppliedToTxnRet = 0
                     Catch ex As Exception
                         ' One catch covers all of this payment's child rows. A failure stops its
                         ' remaining inserts and logs the failing statement text, and the loop
