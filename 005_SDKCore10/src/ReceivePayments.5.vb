@@ -67,8 +67,8 @@ Partial Public Class ReceivePayments
                     With commandSQL
                         .Parameters.Clear()
                         ' This is the only SET clause without a leading comma, and every later
-                        ' clause begins with one. The statement therefore needs TimeCreated to be
-                        ' non-empty to open a valid SET list.
+                        ' clause begins with one. Without TimeCreated, the leading comma is
+                        ' removed before the WHERE is appended.
                         If rp.TimeCreated <> "" Then .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(rp.TimeCreated)) : sql += "TimeCreated =@TimeCreated" 'Date 
                         If rp.TimeModified <> "" Then .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(rp.TimeModified)) : sql += ",TimeModified=@TimeModified" 'Date 
                         If rp.EditSequence <> "" Then .Parameters.AddWithValue("@EditSequence", rp.EditSequence) : sql += ",EditSequence=@EditSequence" 'String 
@@ -196,6 +196,7 @@ Partial Public Class ReceivePayments
                         If rp.CustomField15 <> "" Then .Parameters.AddWithValue("@CustomField15", rp.CustomField15) Else .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         sql += ",CustomField15=@CustomField15"
                         If rp.UserData <> "" Then .Parameters.AddWithValue("@UserData", rp.UserData) : sql += ",UserData=@UserData" 'String 
+                        sql = sql.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
 
                         ' The WHERE clause is appended after the whole SET list. Any SET clause
                         ' added below this line would land after the filter and break the
@@ -452,8 +453,6 @@ Partial Public Class ReceivePayments
 
                         'Raise event         
                         RaiseEvent ChildTableEvent("")
-
-                        newIDKey = 0
 
                     Catch ex As Exception
 
