@@ -405,6 +405,7 @@ Partial Public Class ReceivePayments
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             sqlquery &= ",UserData=@UserData"
                         End If
+                        sqlquery = sqlquery.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
                         ' The WHERE clause limits the update to this payment. It carries the same
                         ' TxnID value that the existence check counted.
                         If dr.TxnID = "" = False Then
@@ -962,8 +963,6 @@ Partial Public Class ReceivePayments
                         ' This is raised with an empty name once this payment's rows have all been
                         ' written.
                         RaiseEvent ChildTableEvent("")
-
-                        subRecNum = 0
                     Catch ex As Exception
                         ' Here sqlquery holds the last statement built in this method. That is the
                         ' failing row's INSERT, or, when the delete call throws first, text left
