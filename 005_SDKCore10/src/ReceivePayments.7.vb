@@ -80,16 +80,17 @@ Partial Public Class ReceivePayments
                         ' keeps the two together. For a payment where only TxnID, TimeCreated
                         ' and TotalAmount are filled, the text becomes "UPDATE receivepayment
                         ' Set TimeCreated
-                        ' =:TimeCreated,TotalAmount=:TotalAmount,LSData=:LSData WHERE
-                        ' TxnID=:TxnID", with four parameters in that same order.
+                        ' =:TimeCreated,TotalAmount=:TotalAmount WHERE
+                        ' TxnID=:TxnID", with three parameters in that same order.
                         commandOracle = New OracleCommand
                         With commandOracle
                             .Parameters.Clear()
                             ' Only this entry is appended without a leading comma, and every
                             ' later entry starts with one. Keep this column first when
-                            ' reordering or adding columns. In Visual Basic, a Nothing string
-                            ' compares equal to "", so a field that is Nothing is skipped the
-                            ' same way as an empty one.
+                            ' reordering or adding columns; without it, the leading comma is
+                            ' removed before the WHERE is appended. In Visual Basic, a Nothing
+                            ' string compares equal to "", so a field that is Nothing is
+                            ' skipped the same way as an empty one.
                             If dr.TimeCreated <> "" Then
                                 ' Convert.ToDateTime parses with the current culture. A string
                                 ' it cannot parse throws a FormatException before anything is
@@ -100,7 +101,7 @@ Partial Public Class ReceivePayments
 
                             ' A field that is empty or Nothing is left out of the SET list, so
                             ' the column keeps whatever the existing row already holds. An
-                            ' update never clears a column to empty, except LSData.
+                            ' update never clears a column to empty.
                             If dr.TimeModified <> "" Then
                                 .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(dr.TimeModified)))
                                 sSQLcmd_update = sSQLcmd_update + ",TimeModified=:TimeModified"
@@ -407,12 +408,6 @@ Partial Public Class ReceivePayments
                                 sSQLcmd_update = sSQLcmd_update + ",CustomField15=:CustomField15"
                             End If
 
-                            ' LSData is always included, with an empty string value, so this
-                            ' column is overwritten on every update whatever the payment
-                            ' holds.
-                            .Parameters.Add(New OracleParameter("LSData", ""))
-                            sSQLcmd_update = sSQLcmd_update + ",LSData=:LSData"
-
                             ' UserData is written only when present. An existing row's
                             ' UserData is kept when the incoming value is empty.
                             If dr.UserData <> "" Then
@@ -420,6 +415,7 @@ Partial Public Class ReceivePayments
                                 sSQLcmd_update = sSQLcmd_update + ",UserData=:UserData"
                             End If
 
+                            sSQLcmd_update = sSQLcmd_update.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
                             ' The WHERE clause and its parameter are appended last, after
                             ' every SET entry, so the TxnID parameter is also the last one
                             ' bound. Any column added to the update must go above this block.
@@ -1076,7 +1072,6 @@ Partial Public Class ReceivePayments
                             ' An empty name is raised after this payment's child rows, before
                             ' the next payment's delete.
                             RaiseEvent ChildTableEvent("")
-                            AppliedToTxnRetCount = 0
 
                         End If
 
