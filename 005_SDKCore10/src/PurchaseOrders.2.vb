@@ -122,8 +122,8 @@ Partial Public Class PurchaseOrders
             End If
 
 
-            ' Each pass adds that batch's gRetCount to mRecordCount. The loop ends only when the
-            ' count reaches the total fixed after the first response.
+            ' Each pass adds that batch's gRetCount to mRecordCount. The loop ends when the count
+            ' reaches the total fixed after the first response, or when a batch comes back empty.
             While Not (mRecordCount >= gtotalRecord)
 
 
@@ -166,6 +166,10 @@ Partial Public Class PurchaseOrders
                 'Notes:
                 'Calls the parse (abstract method), and populates gRecordSent with the record count returned.
                 mRecordCount += Integer.Parse(gRetCount)
+                ' An empty batch ends the loop.
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 ' The list was recreated at the top of this pass, so only this batch is parsed and
                 ' sent.
                 WalkPurchaseOrderQueryRs(purchaseOrderList, "", False, False)
