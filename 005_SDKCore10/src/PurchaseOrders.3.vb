@@ -69,8 +69,8 @@ Partial Public Class PurchaseOrders
                     DeleteChildRecordFromDB("linkedtxnret", _tempPurchaseOrder.TxnID)
                     DeleteChildRecordFromDB("purchaseorderlineret", _tempPurchaseOrder.TxnID)
                     DeleteChildRecordFromDB("purchaseorderlinegroupret", _tempPurchaseOrder.TxnID)
-                    ' This only reaches group lines loaded on the in-memory order. With an empty
-                    ' group list, those rows stay in the database.
+                    ' This reaches the group lines loaded on the in-memory order, which UpdateQB
+                    ' loads for every order marked delete.
                     For Each x In _tempPurchaseOrder.purchaseOrderLineGroupRetList
                         DeleteChildRecordFromDB("purchaseorderlineret", x.TxnLineID)
                     Next
@@ -107,9 +107,18 @@ Partial Public Class PurchaseOrders
             errorString = _tempPurchaseOrder.CheckBeforeSend_AddRq()
             If errorString = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_AddRq ends the add here with no request sent,
-                ' no counter change, no log entry and no error record.
-                If _tempPurchaseOrder.BuildXml_AddRq <> "" Then Exit Sub
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the add here with no request sent and no counter change, and the row
+                ' is marked like a failed add.
+                errorString = _tempPurchaseOrder.BuildXml_AddRq
+                If errorString <> "" Then
+                    gRequestXmlList.Add(New Tuple(Of String, String)(_tempPurchaseOrder.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(New Tuple(Of String, String)(_tempPurchaseOrder.TxnID, errorString))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempPurchaseOrder.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 gResponse = gXmlBuilder.NewSendRequest()
                 GetAttributesFromAddRs(TableNameQB)
@@ -117,10 +126,9 @@ Partial Public Class PurchaseOrders
                 If gResponseQBError <> "" Then gOperationResult = "Error" Else gOperationResult = gStatusSeverity
                 gRequestXmlList.Add(New Tuple(Of String, String)(_tempPurchaseOrder.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(New Tuple(Of String, String)(_tempPurchaseOrder.TxnID, gResponse))
-                ' Every sent request is counted, including those that come back as errors.
-                ' RecordEvent is raised only for successful ones.
-                gRecordAdded += 1
+                ' Only successful requests are counted, before RecordEvent reports them.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     'We need to remove the existing record from the DB.
                     If gRefreshDatabase Then
@@ -161,7 +169,6 @@ Partial Public Class PurchaseOrders
                         Catch err As Exception
                             NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & cf, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: PurchaseOrder. " & gStatusMessage & ". Custom Field: " & cf, gMyName, False)
-                            i += 1
                         End Try
                     Next
                     If gRefreshDatabase Then
