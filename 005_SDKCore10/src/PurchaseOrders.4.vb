@@ -101,6 +101,13 @@ Partial Public Class PurchaseOrders
                         GetAttributesFromModRs(TableNameQB)
 
                     Else
+                        ' The builder has logged and recorded its error. The row is marked like a
+                        ' failed mod, and the builder's message is stored as the response.
+                        gRequestXmlList.Add(Tuple.Create(_tempPurchaseOrder.TxnID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(_tempPurchaseOrder.TxnID, _builderError))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempPurchaseOrder.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
 
@@ -127,13 +134,11 @@ Partial Public Class PurchaseOrders
                 gRequestXmlList.Add(Tuple.Create(_tempPurchaseOrder.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempPurchaseOrder.TxnID, gResponse))
 
-                ' Counted for every attempt that reaches here, but RecordEvent fires only when the
-                ' mod succeeded.
-                gRecordUpdated += 1
-
                 'After a successful record add, the purchaseorder list is updated to the database.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+                    ' Counted only when the mod succeeded, before RecordEvent reports it.
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
                     purchaseOrderList = New List(Of PurchaseOrder)
@@ -160,6 +165,7 @@ Partial Public Class PurchaseOrders
 
                     'Loop that adds and modifies custom fields
                     For Each tempString As String In gCustomFieldList
+                        Dim fieldStartCounter As Integer = _customFieldCounter
 
                         Try
                             ' Order-level fields are compared by position: entry n of
@@ -215,7 +221,7 @@ Partial Public Class PurchaseOrders
                         Catch ex As Exception
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & tempString, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: PurchaseOrder. " & gStatusMessage & ". Custom Field: " & tempString, gMyName, False)
-                            _customFieldCounter += 1
+                            _customFieldCounter = fieldStartCounter + 1
                         End Try
 
                     Next
@@ -280,6 +286,7 @@ Partial Public Class PurchaseOrders
 
                                 'This seperate loop will now add modify delete the customfields that have been updated.
                                 For Each tempString As String In gCustomFieldList
+                                    Dim lineFieldStartCounter As Integer = _customFieldCounter
                                     Try
 
                                         'This will skip posting the custom field if it is null.
@@ -376,7 +383,7 @@ Partial Public Class PurchaseOrders
                                     Catch ex As Exception
                                         NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & tempString, gIDKEYUpdating)
                                         glog.LogEntry(gError, "Error modifying record. Table: PurchaseOrder. " & gStatusMessage & ". TxnLineID: " & tempPurchaseOrderLineRet.TxnLineID & ". Custom Field: " & tempString, gMyName, False)
-                                        _customFieldCounter += 1
+                                        _customFieldCounter = lineFieldStartCounter + 1
 
                                     End Try
                                 Next
