@@ -284,7 +284,9 @@ Partial Public Class PurchaseOrders
                     Return False
                 End If
                 ' An empty queue sends the loop straight back without sleeping, so cancel is still
-                ' checked on every pass.
+                ' checked on every pass. Once the fetch thread has ended and its last batch is
+                ' taken, the loop ends.
+                If Not GetRecordsFromQBThread.IsAlive AndAlso mPurchaseOrderParsedQueue.Count = 0 Then Exit Do
                 If mPurchaseOrderParsedQueue.Count = 0 Then Continue Do
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel = True Then
@@ -346,6 +348,8 @@ Partial Public Class PurchaseOrders
                 WalkPurchaseOrderQueryRs(purchaseOrderList, mResponseQueue.Dequeue(), False, False)
                 mPurchaseOrderParsedQueue.Enqueue(purchaseOrderList)
                 mRecordCount += Integer.Parse(gRetCount)
+                ' A page that comes back empty ends the fetch.
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
             Loop
         Catch ex As Exception
             ' Aborts and cancels end the thread without logging or raising an error.
