@@ -550,6 +550,7 @@ Partial Public Class PurchaseOrders
                             insertSQL = insertSQL & ",UserData=@UserData"
                         End If
 
+                        insertSQL = insertSQL.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
                         ' Finish off the insert SQL
                         If _PurchaseOrder.TxnID <> "" Then
                             ' The TxnID parameter is added last because its placeholder is the
@@ -1169,7 +1170,6 @@ Partial Public Class PurchaseOrders
                         Next
                         ' Update Progress
                         RaiseEvent ChildTableEvent("")
-                        linkedTxnRowCount = 0
                     Catch ex As Exception
                         ' A failing linked transaction ends this order's pass. Its remaining rows
                         ' are not written, and the loop continues with the next order. The logged
@@ -1488,7 +1488,6 @@ Partial Public Class PurchaseOrders
                         Next
                         ' Update Progress
                         RaiseEvent ChildTableEvent("")
-                        purchaseOrderLineRetRowCount = 0
                     Catch ex As Exception
                         ' Logs the failing statement and TxnID, then moves on to the next order's
                         ' lines.
@@ -1965,7 +1964,6 @@ Partial Public Class PurchaseOrders
                         Next
                         ' Update Progress
                         RaiseEvent ChildTableEvent("")
-                        purchaseOrderLineGroupRetRowCount = 0
                     Catch ex As Exception
                         ' Logs the statement of the row that failed, whether a group row or a line
                         ' row, together with the TxnID. The loop then continues with the next
