@@ -86,11 +86,11 @@ Partial Public Class PurchaseOrders
                             ' Catch and this whole order is skipped.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(purchaseOrder.TimeCreated))
                             ' This is the only SET clause written without a leading comma, and
-                            ' every clause after it starts with one. The statement parses only
-                            ' when TimeCreated is non-empty. A new column goes after this block
-                            ' with its own leading comma. Example: with TimeCreated and
-                            ' EditSequence set, the text begins "UPDATE purchaseorder Set
-                            ' TimeCreated=@TimeCreated,EditSequence=@EditSequence".
+                            ' every clause after it starts with one. When TimeCreated is empty,
+                            ' the leading comma is removed before the WHERE is appended. A new
+                            ' column goes after this block with its own leading comma. Example:
+                            ' with TimeCreated and EditSequence set, the text begins "UPDATE
+                            ' purchaseorder Set TimeCreated=@TimeCreated,EditSequence=@EditSequence".
                             SQLstring = SQLstring & "TimeCreated=@TimeCreated"
                         End If
                         If purchaseOrder.TimeModified <> "" Then
@@ -545,6 +545,7 @@ Partial Public Class PurchaseOrders
                             SQLstring = SQLstring & ",UserData=@UserData"
                         End If
 
+                        SQLstring = SQLstring.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
                         ' The WHERE parameter reuses the name @TxnID. No other parameter in this
                         ' statement has that name, because each order gets a new command.
                         If purchaseOrder.TxnID <> "" Then
@@ -1168,7 +1169,6 @@ Partial Public Class PurchaseOrders
 
                     ' The empty name marks the end of this order's linked transactions.
                     RaiseEvent ChildTableEvent("")
-                    linkedtxnPopulatedCount = 0
                 Catch ex As Exception
                     ' An error here stops only this order's linked transactions. The pass
                     ' continues with the next order.
@@ -1500,7 +1500,6 @@ Partial Public Class PurchaseOrders
                     Next purchaseorderLine
 
                     RaiseEvent ChildTableEvent("PurchaseOrderLineRet")
-                    purchaseorderLinePopulatedCount = 0
                 Catch ex As Exception
                     ' An error here stops only this order's lines. The lines already written for
                     ' it stay, and the pass continues with the next order.
@@ -2029,7 +2028,6 @@ Partial Public Class PurchaseOrders
                     Next purchaseorderLineGroup
 
                     RaiseEvent ChildTableEvent("")
-                    purchaseorderLineGroupPopulatedCount = 0
                 Catch ex As Exception
                     ' A failure stops the rest of this order's groups and their lines. Groups and
                     ' lines already written stay, and the pass continues with the next order.
