@@ -571,6 +571,7 @@ Partial Public Class PurchaseOrders
                             sql = sql & ",UserData=@UserData"
                         End If
 
+                        sql = sql.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
 
                         If purchaseOrder.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", purchaseOrder.TxnID)
@@ -1219,8 +1220,6 @@ Partial Public Class PurchaseOrders
                         ' An empty table name tells the caller this order's linked rows are done.
                         RaiseEvent ChildTableEvent("")
 
-                        qlinkTxnRecordcount = 0
-
                     Catch ex As Exception
                         ' The log shows the order's TxnID, not the failing child's. Linked
                         ' transactions after the failing one are not written for this order.
@@ -1561,8 +1560,6 @@ Partial Public Class PurchaseOrders
 
                         ' Signals that this order's line items are finished.
                         RaiseEvent ChildTableEvent("")
-
-                        qrecordcountLineRet = 0
 
                     Catch ex As Exception
                         ' A failure stops the remaining line items of this order only. The next
@@ -2109,8 +2106,6 @@ Partial Public Class PurchaseOrders
 
                         ' Signals that this order's groups and member lines are finished.
                         RaiseEvent ChildTableEvent("")
-
-                        qrecordcountLineGroupRet = 0
 
                     Catch ex As Exception
                         ' Group rows and member lines inserted before the failure stay in place.
