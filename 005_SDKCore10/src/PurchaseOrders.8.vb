@@ -469,18 +469,13 @@ Partial Public Class PurchaseOrders
                             insertSQL += ",CustomField15=:CustomField15"
                         End If
 
-                        ' LSData is bound as an empty string, which Oracle stores as NULL, so
-                        ' every update clears LSData whatever it held before. The INSERT branch
-                        ' never lists LSData, so a new row gets the column default, or NULL if
-                        ' there is none.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        insertSQL += ",LSData=:LSData"
                         ' As with the other optional fields, an empty UserData leaves the stored
                         ' value unchanged on update.
                         If dRec.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", dRec.UserData))
                             insertSQL += ",UserData=:UserData"
                         End If
+                        insertSQL = insertSQL.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
                         If dRec.TxnID <> "" Then
                             ' ODP.NET binds parameters by position unless BindByName is set, and
                             ' this command leaves it at its default of false. TxnID must therefore
@@ -1185,7 +1180,6 @@ Partial Public Class PurchaseOrders
                         ' Clearing the child-table name after each order's rows resets the
                         ' indicator raised at the start of that order.
                         RaiseEvent ChildTableEvent("")
-                        totalLinkedTxnRecord = 0
                     Catch ex As Exception
                         ' insertSQL holds the last statement built. If DeleteChildRecordFromDB
                         ' throws, it still holds the text from the previous order, so the logged
@@ -1567,7 +1561,6 @@ Partial Public Class PurchaseOrders
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalPurchaseOrderLineRetRecord = 0
                     Catch ex As Exception
                         ' Only this order's lines are abandoned on failure. The stored rows that
                         ' were deleted are not restored, and the loop moves on to the next order.
@@ -1813,7 +1806,6 @@ Partial Public Class PurchaseOrders
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalPurchaseOrderLineGroupRetRecord = 0
                     Catch ex As Exception
                         ' Only this order's groups are abandoned on failure, as in the other child
                         ' passes. Rows already written or deleted stay as they are.
