@@ -262,14 +262,16 @@ Partial Public Class SalesOrders
                 Return False
             End If
             Do While True
-                ' This waits by polling until a parsed batch is queued. Cancelling is the only
-                ' other way out, and it aborts the fetch thread.
+                ' This waits by polling until a parsed batch is queued. Cancelling aborts the
+                ' fetch thread; once that thread has ended and its last batch is taken, the
+                ' population is done.
                 Do
                     If gCancel Then
                         aThread.Abort()
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    If Not aThread.IsAlive AndAlso mSalesOrderParsedQueue.Count = 0 Then Return True
                 Loop While mSalesOrderParsedQueue.Count = 0
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -349,8 +351,9 @@ Partial Public Class SalesOrders
                 Call WalkSalesOrderQueryRs(aSalesOrderList, mResponseQueue.Dequeue, False, False)
                 mSalesOrderParsedQueue.Enqueue(aSalesOrderList)
                 ' The fetch loop stops when the running count of returned records reaches the
-                ' total worked out from the first page.
+                ' total worked out from the first page, or when a page comes back empty.
                 mRecordCount = mRecordCount + Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
             Loop
         Catch ex As Exception
             ' Aborting from the consumer surfaces here as an exception. It is dropped without
