@@ -84,9 +84,9 @@ Partial Public Class SalesOrders
             SendResponseToDatabase(salesOrderList)
 
             ' Total is this batch plus what the iterator still holds. For example, 500 returned
-            ' with 1200 remaining gives 1700, and the loop runs until mRecordCount reaches 1700.
-            ' An empty or non-numeric count makes Integer.Parse throw, and the Catch returns
-            ' False.
+            ' with 1200 remaining gives 1700, and the loop runs until mRecordCount reaches 1700
+            ' or a page comes back empty. An empty or non-numeric count makes Integer.Parse
+            ' throw, and the Catch returns False.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             mRecordCount += Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
@@ -113,6 +113,9 @@ Partial Public Class SalesOrders
                 End If
 
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 WalkSalesOrderQueryRs(salesOrderList, "", False, False)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
