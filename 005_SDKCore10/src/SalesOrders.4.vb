@@ -24,9 +24,17 @@ Partial Public Class SalesOrders
             strError = _tempSalesOrder.CheckBeforeSend_AddRq()
             If strError = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result means the body could not be built. The method stops here:
-                ' nothing is sent and nothing is logged.
-                If _tempSalesOrder.BuildXml_AddRq <> "" Then Exit Sub
+                ' A non-empty result means the body could not be built (BuildXml_AddRq has logged
+                ' and recorded the error). The row is marked as a failed add and nothing is sent.
+                strError = _tempSalesOrder.BuildXml_AddRq
+                If strError <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, strError))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempSalesOrder.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 gResponse = gXmlBuilder.NewSendRequest()
                 GetAttributesFromAddRs(TableNameQB)
@@ -40,14 +48,13 @@ Partial Public Class SalesOrders
                 ' accepted the add.
                 gRequestXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, gResponse))
-                ' This counts attempts, so it increases for rejected adds as well.
-                gRecordAdded += 1
 
                 ' Success needs both a non-error severity and a non-empty response.
                 If Not gStatusSeverity = "Error" And Not gResponse = "" Then
                     gOperationResult = "Adding"
                     ' The row stays marked "Adding" unless a later step overwrites the result.
                     SetOperationFieldTxnID(TableNameDB, _tempSalesOrder.TxnID)
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase Then
@@ -115,7 +122,6 @@ Partial Public Class SalesOrders
                         Catch ex As Exception
                             NewError(TableNameQB, "AddRecords", gStatusMessage + ". Custom Field: " & dataExt, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: " + "SalesOrder" + ". " + gStatusMessage + ". Custom Field: " & dataExt, gMyName, False)
-                            i = i + 1
                         End Try
                     Next
 
