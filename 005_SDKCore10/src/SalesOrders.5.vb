@@ -91,9 +91,15 @@ Partial Public Class SalesOrders
                     ' carrying the latest EditSequence.
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    ' A non-empty result from building the request ends the whole method. Nothing
-                    ' is recorded and no operation field is set.
-                    If _tempSalesOrder.BuildXml_ModRq() <> "" Then
+                    ' A non-empty result from building the request (BuildXml_ModRq has logged and
+                    ' recorded the error) marks the row as a failed modify and ends the method.
+                    errortext = _tempSalesOrder.BuildXml_ModRq()
+                    If errortext <> "" Then
+                        GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, gXmlBuilder.GetXmlRequest))
+                        GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, errortext))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempSalesOrder.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -121,17 +127,16 @@ Partial Public Class SalesOrders
                 End If
 
                 ' Only the final attempt of the retry loop is recorded. The record counter rises
-                ' whether or not the modify succeeded.
+                ' only when the modify succeeded.
                 GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, gXmlBuilder.GetXmlRequest))
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, gResponse))
-
-                GlobalVariable.gRecordUpdated = GlobalVariable.gRecordUpdated + 1
 
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
                     gOperationResult = "Updating"
                     SetOperationFieldTxnID(TableNameDB, _tempSalesOrder.TxnID)
 
+                    GlobalVariable.gRecordUpdated = GlobalVariable.gRecordUpdated + 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordUpdated, GlobalVariable.gRecordUpdateCount)
 
                     ' TxnID is taken from the modify reply. All DataExt requests and the refresh
@@ -156,6 +161,7 @@ Partial Public Class SalesOrders
                     ' number sent is 1-based. For example, a difference in the third position
                     ' sends slot 3. A value of "Null" means delete the slot.
                     For Each level In gCustomFieldList
+                        Dim countMODBefore As Integer = countMOD
 
                         Try
 
@@ -203,12 +209,12 @@ Partial Public Class SalesOrders
 
 
                         Catch ex As Exception
-                            ' Raise the counter here too, so the fields after a failed one keep
-                            ' their slot numbers.
+                            ' Advance the counter once from where this field started, so the
+                            ' fields after a failed one keep their slot numbers.
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & level, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & gStatusMessage & ". Custom Field: " & level, gMyName, False)
 
-                            countMOD = countMOD + 1
+                            countMOD = countMODBefore + 1
                         End Try
 
                     Next
@@ -271,6 +277,7 @@ Partial Public Class SalesOrders
                                 Dim countLine As Integer = 0
 
                                 For Each level In gCustomFieldList
+                                    Dim countLineBefore As Integer = countLine
 
                                     Try
                                         ' A new line has no stored values. "Null" slots are
@@ -366,7 +373,7 @@ Partial Public Class SalesOrders
                                         glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & gStatusMessage & ". TxnLineID: " & lineRet.TxnLineID & ". Custom Field: " & level, gMyName, False)
                                         ' Keeps the line slot numbering aligned after a failure,
                                         ' in the same way as the header loop.
-                                        countLine = countLine + 1
+                                        countLine = countLineBefore + 1
                                     End Try
 
 
