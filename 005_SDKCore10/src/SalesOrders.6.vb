@@ -83,9 +83,8 @@ Partial Public Class SalesOrders
                         .Parameters.Clear()
 
                         ' Only this first assignment has no leading comma, and every later one
-                        ' starts with ",". The SET list is well formed only when TimeCreated
-                        ' is present. Any field placed ahead of it, or made conditional before
-                        ' it, has to take over the job of being written without a comma.
+                        ' starts with ",". When TimeCreated is empty, the leading comma this
+                        ' leaves after "Set" is removed before the WHERE is appended.
                         If itm.TimeCreated <> "" Then
                             ' Convert.ToDateTime reads the string with the current culture and
                             ' throws FormatException on text it cannot read. That exception
@@ -627,6 +626,7 @@ Partial Public Class SalesOrders
                             strSQLcmd = strSQLcmd & ",UserData=@UserData"
                         End If
 
+                        strSQLcmd = strSQLcmd.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
                         'filters
                         If itm.TxnID <> "" Then
                             ' The filter is added after every SET parameter because the WHERE
@@ -1357,7 +1357,6 @@ Partial Public Class SalesOrders
                         ' An empty table name signals that this order's linked transactions
                         ' are finished.
                         RaiseEvent ChildTableEvent("")
-                        linkedtxncnt = 0
                     Catch ex As Exception
                         ' The Catch is per order. One failing order stops only its own
                         ' remaining children, and later orders in this pass still run.
@@ -1716,7 +1715,6 @@ Partial Public Class SalesOrders
 
                         ' An empty table name marks the end of this order's lines.
                         RaiseEvent ChildTableEvent("")
-                        salesorderlinerettxncnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & itm.TxnID & ". " & strSQLcmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
@@ -2299,7 +2297,6 @@ Partial Public Class SalesOrders
                         ' An empty table name marks the end of this order's groups and their
                         ' member lines.
                         RaiseEvent ChildTableEvent("")
-                        salesorderlinegroupretcnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & itm.TxnID & ". " & strSQLcmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
