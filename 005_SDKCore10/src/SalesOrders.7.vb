@@ -79,9 +79,10 @@ Partial Public Class SalesOrders
                     With commandSQL
                         .Parameters.Clear()
                         ' This fragment must stay first and keep its missing comma. Every later
-                        ' SET fragment starts with ",", so the UPDATE text parses only when
-                        ' TimeCreated is non-empty. A Nothing string compares equal to "" in VB,
-                        ' so Nothing and empty are treated alike in every test of this form.
+                        ' SET fragment starts with ",", so when TimeCreated is empty the leading
+                        ' comma after "Set" is removed before the WHERE is appended. A Nothing
+                        ' string compares equal to "" in VB, so Nothing and empty are treated
+                        ' alike in every test of this form.
                         If oSalesOrder.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. A day-and-month
                             ' string where both parts are 12 or less reads differently under en-US
@@ -644,6 +645,7 @@ Partial Public Class SalesOrders
                             sqlStr = sqlStr & ",UserData=@UserData"
                         End If
 
+                        sqlStr = sqlStr.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
                         ' The WHERE clause is appended after every SET fragment. A field added to
                         ' the UPDATE below this block would land after the WHERE and make the
                         ' statement unparsable.
