@@ -55,8 +55,9 @@ Partial Public Class SalesOrders
                 ' place. Otherwise a new row is inserted.
                 If RecordCount > 0 Then
                     ' Only the first assignment, TimeCreated, is appended without a leading comma,
-                    ' and every later assignment begins with one. The SET list is well formed only
-                    ' when TimeCreated is present, so it has to stay first.
+                    ' and every later assignment begins with one, so it has to stay first. When
+                    ' TimeCreated is empty, the leading comma after "Set" is removed before the
+                    ' WHERE is appended.
                     SqlString = "UPDATE salesorder Set "
                     commandMySQL = New MySqlCommand
                     With commandMySQL
@@ -508,6 +509,7 @@ Partial Public Class SalesOrders
                             .Parameters.AddWithValue("@UserData", CD.UserData)
                             SqlString &= ",UserData=@UserData"
                         End If
+                        SqlString = SqlString.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
                         If CD.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", CD.TxnID)
                             SqlString &= " WHERE TxnID=@TxnID"
@@ -1102,7 +1104,6 @@ Partial Public Class SalesOrders
                         ' An empty name signals that writing to this child table has finished for
                         ' the current order.
                         RaiseEvent ChildTableEvent("")
-                        childRowsAdded = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & mySalesOrder.TxnID & ". " & SqlString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
@@ -1404,7 +1405,6 @@ Partial Public Class SalesOrders
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childRowsLineAdded = 0
                     Catch ex As Exception
                         ' An error affects only this order's lines. The other orders in the list
                         ' are still processed.
@@ -1892,7 +1892,6 @@ Partial Public Class SalesOrders
                             Next
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childRowsLineGroupAdded = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & mySalesOrder.TxnID & ". " & SqlString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
