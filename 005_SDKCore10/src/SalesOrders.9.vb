@@ -585,10 +585,10 @@ Partial Public Class SalesOrders
 
 #Region "Field Names"
 
-                        ' TimeCreated is the only SET piece written without a leading comma,
-                        ' so the statement is well formed only when TimeCreated is non-empty.
+                        ' TimeCreated is the only SET piece written without a leading comma.
                         ' Every other piece starts with a comma and relies on this one coming
-                        ' first.
+                        ' first; when TimeCreated is empty, the leading comma after "Set" is
+                        ' removed before the WHERE is appended.
                         If aRecord.TimeCreated <> "" Then
                             .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(aRecord.TimeCreated)))
                             sqlstmt = sqlstmt & "TimeCreated=:TimeCreated"
@@ -921,25 +921,21 @@ Partial Public Class SalesOrders
                             .Parameters.Add(New OracleParameter("CustomField15", aRecord.CustomField15))
                             sqlstmt = sqlstmt & ",CustomField15=:CustomField15"
                         End If
-                        ' LSData is written on every update, whatever the source record holds.
-                        ' The insert never sets LSData, so new rows get the column's default.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlstmt = sqlstmt & ",LSData=:LSData"
                         ' UserData is written only when non-empty, so an empty source value
-                        ' keeps the stored one. It sits after LSData and before the WHERE
-                        ' parameter.
+                        ' keeps the stored one. It sits before the WHERE parameter.
                         If aRecord.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", aRecord.UserData))
                             sqlstmt = sqlstmt & ",UserData=:UserData"
                         End If
+                        sqlstmt = sqlstmt.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
                         If aRecord.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", aRecord.TxnID))
                             ' The row is matched on the same TxnID key that the existence
                             ' check counted. As an example, an order with TimeCreated,
                             ' TimeModified and RefNumber set and PONumber empty gives "UPDATE
                             ' salesorder Set
-                            ' TimeCreated=:TimeCreated,TimeModified=:TimeModified,RefNumber=:RefNumber,PONumber=:PONumber,LSData=:LSData
-                            ' WHERE TxnID=:TxnID". That statement has six positional
+                            ' TimeCreated=:TimeCreated,TimeModified=:TimeModified,RefNumber=:RefNumber,PONumber=:PONumber
+                            ' WHERE TxnID=:TxnID". That statement has five positional
                             ' parameters.
                             sqlstmt = sqlstmt & " WHERE TxnID=:TxnID"
                         End If
@@ -1085,7 +1081,6 @@ Partial Public Class SalesOrders
                         ' An empty table name is raised after each order's linked rows, not
                         ' once at the end of the whole pass.
                         RaiseEvent ChildTableEvent("")
-                        linkedTotal = 0
                     Catch exc As Exception
                         ' The order's TxnID is logged with the error. sqlstmt is not cleared
                         ' before the delete, so a failure before the first insert logs the
@@ -1404,7 +1399,6 @@ Partial Public Class SalesOrders
                         Next
                         ' ChildTableEvent("") is raised once for each order that has lines.
                         RaiseEvent ChildTableEvent("")
-                        soLineTotal = 0
                     Catch exc As Exception
                         ' A failing line insert ends this order's line pass, while the rows
                         ' already deleted and inserted for it remain. The next order
@@ -1919,7 +1913,6 @@ Partial Public Class SalesOrders
                         Next
                         ' ChildTableEvent("") is raised once for each order that has groups.
                         RaiseEvent ChildTableEvent("")
-                        soLineGroupTotal = 0
                     Catch exc As Exception
                         ' An error in a group row or in one of its lines ends this order's
                         ' group pass. Groups and lines written before the error stay in the
