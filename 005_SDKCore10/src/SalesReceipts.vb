@@ -365,6 +365,8 @@ Partial Public Class SalesReceipts
                     RaiseEvent CancelEvent()
                     Return False
                 ElseIf mSalesReceiptParsedQueue.Count = 0 Then
+                    ' Once the fetch thread has ended and its last block is taken, the loop ends.
+                    If Not tGetFromQuickBooks.IsAlive AndAlso mSalesReceiptParsedQueue.Count = 0 Then Exit While
                     ' Nothing parsed yet, so poll the queue again.
                     Continue While
                 End If
@@ -450,6 +452,8 @@ Partial Public Class SalesReceipts
                 WalkSalesReceiptQueryRs(mSalesReceiptList, mResponseQueue.Dequeue, False, False)
                 mSalesReceiptParsedQueue.Enqueue(mSalesReceiptList)
                 mRecordCount += Integer.Parse(gRetCount)
+                ' An empty block (receipts deleted meanwhile) ends the fetch as well.
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' A cancel or an abort from the consumer loop is an expected stop, not an error.
