@@ -86,8 +86,8 @@ Partial Public Class SalesReceipts
             mRecordCount += Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
-            ' The loop stops only when the received count reaches the total. Each pass must add
-            ' its returned count to mRecordCount.
+            ' The loop stops when the received count reaches the total, or when a page comes back
+            ' empty. Each pass must add its returned count to mRecordCount.
             While (mRecordCount < gtotalRecord)
 
                 salesReceiptList = New List(Of SalesReceipt)
@@ -115,6 +115,9 @@ Partial Public Class SalesReceipts
 
 
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
 
                 WalkSalesReceiptQueryRs(salesReceiptList, "", False, False)
 
