@@ -149,9 +149,16 @@ Partial Public Class SalesReceipts
 
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result ends the add before the footer is built and before anything
-                ' is sent.
-                If _tempSalesReceipt.BuildXml_AddRq <> "" Then
+                ' A non-empty result (BuildXml_AddRq has logged and recorded the error) marks the
+                ' row as a failed add and ends the add before the footer is built and before
+                ' anything is sent.
+                CheckIfDuplicatedRecord = _tempSalesReceipt.BuildXml_AddRq
+                If CheckIfDuplicatedRecord <> "" Then
+                    GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gXmlBuilder.GetXmlRequest))
+                    GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, CheckIfDuplicatedRecord))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempSalesReceipt.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -170,12 +177,9 @@ Partial Public Class SalesReceipts
                 GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gXmlBuilder.GetXmlRequest))
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gResponse))
 
-                ' Counted once the request is sent, whatever the outcome. RecordEvent only fires
-                ' on success.
-                GlobalVariable.gRecordAdded += 1
-
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+                    GlobalVariable.gRecordAdded += 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordAdded, GlobalVariable.gRecordAddCount)
 
                     If GlobalVariable.gRefreshDatabase = True Then
@@ -207,8 +211,8 @@ Partial Public Class SalesReceipts
                     '___________________________________________________________
                     CustomFieldsListMaker(_tempSalesReceipt.CustomField1, _tempSalesReceipt.CustomField2, _tempSalesReceipt.CustomField3, _tempSalesReceipt.CustomField4, _tempSalesReceipt.CustomField5, _tempSalesReceipt.CustomField6, _tempSalesReceipt.CustomField7, _tempSalesReceipt.CustomField8, _tempSalesReceipt.CustomField9, _tempSalesReceipt.CustomField10, _tempSalesReceipt.CustomField11, _tempSalesReceipt.CustomField12, _tempSalesReceipt.CustomField13, _tempSalesReceipt.CustomField14, _tempSalesReceipt.CustomField15)
 
-                    ' Used as the request ID for each DataExt request, starting at 1. After an
-                    ' exception the index advances twice, so IDs stay unique but can skip.
+                    ' Used as the request ID and field position for each DataExt request,
+                    ' starting at 1.
                     Dim ID_INDEX As Integer = 0
                     For Each cfName As String In gCustomFieldList
                         Try
@@ -245,7 +249,6 @@ Partial Public Class SalesReceipts
                         Catch ex As Exception
                             NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & cfName, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & gStatusMessage & ". Custom Field: " & cfName, gMyName)
-                            ID_INDEX += 1
                         End Try
                     Next
 
