@@ -76,7 +76,8 @@ tryagain:
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
                 'Create and add the modify request info to xml string
-                If _tempSalesReceipt.BuildXml_ModRq() = "" Then
+                _errorMsg = _tempSalesReceipt.BuildXml_ModRq()
+                If _errorMsg = "" Then
                     'Finish the request xml string with the table footer 
                     BuildXmlTableFooterModRq(TableNameQB)
 
@@ -103,10 +104,8 @@ tryagain:
                     End If
                     gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gXmlBuilder.GetXmlRequest))
                     gResponseXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gResponse))
-                    ' Counted even when the modify failed, so RecordEvent progress reflects
-                    ' records attempted.
-                    gRecordUpdated = gRecordUpdated + 1
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                        gRecordUpdated = gRecordUpdated + 1
                         RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
                         salesReceiptList = New List(Of SalesReceipt)
@@ -126,6 +125,7 @@ tryagain:
                         'Do the Dataext add and remove only if the value needs to be added or removed.
                         _TempCustomField = CustomFieldsListCopier(_tempSalesReceiptList.First.CustomField1, _tempSalesReceiptList.First.CustomField2, _tempSalesReceiptList.First.CustomField3, _tempSalesReceiptList.First.CustomField4, _tempSalesReceiptList.First.CustomField5, _tempSalesReceiptList.First.CustomField6, _tempSalesReceiptList.First.CustomField7, _tempSalesReceiptList.First.CustomField8, _tempSalesReceiptList.First.CustomField9, _tempSalesReceiptList.First.CustomField10, _tempSalesReceiptList.First.CustomField11, _tempSalesReceiptList.First.CustomField12, _tempSalesReceiptList.First.CustomField13, _tempSalesReceiptList.First.CustomField14, _tempSalesReceiptList.First.CustomField15)
                         For Each CF In gCustomFieldList
+                            Dim _indexBefore As Integer = _index
                             Try
                                 If CF = _TempCustomField(_index) Then
                                     _index = _index + 1
@@ -185,7 +185,7 @@ tryagain:
                             Catch ex As Exception
                                 NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & CF, gIDKEYUpdating)
                                 glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & gStatusMessage & ". Custom Field: " & CF, gMyName, False)
-                                _index = _index + 1
+                                _index = _indexBefore + 1
                             End Try
 
                         Next
@@ -234,6 +234,7 @@ tryagain:
 
                                     _index = 0
                                     For Each CF In gCustomFieldList
+                                        Dim _indexBefore As Integer = _index
                                         Try
                                             ' For a line just added there is nothing in QuickBooks
                                             ' to compare or delete. "Null" fields are skipped, and
@@ -339,7 +340,7 @@ tryagain:
                                         Catch ex As Exception
                                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & CF, gIDKEYUpdating)
                                             glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & gStatusMessage & ". TxnLineID: " & TempLine.TxnLineID & ". Custom Field: " & CF, gMyName, False)
-                                            _index = _index + 1
+                                            _index = _indexBefore + 1
                                         End Try
                                     Next
                                 Next
@@ -402,6 +403,14 @@ tryagain:
                         SetOperationFieldTxnID(TableNameDB, _tempSalesReceipt.TxnID)
                         RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     End If
+                Else
+                    ' The modify body could not be built. BuildXml_ModRq has logged and recorded
+                    ' the error, so the row is only marked as a failed modify; nothing is sent.
+                    gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, _errorMsg))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempSalesReceipt.TxnID)
+                    RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
                 ' Validation failed, so nothing is sent to QuickBooks. The logged response is the
