@@ -727,6 +727,7 @@ Partial Public Class SalesReceipts
                             insertString = insertString & ",UserData=@UserData"
                         End If
 
+                        insertString = insertString.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
                         ' The key is bound last because its placeholder sits after every SET
                         ' clause. Moving this block up would bind the TxnID value to a SET column
                         ' instead.
@@ -1946,7 +1947,6 @@ Partial Public Class SalesReceipts
                         ' Raised only when every line of the receipt was written. After a failure
                         ' it is not raised for this receipt.
                         RaiseEvent ChildTableEvent("")
-                        tParentRows = 0
                     Catch ex As Exception
                         ' A failed line skips the rest of this receipt's lines. The next receipt
                         ' is still processed.
@@ -2675,7 +2675,6 @@ Partial Public Class SalesReceipts
 
                         ' Raised only when every group and group line of the receipt was written.
                         RaiseEvent ChildTableEvent("")
-                        tParentGroupRows = 0
                     Catch ex As Exception
                         ' Any failure in a receipt's groups or group lines ends that receipt's
                         ' group pass here. The next receipt is still processed.
