@@ -761,6 +761,7 @@ Partial Public Class SalesReceipts
                         End If
 
 
+                        sqlTemp = sqlTemp.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
                         ' The WHERE clause is appended only after every SET clause, because the
                         ' statement text is built strictly left to right. If several rows share
                         ' this TxnID, the UPDATE changes all of them.
@@ -2021,7 +2022,6 @@ Partial Public Class SalesReceipts
                         ' Raised only when every line of this receipt was inserted. After a
                         ' failure the Catch runs instead and this event is not raised.
                         RaiseEvent ChildTableEvent("")
-                        cntRows = 0
 
                     Catch ex As Exception
                         ' A failure stops the remaining lines of this receipt only. The delete
@@ -2762,7 +2762,6 @@ Partial Public Class SalesReceipts
                         ' Raised only when every group of this receipt, and every line inside
                         ' those groups, was inserted without an exception.
                         RaiseEvent ChildTableEvent("")
-                        cntRowsGroup = 0
 
                     Catch ex As Exception
                         ' A failure stops the rest of this receipt's groups and group lines. Rows
