@@ -61,7 +61,8 @@ Partial Public Class SalesReceipts
                         ' Dates, numbers and flags are added to SET only when non-empty. An empty
                         ' value leaves the stored column unchanged instead of nulling it.
                         ' TimeCreated carries no leading comma, and every later item brings its
-                        ' own, so the SET list is well formed only when TimeCreated is present.
+                        ' own; when TimeCreated is empty, the leading comma after "Set" is
+                        ' removed before the WHERE is appended.
                         If dataRecord.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture, so the text must
                             ' match its date order. If the text carries a UTC offset,
@@ -614,6 +615,7 @@ Partial Public Class SalesReceipts
                             .Parameters.AddWithValue("@UserData", dataRecord.UserData)
                             MySQLString &= ",UserData=@UserData"
                         End If
+                        MySQLString = MySQLString.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
                         ' TxnID is bound as a parameter for the WHERE match.
                         If dataRecord.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", dataRecord.TxnID)
@@ -1659,7 +1661,6 @@ Partial Public Class SalesReceipts
                         Next
                         ' An empty name is raised after each receipt's line rows are done.
                         RaiseEvent ChildTableEvent("")
-                        LineTotal = 0
                     Catch ex As Exception
                         ' A failure aborts only the current receipt's remaining lines. The loop
                         ' goes on with the next receipt.
@@ -2286,7 +2287,6 @@ Partial Public Class SalesReceipts
                         Next
                         ' An empty name is raised after each receipt's group rows are done.
                         RaiseEvent ChildTableEvent("")
-                        LineGroupTotal = 0
                     Catch ex As Exception
                         ' A failure anywhere in this receipt's groups or their nested lines
                         ' abandons the rest of that receipt's groups. The loop goes on with the
