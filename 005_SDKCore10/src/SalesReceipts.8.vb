@@ -74,8 +74,8 @@ Partial Public Class SalesReceipts
                         .Parameters.Clear()
 
                         ' TimeCreated is the only SET item written without a leading comma. It
-                        ' must stay first and be non-empty for the statement to parse, because
-                        ' every later item begins with a comma.
+                        ' must stay first, because every later item begins with a comma; when it
+                        ' is empty, the leading comma after "Set" is removed before the WHERE.
                         If oSalesReceipt.TimeCreated <> "" Then
                             ' Convert.ToDateTime also parses with the current culture. A string it
                             ' cannot read throws FormatException before any SQL runs for this
@@ -612,10 +612,7 @@ Partial Public Class SalesReceipts
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", oSalesReceipt.UserData))
                             sSQLL = sSQLL & ",UserData=:UserData"
                         End If
-                        ' LSData is set on every update, whatever the receipt holds. Oracle treats
-                        ' an empty string as NULL, so after each update LSData is NULL.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        sSQLL = sSQLL & ",LSData=:LSData"
+                        sSQLL = sSQLL.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
                         'WHERE
                         If oSalesReceipt.TxnID <> "" Then
                             ' TxnID is added last because its placeholder comes last, after every
@@ -1998,7 +1995,6 @@ Partial Public Class SalesReceipts
                         ' Raised with an empty name once this receipt's lines are all written. It
                         ' is not raised when a line fails.
                         RaiseEvent ChildTableEvent("")
-                        tLineCount = 0
                     Catch ex As Exception
                         ' sSQLL here holds the line statement being built or run when the error
                         ' occurred.
@@ -2815,7 +2811,6 @@ Partial Public Class SalesReceipts
                         ' Raised with an empty name once this receipt's groups and nested lines
                         ' are all written. It is not raised on failure.
                         RaiseEvent ChildTableEvent("")
-                        tGroupLineCount = 0
                     Catch ex As Exception
                         ' The failure ends this receipt's group pass, including any groups and
                         ' nested lines not yet written.
