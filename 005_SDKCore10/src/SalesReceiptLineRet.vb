@@ -252,7 +252,7 @@ Public Class SalesReceiptLineRet
                                 .CreateElement("SerialNumber", SerialNumber)
                             End If
                         ElseIf Preferences.IsTrackingSerialOrLotNumber = "LotNumber" Then
-                            .CreateElement("LotNumber", LotNumber)
+                            If LotNumber <> "" Then .CreateElement("LotNumber", LotNumber)
                         End If
                     End If
                 End If
@@ -398,7 +398,7 @@ Public Class SalesReceiptLineRet
                                 .CreateElement("SerialNumber", SerialNumber)
                             End If
                         ElseIf Preferences.IsTrackingSerialOrLotNumber = "LotNumber" Then
-                            .CreateElement("LotNumber", LotNumber)
+                            If LotNumber <> "" Then .CreateElement("LotNumber", LotNumber)
                         End If
                     End If
                 End If
