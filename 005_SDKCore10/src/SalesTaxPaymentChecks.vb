@@ -282,13 +282,15 @@ Partial Public Class SalesTaxPaymentChecks
 
             Do
                 ' This spins until the producer has queued a parsed batch. gCancel is checked on
-                ' every pass so a cancel also aborts the producer.
+                ' every pass so a cancel also aborts the producer. Once the producer has ended and
+                ' its last batch is taken, the populate is done.
                 Do 'Wait until we have at least 1 Record in Parsed Queue
                     If gCancel Then
                         thrProducer.Abort()
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    If Not thrProducer.IsAlive AndAlso mSalesTaxPaymentCheckParsedQueue.Count = 0 Then Return True
                 Loop While (mSalesTaxPaymentCheckParsedQueue.Count = 0)
 
                 RaiseEvent StatusEvent("Sending records to database")
@@ -298,8 +300,8 @@ Partial Public Class SalesTaxPaymentChecks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' The consumer stops after a number of batches worked out from the count, not when
-                ' the producer signals it has finished.
+                ' The consumer stops after a number of batches worked out from the count, or
+                ' earlier once the producer has ended and nothing is left queued (see above).
                 numOfIterations -= (gTask.AmountRecordsPerQuery)
                 salesTaxPaymentCheckList = mSalesTaxPaymentCheckParsedQueue.Dequeue
                 SendResponseToDatabase(salesTaxPaymentCheckList)
@@ -360,8 +362,9 @@ Partial Public Class SalesTaxPaymentChecks
                 WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckParsedList, mResponseQueue.Dequeue, False, False)
                 mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckParsedList)
                 ' This adds the count from the response just fetched, which moves the loop toward
-                ' gtotalRecord.
+                ' gtotalRecord. An empty response ends the loop.
                 mRecordCount += Int32.Parse(gRetCount)
+                If Int32.Parse(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' An abort from the consumer after a cancel arrives here as an exception. It counts as
