@@ -47,7 +47,7 @@ Partial Public Class SalesTaxPaymentChecks
             SendResponseToDatabase(salesTaxPaymentCheckList)
             ' The first batch sets the expected total: returned rows plus what the iterator still
             ' holds. For example, 500 returned and 1200 remaining gives 1700, so the loop runs
-            ' until mRecordCount reaches 1700.
+            ' until mRecordCount reaches 1700 or a batch comes back empty.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             mRecordCount += Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mRecordCount.ToString())
@@ -69,6 +69,9 @@ Partial Public Class SalesTaxPaymentChecks
                 ' Here the batch size is counted before the rows are walked. In the first batch it
                 ' is counted after sending.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then
+                    Exit While
+                End If
                 WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckList, "")
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
