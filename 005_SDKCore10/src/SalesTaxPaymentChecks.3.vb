@@ -71,8 +71,10 @@ Partial Public Class SalesTaxPaymentChecks
                 if sResponse = "" then
                     BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                     ' The same convention applies: an empty return means the request body was
-                    ' built. Otherwise nothing is sent and nothing is logged.
-                    if _tempSalesTaxPaymentCheck.BuildXml_AddRq() = "" then
+                    ' built. Otherwise (BuildXml_AddRq has logged and recorded the error) nothing
+                    ' is sent and the row is marked as a failed add.
+                    sResponse = _tempSalesTaxPaymentCheck.BuildXml_AddRq()
+                    if sResponse = "" then
                         BuildXmlTableFooterAddRq(TableNameQB)
                         gResponse = gXmlBuilder.NewSendRequest()
                         GetAttributesFromAddRs(TableNameQB)
@@ -85,11 +87,10 @@ Partial Public Class SalesTaxPaymentChecks
                         gResponseXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, gResponse))
 
                         'Update DB
-                        gRecordAdded += 1
-                        ' The counter above has already advanced for every sent request, failed or
-                        ' not, and only a success raises RecordEvent. VB And evaluates both sides
+                        ' Only a success counts and raises RecordEvent. VB And evaluates both sides
                         ' here, which is harmless because both are plain string comparisons.
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
+                            gRecordAdded += 1
                             RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                             if gRefreshDatabase then
                                 ' The rows are removed by the TxnID that was sent and then rebuilt
@@ -125,6 +126,12 @@ Partial Public Class SalesTaxPaymentChecks
                             SetOperationFieldTxnID(TableNameDB, _tempSalesTaxPaymentCheck.TxnID)
                             RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                         End If
+                    else
+                        gRequestXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, sResponse))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempSalesTaxPaymentCheck.TxnID)
+                        RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     end if
                 else
                     gRequestXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest()))
@@ -164,7 +171,8 @@ Partial Public Class SalesTaxPaymentChecks
                     ' repeats as long as 3200 comes back, and any other status leaves the loop.
                     Do
                         BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                        If _tempSalesTaxPaymentCheck.Buildxml_ModRq() = "" Then
+                        sResponse = _tempSalesTaxPaymentCheck.Buildxml_ModRq()
+                        If sResponse = "" Then
                             BuildXmlTableFooterModRq(TableNameQB)
                             gResponse = gXmlBuilder.NewSendRequest()
                             GetAttributesFromModRs(TableNameQB)
@@ -178,9 +186,14 @@ Partial Public Class SalesTaxPaymentChecks
                                 Exit Do
                             End If
                         Else
-                            ' If the request body cannot be built, the method returns without
-                            ' recording the request, logging, counting or touching the operation
-                            ' field.
+                            ' If the request body cannot be built (BuildXml_ModRq has logged and
+                            ' recorded the error), the row is marked as a failed modify and the
+                            ' method returns without sending or counting.
+                            gRequestXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest()))
+                            gResponseXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, sResponse))
+                            gOperationResult = "Error"
+                            SetOperationFieldTxnID(TableNameDB, _tempSalesTaxPaymentCheck.TxnID)
+                            RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                             Return
                         end if
 
@@ -198,8 +211,8 @@ Partial Public Class SalesTaxPaymentChecks
                     gResponseXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, gResponse))
 
                     'Update DB
-                    gRecordUpdated += 1
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
+                            gRecordUpdated += 1
                             RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                             gOperationResult = "Updated"
 
