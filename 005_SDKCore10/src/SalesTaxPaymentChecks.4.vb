@@ -227,6 +227,7 @@ Partial Public Class SalesTaxPaymentChecks
                             sTableAction &= ",UserData=@UserData"
                         End If
 
+                        sTableAction = sTableAction.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         If xSalesTaxPaymentCheck.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", xSalesTaxPaymentCheck.TxnID)
                             ' Example: with only TimeCreated, Amount and TxnID non-empty among the
@@ -545,7 +546,6 @@ Partial Public Class SalesTaxPaymentChecks
 
                         ' An empty name signals that this check's line items are done.
                         RaiseEvent ChildTableEvent("")
-                        childRecordCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. " & "TxnID:" & xSalesTaxPaymentCheck.TxnID & ". " & sTableAction & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
