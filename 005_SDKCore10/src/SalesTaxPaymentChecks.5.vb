@@ -265,6 +265,7 @@ Partial Public Class SalesTaxPaymentChecks
                             strSQL = strSQL + ",UserData=@UserData"
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         ' TxnID is the key the COUNT lookup matched on, so the update targets
                         ' the same row or rows.
                         If dr.TxnID <> "" Then
@@ -580,7 +581,6 @@ Partial Public Class SalesTaxPaymentChecks
                         ' An empty name tells the listener the child table is finished for
                         ' this check.
                         RaiseEvent ChildTableEvent("")
-                        totalCount = 0
                     Catch ex As Exception
                         ' If the delete fails, strSQL may still hold a statement from an
                         ' earlier record or line.
