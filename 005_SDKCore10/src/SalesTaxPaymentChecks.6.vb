@@ -65,8 +65,8 @@ Partial Public Class SalesTaxPaymentChecks
                     With commandMySQL
                         .Parameters.Clear()
                         ' TimeCreated is the only assignment written without a leading comma, and
-                        ' every later one starts with one. The SET list therefore depends on
-                        ' TimeCreated being present and staying first.
+                        ' every later one starts with one, so it has to stay first. When it is
+                        ' empty, the leading comma after "Set" is removed before the WHERE.
                         If Not dr.TimeCreated = "" Then
                             ' Convert.ToDateTime parses with the current culture. Text it cannot
                             ' read throws, and the catch below logs the record and skips it.
@@ -216,6 +216,7 @@ Partial Public Class SalesTaxPaymentChecks
                             .Parameters.AddWithValue("@UserData", dr.UserData)
                             lSubSQLString = lSubSQLString & ",UserData=@UserData"
                         End If
+                        lSubSQLString = lSubSQLString.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         ' TxnID is bound last because it is only used in the WHERE clause, which
                         ' must follow all of the SET assignments.
                         If Not dr.TxnID = "" Then
@@ -524,8 +525,6 @@ Partial Public Class SalesTaxPaymentChecks
                         Next
 
                         RaiseEvent ChildTableEvent("")
-
-                        lChildRecCnt = 0
 
 
                     Catch ex As Exception
