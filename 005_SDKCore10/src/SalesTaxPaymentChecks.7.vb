@@ -67,9 +67,9 @@ Partial Public Class SalesTaxPaymentChecks
                         ' parameter is added in the same order its placeholder appears in the SQL
                         ' text.
                         .Parameters.Clear()
-                        ' Only this SET item has no leading comma, so the clause is well formed
-                        ' only when TimeCreated is non-empty. An empty field is left out of the
-                        ' SET list, so the stored value stays unchanged.
+                        ' Only this SET item has no leading comma; when TimeCreated is empty, the
+                        ' leading comma after "Set" is removed before the WHERE. An empty field is
+                        ' left out of the SET list, so the stored value stays unchanged.
                         If dr.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. A value it
                             ' cannot read throws, and the catch below skips the whole record.
@@ -170,15 +170,11 @@ Partial Public Class SalesTaxPaymentChecks
                             .Parameters.Add(New OracleParameter("ExternalGUID", dr.ExternalGUID))
                             cmd1 += ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is written on every update, even though no field supplies it, and
-                        ' the insert path never sets it. Oracle stores a zero-length string as
-                        ' NULL.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        cmd1 += ",LSData=:LSData"
                         If dr.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", dr.UserData))
                             cmd1 += ",UserData=:UserData"
                         End If
+                        cmd1 = cmd1.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         ' The row is matched on TxnID, the same key the COUNT lookup used.
                         If dr.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", dr.TxnID))
@@ -435,7 +431,6 @@ Partial Public Class SalesTaxPaymentChecks
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        countChildren = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & dr.TxnID & ". " & cmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
