@@ -611,10 +611,17 @@ Public Class ShipMethods
             If _ret = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result means the XML for this record could not be built. The record
-                ' is dropped here: no request is sent and no error is recorded for it.
-                If _tempShipMethod.BuildXml_AddRq <> "" Then
+                ' A non-empty result means the XML for this record could not be built
+                ' (BuildXml_AddRq has logged and recorded the error). The record is marked as a
+                ' failed add and no request is sent.
+                _ret = _tempShipMethod.BuildXml_AddRq
+                If _ret <> "" Then
                     'the record couldn't be added because some of the data is wrong
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempShipMethod.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempShipMethod.ListID, _ret))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempShipMethod.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -636,10 +643,9 @@ Public Class ShipMethods
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempShipMethod.ListID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempShipMethod.ListID, gResponse & gResponseQBError))
 
-                ' This counter goes up for every request sent, including ones that QuickBooks
-                ' rejects. RecordEvent is raised only on success.
-                gRecordAdded += 1
+                ' This counter goes up, and RecordEvent is raised, only on success.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The row stored under the database's ListID is removed first. The record
@@ -674,8 +680,8 @@ Public Class ShipMethods
                     glog.LogEntry(gError, "Error adding record. Table: ShipMethod. " & gStatusMessage, gMyName, False)
                     gOperationResult = "Error"
                     ' This failure path writes "Error" to the Operation field whether or not
-                    ' gSetOperationFieldToResult is set. The other error paths check that flag
-                    ' first.
+                    ' gSetOperationFieldToResult is set. The validation failure below checks that
+                    ' flag first.
                     SetOperationFieldListID(TableNameDB, _tempShipMethod.ListID)
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
@@ -810,6 +816,7 @@ Public Class ShipMethods
                             sSQLStringInsert = sSQLStringInsert & ",UserData=@UserData"
                         End If
 
+                        sSQLStringInsert = sSQLStringInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         If oTempShipMethod.ListID <> "" Then
                             ' OleDb binds parameters by position and ignores their names. ListID
                             ' has to be added last so it lines up with the WHERE clause appended
@@ -971,6 +978,7 @@ Public Class ShipMethods
                             sSQLStringInsert = sSQLStringInsert & ",UserData=@UserData"
                         End If
 
+                        sSQLStringInsert = sSQLStringInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         If oTempShipMethod.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", oTempShipMethod.ListID)
                             sSQLStringInsert = sSQLStringInsert & " WHERE ListID=@ListID"
@@ -1125,6 +1133,7 @@ Public Class ShipMethods
                             sSQLStringInsert = sSQLStringInsert & ",UserData=@UserData"
                         End If
 
+                        sSQLStringInsert = sSQLStringInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         If oTempShipMethod.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", oTempShipMethod.ListID)
                             sSQLStringInsert = sSQLStringInsert & " WHERE ListID=@ListID"
@@ -1277,20 +1286,16 @@ Public Class ShipMethods
                             sSQLStringInsert = sSQLStringInsert & ",IsActive=:IsActive"
                         End If
 
-                        ' Every Oracle update sets LSData to an empty string. The Oracle insert
-                        ' does not set LSData, and the other three databases never write it.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sSQLStringInsert = sSQLStringInsert & ",LSData=:LSData"
-
                         If oTempShipMethod.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", oTempShipMethod.UserData))
                             sSQLStringInsert = sSQLStringInsert & ",UserData=:UserData"
                         End If
 
+                        sSQLStringInsert = sSQLStringInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         If oTempShipMethod.ListID <> "" Then
                             ' An OracleCommand binds by position unless BindByName is set. ListID
-                            ' is added after LSData and UserData so it matches the WHERE clause at
-                            ' the end of the text.
+                            ' is added after UserData so it matches the WHERE clause at the end of
+                            ' the text.
                             .Parameters.Add(New OracleParameter("ListID", oTempShipMethod.ListID))
                             sSQLStringInsert = sSQLStringInsert & " WHERE ListID=:ListID"
                         End If
