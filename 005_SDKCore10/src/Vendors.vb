@@ -364,6 +364,8 @@ Partial Public Class Vendors
                     RaiseEvent CancelEvent()
                     Return False
                 End If
+                ' Once the reader thread has ended and its last batch is taken, the loop ends.
+                If Not getRecordThread.IsAlive AndAlso mVendorParsedQueue.Count = 0 Then Exit Do
                 ' if no record in the collection, just wait
                 If mVendorParsedQueue.Count = 0 Then
                     ' No parsed batch is ready yet, so the loop checks again.
@@ -406,7 +408,7 @@ Partial Public Class Vendors
 
             ' The first response fixes the total: records returned plus those the iterator still
             ' holds. For example, 500 returned and 1200 remaining gives 1700, so the loop below
-            ' runs until mRecordCount reaches 1700.
+            ' runs until mRecordCount reaches 1700, or until a page comes back empty.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             mRecordCount = Integer.Parse(gRetCount)
             ' Peek before Dequeue so the trace records the same response that is then parsed.
@@ -437,6 +439,7 @@ Partial Public Class Vendors
                 WalkVendorQueryRs(inlList, mResponseQueue.Dequeue, False, False)
                 mVendorParsedQueue.Enqueue(inlList)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
         Catch ex As ThreadAbortException
 
