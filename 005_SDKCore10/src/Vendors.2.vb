@@ -89,8 +89,9 @@ Partial Public Class Vendors
                 End If
 
                 ' The count grows by what QuickBooks reports returning, not by how many vendors
-                ' were walked, so the loop end follows gRetCount.
+                ' were walked, so the loop end follows gRetCount. An empty page ends the loop.
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit While
 
                 WalkVendorQueryRs(vendorList)
 
