@@ -137,7 +137,14 @@ Partial Public Class Vendors
             If _checkBeforeSend_AddRq = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 _AddCommand = _tempVendor.BuildXml_AddRq()
+                ' A non-empty result is error text that BuildXml_AddRq has logged and recorded.
+                ' Nothing is sent, and the row is marked as a failed add.
                 If _AddCommand <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempVendor.ListID, _AddCommand))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempVendor.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -153,10 +160,9 @@ Partial Public Class Vendors
                 gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempVendor.ListID, gResponse + gResponseQBError))
 
-                ' Counted after every send, successful or not. RecordEvent is only raised on
-                ' success.
-                gRecordAdded += 1
+                ' Counted only when the add succeeded, just before RecordEvent is raised.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     ' Removes the local rows stored under the database ListID. The vendor is
@@ -187,6 +193,7 @@ Partial Public Class Vendors
                     ' at 1. For example, three custom fields give requests 1, 2 and 3.
                     Dim dataExtML As Integer = 0
                     For Each dataExt As String In gCustomFieldList
+                        Dim dataExtStart As Integer = dataExtML
                         ' Each custom field has its own Try, so one failing field does not
                         ' stop the remaining fields or the database refresh that follows.
                         Try
@@ -211,7 +218,7 @@ Partial Public Class Vendors
                             glog.LogEntry(gError,
                                           "Error modifying record. Table: Vendor. " + gStatusMessage + ". Custom Field: " + dataExt,
                                           gMyName, False)
-                            dataExtML = dataExtML + 1
+                            dataExtML = dataExtStart + 1
 
                         End Try
                     Next
