@@ -31,10 +31,16 @@ Partial Public Class Vendors
 
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempVendor.BuildXml_ModRq <> "" Then
-                        ' A non-empty result from BuildXml_ModRq leaves the method before anything
-                        ' is logged, counted or written back. This check runs again on every retry
-                        ' pass.
+                    _checkvariable = _tempVendor.BuildXml_ModRq
+                    If _checkvariable <> "" Then
+                        ' A non-empty result from BuildXml_ModRq (which has logged and recorded the
+                        ' error) marks the row as a failed modify and leaves the method before
+                        ' anything is sent or counted. This check runs again on every retry pass.
+                        gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVendor.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempVendor.ListID, _checkvariable))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempVendor.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub 'Has false data and won't be send to QuickBooks.
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -66,10 +72,10 @@ Partial Public Class Vendors
                 End If
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVendor.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempVendor.ListID, gResponse & gResponseQBError))
-                ' Counted whether or not the modify succeeded.
-                gRecordUpdated = gRecordUpdated + 1
                 'This if will send a message for any response does not have error . If the response have error actions will be taken in the else condition.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    ' Counted only when the modify succeeded.
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     vendorList = New List(Of Vendor)
                     WalkVendorQueryRs(vendorList, gResponse, False, True)
@@ -93,6 +99,7 @@ Partial Public Class Vendors
                     ' are 1-based. For example, if only the third field differs, its request uses
                     ' index 3.
                     For Each _customField As String In gCustomFieldList
+                        Dim _customFieldStart As Integer = _customFieldIndex
                         Try
                             If _customField = _fieldDictionary(_customFieldIndex) Then
                                 _customFieldIndex = _customFieldIndex + 1
@@ -140,7 +147,7 @@ Partial Public Class Vendors
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _customField, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: Vendor. " & gStatusMessage & ". Custom Field: " & _customField, gMyName)
                             ' Keeps later fields aligned with their old values after an exception.
-                            _customFieldIndex = _customFieldIndex + 1
+                            _customFieldIndex = _customFieldStart + 1
                         End Try
                     Next
 
