@@ -745,6 +745,7 @@ Partial Public Class Vendors
                             command = command & ",UserData=@UserData"
                         End If
 
+                        command = command.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
                         ' This parameter and the WHERE clause are both added last, so the
                         ' positional binding pairs them. Any field added after this point would
                         ' take ListID's slot.
@@ -1449,8 +1450,8 @@ Partial Public Class Vendors
             ' over the full list. Each phase includes vendors whose own write failed above.
             For Each row As Vendor In _vendorList
 
-                ' A vendor with an empty list is skipped entirely, so its delete call is never
-                ' made and any rows stored for it earlier stay in place.
+                ' A vendor with an empty list only has its stored rows deleted, in the Else
+                ' branch below.
                 If row.additionalContactList.Count > 0 Then
 
                     Try
@@ -1538,7 +1539,6 @@ Partial Public Class Vendors
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalContact = 0
 
                     Catch ex As Exception
                         ' Logged under the parent vendor's ListID, with the SQL of the child
@@ -1546,6 +1546,10 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & row.ListID & ". " & command & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+
+                Else
+
+                    DeleteChildRecordFromDB("additionalcontactret", row.ListID)
 
                 End If
 
@@ -1739,12 +1743,15 @@ Partial Public Class Vendors
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalCContact = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & row.ListID & ". " & command & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+
+                Else
+
+                    DeleteChildRecordFromDB("contactsret", row.ListID)
 
                 End If
 
@@ -1844,12 +1851,15 @@ Partial Public Class Vendors
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalNotes = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & row.ListID & ". " & command & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+
+                Else
+
+                    DeleteChildRecordFromDB("additionalnotesret", row.ListID)
 
                 End If
             Next
@@ -1939,7 +1949,6 @@ Partial Public Class Vendors
                         Next
 
                         RaiseEvent ChildTableEvent("")
-                        totalPrefill = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & row.ListID & ". " & command & " " & ex.Message, gMyName, False)
