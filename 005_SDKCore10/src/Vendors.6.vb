@@ -86,12 +86,11 @@ Partial Public Class Vendors
                     With commandSQL
                         .Parameters.Clear()
                         ' This is the only SET clause written without a leading comma, and every
-                        ' later clause adds its own. It therefore has to stay first, and the
-                        ' statement text is correct only when TimeCreated is non-empty. Whatever
-                        ' is moved to the front must drop its comma. The text is read with
-                        ' Convert.ToDateTime under the current culture. Unparsable text throws
-                        ' FormatException before anything runs, and the catch below then skips the
-                        ' whole vendor.
+                        ' later clause adds its own. It therefore has to stay first; when
+                        ' TimeCreated is empty, the comma left after "Set" is removed before the
+                        ' WHERE is appended. The text is read with Convert.ToDateTime under the
+                        ' current culture. Unparsable text throws FormatException before anything
+                        ' runs, and the catch below then skips the whole vendor.
                         If Vendor.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(Vendor.TimeCreated))
                             SQLquerySuccess = SQLquerySuccess + "TimeCreated =@TimeCreated"
@@ -624,6 +623,7 @@ Partial Public Class Vendors
                             .Parameters.AddWithValue("@UserData", Vendor.userData)
                             SQLquerySuccess = SQLquerySuccess + ",UserData=@UserData"
                         End If
+                        SQLquerySuccess = SQLquerySuccess.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
                         ' The WHERE clause must be the last thing appended to the statement. Any
                         ' clause added after it would follow the WHERE and break the SQL. Because
                         ' the WHERE matches on ListID alone, every row that carries this ListID is
@@ -1206,10 +1206,10 @@ Partial Public Class Vendors
             'AdditionalContact
             ' AdditionalContactRef() refNumber -> '[ContactName,ContactValue]
             For Each Vendor In _vendorList
-                ' A vendor's stored rows in additionalcontactret are deleted and rewritten only
-                ' when it has at least one additional contact now. For a vendor whose list is
-                ' empty, nothing in this pass touches what is already stored. The same rule
-                ' applies to the three passes below.
+                ' A vendor's stored rows in additionalcontactret are deleted and rewritten when
+                ' it has at least one additional contact now. For a vendor whose list is empty,
+                ' the stored rows are only deleted, in the Else branch below. The same rule
+                ' applies to the contacts and notes passes below.
                 If Vendor.additionalContactList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -1280,18 +1280,19 @@ Partial Public Class Vendors
                             commandSQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        additionalContactCnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & Vendor.ListID & ". " & SQLquerySuccess & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", Vendor.ListID)
                 End If
             Next 'Vendor
             'contactsRetList
             ' ContactsRet() refNumber -> '[refNumber]
             For Each Vendor In _vendorList
-                ' The contacts pass follows the same rule as the first pass: only vendors that
-                ' have contacts now are deleted and rewritten.
+                ' The contacts pass follows the same rule as the first pass: vendors that have
+                ' contacts now are deleted and rewritten, the others only deleted.
                 If Vendor.contactsRetList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: ContactsRet")
@@ -1434,18 +1435,19 @@ Partial Public Class Vendors
 
                         Next
                         RaiseEvent ChildTableEvent("")
-                        contactsRetCnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & Vendor.ListID & ". " & SQLquerySuccess & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", Vendor.ListID)
                 End If
             Next 'Vendor
             'AdditionalNotesRet
             ' AdditionalNotesRet() refNumber -> '[RefNumber,Date,[Note] ]
             For Each Vendor In _vendorList
-                ' The notes pass follows the same rule as the first pass: only vendors that have
-                ' notes now are deleted and rewritten.
+                ' The notes pass follows the same rule as the first pass: vendors that have notes
+                ' now are deleted and rewritten, the others only deleted.
                 If Vendor.AdditionalNotesRetList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
@@ -1508,18 +1510,19 @@ Partial Public Class Vendors
                             commandSQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        additionalNotesCnt = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & Vendor.ListID & ". " & SQLquerySuccess & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", Vendor.ListID)
                 End If
             Next 'Vendor
             'PrefillAccountRef
             ' PrefillAccountRef() refNumber -> '[ListID,FullName]
             For Each Vendor In _vendorList
-                ' The prefill pass follows the same rule as the first pass: only vendors that have
-                ' prefill accounts now are deleted and rewritten.
+                ' Only vendors that have prefill accounts now are deleted and rewritten in this
+                ' pass.
                 If Vendor.prefillAccountRetList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: PrefillAccountRef")
@@ -1571,7 +1574,6 @@ Partial Public Class Vendors
                             commandSQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        prefillAccountCnt = 0
                     Catch ex As Exception
                         ' A failure affects only this vendor's prefill rows. Rows already inserted
                         ' for it stay, and the loop moves on to the next vendor.
