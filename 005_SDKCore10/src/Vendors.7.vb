@@ -700,6 +700,7 @@ Partial Public Class Vendors
                             sSQLCmdMySQL = sSQLCmdMySQL & ",UserData=@UserData"
                         End If
 
+                        sSQLCmdMySQL = sSQLCmdMySQL.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
                         ' The WHERE clause is appended after every SET entry. New columns must be
                         ' added above this block, not below it.
                         If ven.ListID <> "" Then
@@ -1329,8 +1330,8 @@ Partial Public Class Vendors
             'populate additionalcontactret
             For Each ven As Vendor In _vendorList
 
-                ' A vendor with an empty list is skipped entirely, so its existing rows in this
-                ' table are not deleted. Only a non-empty list replaces them.
+                ' A non-empty list replaces a vendor's existing rows in this table. For a vendor
+                ' with an empty list they are only deleted, in the Else branch below.
                 If ven.additionalContactList.Count > 0 Then
 
                     Try 'delete the additionalcontact rows that exists for this ParentListID
@@ -1423,13 +1424,15 @@ Partial Public Class Vendors
                         ' with the named call before the inserts.
                         RaiseEvent ChildTableEvent("")
 
-                        totalAddConList = 0
-
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & ven.ListID & ". " & sSQLCmdMySQL & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
 
                     End Try
+
+                Else
+
+                    Call DeleteChildRecordFromDB("additionalcontactret", ven.ListID)
 
                 End If
 
@@ -1616,13 +1619,15 @@ Partial Public Class Vendors
 
                         RaiseEvent ChildTableEvent("")
 
-                        totalConRetList = 0
-
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & ven.ListID & ". " & sSQLCmdMySQL & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
 
                     End Try
+
+                Else
+
+                    Call DeleteChildRecordFromDB("contactsret", ven.ListID)
 
                 End If
             Next
@@ -1712,13 +1717,15 @@ Partial Public Class Vendors
 
                         RaiseEvent ChildTableEvent("")
 
-                        totalAddNotesList = 0
-
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & ven.ListID & ". " & sSQLCmdMySQL & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
 
                     End Try
+
+                Else
+
+                    Call DeleteChildRecordFromDB("additionalnotesret", ven.ListID)
 
                 End If
             Next
@@ -1795,8 +1802,6 @@ Partial Public Class Vendors
                         Next
 
                         RaiseEvent ChildTableEvent("")
-
-                        totalpref_accountList = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & ven.ListID & ". " & sSQLCmdMySQL & " " & ex.Message, gMyName, False)
