@@ -64,7 +64,7 @@ Partial Public Class Vendors
                     ' Nothing string as equal to "", so fields that are Nothing are skipped the
                     ' same way. For a vendor with only TimeCreated, Name and ListID set, the
                     ' finished text is "UPDATE vendor Set TimeCreated
-                    ' =:TimeCreated,Name=:Name,LSData=:LSData WHERE ListID=:ListID".
+                    ' =:TimeCreated,Name=:Name WHERE ListID=:ListID".
                     sSql = "UPDATE vendor Set "
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                     ' Parameters are added in the same order as their placeholders appear in the
@@ -82,9 +82,8 @@ Partial Public Class Vendors
                             ' for that vendor because the statement has not run yet.
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeCreated", Convert.ToDateTime(pVendor.TimeCreated)))
                             ' This is the only SET clause without a leading comma, and every later
-                            ' clause begins with ",". The statement is well formed only when
-                            ' TimeCreated is non-empty, because otherwise the first clause that
-                            ' follows comes straight after "Set " with its comma.
+                            ' clause begins with ",". When TimeCreated is empty, the comma of the
+                            ' first clause that follows is removed before the WHERE is appended.
                             sSql = sSql & "TimeCreated =:TimeCreated"
                         End If
 
@@ -474,17 +473,13 @@ Partial Public Class Vendors
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField15", pVendor.CustomField15))
                             sSql = sSql & ",CustomField15=:CustomField15"
                         End If
-                        ' LSData is written on every update, and always with an empty string,
-                        ' whatever the vendor holds. This also means the SET list always has at
-                        ' least one clause. The INSERT path never names this column.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        sSql = sSql & ",LSData=:LSData"
                         ' UserData follows the skip-if-empty rule. A stored UserData therefore
                         ' survives an update from a vendor that has none.
                         If Not pVendor.UserData = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", pVendor.UserData))
                             sSql = sSql & ",UserData=:UserData"
                         End If
+                        sSql = sSql.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
                         If Not pVendor.ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", pVendor.ListID))
                             ' ListID is the only filter on this UPDATE, and the WHERE clause is
@@ -1076,8 +1071,8 @@ Partial Public Class Vendors
         ' nested additional contacts, notes, and prefill accounts.
         If gSupportSubTablesPopulate Then
             For Each objVendor In _vendorList
-                ' A vendor with an empty list is skipped before the delete. Any child rows it
-                ' already has in the database for this table are kept rather than cleared.
+                ' A vendor with an empty list only has the child rows it already has in the
+                ' database for this table deleted, in the Else branch below.
                 If objVendor.additionalContactList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -1151,12 +1146,13 @@ Partial Public Class Vendors
                         Next
                         RaiseEvent ChildTableEvent("")
 
-                        additionalContactCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", objVendor.ListID)
                 End If
             Next
 
@@ -1315,12 +1311,13 @@ Partial Public Class Vendors
                         Next
                         RaiseEvent ChildTableEvent("")
 
-                        contactsRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("contactsret", objVendor.ListID)
                 End If
 
             Next
@@ -1392,12 +1389,13 @@ Partial Public Class Vendors
                         Next
                         RaiseEvent ChildTableEvent("")
 
-                        additionalNotesRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", objVendor.ListID)
                 End If
             Next
 
@@ -1462,7 +1460,6 @@ Partial Public Class Vendors
                         Next
                         RaiseEvent ChildTableEvent("PrefillAccountRef")
 
-                        prefillAccountRetCount = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
