@@ -300,6 +300,8 @@ Public Class VendorCredits
                 WalkVendorCreditQueryRs(_blockList, mResponseQueue.Dequeue)
                 mVendorCreditParsedQueue.Enqueue(_blockList)
                 mRecordCount += CInt(gRetCount)
+                'an empty block (records deleted meanwhile) ends the retrieval
+                If CInt(gRetCount) = 0 Then Exit While
             End While
         Catch ex As Exception
             ' Abort and cancel end the thread through here on purpose and are not reported.
@@ -366,6 +368,8 @@ Public Class VendorCredits
                     Return False
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                'an empty block (records deleted meanwhile) ends the loop
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
                 WalkVendorCreditQueryRs(vendorCreditList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
@@ -691,7 +695,14 @@ Public Class VendorCredits
             Dim _checkBeforeSend As String = _tempVendorCredit.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                If _tempVendorCredit.BuildXml_AddRq() <> "" Then
+                'the builder has logged and recorded its error; the row is marked as a failed add
+                _checkBeforeSend = _tempVendorCredit.BuildXml_AddRq()
+                If _checkBeforeSend <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempVendorCredit.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -704,8 +715,8 @@ Public Class VendorCredits
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gResponse))
-                gRecordAdded = gRecordAdded + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'the row stored under the database's TxnID is replaced by the record of the add response
@@ -758,7 +769,14 @@ Public Class VendorCredits
             If _checkBeforeSend = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    If _tempVendorCredit.BuildXml_ModRq() <> "" Then
+                    'the builder has logged and recorded its error; the row is marked as a failed modify
+                    _checkBeforeSend = _tempVendorCredit.BuildXml_ModRq()
+                    If _checkBeforeSend <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempVendorCredit.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -778,8 +796,8 @@ Public Class VendorCredits
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gResponse))
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
