@@ -536,9 +536,16 @@ Public Class VendorTypes
                 ' order before the single send. _requestID is passed into the header.
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty return from BuildXml_AddRq ends this record before the footer is
-                ' built and before anything is sent.
-                If _tempVendorType.BuildXml_AddRq <> "" Then
+                ' A non-empty return from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends this record before the footer is built and before anything is
+                ' sent, and marks the row as a failed add.
+                checkMess = _tempVendorType.BuildXml_AddRq
+                If checkMess <> "" Then
+                    gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempVendorType.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempVendorType.ListID, checkMess))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempVendorType.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -559,13 +566,10 @@ Public Class VendorTypes
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempVendorType.ListID, gResponse & gResponseQBError))
 
 
-                ' gRecordAdded counts every add request that was sent, including ones that
-                ' came back with an error. RecordEvent is raised only for successes.
-                gRecordAdded += 1
-
-
-
+                ' gRecordAdded counts only the adds that succeeded, just before RecordEvent is
+                ' raised for them.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The row is deleted under the ListID it had in the database. It is
@@ -778,6 +782,7 @@ Public Class VendorTypes
                             insertSQL = insertSQL & ",UserData=@UserData"
                         End If
 
+                        insertSQL = insertSQL.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If tempVendorType.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempVendorType.ListID)
                             insertSQL = insertSQL & " WHERE ListID=@ListID"
@@ -1015,6 +1020,7 @@ Public Class VendorTypes
                             insertSQL = insertSQL & ",UserData=@UserData"
                         End If
 
+                        insertSQL = insertSQL.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If tempVendorType.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempVendorType.ListID)
                             insertSQL = insertSQL & " WHERE ListID=@ListID"
@@ -1245,6 +1251,7 @@ Public Class VendorTypes
                             insertSQL = insertSQL & ",UserData=@UserData"
                         End If
 
+                        insertSQL = insertSQL.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If tempVendorType.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempVendorType.ListID)
                             insertSQL = insertSQL & " WHERE ListID=@ListID"
@@ -1470,19 +1477,13 @@ Public Class VendorTypes
                         End If
 
 
-                        ' LSData is written on every Oracle update and in no other path.
-                        ' Oracle stores an empty string as NULL, so this clears the column
-                        ' each time a row is updated.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        insertSQL = insertSQL & ",LSData=:LSData"
-
-
                         If tempVendorType.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", tempVendorType.UserData))
                             insertSQL = insertSQL & ",UserData=:UserData"
                         End If
 
 
+                        insertSQL = insertSQL.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If tempVendorType.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", tempVendorType.ListID))
                             insertSQL = insertSQL & " WHERE ListID=:ListID"
