@@ -450,10 +450,18 @@ Public Class WorkersCompCodes
             checkResult = _tempWorkersCompCode.CheckBeforeSend_AddRq()
             If checkResult = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result from BuildXml_AddRq leaves without sending. The record is
-                ' then neither counted nor added to the request/response lists, and its operation
-                ' field is not set.
-                If _tempWorkersCompCode.BuildXml_AddRq() <> "" Then Exit Sub
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) leaves without sending. The record is not counted, and it is marked as a
+                ' failed add.
+                checkResult = _tempWorkersCompCode.BuildXml_AddRq()
+                If checkResult <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, checkResult))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempWorkersCompCode.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 gResponse = gXmlBuilder.NewSendRequest()
                 GetAttributesFromAddRs(TableNameQB)
@@ -464,11 +472,10 @@ Public Class WorkersCompCodes
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, gResponse & gResponseQBError))
-                ' This counts every add that reached QuickBooks, including ones whose response
-                ' reports an error.
-                gRecordAdded = gRecordAdded + 1
-                ' Success needs both a severity other than "Error" and a non-empty response.
+                ' Success needs both a severity other than "Error" and a non-empty response. Only
+                ' a successful add is counted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The row is deleted under the ListID it had in the database, together
@@ -540,9 +547,17 @@ Public Class WorkersCompCodes
             If checkResult = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    ' A non-empty result from BuildXml_ModRq leaves without sending. Nothing is
-                    ' then added to the request/response lists and the operation field is not set.
-                    If _tempWorkersCompCode.BuildXml_ModRq() <> "" Then Exit Sub
+                    ' A non-empty result from BuildXml_ModRq (which has logged and recorded the
+                    ' error) leaves without sending, and the record is marked as a failed modify.
+                    checkResult = _tempWorkersCompCode.BuildXml_ModRq()
+                    If checkResult <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, checkResult))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempWorkersCompCode.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                        Exit Sub
+                    End If
                     BuildXmlTableFooterModRq(TableNameQB)
                     gResponse = gXmlBuilder.NewSendRequest()
                     GetAttributesFromModRs(TableNameQB)
@@ -563,9 +578,9 @@ Public Class WorkersCompCodes
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempWorkersCompCode.ListID, gResponse & gResponseQBError))
-                ' This counts every modification that reached QuickBooks, including failed ones.
-                gRecordUpdated = gRecordUpdated + 1
+                ' Only a modification that succeeded is counted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' "Updated" is set before the refresh branch so that SetOperationFieldListID
                     ' on the refresh path writes it.
@@ -816,8 +831,8 @@ Public Class WorkersCompCodes
                         .Parameters.Clear()
                         If aWorkersCompCode.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(aWorkersCompCode.TimeCreated))
-                            ' TimeCreated must be present. It is the only SET clause without a
-                            ' leading comma, and every later clause relies on it coming first.
+                            ' It is the only SET clause without a leading comma. When TimeCreated
+                            ' is empty, the comma left after "Set" is removed before the WHERE.
                             sInsert += "TimeCreated =@TimeCreated"
                         End If
                         If aWorkersCompCode.TimeModified <> "" Then
@@ -866,6 +881,7 @@ Public Class WorkersCompCodes
                             .Parameters.AddWithValue("@UserData", aWorkersCompCode.UserData)
                             sInsert += ",UserData=@UserData"
                         End If
+                        sInsert = sInsert.Replace("UPDATE workerscompcode Set ,", "UPDATE workerscompcode Set ")
                         If aWorkersCompCode.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", aWorkersCompCode.ListID)
                             ' The WHERE is only appended when ListID is set. The lookup above
@@ -1119,8 +1135,8 @@ Public Class WorkersCompCodes
                     With commandSQL
                         .Parameters.Clear()
 
-                        ' TimeCreated must be present. It is the only SET clause without a leading
-                        ' comma.
+                        ' TimeCreated is the only SET clause without a leading comma. When it is
+                        ' empty, the comma left after "Set" is removed before the WHERE.
                         If aWorkersCompCode.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(aWorkersCompCode.TimeCreated))
                             sInsert += "TimeCreated =@TimeCreated"
@@ -1167,6 +1183,7 @@ Public Class WorkersCompCodes
                             sInsert += ",UserData=@UserData"
                         End If
 
+                        sInsert = sInsert.Replace("UPDATE workerscompcode Set ,", "UPDATE workerscompcode Set ")
                         If aWorkersCompCode.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", aWorkersCompCode.ListID)
                             sInsert += " WHERE ListID=@ListID"
@@ -1412,8 +1429,8 @@ Public Class WorkersCompCodes
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand
                     With commandMySQL
                         .Parameters.Clear()
-                        ' TimeCreated must be present. It is the only SET clause without a leading
-                        ' comma.
+                        ' TimeCreated is the only SET clause without a leading comma. When it is
+                        ' empty, the comma left after "Set" is removed before the WHERE.
                         If aWorkersCompCode.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(aWorkersCompCode.TimeCreated))
                             sInsert += "TimeCreated =@TimeCreated"
@@ -1461,6 +1478,7 @@ Public Class WorkersCompCodes
                             sInsert += ",UserData=@UserData"
                         End If
 
+                        sInsert = sInsert.Replace("UPDATE workerscompcode Set ,", "UPDATE workerscompcode Set ")
                         If aWorkersCompCode.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", aWorkersCompCode.ListID)
                             sInsert += " WHERE ListID=@ListID"
@@ -1712,8 +1730,8 @@ Public Class WorkersCompCodes
                     commandOracle = New OracleCommand
                     With commandOracle
                         .Parameters.Clear()
-                        ' TimeCreated must be present. It is the only SET clause without a leading
-                        ' comma.
+                        ' TimeCreated is the only SET clause without a leading comma. When it is
+                        ' empty, the comma left after "Set" is removed before the WHERE.
                         If aWorkersCompCode.TimeCreated <> "" Then
                             .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(aWorkersCompCode.TimeCreated)))
                             sInsert += "TimeCreated =:TimeCreated"
@@ -1732,7 +1750,7 @@ Public Class WorkersCompCodes
                         End If
                         If aWorkersCompCode.IsActive <> "" Then
                             ' The same positional rule applies: this list runs TimeCreated through
-                            ' NextEffectiveDate, then LSData, UserData and ListID, matching the
+                            ' NextEffectiveDate, then UserData and ListID, matching the
                             ' SET text and the WHERE.
                             .Parameters.Add(New OracleParameter("IsActive", Convert.ToBoolean(aWorkersCompCode.IsActive)))
                             sInsert += ",IsActive=:IsActive"
@@ -1757,15 +1775,11 @@ Public Class WorkersCompCodes
                             .Parameters.Add(New OracleParameter("NextEffectiveDate", Convert.ToDateTime(aWorkersCompCode.NextEffectiveDate)))
                             sInsert += ",NextEffectiveDate=:NextEffectiveDate"
                         End If
-                        ' LSData is written as an empty string on every Oracle update, and Oracle
-                        ' stores an empty string as NULL. The insert below does not set this
-                        ' column.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sInsert += ",LSData=:LSData"
                         If aWorkersCompCode.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", aWorkersCompCode.UserData))
                             sInsert += ",UserData=:UserData"
                         End If
+                        sInsert = sInsert.Replace("UPDATE workerscompcode Set ,", "UPDATE workerscompcode Set ")
                         If aWorkersCompCode.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", aWorkersCompCode.ListID))
                             sInsert += " WHERE ListID=:ListID"
