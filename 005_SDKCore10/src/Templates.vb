@@ -410,6 +410,7 @@ Public Class Templates
                             .Parameters.AddWithValue("@UserData", qbTemplate.UserData)
                             sqlCmd += ",UserData=@UserData"
                         End If
+                        sqlCmd = sqlCmd.Replace("UPDATE template Set ,", "UPDATE template Set ")
                         If qbTemplate.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", qbTemplate.ListID)
                             sqlCmd += " WHERE ListID=@ListID"
@@ -547,6 +548,7 @@ Public Class Templates
                             .Parameters.AddWithValue("@UserData", qbTemplate.UserData)
                             sqlCmd += ",UserData=@UserData"
                         End If
+                        sqlCmd = sqlCmd.Replace("UPDATE template Set ,", "UPDATE template Set ")
                         If qbTemplate.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", qbTemplate.ListID)
                             sqlCmd += " WHERE ListID=@ListID"
@@ -689,17 +691,12 @@ Public Class Templates
                             .Parameters.Add(New OracleParameter("TemplateType", qbTemplate.TemplateType))
                             sqlCmd += ",TemplateType=:TemplateType"
                         End If
-                        ' LSData is overwritten with an empty string on every Oracle update. Its
-                        ' parameter is added exactly where the column sits in the SET list because
-                        ' ODP.NET binds parameters by position by default, not by name.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlCmd += ",LSData=:LSData"
-
                         If qbTemplate.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", qbTemplate.UserData))
                             sqlCmd += ",UserData=:UserData"
                         End If
 
+                        sqlCmd = sqlCmd.Replace("UPDATE template Set ,", "UPDATE template Set ")
                         If qbTemplate.ListID <> "" Then
                             ' ListID is added last because the WHERE clause comes last and Oracle
                             ' parameters are matched by position here. Moving this block would
