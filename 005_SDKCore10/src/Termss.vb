@@ -574,9 +574,16 @@ Public Class Termss
                 ' matched by number.
                 Call BuildXmlTableHeaderAddRq("DateDrivenTerms", _requestID)
 
-                ' A non-empty result from BuildXml_AddRq ends the add for this record. Nothing is
-                ' sent, logged or marked.
-                If _tempDateDrivenTerms.BuildXml_AddRq <> "" Then
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the add for this record. Nothing is sent, and the row is marked as a
+                ' failed add.
+                _ResponseXML = _tempDateDrivenTerms.BuildXml_AddRq
+                If _ResponseXML <> "" Then
+                    GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempDateDrivenTerms.ListID, gXmlBuilder.GetXmlRequest))
+                    GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempDateDrivenTerms.ListID, _ResponseXML))
+                    gOperationResult = "Error"
+                    Call SetOperationFieldListID("datedriventerms", _tempDateDrivenTerms.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -597,11 +604,9 @@ Public Class Termss
                 GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempDateDrivenTerms.ListID, gXmlBuilder.GetXmlRequest))
 
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempDateDrivenTerms.ListID, gResponse + gResponseQBError))
-                ' gRecordAdded counts every request sent, failed ones included. RecordEvent below
-                ' is raised only for successful adds.
-                GlobalVariable.gRecordAdded = GlobalVariable.gRecordAdded + 1
-
+                ' gRecordAdded counts only successful adds, just before RecordEvent is raised.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    GlobalVariable.gRecordAdded = GlobalVariable.gRecordAdded + 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordAdded, GlobalVariable.gRecordAddCount)
 
                     ' With gRefreshDatabase, the database copy is replaced by what the add reply
@@ -725,7 +730,13 @@ Public Class Termss
             If _ResponseXML = "" Then
                 Call BuildXmlTableHeaderAddRq("StandardTerms", _requestID)
 
-                If _tempStandardTerms.BuildXml_AddRq <> "" Then
+                _ResponseXML = _tempStandardTerms.BuildXml_AddRq
+                If _ResponseXML <> "" Then
+                    GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempStandardTerms.ListID, gXmlBuilder.GetXmlRequest))
+                    GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempStandardTerms.ListID, _ResponseXML))
+                    gOperationResult = "Error"
+                    Call SetOperationFieldListID("standardterms", _tempStandardTerms.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -743,9 +754,9 @@ Public Class Termss
                 GlobalVariable.gRequestXmlList.Add(Tuple.Create(_tempStandardTerms.ListID, gXmlBuilder.GetXmlRequest))
 
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(_tempStandardTerms.ListID, gResponse + gResponseQBError))
-                GlobalVariable.gRecordAdded = GlobalVariable.gRecordAdded + 1
 
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    GlobalVariable.gRecordAdded = GlobalVariable.gRecordAdded + 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordAdded, GlobalVariable.gRecordAddCount)
 
                     If GlobalVariable.gRefreshDatabase = True Then
@@ -1021,6 +1032,7 @@ Public Class Termss
                             strSQL = strSQL & ",DiscountPct=@DiscountPct"
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
                         If tempDateDrivenTerms.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempDateDrivenTerms.ListID)
                             strSQL = strSQL & " WHERE ListID=@ListID"
@@ -1270,6 +1282,7 @@ Public Class Termss
                             strSQL = strSQL & ",DiscountPct=@DiscountPct"
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
                         If tempStandardTerms.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempStandardTerms.ListID)
                             strSQL = strSQL & " WHERE ListID=@ListID"
@@ -1519,6 +1532,7 @@ Public Class Termss
                             strSQL = strSQL & ",DiscountPct=@DiscountPct"
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
                         If tempDateDrivenTerms.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempDateDrivenTerms.ListID)
                             strSQL = strSQL & " WHERE ListID=@ListID"
@@ -1757,6 +1771,7 @@ Public Class Termss
                             strSQL = strSQL & ",DiscountPct=@DiscountPct"
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
                         If tempStandardTerms.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempStandardTerms.ListID)
                             strSQL = strSQL & " WHERE ListID=@ListID"
@@ -2006,6 +2021,7 @@ Public Class Termss
                             strSQL = strSQL & ",DiscountPct=@DiscountPct"
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
                         If tempDateDrivenTerms.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempDateDrivenTerms.ListID)
                             strSQL = strSQL & " WHERE ListID=@ListID"
@@ -2244,6 +2260,7 @@ Public Class Termss
                             strSQL = strSQL & ",DiscountPct=@DiscountPct"
                         End If
 
+                        strSQL = strSQL.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
                         If tempStandardTerms.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", tempStandardTerms.ListID)
                             strSQL = strSQL & " WHERE ListID=@ListID"
@@ -2337,8 +2354,7 @@ Public Class Termss
 
     ''' <summary>
     ''' Same flow as the other writers, but with :name placeholders and parameter names given
-    ''' without the colon. Binding here is positional, and only the update statements also write
-    ''' LSData.
+    ''' without the colon. Binding here is positional.
     ''' </summary>
     Private Sub OraclePopulate(_termsObj As Terms)
         Dim strSQLCount As String = ""
@@ -2375,7 +2391,7 @@ Public Class Termss
                     commandOracle = New OracleCommand
                     ' ODP.NET binds parameters by position unless BindByName is set, and it is not
                     ' set here. Each OracleParameter must therefore be added in the same order its
-                    ' :placeholder appears in strSQL: Name, TableName, LSData, UserData, then
+                    ' :placeholder appears in strSQL: Name, TableName, UserData, then
                     ' ListID for the WHERE clause. Moving one block changes which value lands in
                     ' which column.
                     With commandOracle
@@ -2388,9 +2404,6 @@ Public Class Termss
 
                         .Parameters.Add(New OracleParameter("TableName", "datedriventerms"))
                         strSQL = strSQL & ",TableName=:TableName"
-
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        strSQL = strSQL & ",LSData=:LSData"
 
                         If tempDateDrivenTerms.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", tempDateDrivenTerms.UserData))
@@ -2509,14 +2522,7 @@ Public Class Termss
                         End If
 
 
-                        ' Only the Oracle update statements write LSData. It is placed after
-                        ' DiscountPct and before the WHERE ListID so that the positional order of
-                        ' the parameters still matches the text. The Oracle inserts and the other
-                        ' providers do not touch LSData.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        strSQL = strSQL & ",LSData=:LSData"
-
-
+                        strSQL = strSQL.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
                         If tempDateDrivenTerms.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", tempDateDrivenTerms.ListID))
                             strSQL = strSQL & " WHERE ListID=:ListID"
@@ -2644,9 +2650,6 @@ Public Class Termss
                         .Parameters.Add(New OracleParameter("TableName", "standardterms"))
                         strSQL = strSQL & ",TableName=:TableName"
 
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        strSQL = strSQL & ",LSData=:LSData"
-
                         If tempStandardTerms.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", tempStandardTerms.UserData))
                             strSQL = strSQL & ",UserData=:UserData"
@@ -2758,9 +2761,7 @@ Public Class Termss
                             strSQL = strSQL & ",DiscountPct=:DiscountPct"
                         End If
 
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        strSQL = strSQL & ",LSData=:LSData"
-
+                        strSQL = strSQL.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
                         If tempStandardTerms.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", tempStandardTerms.ListID))
                             strSQL = strSQL & " WHERE ListID=:ListID"
