@@ -328,6 +328,8 @@ Public Class TimeTrackings
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
+                ' Once the background thread has ended and its last page is taken, the loop ends.
+                If Not gThread.IsAlive AndAlso mTimeTrackingParsedQueue.Count = 0 Then Exit Do
                 If mTimeTrackingParsedQueue.Count = 0 Then
                     Continue Do
                 End If
@@ -382,8 +384,8 @@ Public Class TimeTrackings
             If gCancel = True Then
                 Return
             End If
-            ' Each page adds its returned count. A gRetCount that fails to parse throws, and the
-            ' catch ends the fetch.
+            ' Each page adds its returned count, and a page that comes back empty ends the fetch.
+            ' A gRetCount that fails to parse throws, and the catch ends the fetch.
             Do While mRecordCount < gtotalRecord
                 If gCancel = True Then
                     Return
@@ -400,6 +402,7 @@ Public Class TimeTrackings
                 WalkTimeTrackingQueryRs(timeTrackingList1, mResponseQueue.Dequeue)
                 mTimeTrackingParsedQueue.Enqueue(timeTrackingList1)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
             Loop
         Catch ex As Exception
             ' Matched on message text, not exception type. An abort or any error after a cancel
@@ -467,8 +470,8 @@ Public Class TimeTrackings
             ' The trace for the paged modes records the running count, not the response text.
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
-            ' Ends once the received count reaches or passes the total. Example: 1000 + 1000 + 200
-            ' = 2200 stops after the third page.
+            ' Ends once the received count reaches or passes the total, or when a page comes back
+            ' empty. Example: 1000 + 1000 + 200 = 2200 stops after the third page.
             Do Until mRecordCount >= gtotalRecord
                 timeTrackingList = New List(Of TimeTracking)
                 RaiseEvent StatusEvent("Querying QuickBooks")
@@ -483,6 +486,7 @@ Public Class TimeTrackings
                     Return (False)
                 End If
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
                 WalkTimeTrackingQueryRs(timeTrackingList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel = True Then
@@ -817,6 +821,7 @@ Public Class TimeTrackings
                             .Parameters.AddWithValue("@UserData", lTimeTracking.UserData)
                             sSQLString &= ",UserData=@UserData"
                         End If
+                        sSQLString = sSQLString.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         If lTimeTracking.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", lTimeTracking.TxnID)
                             sSQLString &= " WHERE TxnID=@TxnID"
@@ -1152,6 +1157,7 @@ Public Class TimeTrackings
                             .Parameters.AddWithValue("@UserData", lTimeTracking.UserData)
                             sSQLString &= ",UserData=@UserData"
                         End If
+                        sSQLString = sSQLString.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         If lTimeTracking.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", lTimeTracking.TxnID)
                             sSQLString &= " WHERE TxnID=@TxnID"
@@ -1471,6 +1477,7 @@ Public Class TimeTrackings
                             .Parameters.AddWithValue("@UserData", lTimeTracking.UserData)
                             sSQLString &= ",UserData=@UserData"
                         End If
+                        sSQLString = sSQLString.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         If lTimeTracking.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", lTimeTracking.TxnID)
                             sSQLString &= " WHERE TxnID=@TxnID"
@@ -1637,8 +1644,8 @@ Public Class TimeTrackings
     End Sub
 
     ''' <summary>
-    ''' Oracle counterpart of the upsert. It uses ":" placeholders and positional binding, sends
-    ''' some values as text, and clears LSData on every update.
+    ''' Oracle counterpart of the upsert. It uses ":" placeholders and positional binding, and
+    ''' sends some values as text.
     ''' </summary>
     Private Sub OraclePopulate(_timeTrackingList As List(Of TimeTracking))
         Dim strSQL As String = ""
@@ -1669,8 +1676,8 @@ Public Class TimeTrackings
                     sSQLString = "UPDATE timetracking Set "
                     ' ODP.NET binds parameters by position unless BindByName is set, and it is not
                     ' set here. Each Parameters.Add must therefore stay in the same order as its
-                    ' placeholder appears in the SET list: LSData comes before UserData, and TxnID
-                    ' comes last for the WHERE clause.
+                    ' placeholder appears in the SET list, and TxnID comes last for the WHERE
+                    ' clause.
                     commandOracle = New OracleCommand()
                     With commandOracle
                         .Parameters.Clear()
@@ -1769,13 +1776,11 @@ Public Class TimeTrackings
                             .Parameters.Add(New OracleParameter("ExternalGUID", lTimeTracking.ExternalGUID))
                             sSQLString &= ",ExternalGUID=:ExternalGUID"
                         End If
-                        ' LSData is reset on every update. Oracle stores an empty string as NULL.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sSQLString &= ",LSData=:LSData"
                         If lTimeTracking.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", lTimeTracking.UserData))
                             sSQLString &= ",UserData=:UserData"
                         End If
+                        sSQLString = sSQLString.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         ' TxnID is the last parameter added, matching the WHERE clause at the end
                         ' of the text under positional binding.
                         If lTimeTracking.TxnID <> "" Then
@@ -2179,9 +2184,15 @@ Public Class TimeTrackings
 
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result from BuildXml_AddRq ends the method without sending, logging
-                ' or touching the operation field.
-                If _tempTimeTracking.BuildXml_AddRq() <> "" Then
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends the method without sending, and marks the row as a failed add.
+                vResult = _tempTimeTracking.BuildXml_AddRq()
+                If vResult <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, vResult))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempTimeTracking.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -2198,11 +2209,10 @@ Public Class TimeTrackings
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, gResponse))
-                ' Counted for every add that was sent, whether or not it was accepted.
-                gRecordAdded = gRecordAdded + 1
-
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+                    ' Counted only for an add that was accepted.
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase = True Then
@@ -2277,7 +2287,16 @@ Public Class TimeTrackings
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    If _tempTimeTracking.BuildXml_ModRq() <> "" Then
+                    ' A non-empty result from BuildXml_ModRq (which has logged and recorded the
+                    ' error) ends the method without sending, and marks the row as a failed
+                    ' modify.
+                    vResult = _tempTimeTracking.BuildXml_ModRq()
+                    If vResult <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, vResult))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempTimeTracking.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
 
@@ -2305,9 +2324,9 @@ Public Class TimeTrackings
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempTimeTracking.TxnID, gResponse))
-                ' Counted for every update that was sent, whether or not it was accepted.
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    ' Counted only for an update that was accepted.
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' Set on success, but the operation field is only written inside the refresh
                     ' branch.
