@@ -502,9 +502,17 @@ Public Class ToDos
 
             If _Status = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result leaves the method at once. Nothing is sent, no request or
-                ' response is recorded, and neither the counter nor the operation field changes.
-                If _tempToDo.BuildXml_AddRq <> "" Then Exit Sub
+                ' A non-empty result (BuildXml_AddRq has logged and recorded the error) leaves the
+                ' method at once. Nothing is sent or counted, and the row is marked as a failed add.
+                _Status = _tempToDo.BuildXml_AddRq
+                If _Status <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempToDo.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempToDo.ListID, _Status))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempToDo.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                    Exit Sub
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
 
                 gResponse = gXmlBuilder.NewSendRequest()
@@ -519,11 +527,10 @@ Public Class ToDos
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempToDo.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempToDo.ListID, gResponse & gResponseQBError))
-                ' gRecordAdded counts every request that reached QuickBooks, whether it succeeded
-                ' or not. The progress event below fires only on success.
-                gRecordAdded += 1
-
+                ' gRecordAdded counts only the requests that succeeded, just before the progress
+                ' event.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     'if we want to refresh the record to the database.
@@ -603,10 +610,18 @@ Public Class ToDos
                     ' Every retry reuses the same _requestID, so a resent request carries the ID
                     ' of the first attempt.
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    ' A non-empty result leaves the method at once. Nothing is sent, no request or
-                    ' response is recorded, and neither the counter nor the operation field
-                    ' changes.
-                    If _tempToDo.BuildXml_ModRq <> "" Then Exit Sub
+                    ' A non-empty result (BuildXml_ModRq has logged and recorded the error) leaves
+                    ' the method at once. Nothing is sent or counted, and the row is marked as a
+                    ' failed modify.
+                    _Status = _tempToDo.BuildXml_ModRq
+                    If _Status <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempToDo.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempToDo.ListID, _Status))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempToDo.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                        Exit Sub
+                    End If
                     BuildXmlTableFooterModRq(TableNameQB)
 
                     gResponse = gXmlBuilder.NewSendRequest
@@ -627,11 +642,10 @@ Public Class ToDos
                 End If
                 gRequestXmlList.Add(Tuple.Create(_tempToDo.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempToDo.ListID, gResponse & gResponseQBError))
-                ' gRecordUpdated counts every request sent, whether it succeeded or not. The
-                ' progress event fires only on success.
-                gRecordUpdated += 1
-
+                ' gRecordUpdated counts only the requests that succeeded, just before the progress
+                ' event.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
 
                     ' This is set before the refresh branch so that its SetOperationFieldListID
@@ -745,7 +759,8 @@ Public Class ToDos
                     With commandAccess
                         .Parameters.Clear()
                         ' TimeCreated is the only SET clause without a leading comma. Every later
-                        ' clause begins with one, so this assignment has to stay first.
+                        ' clause begins with one, so this assignment has to stay first; when it is
+                        ' empty, the comma left after "Set" is removed before the WHERE.
                         If toDoItem.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. Text it cannot
                             ' read throws, and the row is skipped by the Catch below.
@@ -858,6 +873,7 @@ Public Class ToDos
                             .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
                             sSQLCmd2 &= ",UserData=@UserData"
                         End If
+                        sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
                             sSQLCmd2 &= " WHERE ListID=@ListID"
@@ -1140,6 +1156,7 @@ Public Class ToDos
                             .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
                             sSQLCmd2 &= ",UserData=@UserData"
                         End If
+                        sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
                             sSQLCmd2 &= " WHERE ListID=@ListID"
@@ -1418,6 +1435,7 @@ Public Class ToDos
                             .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
                             sSQLCmd2 &= ",UserData=@UserData"
                         End If
+                        sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
                             sSQLCmd2 &= " WHERE ListID=@ListID"
@@ -1560,7 +1578,7 @@ Public Class ToDos
 
     ''' <summary>
     ''' Same flow as AccessPopulate but with :name placeholders. Empty fields are never cleared
-    ''' here, and LSData is reset on update.
+    ''' here.
     ''' </summary>
     Private Sub OraclePopulate()
         Dim sSQLCmd As String = ""
@@ -1596,7 +1614,7 @@ Public Class ToDos
                     sSQLCmd2 = "UPDATE todo Set "
                     ' OracleCommand binds by position unless BindByName is set, and it is not set
                     ' here. Parameters must therefore be added in the order their :names appear in
-                    ' the text. LSData sits between VendorRef_FullName and UserData in both.
+                    ' the text.
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                     With commandOracle
                         .Parameters.Clear()
@@ -1678,16 +1696,11 @@ Public Class ToDos
                             sSQLCmd2 &= ",VendorRef_FullName=:VendorRef_FullName"
                         End If
 
-                        ' LSData is written on every Oracle update, and Oracle stores an empty
-                        ' string as NULL, so this clears the column each time. The other providers
-                        ' never touch LSData.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        sSQLCmd2 &= ",LSData=:LSData"
-
                         If toDoItem.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", CType(toDoItem.UserData, String)))
                             sSQLCmd2 &= ",UserData=:UserData"
                         End If
+                        sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", CType(toDoItem.ListID, String)))
                             sSQLCmd2 &= " WHERE ListID=:ListID"
