@@ -277,6 +277,9 @@ Partial Public Class Transactions
                     Return False
                 End If
 
+                ' Once the fetching thread has ended and its last block is taken, the loop ends.
+                If Not qbThread.IsAlive AndAlso mTransactionParsedQueue.Count = 0 Then Exit Do
+
                 If mTransactionParsedQueue.Count <> 0 Then
 
                     'Send QB Response in Database
@@ -317,8 +320,9 @@ Partial Public Class Transactions
 
             ' gTotalRecord is rebuilt from the first reply as the records returned plus the
             ' iterator's remaining count. With 1000 returned and 1500 remaining the total is 2500,
-            ' and the loop below keeps fetching until mRecordCount reaches 2500. This thread
-            ' overwrites the same global that the consumer's progress events read.
+            ' and the loop below keeps fetching until mRecordCount reaches 2500, or until a reply
+            ' comes back empty. This thread overwrites the same global that the consumer's
+            ' progress events read.
             gTotalRecord = CInt(gRetCount) + CInt(gIteratorRemainingCount)
             mRecordCount = CInt(gRetCount)
 
@@ -354,6 +358,7 @@ Partial Public Class Transactions
                 mTransactionParsedQueue.Enqueue(lTransactionList)
 
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit While
             End While
 
             Exit Sub
@@ -545,6 +550,8 @@ Partial Public Class Transactions
                 End If
 
                 mRecordCount += CInt(gRetCount)
+                ' An empty block (records deleted meanwhile) ends the loop.
+                If CInt(gRetCount) = 0 Then Exit While
                 WalkTransactionQueryRs(transactionList)
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
