@@ -132,6 +132,7 @@ Partial Public Class Transactions
                             sqlstmt = sqlstmt & ",UserData=@UserData"
                         End If
 
+                        sqlstmt = sqlstmt.Replace("UPDATE [transaction] Set ,", "UPDATE [transaction] Set ")
                         ' TxnID is added last because its placeholder comes last in the statement.
                         ' With positional binding, moving this block or any field block above it
                         ' would put values into the wrong columns.
@@ -407,6 +408,7 @@ Partial Public Class Transactions
                             sqlstmt = sqlstmt & ",UserData=@UserData"
                         End If
 
+                        sqlstmt = sqlstmt.Replace("UPDATE [transaction] Set ,", "UPDATE [transaction] Set ")
                         If lTransaction.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", lTransaction.TxnID)
                             sqlstmt = sqlstmt & " WHERE TxnID=@TxnID"
@@ -669,6 +671,7 @@ Partial Public Class Transactions
                             sqlstmt = sqlstmt & ",UserData=@UserData"
                         End If
 
+                        sqlstmt = sqlstmt.Replace("UPDATE `transaction` Set ,", "UPDATE `transaction` Set ")
                         If lTransaction.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", lTransaction.TxnID)
                             sqlstmt = sqlstmt & " WHERE TxnID=@TxnID"
@@ -944,16 +947,12 @@ Partial Public Class Transactions
                             .Parameters.Add(New OracleParameter("Memo", lTransaction.Memo))
                             sqlstmt = sqlstmt & ",Memo=:Memo"
                         End If
-                        ' Oracle stores an empty string as NULL, so LSData becomes NULL on every
-                        ' update. The insert below does not list LSData.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlstmt = sqlstmt & ",LSData=:LSData"
-
                         If lTransaction.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", lTransaction.UserData))
                             sqlstmt = sqlstmt & ",UserData=:UserData"
                         End If
 
+                        sqlstmt = sqlstmt.Replace("UPDATE transaction Set ,", "UPDATE transaction Set ")
                         ' With positional binding, TxnID must stay the last parameter added,
                         ' matching its place after WHERE.
                         If lTransaction.TxnID <> "" Then
