@@ -208,7 +208,9 @@ Public Class Transfers
                     Return False
                 End If
                 ' Until the producer queues a parsed block, the loop goes straight round again,
-                ' checking only gCancel.
+                ' checking only gCancel. Once the producer has ended and its last block is taken,
+                ' the loop ends.
+                If Not t.IsAlive AndAlso mTransferParsedQueue.Count = 0 Then Exit Do
                 If mTransferParsedQueue.Count = 0 Then
                     Continue Do
                 End If
@@ -247,7 +249,8 @@ Public Class Transfers
             mResponseQueue.Enqueue(gResponse)
             ' The first request starts the iterator. The total is the records returned plus those
             ' QuickBooks reports as still remaining. Example: 500 returned and 1,700 remaining
-            ' gives 2,200, and the loop below runs until mRecordCount reaches 2,200.
+            ' gives 2,200, and the loop below runs until mRecordCount reaches 2,200, or until a
+            ' block comes back empty.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
             mRecordCount = Integer.Parse(gRetCount)
             ' Peek runs before Dequeue, so the trace saves the same response text that is then
@@ -275,6 +278,7 @@ Public Class Transfers
                 WalkTransferQueryRs(tempTransferParsedList, mResponseQueue.Dequeue)
                 mTransferParsedQueue.Enqueue(tempTransferParsedList)
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit Do
             Loop
 
         Catch ex As Exception
@@ -351,8 +355,9 @@ Public Class Transfers
                     Return False
                 End If
                 ' mRecordCount grows by the number returned in each block, and the loop ends once
-                ' it reaches gtotalRecord.
+                ' it reaches gtotalRecord, or when a block comes back empty.
                 mRecordCount += CInt(gRetCount)
+                If CInt(gRetCount) = 0 Then Exit Do
                 WalkTransferQueryRs(transferList)
 
                 RaiseEvent StatusEvent("Sending records to database")
@@ -732,9 +737,17 @@ Public Class Transfers
             checkStr = _TempTransfer.CheckBeforeSend_AddRq
             If checkStr = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result ends this record here, with no request or response stored and
-                ' no operation field written.
-                If _TempTransfer.BuildXml_AddRq() <> "" Then Return
+                ' A non-empty result (BuildXml_AddRq has logged and recorded the error) ends this
+                ' record here, and the row is marked as a failed add.
+                checkStr = _TempTransfer.BuildXml_AddRq()
+                If checkStr <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_TempTransfer.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_TempTransfer.TxnID, checkStr))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _TempTransfer.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
+                    Return
+                End If
                 BuildXmlTableFooterAddRq(TableNameQB)
                 gResponse = gXmlBuilder.NewSendRequest()
                 GetAttributesFromAddRs(TableNameQB)
@@ -747,12 +760,10 @@ Public Class Transfers
                 End If
                 gRequestXmlList.Add(Tuple.Create(_TempTransfer.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_TempTransfer.TxnID, gResponse))
-                ' The counter grows for every request sent, failed ones included. RecordEvent is
-                ' raised only on success.
-                gRecordAdded += 1
                 ' Success means a non-empty response whose severity is not "Error", so warnings
-                ' count as success.
+                ' count as success. Only a successful request is counted.
                 If Not (gStatusSeverity = "Error") And gResponse <> "" Then
+                    gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' On add, QuickBooks assigns the TxnID, so the database row keyed by the
@@ -823,9 +834,17 @@ Public Class Transfers
             If fromDB = "" Then
                 Do
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                    ' A non-empty result ends this record here, with no request or response stored
-                    ' and no operation field written.
-                    If _TempTransfer.BuildXml_ModRq() <> "" Then Return
+                    ' A non-empty result (BuildXml_ModRq has logged and recorded the error) ends
+                    ' this record here, and the row is marked as a failed modify.
+                    checkStr = _TempTransfer.BuildXml_ModRq()
+                    If checkStr <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_TempTransfer.TxnID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(_TempTransfer.TxnID, checkStr))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _TempTransfer.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
+                        Return
+                    End If
                     BuildXmlTableFooterModRq(TableNameQB)
                     gResponse = gXmlBuilder.NewSendRequest()
                     GetAttributesFromModRs(TableNameQB)
@@ -849,12 +868,10 @@ Public Class Transfers
                 End If
                 gRequestXmlList.Add(Tuple.Create(_TempTransfer.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_TempTransfer.TxnID, gResponse))
-                ' The counter grows for every request sent, failed ones included. RecordEvent is
-                ' raised only on success.
-                gRecordUpdated += 1
                 ' Success means a non-empty response whose severity is not "Error", so warnings
-                ' count as success.
+                ' count as success. Only a successful request is counted.
                 If Not (gStatusSeverity = "Error") And gResponse <> "" Then
+                    gRecordUpdated += 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     ' The result is set before the refresh so that SetOperationFieldTxnID writes
                     ' "Updated".
@@ -1065,6 +1082,7 @@ Public Class Transfers
                             sCommand = sCommand & ",UserData=@UserData"
                         End If
 
+                        sCommand = sCommand.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         ' OleDb binds parameters by position, not by name. The parameters must be
                         ' added in the same order as their placeholders appear in sCommand, so
                         ' TxnID is added last to line up with the WHERE clause.
@@ -1321,6 +1339,7 @@ Public Class Transfers
                             sCommand = sCommand & ",UserData=@UserData"
                         End If
 
+                        sCommand = sCommand.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         If _Transfer.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", _Transfer.TxnID)
                             sCommand = sCommand & " WHERE TxnID=@TxnID"
@@ -1573,6 +1592,7 @@ Public Class Transfers
                             sCommand = sCommand & ",UserData=@UserData"
                         End If
 
+                        sCommand = sCommand.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         If _Transfer.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", _Transfer.TxnID)
                             sCommand = sCommand & " WHERE TxnID=@TxnID"
@@ -1810,15 +1830,12 @@ Public Class Transfers
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Memo", _Transfer.Memo))
                             sCommand = sCommand & ",Memo=:Memo"
                         End If
-                        ' Every Oracle update writes an empty string to LSData, whatever the
-                        ' record holds.
-                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
-                        sCommand = sCommand & ",LSData=:LSData"
                         If _Transfer.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", _Transfer.UserData))
                             sCommand = sCommand & ",UserData=:UserData"
                         End If
 
+                        sCommand = sCommand.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         ' ODP.NET binds parameters by position unless BindByName is set, which
                         ' this command never does. TxnID is added last so it matches the WHERE
                         ' placeholder, which comes last in the text.
