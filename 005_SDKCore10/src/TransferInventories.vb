@@ -341,8 +341,9 @@ Public Class TransferInventories
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            ' The loop polls the parsed queue without waiting. It ends only when the countdown
-            ' reaches zero or gCancel is set.
+            ' The loop polls the parsed queue without waiting. It ends when the countdown
+            ' reaches zero, when the reader thread has ended and the queue is empty, or when
+            ' gCancel is set.
             Do
                 If gCancel Then
                     ' Abort raises a ThreadAbortException in the reader thread. GetRecordsFromQb
@@ -351,6 +352,7 @@ Public Class TransferInventories
                     RaiseEvent CancelEvent()
                     Return False
                 End If
+                If Not thQueryQBRecords.IsAlive AndAlso mTransferInventoryParsedQueue.Count = 0 Then Exit Do
                 If mTransferInventoryParsedQueue.Count = 0 Then
                     Continue Do
                 End If
@@ -443,8 +445,10 @@ Public Class TransferInventories
                 'Add every response to the queue
                 mTransferInventoryParsedQueue.Enqueue(_TransferInventoryList)
                 ' The count moves by the page size QuickBooks reports, not by the number of
-                ' records parsed. The loop therefore ends on the iterator's own numbers.
+                ' records parsed. The loop therefore ends on the iterator's own numbers, or on a
+                ' page that comes back empty.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
             Loop
 
         Catch ex As Exception
@@ -547,8 +551,9 @@ Public Class TransferInventories
 
                 ' mRecordCount grows before parsing. A page that fails to parse, whose error is
                 ' caught inside the parser, still counts toward the total, so the loop keeps
-                ' moving.
+                ' moving. A page that comes back empty ends the loop.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit Do
                 WalkTransferInventoryQueryRs(transferInventoryList)
 
                 RaiseEvent StatusEvent("Sending records to database")
@@ -977,9 +982,16 @@ Public Class TransferInventories
                 '-----------------------------------------------------------------------------------------------------------------
                 '   Call BUILD AddRq XML Request to add a record to QuickBooks. transferinventoryAdd
                 '-----------------------------------------------------------------------------------------------------------------
-                If _tempTransferInventory.BuildXml_AddRq <> "" Then
-                    ' A non-empty result from BuildXml_AddRq ends the add before anything is sent.
-                    ' There is no log entry and no operation-field change.
+                _checkBeforeSend = _tempTransferInventory.BuildXml_AddRq
+                If _checkBeforeSend <> "" Then
+                    ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                    ' error) ends the add before anything is sent, and marks the row as a failed
+                    ' add.
+                    gRequestXmlList.Add(Tuple.Create(_tempTransferInventory.TxnID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempTransferInventory.TxnID, _checkBeforeSend))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempTransferInventory.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -1007,10 +1019,9 @@ Public Class TransferInventories
                 '-----------------------------------------------------------------------------------------------------------
                 '   Transferring TransferInventory records from the database to QuickBooks
                 '-----------------------------------------------------------------------------------------------------------
-                gRecordAdded = gRecordAdded + 1
-                ' gRecordAdded was counted just above this check, so it counts attempts, failures
-                ' included.
+                ' gRecordAdded is counted only when the add succeeded.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The row stored under the database's TxnID is removed and replaced by the
@@ -1095,9 +1106,16 @@ Public Class TransferInventories
                     '-----------------------------------------------------------------------------------------------------------------
                     '   Call BUILD ModRq XML Request to modify a record to QuickBooks. transferinventoryMod
                     '-----------------------------------------------------------------------------------------------------------------
-                    If _tempTransferInventory.BuildXml_ModRq <> "" Then
-                        ' A non-empty result from BuildXml_ModRq ends the edit before anything is
-                        ' sent, with no log entry.
+                    _checkBeforeSend = _tempTransferInventory.BuildXml_ModRq
+                    If _checkBeforeSend <> "" Then
+                        ' A non-empty result from BuildXml_ModRq (which has logged and recorded
+                        ' the error) ends the edit before anything is sent, and marks the row as a
+                        ' failed edit.
+                        gRequestXmlList.Add(Tuple.Create(_tempTransferInventory.TxnID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempTransferInventory.TxnID, _checkBeforeSend))
+                        gOperationResult = "Error"
+                        SetOperationFieldTxnID(TableNameDB, _tempTransferInventory.TxnID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
                     BuildXmlTableFooterModRq(TableNameQB)
@@ -1134,9 +1152,9 @@ Public Class TransferInventories
                 '-----------------------------------------------------------------------------------------------------------
                 '   Transferring TransferInventory record from the database to QuickBook
                 '-----------------------------------------------------------------------------------------------------------
-                gRecordUpdated = gRecordUpdated + 1
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
 
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     gOperationResult = "Updated"
                     If gRefreshDatabase Then
@@ -1370,6 +1388,7 @@ Public Class TransferInventories
                             CommandText = CommandText + ",UserData=@UserData"
                         End If
 
+                        CommandText = CommandText.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
                         If _record.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", _record.TxnID)
                             CommandText = CommandText + " WHERE TxnID=@TxnID"
@@ -1627,7 +1646,6 @@ Public Class TransferInventories
                         ' Access path passes the table name, while the other paths pass an empty
                         ' string.
                         RaiseEvent ChildTableEvent("TransferInventoryLineRet") 'Call when Update repeat
-                        itemscount2Pop = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _record.TxnID & ". " & CommandText & " " & ex.Message, gMyName)
@@ -1771,6 +1789,7 @@ Public Class TransferInventories
                             CommandText = CommandText + ",UserData=@UserData"
                         End If
 
+                        CommandText = CommandText.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
                         If _record.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", _record.TxnID)
                             CommandText = CommandText + " WHERE TxnID=@TxnID"
@@ -2007,7 +2026,6 @@ Public Class TransferInventories
                         Next
 
                         RaiseEvent ChildTableEvent("") 'Call when Update repeat
-                        itemscount2Pop = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _record.TxnID & ". " & CommandText & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message)
@@ -2148,6 +2166,7 @@ Public Class TransferInventories
                             CommandText = CommandText + ",UserData=@UserData"
                         End If
 
+                        CommandText = CommandText.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
                         If _record.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", _record.TxnID)
                             CommandText = CommandText + " WHERE TxnID=@TxnID"
@@ -2383,7 +2402,6 @@ Public Class TransferInventories
                         Next
 
                         RaiseEvent ChildTableEvent("") 'Call when Update repeat
-                        itemscount2Pop = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _record.TxnID & ". " & CommandText & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message)
@@ -2505,19 +2523,17 @@ Public Class TransferInventories
                             CommandText = CommandText + ",ExternalGUID=:ExternalGUID"
                         End If
 
-                        ' On Oracle, LSData is written as an empty string on every update. The
-                        ' other Oracle update fields are written only when non-empty. Unlike the
+                        ' The Oracle update fields are written only when non-empty. Unlike the
                         ' Access, SQL Server and MySQL paths, an empty RefNumber, site reference
                         ' or Memo therefore leaves the stored value as it was instead of setting
                         ' it to NULL.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        CommandText = CommandText & ",LSData=:LSData"
 
                         If _record.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _record.UserData))
                             CommandText = CommandText + ",UserData=:UserData"
                         End If
 
+                        CommandText = CommandText.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
                         If _record.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", _record.TxnID))
                             CommandText = CommandText + " WHERE TxnID=:TxnID"
@@ -2754,7 +2770,6 @@ Public Class TransferInventories
                         Next
 
                         RaiseEvent ChildTableEvent("") 'Call when Update repeat
-                        itemscount2Pop = 0
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & _record.TxnID & ". " & CommandText & " " & ex.Message, gMyName)
