@@ -456,7 +456,14 @@ Public Class UnitOfMeasureSets
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
                 Dim err As String = _tempUnitOfMeasureSet.BuildXml_AddRq()
+                ' BuildXml_AddRq has logged and recorded its error; the row is marked as a failed
+                ' add and nothing is sent.
                 If err <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempUnitOfMeasureSet.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempUnitOfMeasureSet.ListID, err))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempUnitOfMeasureSet.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -476,11 +483,11 @@ Public Class UnitOfMeasureSets
                 ' The request and response are kept whether or not the add succeeded.
                 gRequestXmlList.Add(Tuple.Create(_tempUnitOfMeasureSet.ListID, gXmlBuilder.GetXmlRequest()))
                 gResponseXmlList.Add(Tuple.Create(_tempUnitOfMeasureSet.ListID, gResponse))
-                ' gRecordAdded counts every add that reached QuickBooks, including failed ones,
-                ' and is the count shown in RecordEvent.
-                gRecordAdded = gRecordAdded + 1
+                ' gRecordAdded counts only the adds that succeeded, and is the count shown in
+                ' RecordEvent.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
                     'Populate element tables
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         ' The stored row is keyed by the ListID from the database, while the row
@@ -602,9 +609,9 @@ Public Class UnitOfMeasureSets
                     ' @ListID is added last because the WHERE clause comes last.
                     With commandAccess
                         .Parameters.Clear()
-                        ' Only the first SET assignment has no leading comma, so this statement is
-                        ' well formed only when TimeCreated is non-empty. A column moved ahead of
-                        ' it must take over that role.
+                        ' Only the first SET assignment has no leading comma. When TimeCreated is
+                        ' empty, the comma left after "Set" is removed before the WHERE is
+                        ' appended.
                         If _unitOfMeasureSet.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_unitOfMeasureSet.TimeCreated))
                             sqlStr = sqlStr & "TimeCreated=@TimeCreated"
@@ -657,6 +664,7 @@ Public Class UnitOfMeasureSets
                             .Parameters.AddWithValue("@UserData", _unitOfMeasureSet.UserData)
                             sqlStr = sqlStr & ",UserData=@UserData"
                         End If
+                        sqlStr = sqlStr.Replace("UPDATE unitofmeasureset Set ,", "UPDATE unitofmeasureset Set ")
                         If _unitOfMeasureSet.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _unitOfMeasureSet.ListID)
                             sqlStr = sqlStr & " WHERE ListID=@ListID"
@@ -810,7 +818,6 @@ Public Class UnitOfMeasureSets
                         Next
                         ' An empty table name signals that this set's child rows are done.
                         RaiseEvent ChildTableEvent("")
-                        childCountDefaultUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
@@ -876,7 +883,6 @@ Public Class UnitOfMeasureSets
                             commandAccess.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childCountRelatedUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
@@ -921,8 +927,8 @@ Public Class UnitOfMeasureSets
                     commandSQL = New SqlCommand()
                     With commandSQL
                         .Parameters.Clear()
-                        ' As in the Access path, the SET list is well formed only when TimeCreated
-                        ' is non-empty.
+                        ' As in the Access path, a comma left after "Set" by an empty TimeCreated
+                        ' is removed before the WHERE is appended.
                         If _unitOfMeasureSet.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_unitOfMeasureSet.TimeCreated))
                             sqlStr = sqlStr & "TimeCreated=@TimeCreated"
@@ -967,6 +973,7 @@ Public Class UnitOfMeasureSets
                             .Parameters.AddWithValue("@UserData", _unitOfMeasureSet.UserData)
                             sqlStr = sqlStr & ",UserData=@UserData"
                         End If
+                        sqlStr = sqlStr.Replace("UPDATE unitofmeasureset Set ,", "UPDATE unitofmeasureset Set ")
                         If _unitOfMeasureSet.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _unitOfMeasureSet.ListID)
                             sqlStr = sqlStr & " WHERE ListID=@ListID"
@@ -1104,7 +1111,6 @@ Public Class UnitOfMeasureSets
                             commandSQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childCountDefaultUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
@@ -1166,7 +1172,6 @@ Public Class UnitOfMeasureSets
                             commandSQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childCountRelatedUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
@@ -1252,6 +1257,7 @@ Public Class UnitOfMeasureSets
                             .Parameters.AddWithValue("@UserData", _unitOfMeasureSet.UserData)
                             sqlStr = sqlStr & ",UserData=@UserData"
                         End If
+                        sqlStr = sqlStr.Replace("UPDATE unitofmeasureset Set ,", "UPDATE unitofmeasureset Set ")
                         If _unitOfMeasureSet.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", _unitOfMeasureSet.ListID)
                             sqlStr = sqlStr & " WHERE ListID=@ListID"
@@ -1389,7 +1395,6 @@ Public Class UnitOfMeasureSets
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childCountDefaultUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
@@ -1451,7 +1456,6 @@ Public Class UnitOfMeasureSets
                             commandMySQL.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childCountRelatedUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
@@ -1461,8 +1465,8 @@ Public Class UnitOfMeasureSets
         End If
     End Sub
     ''' <summary>
-    ''' Same steps as the other paths with Oracle syntax. The UPDATE here also sets LSData and skips
-    ''' empty text columns instead of nulling them.
+    ''' Same steps as the other paths with Oracle syntax. The UPDATE here skips empty text columns
+    ''' instead of nulling them.
     ''' </summary>
     Private Sub OraclePopulate()
         Dim selectSQL As String = ""
@@ -1536,13 +1540,11 @@ Public Class UnitOfMeasureSets
                             .Parameters.Add(New OracleParameter("BaseUnitAbbreviation", _unitOfMeasureSet.BaseUnitAbbreviation))
                             sqlStr = sqlStr & ",BaseUnitAbbreviation=:BaseUnitAbbreviation"
                         End If
-                        ' LSData is always assigned an empty string, which Oracle stores as NULL.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlStr = sqlStr & ",LSData=:LSData"
                         If _unitOfMeasureSet.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _unitOfMeasureSet.UserData))
                             sqlStr = sqlStr & ",UserData=:UserData"
                         End If
+                        sqlStr = sqlStr.Replace("UPDATE unitofmeasureset Set ,", "UPDATE unitofmeasureset Set ")
                         If _unitOfMeasureSet.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", _unitOfMeasureSet.ListID))
                             sqlStr = sqlStr & " WHERE ListID=:ListID"
@@ -1680,7 +1682,6 @@ Public Class UnitOfMeasureSets
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childCountDefaultUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
@@ -1742,7 +1743,6 @@ Public Class UnitOfMeasureSets
                             commandOracle.Dispose()
                         Next
                         RaiseEvent ChildTableEvent("")
-                        childCountRelatedUnitRet = 0
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & _unitOfMeasureSet.ListID & ". " & sqlStr & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
