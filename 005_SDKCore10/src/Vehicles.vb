@@ -529,10 +529,16 @@ Public Class Vehicles
                 'header. Add one by one
                 Call BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result from BuildXml_AddRq ends this record after the header is
-                ' built. No footer is added, no request is sent, and nothing is recorded or
-                ' counted.
-                If _tempVehicle.BuildXml_AddRq <> "" Then
+                ' A non-empty result from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends this record after the header is built. No footer is added, no
+                ' request is sent or counted, and the row is marked as a failed add.
+                gErrorInParse = _tempVehicle.BuildXml_AddRq
+                If gErrorInParse <> "" Then
+                    gRequestXmlList.Add(New Tuple(Of String, String)(_tempVehicle.ListID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(New Tuple(Of String, String)(_tempVehicle.ListID, gErrorInParse))
+                    gOperationResult = "Error"
+                    SetOperationFieldListID(TableNameDB, _tempVehicle.ListID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     Exit Sub
                 End If
 
@@ -556,12 +562,10 @@ Public Class Vehicles
 
                 gResponseXmlList.Add(New Tuple(Of String, String)(_tempVehicle.ListID, gResponse & gResponseQBError))
 
-                ' Counts every request that got this far, whether or not QuickBooks accepted it,
-                ' so RecordEvent can report more than the successes.
-                gRecordAdded = gRecordAdded + 1
-
                 '12) If no errors returned
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    ' Counts only the requests that QuickBooks accepted.
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     'if put it to database
@@ -646,7 +650,15 @@ Public Class Vehicles
                 Do
                     Call BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    If _tempVehicle.BuildXml_ModRq <> "" Then
+                    ' A non-empty result from BuildXml_ModRq (which has logged and recorded the
+                    ' error) ends this record, and the row is marked as a failed modify.
+                    gErrorInParse = _tempVehicle.BuildXml_ModRq
+                    If gErrorInParse <> "" Then
+                        gRequestXmlList.Add(New Tuple(Of String, String)(_tempVehicle.ListID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(New Tuple(Of String, String)(_tempVehicle.ListID, gErrorInParse))
+                        gOperationResult = "Error"
+                        SetOperationFieldListID(TableNameDB, _tempVehicle.ListID)
+                        RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                         Exit Sub
                     End If
 
@@ -684,11 +696,10 @@ Public Class Vehicles
 
                 gResponseXmlList.Add(New Tuple(Of String, String)(_tempVehicle.ListID, gResponse & gResponseQBError))
 
-                ' Counts every request that got this far, whether or not QuickBooks accepted it.
-                gRecordUpdated = gRecordUpdated + 1
-
                 '12) If no errors returned
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    ' Counts only the requests that QuickBooks accepted.
+                    gRecordUpdated = gRecordUpdated + 1
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     'update database with the result of the operation 
                     gOperationResult = "Updated"
@@ -876,6 +887,7 @@ Public Class Vehicles
                             sqlUpdate = sqlUpdate & ",UserData=@UserData"
                         End If
 
+                        sqlUpdate = sqlUpdate.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If myVehicle.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", myVehicle.ListID)
                             sqlUpdate = sqlUpdate & " WHERE ListID=@ListID"
@@ -1052,6 +1064,7 @@ Public Class Vehicles
                             sqlUpdate = sqlUpdate & ",UserData=@UserData"
                         End If
 
+                        sqlUpdate = sqlUpdate.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If myVehicle.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", myVehicle.ListID)
                             sqlUpdate = sqlUpdate & " WHERE ListID=@ListID"
@@ -1224,6 +1237,7 @@ Public Class Vehicles
                             sqlUpdate = sqlUpdate & ",UserData=@UserData"
                         End If
 
+                        sqlUpdate = sqlUpdate.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If myVehicle.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", myVehicle.ListID)
                             sqlUpdate = sqlUpdate & " WHERE ListID=@ListID"
@@ -1317,7 +1331,7 @@ Public Class Vehicles
 
     ''' <summary>
     ''' Writes vehicleList through oConnOracle using :name placeholders. Its update differs from the
-    ''' other providers for IsActive, Description and LSData.
+    ''' other providers for IsActive and Description.
     ''' </summary>
     Private Sub OraclePopulate()
         Dim sql As String = ""
@@ -1393,16 +1407,12 @@ Public Class Vehicles
                             sqlUpdate = sqlUpdate & ",Description=:Description"
                         End If
 
-                        ' Oracle stores an empty string as NULL, so every update sets LSData to
-                        ' NULL.
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        sqlUpdate = sqlUpdate & ",LSData=:LSData"
-
                         If myVehicle.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", myVehicle.UserData))
                             sqlUpdate = sqlUpdate & ",UserData=:UserData"
                         End If
 
+                        sqlUpdate = sqlUpdate.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If myVehicle.ListID <> "" Then
                             .Parameters.Add(New OracleParameter("ListID", myVehicle.ListID))
                             sqlUpdate = sqlUpdate & " WHERE ListID=:ListID"
