@@ -351,8 +351,9 @@ Public Class VehicleMileages
                     Return False
                 End If
 
-                ' This spins until the worker has queued a page. The cancel check above is the
-                ' only way out while waiting.
+                ' This spins until the worker has queued a page. Once the worker has ended and
+                ' its last page is taken, the loop ends.
+                If Not oThread.IsAlive AndAlso mVehicleMileageParsedQueue.Count = 0 Then Exit While
                 If mVehicleMileageParsedQueue.Count = 0 Then Continue While 'provisional
 
                 RaiseEvent StatusEvent("Sending records to database") ' Event
@@ -417,8 +418,8 @@ Public Class VehicleMileages
                 Return
             End If
 
-            ' The loop ends only when the summed gRetCount of all pages reaches gtotalRecord. A
-            ' cancel returns without queuing more.
+            ' The loop ends when the summed gRetCount of all pages reaches gtotalRecord, or when a
+            ' page comes back empty. A cancel returns without queuing more.
             While mRecordCount < gtotalRecord
                 If gCancel Then
                     Return
@@ -443,6 +444,7 @@ Public Class VehicleMileages
                 WalkVehicleMileageQueryRs(vehicleMileageObject, mResponseQueue.Dequeue)
                 mVehicleMileageParsedQueue.Enqueue(vehicleMileageObject)
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
 
         Catch ex As Exception
@@ -539,8 +541,9 @@ Public Class VehicleMileages
                 End If
 
                 ' The page is counted before it is parsed. A page whose parse fails still counts
-                ' toward gtotalRecord, so the loop can still end.
+                ' toward gtotalRecord, so the loop can still end. An empty page ends the loop.
                 mRecordCount += Integer.Parse(gRetCount)
+                If Integer.Parse(gRetCount) = 0 Then Exit While
 
 
                 WalkVehicleMileageQueryRs(vehicleMileageList)
@@ -951,9 +954,14 @@ Public Class VehicleMileages
                 ' before NewSendRequest sends the request.
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 Dim xmlResponseToRead As String = _tempVehicleMileage.BuildXml_AddRq()
-                ' A non-empty return from BuildXml_AddRq ends this row before anything is sent,
-                ' with no log entry, error or operation-field change.
+                ' A non-empty return from BuildXml_AddRq (which has logged and recorded the
+                ' error) ends this row before anything is sent, and marks it as a failed add.
                 If xmlResponseToRead <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempVehicleMileage.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempVehicleMileage.TxnID, xmlResponseToRead))
+                    gOperationResult = "Error"
+                    SetOperationFieldTxnID(TableNameDB, _tempVehicleMileage.TxnID)
+                    RaiseEvent StatusEvent("Error adding record from QuickBooks...") ' Event
                     Return
                 End If
                 BuildXmlTableFooterAddRq(TableNameQB)
@@ -970,12 +978,10 @@ Public Class VehicleMileages
                 ' Adding the sent XML and the response to the appropriate variables for output.
                 gRequestXmlList.Add(Tuple.Create(_tempVehicleMileage.TxnID, gXmlBuilder.GetXmlRequest))
                 gResponseXmlList.Add(Tuple.Create(_tempVehicleMileage.TxnID, gResponse))
-                ' Counts every add request sent, successful or not. RecordEvent below reports it
-                ' against gRecordAddCount.
-                gRecordAdded = gRecordAdded + 1
-
-                ' As in RefreshRecords, warnings count as success here.
+                ' As in RefreshRecords, warnings count as success here. Only a successful add is
+                ' counted; RecordEvent reports it against gRecordAddCount.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
+                    gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount) ' Event
 
                     'It is after adding a new record
@@ -1118,8 +1124,8 @@ Public Class VehicleMileages
                     With commandAccess
                         .Parameters.Clear()
 
-                        ' Only TimeCreated is written without a leading comma. Every later column
-                        ' assumes some column already follows "Set ".
+                        ' Only TimeCreated is written without a leading comma. When it is empty,
+                        ' the comma left after "Set " is removed before the WHERE is appended.
                         If vehicleMileage.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(vehicleMileage.TimeCreated))
                             strTempAccess = strTempAccess & "TimeCreated=@TimeCreated"
@@ -1263,6 +1269,7 @@ Public Class VehicleMileages
                             strTempAccess = strTempAccess & ",UserData=@UserData"
                         End If
 
+                        strTempAccess = strTempAccess.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
                         If vehicleMileage.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", vehicleMileage.TxnID)
                             strTempAccess = strTempAccess & " WHERE TxnID=@TxnID"
@@ -1632,6 +1639,7 @@ Public Class VehicleMileages
                             strTemp = strTemp & ",UserData=@UserData"
                         End If
 
+                        strTemp = strTemp.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
                         If vehicleMileage.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", vehicleMileage.TxnID)
                             strTemp = strTemp & " WHERE TxnID=@TxnID"
@@ -1990,6 +1998,7 @@ Public Class VehicleMileages
                             strTemp = strTemp & ",UserData=@UserData"
                         End If
 
+                        strTemp = strTemp.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
                         If vehicleMileage.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", vehicleMileage.TxnID)
                             strTemp = strTemp & " WHERE TxnID=@TxnID"
@@ -2174,8 +2183,8 @@ Public Class VehicleMileages
 
     ''' <summary>
     ''' This is the same upsert as AccessPopulate, through Oracle.ManagedDataAccess with ":"
-    ''' placeholders. There are two differences: empty reference, Notes and BillableStatus values
-    ''' are left out of the UPDATE instead of being set to null, and LSData is set on every update.
+    ''' placeholders. The difference: empty reference, Notes and BillableStatus values are left
+    ''' out of the UPDATE instead of being set to null.
     ''' </summary>
     Private Sub OraclePopulate(ByVal _vehicleMileageList As List(Of VehicleMileage))
 
@@ -2326,19 +2335,13 @@ Public Class VehicleMileages
                             strTemp = strTemp & ",BillableAmount=:BillableAmount"
                         End If
 
-                        ' HERE WE NEVER FILL THE LSDATA FIELD, AS IT IS FOR INTERNAL USE ONLY
-                        .Parameters.Add(New OracleParameter("LSData", ""))
-                        ' LSData is added after BillableAmount and before UserData and TxnID,
-                        ' which matches its place in the SET list under positional binding. Oracle
-                        ' stores the empty string as NULL.
-                        strTemp = strTemp & ",LSData=:LSData"
-
                         ' HERE WE ADD EACH SPECIFIC FIELD FOR AFTER THE TABLE DB IS LAST UPDATE
                         If vehicleMileage.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", vehicleMileage.UserData))
                             strTemp = strTemp & ",UserData=:UserData"
                         End If
 
+                        strTemp = strTemp.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
                         If vehicleMileage.TxnID <> "" Then
                             ' This is added last to match the WHERE clause at the end of the
                             ' statement.
