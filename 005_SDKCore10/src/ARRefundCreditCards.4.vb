@@ -708,7 +708,7 @@ Partial Public Class ARRefundCreditCards
                         Try
                             nChildCount += 1
                             ' The total passed here is nRecordChildCount, the sum built in the
-                            ' first loop. It is reset only after the last refund's children.
+                            ' first loop. It is not reset between refunds.
                             RaiseEvent ChildRecordEvent(nChildCount, nRecordChildCount)
                             sSQLFieldList = ""
                             sSQLValueList = ""
@@ -827,7 +827,6 @@ Partial Public Class ARRefundCreditCards
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            nRecordChildCount = 0
         End If
     End Sub
 #End Region

@@ -869,7 +869,6 @@ Partial Public Class ARRefundCreditCards
                 End If
             End If
         Next
-        zcount = 0
 
     End Sub
 #End Region

@@ -839,7 +839,6 @@ Partial Public Class ARRefundCreditCards
                 End If
             End If
         Next
-        totalSubitems = 0
     End Sub
 
 #End Region

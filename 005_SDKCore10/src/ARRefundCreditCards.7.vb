@@ -807,8 +807,6 @@ Partial Public Class ARRefundCreditCards
 
 
         Next
-        ' Cleared once every parent's children have been sent.
-        total = 0
     End Sub
 
 

@@ -695,7 +695,6 @@ Partial Public Class BillPaymentChecks
             End If
 
         Next
-        recChildCount = 0
 
 
     End Sub

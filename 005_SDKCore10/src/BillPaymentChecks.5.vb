@@ -608,7 +608,6 @@ Partial Public Class BillPaymentChecks
                 End If
             End If
         Next
-        nChildCtr = 0
 
     End Sub
 

@@ -709,7 +709,6 @@ Partial Public Class BillPaymentChecks
                 End If
             End If
         Next
-        totalChildrecs = 0
 
     End Sub
 

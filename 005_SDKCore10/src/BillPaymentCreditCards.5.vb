@@ -445,7 +445,6 @@ Partial Public Class BillPaymentCreditCards
 
             End If
         Next
-        childCount = 0
     End Sub
 #End Region
 End Class

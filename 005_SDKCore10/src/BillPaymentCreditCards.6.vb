@@ -450,7 +450,6 @@ Partial Public Class BillPaymentCreditCards
             End If
 
         Next dr
-        gChildRecordCount = 0
     End Sub
 
 End Class

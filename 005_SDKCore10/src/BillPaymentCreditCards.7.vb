@@ -436,7 +436,6 @@ Partial Public Class BillPaymentCreditCards
                 End If
             End If
         Next
-        subTotalPop = 0
     End Sub
 #End Region
 

@@ -786,7 +786,6 @@ Partial Public Class Bills
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            LinkedTxnCnt = 0
 
 
             '3rd expenseLineRetList -----------------------------------------------------------
@@ -1041,7 +1040,6 @@ Partial Public Class Bills
 
                 End If
             Next
-            ExpenseLineRetCnt = 0
 
 
             '4th itemLineRetList -----------------------------------------------------------
@@ -1378,7 +1376,6 @@ Partial Public Class Bills
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            ItemLineRetCnt = 0
 
             '5th Item Group Lines ---------------------------------------------------------------------------------
 
@@ -1923,7 +1920,6 @@ Partial Public Class Bills
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            ItemGroupLineRetCnt = 0
         End If
     End Sub
 

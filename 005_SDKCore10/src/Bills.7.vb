@@ -826,7 +826,6 @@ Partial Public Class Bills
                     ' Closes the child progress opened above for this bill.
                     RaiseEvent ChildTableEvent("")
                 Next
-                linkedTxnTotalCounter = 0
 
                 '------------------------------------------------------------------------------------------------------------
                 'ExpenseLineRetList
@@ -1107,7 +1106,6 @@ Partial Public Class Bills
 
                     RaiseEvent ChildTableEvent("")
                 Next
-                expenseLineTotalCounter = 0
 
                 '------------------------------------------------------------------------------------------------------------
                 'ItemLineRetList
@@ -1490,7 +1488,6 @@ Partial Public Class Bills
                     Next
                     RaiseEvent ChildTableEvent("")
                 Next
-                itemLineTotalCounter = 0
 
                 '------------------------------------------------------------------------------------------------------------
                 'ItemGroupLineRetList
@@ -2110,7 +2107,6 @@ Partial Public Class Bills
                     ' tried.
                     RaiseEvent ChildTableEvent("")
                 Next
-                itemGroupLineTotalCounter = 0
             End If
         Finally
 

@@ -452,7 +452,6 @@ Partial Public Class BuildAssemblies
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            iChildCount = 0
         End If
     End Sub
 

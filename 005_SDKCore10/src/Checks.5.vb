@@ -734,7 +734,6 @@ Partial Public Class Checks
 
                 End If
             Next
-            totalLinkedRecord = 0
 
             '=========================================================================
             ' Now step through the ExpenseLineRet and insert them into the  database
@@ -982,7 +981,6 @@ Partial Public Class Checks
 
                 End If
             Next
-            totalExpenseLineRetRecord = 0
 
             '=========================================================================
             ' Now step through the ItemLineRet and insert them into the  database
@@ -1313,7 +1311,6 @@ Partial Public Class Checks
 
                 End If
             Next
-            totalItemLineRetRecord = 0
 
             '=========================================================================
             ' Now step through the itemGroupLineRet and insert them into the  database
@@ -1852,7 +1849,6 @@ Partial Public Class Checks
 
                 End If
             Next
-            totalItemGroupLineRetRecord = 0
         End If
 
     End Sub

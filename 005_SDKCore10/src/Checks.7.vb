@@ -762,8 +762,6 @@ Partial Public Class Checks
 
             Next
 
-            totalLinkedTxn = 0
-
             '=====================expenselineret=====================
             For Each _check In _checkList
 
@@ -1051,8 +1049,6 @@ Partial Public Class Checks
                 End If
 
             Next
-
-            totalExpenseLineRet = 0
 
             '=====================itemlineret=====================
             For Each _check In _checkList
@@ -1442,8 +1438,6 @@ Partial Public Class Checks
                 End If
 
             Next
-
-            totalItemLineRet = 0
 
             '=====================itemgrouplineret=====================
             For Each _check In _checkList
@@ -2079,8 +2073,6 @@ Partial Public Class Checks
                 End If
 
             Next
-
-            totalItemGroupLineRet = 0
 
         End If
 

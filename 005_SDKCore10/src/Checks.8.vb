@@ -537,7 +537,6 @@ Partial Public Class Checks
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            linkedTxnCount = 0
 
             For Each chk In _checkList
                 ' The same replace rule holds for expense lines: an empty list leaves the stored
@@ -745,7 +744,6 @@ Partial Public Class Checks
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            expenseLineRetCount = 0
 
             For Each chk In _checkList
                 ' Top-level item lines follow the same rule: they are replaced only when the new
@@ -1028,7 +1026,6 @@ Partial Public Class Checks
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            itemLineRetCount = 0
 
             For Each chk In _checkList
                 ' Group lines are replaced only when the new list is non-empty, matching the other
@@ -1486,7 +1483,6 @@ Partial Public Class Checks
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            itemGroupLineRetCount = 0
         End If
     End Sub
 #End Region

@@ -606,7 +606,6 @@ Partial Public Class CreditCardCharges
                     RaiseEvent ChildTableEvent("")
                 End If
             Next detailRet
-            expenselineTotal = 0
 
             'loop through the list of itemLineRet's
             For Each detailRet In _creditCardChargeList
@@ -889,7 +888,6 @@ Partial Public Class CreditCardCharges
                     RaiseEvent ChildTableEvent("")
                 End If
             Next detailRet
-            itemlineTotal = 0
 
             'loop through the list of itemGroupLineRet's
             For Each detailRet In _creditCardChargeList
@@ -1346,7 +1344,6 @@ Partial Public Class CreditCardCharges
                     RaiseEvent ChildTableEvent("")
                 End If
             Next detailRet
-            itemgrouplineTotal = 0
         End If
     End Sub
 

@@ -709,7 +709,6 @@ Partial Public Class CreditCardCharges
 
                 End If
             Next creditCardCharge
-            totExpenseLine = 0
 
             '------------------------------------------------  ItemLineRet
             For Each creditCardCharge As CreditCardCharge In _creditCardChargeList
@@ -1051,7 +1050,6 @@ Partial Public Class CreditCardCharges
 
                 End If
             Next creditCardCharge
-            totItemLine = 0
 
             '----------------------------    ItemGroupLine
             For Each creditCardCharge As CreditCardCharge In _creditCardChargeList
@@ -1592,7 +1590,6 @@ Partial Public Class CreditCardCharges
 
                 End If
             Next creditCardCharge
-            totItemGroupLine = 0
         End If
 
         Return

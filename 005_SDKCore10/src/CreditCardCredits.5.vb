@@ -653,7 +653,6 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If '---that if is needed for this module
             Next obj
-            totalExpenselineretAdded = 0
             ' The item line pass follows the same delete-then-insert pattern per credit, with
             ' linked transaction and group parent columns added.
             For Each obj As CreditCardCredit In _CreditCardCreditList
@@ -952,7 +951,6 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If '---that if is needed for this module
             Next obj
-            totalItemlineretAdded = 0
             ' The group pass writes each group row and then the item lines nested under it.
             For Each obj As CreditCardCredit In _CreditCardCreditList
                 ' A credit with no group lines keeps its stored itemgrouplineret rows.
@@ -1433,7 +1431,6 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If '---that if is needed for this module
             Next obj
-            totalItemgrouplineretAdded = 0
         End If '----that if is needed for this module is there is no subtables
     End Sub
 #End Region

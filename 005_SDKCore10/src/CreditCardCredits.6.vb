@@ -614,7 +614,6 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If
             Next
-            expenseLineCount = 0
 
             'ItemLineRet
             For Each _CreditCardCredit As CreditCardCredit In _CreditCardCreditList
@@ -897,7 +896,6 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If
             Next
-            itemLineCount = 0
 
             'ItemGroupLineRet
             For Each _CreditCardCredit As CreditCardCredit In _CreditCardCreditList
@@ -1361,7 +1359,6 @@ Partial Public Class CreditCardCredits
                     End Try
                 End If
             Next
-            itemGroupLineCount = 0
         End If
     End Sub
 

@@ -1194,7 +1194,6 @@ Partial Public Class CreditMemos
                     End Try
                 End If
             Next
-            ctrLinkedTxn = 0
 
             'CreditMemoLineRet
             For Each oCreditMemo In _creditMemoList
@@ -1633,7 +1632,6 @@ Partial Public Class CreditMemos
                     End Try
                 End If
             Next
-            ctrLines = 0
 
             'CreditMemoLineGroupRet
             For Each oCreditMemo In _creditMemoList
@@ -2256,7 +2254,6 @@ Partial Public Class CreditMemos
                     End Try
                 End If
             Next
-            ctrLinesGroup = 0
         End If
     End Sub
 

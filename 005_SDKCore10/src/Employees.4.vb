@@ -1494,9 +1494,6 @@ Partial Public Class Employees
 				End If
 			Next
 
-			'Reset variables
-			totalAdditionalContactCount = 0
-
 			'Do Additional Notes-------------------------------------------------------------------
 			For Each qbrecord In _employeeList
 				' As with contacts, an employee without notes only has its stored rows for this
@@ -1585,9 +1582,6 @@ Partial Public Class Employees
 					DeleteChildRecordFromDB("additionalnotesret", qbrecord.ListID)
 				End If
 			Next
-
-			'Reset variables
-			totalAdditionalNotesCount = 0
 
 			'Do Earnings-------------------------------------------------------------------
 			For Each qbrecord In _employeeList
@@ -1680,9 +1674,6 @@ Partial Public Class Employees
 					End Try
 				End If
 			Next
-
-			'Reset variables
-			totalEarningsCount = 0
 		End If
 	End Sub
 End Class

@@ -1324,7 +1324,6 @@ Partial Public Class Employees
                     DeleteChildRecordFromDB("additionalcontactret", employee.ListID)
                 End If
             Next
-            totaladditionalContactRetRecords = 0
             ' loop thru employeeList
             For Each employee As Employee In _employeeList
                 ' Notes follow the same rule as contacts. An empty list only has the stored
@@ -1409,7 +1408,6 @@ Partial Public Class Employees
                     DeleteChildRecordFromDB("additionalnotesret", employee.ListID)
                 End If
             Next
-            totaladditionalNotesRetRecords = 0
             ' loop thru employeeList
             For Each employee As Employee In _employeeList
                 ' Earnings follow the same rule. An empty list skips the DeleteChildRecordFromDB
@@ -1501,7 +1499,6 @@ Partial Public Class Employees
                     End Try
                 End If
             Next
-            totalEarningsRecords = 0
         End If
     End Sub
 #End Region

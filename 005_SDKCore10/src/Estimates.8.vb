@@ -1382,9 +1382,6 @@ Partial Public Class Estimates
             End If
         Next
 
-        'Reset ChildCount
-        linkedTxnCount = 0
-
 
         '-----------------------------------------------------------------------
         'Create Oracle records from SDK data for subtable_EstimateLineRet
@@ -1796,9 +1793,6 @@ Partial Public Class Estimates
                 End Try
             End If
         Next
-
-        'Reset ChildCount
-        estimateLineRetCount = 0
 
 
         '-------------------------------------------------------------------------------------------
@@ -2478,9 +2472,6 @@ Partial Public Class Estimates
                 End Try
             End If
         Next
-
-        'Reset ChildCount
-        estimateLineGroupRetCount = 0
 
 
     End Sub

@@ -601,7 +601,6 @@ Partial Public Class CreditCardCharges
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            expenselinelinecounter = 0
 
             'itemLineRetList
             For Each rs As CreditCardCharge In _creditCardChargeList
@@ -888,7 +887,6 @@ Partial Public Class CreditCardCharges
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            itemlinelinecounter = 0
 
             'itemGroupLineRetList
             For Each rs As CreditCardCharge In _creditCardChargeList
@@ -1354,7 +1352,6 @@ Partial Public Class CreditCardCharges
                     RaiseEvent ChildTableEvent("")
                 End If
             Next
-            itemgrouplinelinecounter = 0
         End If
 
     End Sub
