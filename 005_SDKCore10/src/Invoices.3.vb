@@ -314,7 +314,7 @@ Partial Public Class Invoices
                             SetOperationFieldTxnID(TableNameDB, invoiceList.First.TxnID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "Invoice is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating  Invoice   Table. " & gStatusMessage, gMyName, False)
@@ -337,7 +337,7 @@ Partial Public Class Invoices
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, ""))
                 ' The validation message is stored in place of a QuickBooks response.
                 gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, requestError))
                 glog.LogEntry(gError, "Invoice table. TxnID: " & _tempInvoice.TxnID & ". Error . " & requestError, gMyName, False)
