@@ -383,17 +383,17 @@ Public Class ItemNonInventory
             ' Each reference block holds one identifier. ListID wins, and FullName is written only
             ' when there is no ListID. For example, ListID "80000001" with FullName "Parts" sends
             ' only <ListID>80000001</ListID>.
-            If ParentRef_ListID <> "" Or ParentRef_FullName <> "" Then
-                X.OpenAggregateOnly("ParentRef", "", "", "")
-                If ParentRef_ListID <> "" Then X.CreateElement("ListID", ParentRef_ListID)
-                If (ParentRef_FullName <> "") And (ParentRef_ListID = "") Then X.CreateElement("FullName", ParentRef_FullName)
-                X.EndAggregate("ParentRef")
-            End If
             If ClassRef_ListID <> "" Or ClassRef_FullName <> "" Then
                 X.OpenAggregateOnly("ClassRef", "", "", "")
                 If ClassRef_ListID <> "" Then X.CreateElement("ListID", ClassRef_ListID)
                 If (ClassRef_FullName <> "") And (ClassRef_ListID = "") Then X.CreateElement("FullName", ClassRef_FullName)
                 X.EndAggregate("ClassRef")
+            End If
+            If ParentRef_ListID <> "" Or ParentRef_FullName <> "" Then
+                X.OpenAggregateOnly("ParentRef", "", "", "")
+                If ParentRef_ListID <> "" Then X.CreateElement("ListID", ParentRef_ListID)
+                If (ParentRef_FullName <> "") And (ParentRef_ListID = "") Then X.CreateElement("FullName", ParentRef_FullName)
+                X.EndAggregate("ParentRef")
             End If
             If ManufacturerPartNumber <> "" Then X.CreateElement("ManufacturerPartNumber", ManufacturerPartNumber)
             If UnitOfMeasureSetRef_ListID <> "" Or UnitOfMeasureSetRef_FullName <> "" Then
