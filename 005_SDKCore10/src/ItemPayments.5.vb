@@ -39,6 +39,7 @@ Partial Public Class ItemPayments
                     commandSQL = New SqlClient.SqlCommand(SQL, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", rec.ListID)
                     myCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' A count above zero means at least one row already has this ListID. The UPDATE
