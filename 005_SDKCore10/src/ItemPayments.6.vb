@@ -45,6 +45,7 @@ Partial Public Class ItemPayments
                     ' ExecuteScalar returns the count as a boxed number. The comparison below on
                     ' an Object relies on late binding.
                     exist = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 If exist > 0 Then
@@ -502,6 +503,7 @@ Partial Public Class ItemPayments
                 ' records do not advance it.
                 RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gtotalRecord)
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log line carries the ListID and the SQL built so far, so a failed record can
                 ' be traced to its statement.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & oItemPayment.ListID & ". " & sql & " " & ex.Message, gMyName, False)
