@@ -184,6 +184,9 @@ Partial Public Class ItemReceipts
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then
+                dataReaderObject.Close()
+            End If
             glog.LogEntry(gError, "Error Updating QuickBooks ItemReceipt table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
