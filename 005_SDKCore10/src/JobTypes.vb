@@ -1510,6 +1510,7 @@ Public Class JobTypes
         Catch ex As Exception
             glog.LogEntry(gError, "Error Parsing JobType Table." & ex.Message, gMyName, False)
             NewError(TableNameQB, "WalkJobTypeQueryRs", ex.Message, "")
+            Throw
         End Try
     End Sub
 
