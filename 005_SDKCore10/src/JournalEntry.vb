@@ -200,6 +200,9 @@ Public Class JournalEntry
             If RefNumber <> "" Then
                 x.CreateElement("RefNumber", RefNumber)
             End If
+            If IsAdjustment <> "" Then
+                x.CreateElement("IsAdjustment", x.QBFormatBoolean(IsAdjustment))
+            End If
             ' The comparison is case-sensitive, so only an exact "False" counts as off. For
             ' example, "True" writes only IsHomeCurrencyAdjustment and skips
             ' IsAmountsEnteredInHomeCurrency, CurrencyRef and ExchangeRate.
@@ -248,9 +251,8 @@ Public Class JournalEntry
     End Function
 
     ''' <summary>
-    ''' Unlike the add request, this writes IsAdjustment and IsAmountsEnteredInHomeCurrency whenever
-    ''' they are non-empty, including "False". It has no home-currency branch and never sends
-    ''' ExternalGUID.
+    ''' Unlike the add request, this writes IsAmountsEnteredInHomeCurrency whenever it is
+    ''' non-empty, including "False". It has no home-currency branch and never sends ExternalGUID.
     ''' </summary>
     Public Function BuildXml_ModRq() As String
         Try
