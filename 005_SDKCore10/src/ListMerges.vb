@@ -424,9 +424,9 @@ Public Class ListMerges
                 End If
 
                 ' An XPath starting with // searches the whole response document, not just
-                ' gResponseNode. Every ListMergeType match is walked in turn, so a later match
+                ' gResponseNode. Every ListMergeRs match is walked in turn, so a later match
                 ' overwrites fields set by an earlier one.
-                Dim MergeList As XmlNodeList = gResponseNode.SelectNodes("//ListMergeType")
+                Dim MergeList As XmlNodeList = gResponseNode.SelectNodes("//ListMergeRs")
                 For i As Integer = 0 To MergeList.Count - 1
                     Dim MergeRet As XmlNode = MergeList.Item(i)
                     WalkListMergeRet(MergeRet, _ListMerge)
