@@ -51,6 +51,7 @@ Partial Module Module_SDKCore
             ' The numeric type that COUNT(*) returns depends on the provider. The comparison below
             ' works on it through late binding of the Object.
             nCount = commandAccess.ExecuteScalar()
+            commandAccess.Dispose()
 
             If nCount > 0 Then ' update existing record
 
@@ -170,6 +171,7 @@ Partial Module Module_SDKCore
             commandOracle.Parameters.Add(New OracleParameter("TxnID", If(_TxnDeletedRet.TxnID, "")))
             ' Oracle returns COUNT(*) as a decimal, and late binding still lets it compare with 0.
             nCount = commandOracle.ExecuteScalar()
+            commandOracle.Dispose()
 
             If nCount > 0 Then ' update existing record
 
@@ -311,6 +313,7 @@ Partial Module Module_SDKCore
             ' A Nothing ListID is looked up as an empty string.
             commandSQL.Parameters.AddWithValue("@ListID", If(_ListDeletedRet.ListID, ""))
             nCount = commandSQL.ExecuteScalar()
+            commandSQL.Dispose()
 
             If nCount > 0 Then ' update existing record
 
@@ -338,6 +341,7 @@ Partial Module Module_SDKCore
                         .Parameters.AddWithValue("@FullName", _ListDeletedRet.FullName)
                         sSQL += ",FullName=@FullName"
                     End If
+                    sSQL = sSQL.Replace("UPDATE listdeleted Set ,", "UPDATE listdeleted Set ")
                     If _ListDeletedRet.ListID <> "" Then
                         .Parameters.AddWithValue("@ListID", _ListDeletedRet.ListID)
                         sSQL += " WHERE ListID=@ListID"
@@ -384,7 +388,7 @@ Partial Module Module_SDKCore
 
                     ' Example with only a type, an ID and a full name: INSERT INTO listdeleted (
                     ' ListDelType,ListID,FullName ) VALUES ( @ListDelType,@ListID,@FullName )
-                    sSQL += sFields & " ) VALUES ( " & sValues & " )"
+                    sSQL += sFields.TrimStart(","c) & " ) VALUES ( " & sValues.TrimStart(","c) & " )"
 
                     .Connection = oConnSQL
                     .CommandType = CommandType.Text
@@ -421,6 +425,7 @@ Partial Module Module_SDKCore
             ' MySQL returns COUNT(*) as a 64-bit integer, which compares with 0 through late
             ' binding.
             nCount = commandMySQL.ExecuteScalar()
+            commandMySQL.Dispose()
 
             If nCount > 0 Then ' update existing record
 
@@ -446,6 +451,7 @@ Partial Module Module_SDKCore
                         .Parameters.AddWithValue("@FullName", _ListDeletedRet.FullName)
                         sSQL += ",FullName=@FullName"
                     End If
+                    sSQL = sSQL.Replace("UPDATE listdeleted Set ,", "UPDATE listdeleted Set ")
                     If _ListDeletedRet.ListID <> "" Then
                         .Parameters.AddWithValue("@ListID", _ListDeletedRet.ListID)
                         sSQL += " WHERE ListID=@ListID"
@@ -490,7 +496,7 @@ Partial Module Module_SDKCore
                         sValues += ",@FullName"
                     End If
 
-                    sSQL += sFields & " ) VALUES ( " & sValues & " )"
+                    sSQL += sFields.TrimStart(","c) & " ) VALUES ( " & sValues.TrimStart(","c) & " )"
 
                     .Connection = oConnMySQL
                     .CommandType = CommandType.Text
@@ -525,6 +531,7 @@ Partial Module Module_SDKCore
             ' A Nothing ListID is looked up as an empty string.
             commandAccess.Parameters.AddWithValue("@ListID", If(_ListDeletedRet.ListID, ""))
             nCount = commandAccess.ExecuteScalar()
+            commandAccess.Dispose()
 
             If nCount > 0 Then ' update existing record
 
@@ -552,6 +559,7 @@ Partial Module Module_SDKCore
                         .Parameters.AddWithValue("@FullName", _ListDeletedRet.FullName)
                         sSQL += ",FullName=@FullName"
                     End If
+                    sSQL = sSQL.Replace("UPDATE listdeleted Set ,", "UPDATE listdeleted Set ")
                     ' Must stay last, matching the position of the WHERE clause, because binding
                     ' is positional.
                     If _ListDeletedRet.ListID <> "" Then
@@ -600,7 +608,7 @@ Partial Module Module_SDKCore
                         sValues += ",@FullName"
                     End If
 
-                    sSQL += sFields & " ) VALUES ( " & sValues & " )"
+                    sSQL += sFields.TrimStart(","c) & " ) VALUES ( " & sValues.TrimStart(","c) & " )"
 
                     .Connection = oConnAccess
                     .CommandType = CommandType.Text
