@@ -26,6 +26,7 @@ Partial Module Module_SDKCore
             ' is 0 and the insert path runs.
             commandOracle.Parameters.Add(New OracleParameter("ListID", If(_ListDeletedRet.ListID, "")))
             obj = commandOracle.ExecuteScalar()
+            commandOracle.Dispose()
             ' ExecuteScalar returns the COUNT as an Object. The comparison is late-bound, so any
             ' provider numeric type works here.
             If obj > 0 Then
@@ -60,6 +61,7 @@ Partial Module Module_SDKCore
                         sqlInsert += ",FullName=:FullName"
                     End If
 
+                    sqlInsert = sqlInsert.Replace("UPDATE listdeleted Set ,", "UPDATE listdeleted Set ")
                     ' The update path runs only when the count matched a row. A matched ListID
                     ' cannot be empty, so the WHERE clause is always added here.
                     If _ListDeletedRet.ListID <> "" Then
@@ -113,7 +115,7 @@ Partial Module Module_SDKCore
                     ' With ListDelType, ListID and FullName set, this gives "INSERT INTO
                     ' listdeleted ( ListDelType,ListID,FullName ) VALUES (
                     ' :ListDelType,:ListID,:FullName )".
-                    sqlInsert += _columnNames & " ) VALUES ( " & _columnValues & " )"
+                    sqlInsert += _columnNames.TrimStart(","c) & " ) VALUES ( " & _columnValues.TrimStart(","c) & " )"
 
                     .Connection = oConnOracle
                     .CommandType = CommandType.Text
@@ -181,6 +183,7 @@ Partial Module Module_SDKCore
             commandAccess.ExecuteNonQuery()
             commandAccess.Dispose()
         Catch ex As Exception
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
             glog.LogEntry(gError, ex.Message + ". Method: DeleteChildRecordFromDBAccess", gMyName, False)
             ' The key goes into the error record so the failing parent can be identified.
             NewError("ModuleDLL", "DeleteChildRecordFromDBAccess", ex.Message, _PARENT_IDKEY)
@@ -529,6 +532,8 @@ Partial Module Module_SDKCore
             If (_LogError = False) Then
                 Exit Sub
             End If
+            glog.LogEntry(gError, ex.Message + ". Method: DeleteRecordFromDBAccess", gMyName, False)
+            NewError("ModuleDLL", "DeleteRecordFromDBAccess", ex.Message, "")
             ' A connection-related message marks the link as lost for callers that check
             ' gConnectionOpen.
             If (ex.Message.Contains("Connection")) Then
