@@ -149,8 +149,10 @@ Partial Module Module_SDKCore
             commandAccess.Dispose()
 
         Catch ex As Exception
-            ' On Access, a failure only updates the connection flag. Nothing is written to the log
-            ' or passed to NewError.
+            ' On Access, a failure is written to the log, passed to NewError and may clear the
+            ' connection flag.
+            glog.LogEntry(gError, ex.Message + ". Method: DeleteHeaderRecordFromDBAccess", gMyName, False)
+            NewError("ModuleDLL", "DeleteHeaderRecordFromDBAccess", ex.Message, "")
             If ex.Message.Contains("Connection") Then
                 gConnectionOpen = False
             End If
