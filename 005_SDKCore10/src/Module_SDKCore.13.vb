@@ -242,13 +242,14 @@ Partial Module Module_SDKCore
             End With
 
             commandSQL.ExecuteNonQuery()
-            commandSQL.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldListIDSql", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldListIDSql", ex.Message, "")
             ' A failure whose message mentions "Connection" marks the connection closed so callers
             ' can reopen it. Any other error leaves the flag unchanged.
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
         End Try
     End Sub
 
@@ -281,11 +282,12 @@ Partial Module Module_SDKCore
             End With
 
             commandOracle.ExecuteNonQuery()
-            commandOracle.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldListIDOracle", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldListIDOracle", ex.Message, "")
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
         End Try
     End Sub
 
@@ -320,11 +322,12 @@ Partial Module Module_SDKCore
             End With
 
             commandMySQL.ExecuteNonQuery()
-            commandMySQL.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldListIDMySql", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldListIDMySql", ex.Message, "")
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
         End Try
 
     End Sub
@@ -363,11 +366,12 @@ Partial Module Module_SDKCore
             End With
 
             commandAccess.ExecuteNonQuery()
-            commandAccess.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldListIDAccess", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldListIDAccess", ex.Message, "")
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
         End Try
 
     End Sub
@@ -424,11 +428,12 @@ Partial Module Module_SDKCore
             End With
 
             commandSQL.ExecuteNonQuery()
-            commandSQL.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldTxnIDSql", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldTxnIDSql", ex.Message, "")
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
         End Try
 
     End Sub
@@ -460,11 +465,12 @@ Partial Module Module_SDKCore
             End With
 
             commandOracle.ExecuteNonQuery()
-            commandOracle.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldTxnIDOracle", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldTxnIDOracle", ex.Message, "")
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
         End Try
 
     End Sub
@@ -500,11 +506,12 @@ Partial Module Module_SDKCore
             End With
 
             commandMySQL.ExecuteNonQuery()
-            commandMySQL.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldTxnIDMySql", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldTxnIDMySql", ex.Message, "")
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
         End Try
 
     End Sub
@@ -537,11 +544,12 @@ Partial Module Module_SDKCore
             End With
 
             commandAccess.ExecuteNonQuery()
-            commandAccess.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". SetOperationFieldTxnIDAccess", gMyName, False)
             NewError("ModuleDLL", "SetOperationFieldTxnIDAccess", ex.Message, "")
             If ex.Message.Contains("Connection") Then gConnectionOpen = False
+        Finally
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
         End Try
 
     End Sub
