@@ -681,7 +681,7 @@ Partial Module Module_SDKCore
             Dim c As Integer
 
             ' These three codes are turned into a plain apostrophe before the character scan.
-            Dim R2 As String = Replace(s, Chr(144), "'")
+            Dim R2 As String = Replace(s, Chr(146), "'")
             R2 = Replace(R2, Chr(145), "'")
             R2 = Replace(R2, Chr(180), "'")
             s = R2
