@@ -73,7 +73,7 @@ Partial Module Module_SDKCore
                         parametersList += ",@ErrorMessage"
                     End If
 
-                    query += columnsList + " ) VALUES ( " + parametersList + " )"
+                    query += columnsList.TrimStart(","c) + " ) VALUES ( " + parametersList.TrimStart(","c) + " )"
 
                     .Connection = oConnSQL
                     .CommandType = CommandType.Text
@@ -149,7 +149,7 @@ Partial Module Module_SDKCore
                             parametersList += ",@ErrorMessage"
                         End If
 
-                        query += columnsList + " ) VALUES ( " + parametersList + " )"
+                        query += columnsList.TrimStart(","c) + " ) VALUES ( " + parametersList.TrimStart(","c) + " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -228,7 +228,7 @@ Partial Module Module_SDKCore
                         parametersList += ",:ErrorMessage"
                     End If
 
-                    query += columnsList + " ) VALUES ( " + parametersList + " )"
+                    query += columnsList.TrimStart(","c) + " ) VALUES ( " + parametersList.TrimStart(","c) + " )"
 
                     .Connection = oConnOracle
                     .CommandType = CommandType.Text
