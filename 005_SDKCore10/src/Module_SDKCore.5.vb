@@ -453,6 +453,7 @@ Partial Module Module_SDKCore
             ' one. This slot is separate from dataReaderSql, and only this function closes it, so
             ' callers must finish reading the old result before calling again.
             If dataReaderDataExtRetSql IsNot Nothing Then dataReaderDataExtRetSql.Close()
+            dataReaderDataExtRetSql = Nothing
 
             Dim sqlStr As String = "SELECT * FROM " & _tableNameDB & " WHERE PARENT_IDKEY=@PARENT_IDKEY"
 
@@ -480,6 +481,7 @@ Partial Module Module_SDKCore
             ' The previous ExtRet reader is closed here even if the caller still holds it, so a
             ' reader returned earlier cannot be used after the next call.
             If dataReaderDataExtRetMySql IsNot Nothing Then dataReaderDataExtRetMySql.Close()
+            dataReaderDataExtRetMySql = Nothing
 
             Dim sqlStr As String = "SELECT * FROM " & _tableNameDB & " WHERE PARENT_IDKEY=@PARENT_IDKEY"
 
@@ -502,6 +504,7 @@ Partial Module Module_SDKCore
     Private Function GetDataRecordsDataExtRetTableAccess(ByVal _tableNameDB As String, ByVal _PARENT_IDKEY As String) As OleDb.OleDbDataReader
         Try
             If dataReaderDataExtRetAccess IsNot Nothing Then dataReaderDataExtRetAccess.Close()
+            dataReaderDataExtRetAccess = Nothing
 
             Dim sqlStr As String = "SELECT * FROM " & _tableNameDB & " WHERE PARENT_IDKEY=@PARENT_IDKEY"
 
@@ -524,6 +527,7 @@ Partial Module Module_SDKCore
     Private Function GetDataRecordsDataExtRetTableOracle(ByVal _tableNameDB As String, ByVal _PARENT_IDKEY As String) As OracleDataReader
         Try
             If dataReaderDataExtRetOracle IsNot Nothing Then dataReaderDataExtRetOracle.Close()
+            dataReaderDataExtRetOracle = Nothing
 
             Dim sqlStr As String = "SELECT * FROM " & _tableNameDB & " WHERE PARENT_IDKEY=:PARENT_IDKEY"
 
