@@ -130,19 +130,22 @@ Partial Module Module_SDKCore
         End Try
     End Sub
     ''' <summary>
-    ''' The delete and the inserts run as separate statements with no enclosing transaction. If an
-    ''' insert fails partway, the old rows are already gone and only the inserts before it remain.
+    ''' The delete and the inserts run in one transaction on the connection. If an insert fails
+    ''' partway, the transaction is rolled back and the old rows are kept.
     ''' </summary>
     Private Sub DataExtDefPopulateSql(_tableNameDB As String, _PARENT_IDKEY As String, _tempDataExtRetList As List(Of DataExtRet))
         Dim queryString As String
+        Dim transactionSql As SqlTransaction = Nothing
 
         Try
+            transactionSql = oConnSQL.BeginTransaction()
 
             'delete all records first
             queryString = "DELETE FROM " & _tableNameDB & " WHERE PARENT_IDKEY=@PARENT_IDKEY"
             commandSQL = New SqlCommand(queryString, oConnSQL)
             With commandSQL
                 .Connection = oConnSQL
+                .Transaction = transactionSql
                 .CommandType = CommandType.Text
                 .CommandText = queryString
                 .Parameters.Clear()
@@ -162,6 +165,7 @@ Partial Module Module_SDKCore
                 commandSQL = New SqlCommand(queryString, oConnSQL)
                 With commandSQL
                     .Connection = oConnSQL
+                    .Transaction = transactionSql
                     .CommandType = CommandType.Text
                     .CommandText = queryString
                     .Parameters.Clear()
@@ -179,8 +183,15 @@ Partial Module Module_SDKCore
                 commandSQL.Dispose()
                 seqNum += 1
             Next
+            transactionSql.Commit()
 
         Catch ex As Exception
+            If transactionSql IsNot Nothing Then
+                Try
+                    transactionSql.Rollback()
+                Catch
+                End Try
+            End If
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message & ". DataExtDefPopulateSql", gMyName, False)
             NewError("ModuleDLL", "DataExtDefPopulateSql", ex.Message, "")
             If ex.Message.Contains("Connection") Then
