@@ -125,8 +125,8 @@ Partial Module Module_SDKCore
         Catch ex As Exception
             glog.LogEntry(gError, "Error creating or sending QuickBooks request. Table: " & _tableName & ex.Message & ". SendRequestToQB", gMyName, False)
             NewError("ModuleDLL", "SendRequestToQB", ex.Message, "")
-            ' Only this sender sets gStatusSeverity in its catch. The other senders leave the
-            ' status globals as they were.
+            ' Among the query senders, only this one sets gStatusSeverity in its catch. The
+            ' custom date range sender leaves the status globals as they were.
             gStatusSeverity = "Error"
             gResponseQBError = ex.Message
             gResponse = ""
@@ -262,6 +262,10 @@ Partial Module Module_SDKCore
         Catch ex As Exception
             glog.LogEntry(gError, "Error deleting record from QuickBooks. Table: " & _tableNameQB & ". " & ex.Message & ". DeleteTxnRecordFromQB", gMyName, False)
             NewError(_tableNameQB, "DeleteTxnRecordFromQB", ex.Message, "")
+            gStatusSeverity = "Error"
+            gStatusCode = "-1"
+            gStatusMessage = ex.Message
+            gResponse = ""
 
         End Try
     End Sub
@@ -297,6 +301,10 @@ Partial Module Module_SDKCore
         Catch ex As Exception
             glog.LogEntry(gError, "Error deleting record from QuickBooks. Table: " & _tableNameQB & ". " & ex.Message & ". DeleteListRecordFromQB", gMyName, False)
             NewError(_tableNameQB, "DeleteListRecordFromQB", ex.Message, "")
+            gStatusSeverity = "Error"
+            gStatusCode = "-1"
+            gStatusMessage = ex.Message
+            gResponse = ""
         End Try
     End Sub
 
