@@ -368,6 +368,7 @@ Partial Module Module_SDKCore
             ' a null field as empty and skip it.
             commandSQL.Parameters.AddWithValue("@TxnID", If(_TxnDeletedRet.TxnID, ""))
             _count = commandSQL.ExecuteScalar
+            commandSQL.Dispose()
             ' _count stays Object so this comparison works whether the provider returns COUNT(*)
             ' as Int32 (SQL Server) or Int64 (MySQL).
             If _count > 0 Then
@@ -494,6 +495,7 @@ Partial Module Module_SDKCore
             ' MySQL returns COUNT(*) as a 64-bit integer. The late-bound comparison below handles
             ' that.
             _count = commandMySQL.ExecuteScalar
+            commandMySQL.Dispose()
             If _count > 0 Then
                 _sql = "UPDATE txndeleted Set "
                 commandMySQL = New MySqlClient.MySqlCommand
