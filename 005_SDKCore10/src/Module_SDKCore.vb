@@ -328,7 +328,7 @@ Partial Module Module_SDKCore
 
         Try
             'Log File
-            Dim dir As String = appDataPath & "\IxlaTra\" & gAppName & "\Log Files\" & _tableName & ".txt"
+            Dim dir As String = appDataPath & "\" & gCompanyName & "\" & gAppName & "\Log Files\" & _tableName & ".txt"
 
             If Not File.Exists(dir) Then
                 Exit Sub
@@ -677,7 +677,7 @@ Partial Module Module_SDKCore
                         strColumnValues = strColumnValues + ",@ErrorMessage"
                     End If
 
-                    SQL = SQL + strColumnName + " ) VALUES ( " + strColumnValues + " )"
+                    SQL = SQL + strColumnName.TrimStart(","c) + " ) VALUES ( " + strColumnValues.TrimStart(","c) + " )"
                     .Connection = oConnAccess
                     .CommandType = CommandType.Text
                     .CommandText = SQL
