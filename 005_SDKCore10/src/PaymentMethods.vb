@@ -788,6 +788,7 @@ Public Class PaymentMethods
                     ' A Nothing ListID is sent as "" so the parameter always carries a value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(_tempPaymentMethod.ListID, ""))
                     _recordCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' _recordCount is an Object because each provider returns COUNT(*) as its own
@@ -949,6 +950,7 @@ Public Class PaymentMethods
                     commandSQL = New SqlCommand(_selectCmd, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(_tempPaymentMethod.ListID, ""))
                     _recordCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 If _recordCount > 0 Then
@@ -1096,6 +1098,7 @@ Public Class PaymentMethods
                     commandMySQL = New MySqlCommand(_selectCmd, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_tempPaymentMethod.ListID, ""))
                     _recordCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 If _recordCount > 0 Then
@@ -1243,6 +1246,7 @@ Public Class PaymentMethods
                     commandOracle = New OracleCommand(_selectCmd, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(_tempPaymentMethod.ListID, "")))
                     _recordCount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 If _recordCount > 0 Then
