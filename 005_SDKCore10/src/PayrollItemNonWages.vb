@@ -339,6 +339,7 @@ Public Class PayrollItemNonWages
 					' and a row without a ListID is matched against an empty key.
 					commandAccess.Parameters.AddWithValue("@ListID", If(payrollItemNonWage.ListID, ""))
 					cnt = commandAccess.ExecuteScalar()
+					commandAccess.Dispose()
 				End If
 
 				If cnt > 0 Then
@@ -522,6 +523,7 @@ Public Class PayrollItemNonWages
 					GlobalVariable.gRowsAdded += 1
 				End If
 			Catch ex As Exception
+				If commandAccess IsNot Nothing Then commandAccess.Dispose()
 				glog.LogEntry(gError, "Error Populating Access db. ListID:" & payrollItemNonWage.ListID & ". " & prefixSQL & " " & ex.Message, gMyName, False)
 				NewError(TableNameQB, "Populating Access", ex.Message, "")
 			End Try
@@ -559,6 +561,7 @@ Public Class PayrollItemNonWages
 					commandSQL = New SqlCommand(appendSQL, oConnSQL)
 					commandSQL.Parameters.AddWithValue("@ListID", If(payrollItemNonWage.ListID, ""))
 					cnt = commandSQL.ExecuteScalar()
+					commandSQL.Dispose()
 				End If
 
 				If cnt > 0 Then
@@ -737,6 +740,7 @@ Public Class PayrollItemNonWages
 					GlobalVariable.gRowsAdded += 1
 				End If
 			Catch ex As Exception
+				If commandSQL IsNot Nothing Then commandSQL.Dispose()
 				glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & payrollItemNonWage.ListID & ". " & prefixSQL & " " & ex.Message, gMyName, False)
 				NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
 			End Try
@@ -773,6 +777,7 @@ Public Class PayrollItemNonWages
 					commandMySQL = New MySqlCommand(appendSQL, oConnMySQL)
 					commandMySQL.Parameters.AddWithValue("@ListID", If(payrollItemNonWage.ListID, ""))
 					cnt = commandMySQL.ExecuteScalar()
+					commandMySQL.Dispose()
 				End If
 
 				If cnt > 0 Then
@@ -950,6 +955,7 @@ Public Class PayrollItemNonWages
 					GlobalVariable.gRowsAdded += 1
 				End If
 			Catch ex As Exception
+				If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
 				glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & payrollItemNonWage.ListID & ". " & prefixSQL & " " & ex.Message, gMyName, False)
 				NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
 			End Try
@@ -986,6 +992,7 @@ Public Class PayrollItemNonWages
 					commandOracle = New OracleCommand(appendSQL, oConnOracle)
 					commandOracle.Parameters.Add(New OracleParameter("ListID", If(payrollItemNonWage.ListID, "")))
 					cnt = commandOracle.ExecuteScalar()
+					commandOracle.Dispose()
 				End If
 
 				If cnt > 0 Then
@@ -1171,6 +1178,7 @@ Public Class PayrollItemNonWages
 					GlobalVariable.gRowsAdded += 1
 				End If
 			Catch ex As Exception
+				If commandOracle IsNot Nothing Then commandOracle.Dispose()
 				glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & payrollItemNonWage.ListID & ". " & prefixSQL & " " & ex.Message, gMyName, False)
 				NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
 			End Try
