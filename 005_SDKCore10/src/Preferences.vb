@@ -1,4 +1,5 @@
 Imports System.Xml
+Imports System.Globalization
 Imports Enumerations
 
 ''' <summary>
@@ -202,6 +203,7 @@ Module Preferences
                 ' This runs only on status "0", before the response is walked.
                 TracePopulateSave(TableNameQB, "")
                 WalkPreferencesQueryRs()
+                mFNRet = True
             Else
                 ' This is an exact text match on the message. Any other wording, or any other
                 ' non-zero status, falls to the error branch and is logged as an error. Both
@@ -293,10 +295,10 @@ Module Preferences
             End If
 
             If Not PreferencesRet.SelectSingleNode("./FinanceChargePreferences") Is Nothing Then
-                ' Decimal.Parse follows the current culture's separators. Under a culture whose
-                ' decimal mark is a comma, the point in "18.00" is not read as the decimal mark.
-                If Not PreferencesRet.SelectSingleNode("./FinanceChargePreferences/AnnualInterestRate") Is Nothing Then AnnualInterestRate = Decimal.Parse(PreferencesRet.SelectSingleNode("./FinanceChargePreferences/AnnualInterestRate").InnerText)
-                If Not PreferencesRet.SelectSingleNode("./FinanceChargePreferences/MinFinanceCharge") Is Nothing Then MinFinanceCharge = Decimal.Parse(PreferencesRet.SelectSingleNode("./FinanceChargePreferences/MinFinanceCharge").InnerText)
+                ' Decimal.Parse uses the invariant culture here, so the point in "18.00" is read as
+                ' the decimal mark whatever the current culture.
+                If Not PreferencesRet.SelectSingleNode("./FinanceChargePreferences/AnnualInterestRate") Is Nothing Then AnnualInterestRate = Decimal.Parse(PreferencesRet.SelectSingleNode("./FinanceChargePreferences/AnnualInterestRate").InnerText, CultureInfo.InvariantCulture)
+                If Not PreferencesRet.SelectSingleNode("./FinanceChargePreferences/MinFinanceCharge") Is Nothing Then MinFinanceCharge = Decimal.Parse(PreferencesRet.SelectSingleNode("./FinanceChargePreferences/MinFinanceCharge").InnerText, CultureInfo.InvariantCulture)
                 ' CInt on text rounds to even and throws on overflow: "2.5" gives 2, "3.5" gives
                 ' 4.
                 If Not PreferencesRet.SelectSingleNode("./FinanceChargePreferences/GracePeriod") Is Nothing Then GracePeriod = CInt(PreferencesRet.SelectSingleNode("./FinanceChargePreferences/GracePeriod").InnerText)
@@ -359,9 +361,9 @@ Module Preferences
                     If Not PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultShipMethodRef/FullName") Is Nothing Then DefaultShipMethodRef_FullName = PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultShipMethodRef/FullName").InnerText
                 End If
                 If Not PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultFOB") Is Nothing Then DefaultFOB = PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultFOB").InnerText
-                ' DefaultMarkup uses the same culture-dependent Decimal.Parse as the finance
+                ' DefaultMarkup uses the same invariant-culture Decimal.Parse as the finance
                 ' charge values.
-                If Not PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultMarkup") Is Nothing Then DefaultMarkup = Decimal.Parse(PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultMarkup").InnerText)
+                If Not PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultMarkup") Is Nothing Then DefaultMarkup = Decimal.Parse(PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/DefaultMarkup").InnerText, CultureInfo.InvariantCulture)
                 If Not PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/IsTrackingReimbursedExpensesAsIncome") Is Nothing Then IsTrackingReimbursedExpensesAsIncome = CBool(PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/IsTrackingReimbursedExpensesAsIncome").InnerText)
                 If Not PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/IsAutoApplyingPayments") Is Nothing Then IsAutoApplyingPayments = CBool(PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/IsAutoApplyingPayments").InnerText)
                 If Not PreferencesRet.SelectSingleNode("./SalesAndCustomersPreferences/PriceLevels") Is Nothing Then
@@ -398,6 +400,7 @@ Module Preferences
                 If Not PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/IsAutomaticLoginAllowed") Is Nothing Then IsAutomaticLoginAllowed = CBool(PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/IsAutomaticLoginAllowed").InnerText)
                 If Not PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/AutomaticLoginUserName") Is Nothing Then AutomaticLoginUserName = PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/AutomaticLoginUserName").InnerText
                 If Not PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/IsPersonalDataAccessAllowed") Is Nothing Then IsPersonalDataAccessAllowed = CBool(PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/IsPersonalDataAccessAllowed").InnerText)
+                If Not PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/IsSensitiveDataAccessAllowed") Is Nothing Then IsSensitiveDataAccessAllowed = CBool(PreferencesRet.SelectSingleNode("./CurrentAppAccessRights/IsSensitiveDataAccessAllowed").InnerText)
             End If
 
             ' Each inventory flag is optional. An absent one keeps its previous value, the same as
