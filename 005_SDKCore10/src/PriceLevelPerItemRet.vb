@@ -96,10 +96,10 @@ Public Class PriceLevelPerItemRet
                 BeforeSend &= "To add a PriceLevelPerItemRet record, you need to enter the ItemRef ListID or FullName."
             End If
 
-            ' This passes when any one of the four pricing fields is set. The message appears only
-            ' when all four are empty, so one Adjust field alone is enough.
+            ' This passes when CustomPrice or CustomPricePercent is set, or when both Adjust fields
+            ' are set. One Adjust field alone is not enough.
             If CustomPrice = "" And CustomPricePercent = "" Then
-                If AdjustPercentage = "" And AdjustRelativeTo = "" Then
+                If AdjustPercentage = "" Or AdjustRelativeTo = "" Then
                     BeforeSend &= "To add a PriceLevelPerItemRet record, you need to enter the AdjustPercentage and AdjustRelativeTo."
                 End If
             End If
@@ -117,7 +117,7 @@ Public Class PriceLevelPerItemRet
             End If
 
             If CustomPrice = "" And CustomPricePercent = "" Then
-                If AdjustPercentage = "" And AdjustRelativeTo = "" Then
+                If AdjustPercentage = "" Or AdjustRelativeTo = "" Then
                     BeforeSend &= "To update a PriceLevelPerItemRet record, you need to enter the AdjustPercentage and AdjustRelativeTo."
                 End If
             End If
