@@ -60,15 +60,15 @@ Partial Public Class QBInterface
             'Check if the task is being runned thru the Windows Service
             If gSetWaitingToConnectToQuickBooksThread Then
                 ' This is the service path. The connect call runs on its own thread while a second
-                ' thread waits on it. Only the waiting thread is joined, and the connect thread
-                ' itself is not joined here. The outcome is read from gConnected once the wait
-                ' ends.
+                ' thread waits on it. Both threads are joined, so the outcome is read from
+                ' gConnected once the connect attempt has finished.
                 Dim ConnectToQuickBooksThread = New Thread(AddressOf ConnectToQuickBooks)
                 ConnectToQuickBooksThread.Start()
 
                 WaitingToConnectToQuickBooksThread = New Thread(AddressOf WaitingToConnectToQuickBooks)
                 WaitingToConnectToQuickBooksThread.Start()
                 WaitingToConnectToQuickBooksThread.Join()
+                ConnectToQuickBooksThread.Join()
                 ' Both connect paths jump to CompletedWithErrors on failure. Only the direct path
                 ' below also records the failure through NewError, which puts it in the error list
                 ' sent to the database.
@@ -223,11 +223,8 @@ Partial Public Class QBInterface
                                 Continue For
                             End If
                         End If
-                        ' This text is DateTime.MinValue as printed with en-US date formatting,
-                        ' and it means no modified date was found for the table. Under a culture
-                        ' that formats dates differently, the text does not match and the Else
-                        ' branch runs.
-                        If gLatestDatetime.ToString = "1/1/0001 12:00:00 AM" Then
+                        ' DateTime.MinValue means no modified date was found for the table.
+                        If gLatestDatetime = Date.MinValue Then
 
                             glog.LogEntry(gInfo, "IxlaTraDesktop didn't find record that the table " & gCurrentTableNameDB & " was populated. So, IxlaTraDesktop will run a full populate operation on the table.", gMyName, False)
                             ' With no date found, RefreshFromQB is not called for this table even
@@ -1038,9 +1035,11 @@ Partial Public Class QBInterface
                         ' gTableEndTime keeps the value from an earlier table.
                         gTableEndTime = Date.Now
                     Catch ex As Exception
-                        ' An exception in a table's work ends that table here, and this method
-                        ' does not log it. The table gets no history rows, no totals, no report
+                        ' An exception in a table's work ends that table here; it is logged and
+                        ' added to the error list. The table gets no history rows, no totals, no report
                         ' line and no cancel check. The loop then goes on with the next table.
+                        glog.LogEntry(gError, ex.Message & ". Table: " & s_Dim_TableName & ". Method: ForceUpdateQuickBooks", gMyName, False)
+                        NewError(s_Dim_TableName, "Method: ForceUpdateQuickBooks", ex.Message, "")
                         Continue For
                     End Try
 
@@ -1062,7 +1061,6 @@ Partial Public Class QBInterface
                                 End If
                             End If
                         Next
-                        s_history_tskResp = s_history_tskResp & "Update Success."
                     End If
                     If gTaskOperationRefreshWhileUpdating Then
                         s_history_tskResp = s_history_tskResp & ".Refresh Success"
@@ -1075,7 +1073,6 @@ Partial Public Class QBInterface
                                 End If
                             End If
                         Next
-                        s_history_tskResp = s_history_tskResp & ".Refresh Success"
                     End If
 
                     ' The refresh-side history row is written only when a refresh or populate
