@@ -600,8 +600,8 @@ Partial Public Class QBInterface
             commandSQL = New SqlClient.SqlCommand(sqlCommand, oConnSQL)
             reader = commandSQL.ExecuteReader()
             While reader.Read()
-                ' A row that throws, such as one with an unparsable ModifiedDateTime, is skipped
-                ' silently, and the scan goes on to later rows for the same table.
+                ' A row that throws, such as one with an unparsable ModifiedDateTime, is logged
+                ' and skipped, and the scan goes on to later rows for the same table.
                 Try
                     If Not IsDBNull(reader("TableName")) Then
                         If reader("TableName") = _tableName Or reader("TableName") = newTableName Then
@@ -618,6 +618,7 @@ Partial Public Class QBInterface
                         End If
                     End If
                 Catch ex As Exception
+                    glog.LogEntry(gError, ex.Message + ". Method: GetLatestDateModifiedTableSql_Azure", gMyName)
                 End Try
             End While
             ' The result is also published in gLatestDatetime. It is Nothing when no row matched
