@@ -110,6 +110,7 @@ Partial Public Class QBInterface
             Dim _record As New ErrorClass
             Dim dr = GetDataRecordsByTableName("error_table")
             If dr IsNot Nothing Then
+                Try
                 Do While dr.Read()
                     ' A new ErrorClass is made for each row so list entries are separate objects.
                     ' The instance created before the loop is never added.
@@ -138,7 +139,9 @@ Partial Public Class QBInterface
 
                 Loop
 
-                dr.Close()
+                Finally
+                    dr.Close()
+                End Try
             End If
 
             Return _result
