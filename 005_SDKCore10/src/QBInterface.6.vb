@@ -40,10 +40,10 @@ Partial Public Class QBInterface
                     WaitingToConnectToQuickBooksThread = New Threading.Thread(AddressOf WaitingToConnectToQuickBooks)
                     WaitingToConnectToQuickBooksThread.Start()
 
-                    ' Only the two-minute wait thread is joined, so gConnected is checked after
-                    ' that fixed wait even if the connect thread finishes sooner or is still
-                    ' running.
+                    ' Both the two-minute wait thread and the connect thread are joined, so
+                    ' gConnected is checked only after the connect attempt has finished.
                     WaitingToConnectToQuickBooksThread.Join()
+                    thConnectToQuickBooks.Join()
 
                     If Not gConnected Then
                         ' On this path the generic text replaces whatever ConnectToQB left in
@@ -182,19 +182,14 @@ ErrorPath:
     End Sub
 
     ''' <summary>
-    ''' On an exception this does its own cleanup and raises TaskErrorEvent on this thread.
-    ''' PopulateReport still reaches its gConnected check after the wait.
+    ''' On an exception this only logs it; PopulateReport reports the error and cleans up
+    ''' through its gConnected check after the wait.
     ''' </summary>
     Private Sub ConnectToQuickBooks()
         Try
             ConnectToQB(AccessCodeRet, gTask.CompanyFilePath)
         Catch ex As Exception
-            StatusUpdate("Error")
             glog.LogEntry(gError, ex.Message & ". Method: ConnectToQuickBooks", gMyName)
-            SendEmailNotification(False, True, "Error running task: " & gTask.Name & ". " & ex.Message, gTaskReportList)
-            CloseQBConnection()
-            CloseDatabaseConnection()
-            RaiseEvent TaskErrorEvent("Error running task: " & gTask.Name & ex.Message)
         End Try
     End Sub
     ''' <summary>
