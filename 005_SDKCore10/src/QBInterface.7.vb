@@ -48,14 +48,15 @@ Partial Public Class QBInterface
 
             'Connect to QuickBooks
             AccessCodeRet = _AccessCode
-            ' Only the waiting thread is joined; the connect thread is not. The result is taken
-            ' from gConnected once the waiting thread ends.
+            ' Both the waiting thread and the connect thread are joined. The result is taken
+            ' from gConnected once the connect attempt has finished.
             If gSetWaitingToConnectToQuickBooksThread = True Then
                 Dim ConnectToQuickBooksThread As New Thread(AddressOf ConnectToQuickBooks)
                 ConnectToQuickBooksThread.Start()
                 WaitingToConnectToQuickBooksThread = New Thread(AddressOf WaitingToConnectToQuickBooks)
                 WaitingToConnectToQuickBooksThread.Start()
                 WaitingToConnectToQuickBooksThread.Join()
+                ConnectToQuickBooksThread.Join()
                 ' On this path no NewError entry is added, so the error list sent at ErrorExit may
                 ' not include the connection failure.
                 If gConnected = False Then
@@ -106,9 +107,8 @@ Partial Public Class QBInterface
 
             'Process each table
             For Each TableName As String In gTask.Tables
-                ' Any exception while preparing or populating a table skips straight to the next
-                ' one, so that table gets no history row, no TablesNotRun entry, no report line
-                ' and no cancel check.
+                ' Any exception while preparing or populating a table is logged and the table is
+                ' handled below as a failed table.
                 Try
                     'Reset these global variables
                     gRowsAdded = 0
@@ -121,6 +121,8 @@ Partial Public Class QBInterface
                     gResponse = ""
                     gResponseQBError = ""
                     'Store the table name in a global variable
+                    gCurrentTableNameDB = TableName
+                    gCurrentTableNameQB = TableName
                     gCurrentTableNameDB = gTableList.GetTableByName(TableName).TableNameDB
                     gCurrentTableNameQB = gTableList.GetTableByName(TableName).TableNameQB
                     'Reset the internal error marker
@@ -292,7 +294,7 @@ Partial Public Class QBInterface
                             gTaskOperationResponse = aRRefundCreditCard.Populate
                         Case "Workers Comp Code"
                             ' Below schema version 6 this table is not populated and, as with an
-                            ' unmatched name, the previous table's result is reused.
+                            ' unmatched name, counts as not run.
                             If gSDKDBVer > 5 Then
                                 gTaskOperationResponse = workersCompCode.Populate()
                             End If
@@ -301,15 +303,16 @@ Partial Public Class QBInterface
                     gTableEndTime = DateTime.Now
 
                 Catch ex As Exception
-                    'Go to the next table
-                    Continue For
+                    glog.LogEntry(gError, ("Error populating table: " + TableName + ". " + ex.Message + ". Method: Populate"), gMyName, False)
+                    NewError(TableName, "Method: Populate", ex.Message, "")
+                    'Record the table as failed
+                    gTaskOperationResponse = False
+                    gTableEndTime = DateTime.Now
                 End Try
 
                 'Create the history table status
                 Dim strTemp As String = ""
-                ' strTemp always ends in ".Populate Success", even after a match, so a failed
-                ' table is stored as ".Populate Failed.Populate Success", or as ".Populate
-                ' Success" when no matching error exists; only a successful table gets the plain
+                ' A failed table is stored as ".Populate Failed"; a successful table gets
                 ' "Populate Success".
                 If gTaskOperationResponse = False Then
                     'Task didn't run on a particular table
@@ -325,8 +328,7 @@ Partial Public Class QBInterface
                             End If
                         End If
                     Next
-                    strTemp = _
-                        strTemp + ".Populate Success"
+                    If strTemp = "" Then strTemp = ".Populate Failed"
                 Else
                     strTemp = _
                         strTemp + "Populate Success"

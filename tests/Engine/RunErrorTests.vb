@@ -92,7 +92,8 @@ Public Class EngineRunErrorTests
         Assert.Contains("Method: OpenDatabaseConnection", mail)
     End Sub
 
-    ' A table name the table list does not hold is skipped; the task's other tables still run.
+    ' A table name the table list does not hold is skipped and recorded as an error under its name;
+    ' the task's other tables still run.
     <Fact>
     Public Sub AnUnknownTableIsSkippedAndTheOtherTablesRun()
         Dim db = "t_e2e_misc_unknown"
@@ -102,8 +103,9 @@ Public Class EngineRunErrorTests
         run.Run()
 
         Assert.Equal({"Account"}, run.Raised("Table"))
-        Assert.StartsWith("Completed at: ", Assert.Single(run.Raised("TaskCompleted")))
+        Assert.StartsWith("Completed with errors at: ", Assert.Single(run.Raised("TaskCompleted")))
         Assert.True(CInt(Scalar(db, "SELECT COUNT(*) FROM account")) > 0)
+        Assert.Equal("No Such Table|Method: Populate", String.Join("|", EngineSetup.Rows(db, "SELECT TableName, FunctionFail FROM error_table").Rows.Cast(Of DataRow)().Single().ItemArray))
     End Sub
 
     ' The running table stops at its next check of the flag, and the next table does not start.
