@@ -41,8 +41,8 @@ Partial Public Class QBInterface
             AccessCodeRet = _AccessCode
 
             Dim connectToQuickBooksThread As Thread
-            ' In this path only the waiting thread is joined, not the connect thread. The outcome
-            ' is read from gConnected once the wait ends.
+            ' In this path both the waiting thread and the connect thread are joined. The outcome
+            ' is read from gConnected once the connect attempt has finished.
             If gSetWaitingToConnectToQuickBooksThread = True Then
                 connectToQuickBooksThread = New Thread(AddressOf ConnectToQuickBooks)
                 connectToQuickBooksThread.Start()
@@ -50,6 +50,7 @@ Partial Public Class QBInterface
                 WaitingToConnectToQuickBooksThread = New Thread(AddressOf WaitingToConnectToQuickBooks)
                 WaitingToConnectToQuickBooksThread.Start()
                 WaitingToConnectToQuickBooksThread.Join()
+                connectToQuickBooksThread.Join()
 
                 ' On this path no NewError entry is added; only the log and gStatusMessage carry
                 ' the failure to EndOFRun.
@@ -119,6 +120,7 @@ Partial Public Class QBInterface
                         gTaskOperationResponse = False
                         gRowsAdded = 0
                         gRowsUpdated = 0
+                        gRowsDeleted = 0
                         gTraceFileCount = 0
                         gResponse = ""
                         gResponseQBError = ""
@@ -164,10 +166,10 @@ Partial Public Class QBInterface
 
                         End If
 
-                        ' This text is how a default (Nothing) DateTime prints under the en-US
+                        ' Compared with how a default (Nothing) DateTime prints under the current
                         ' culture. It means no modification date was found, so the table counts as
                         ' never populated.
-                        If gLatestDatetime.ToString = "1/1/0001 12:00:00 AM" Then
+                        If gLatestDatetime.ToString = DateTime.MinValue.ToString Then
                             glog.LogEntry(gInfo, "IxlaTraDesktop didn't find record that the table " & gCurrentTableNameDB & " was populated. So, IxlaTraDesktop will run a full populate operation on the table.", gMyName, False)
                             gLatestDatetimeFound = False
                         Else
@@ -732,6 +734,9 @@ Partial Public Class QBInterface
                         ' Clears the date so the next table starts without it. Continue For
                         ' bypasses the result handling, the report line and the cancel check for
                         ' this table.
+                        glog.LogEntry(gError, ex.Message & ". Table: " & table & ". Method: RefreshDatabaseFromQB", gMyName, False)
+                        NewError(table, "Method: RefreshDatabaseFromQB", ex.Message, "")
+                        gTask.TablesNotRun.Add(table)
                         gLatestDatetime = Nothing
 
                         Continue For
@@ -742,9 +747,7 @@ Partial Public Class QBInterface
                     Dim Result As String = ""
                     ' On success, Result is ".Refresh Success". On failure, the first "Refreshing"
                     ' error whose table name matches the QuickBooks table name adds ".Refresh
-                    ' Failed", and ".Refresh Success" is then appended in either case. For
-                    ' example, a failure with a matching error gives ".Refresh Failed.Refresh
-                    ' Success", and without one gives ".Refresh Success".
+                    ' Failed", and ".Refresh Failed" is also set when no such error is found.
                     If gTaskOperationResponse = True Then
                         Result = Result & ".Refresh Success"
                     Else
@@ -761,7 +764,9 @@ Partial Public Class QBInterface
                                 End If
                             End If
                         Next
-                        Result = Result & ".Refresh Success"
+                        If Result = "" Then
+                            Result = ".Refresh Failed"
+                        End If
                     End If
 
                     If gTaskOperationResponse = True Then
