@@ -372,6 +372,11 @@ Partial Public Class Report
                 If Not tempCreateTable Then
                     CreateReportTable()
                     tempCreateTable = True
+                    gColDBNameUseStandardizeColumnsList = New List(Of String)
+                    For Each colname As String In gColDBNameList
+                        gColDBNameUseStandardizeColumnsList.Add(colname)
+                    Next
+                    gColDBNameList = New List(Of String)
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 ' gtotalRecord grows chunk by chunk, so the total in RecordEvent only covers
@@ -1107,13 +1112,13 @@ NextRow:
                 End If
                 If _ReportDateMacro = qbReportDateMacro.Custom Then
                     .OpenAggregateOnly("ReportPeriod", "", "", "")
-                    ' For these report names, a passed-days run writes only ToReportDate, with its
-                    ' value taken from _FromReportDate. FromReportDate is not sent.
+                    ' For these report names, a passed-days run writes only ToReportDate.
+                    ' FromReportDate is not sent.
                     If _runpassedDays And (ReportName = qbReportName.NewCustomerSales Or ReportName = qbReportName.NewItemSales Or ReportName = qbReportName.NewVendorPurchases Or ReportName = qbReportName.NewPayeeExpenses Or ReportName = qbReportName.PayrollPaycheckListDetail Or ReportName = qbReportName.PayrollPaycheckListSummary Or ReportName = qbReportName.ProfitLossByClassDetail Or ReportName = qbReportName.ProfitAndLossByClass) Then
                         Dim qbdate As String = .QBFormatDate(_ToReportDate)
                         ' A date that formats to an empty string is left out of ReportPeriod.
                         If qbdate <> "" Then
-                            .CreateElement("ToReportDate", .QBFormatDate(_FromReportDate))
+                            .CreateElement("ToReportDate", .QBFormatDate(_ToReportDate))
                         End If
                     Else
                         Dim qbdate As String = .QBFormatDate(_FromReportDate)
