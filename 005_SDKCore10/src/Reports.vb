@@ -190,11 +190,11 @@ Public Class Reports
             Dim xmlSettings As New XmlWriterSettings()
             xmlSettings.Indent = True
 
-            ' The old file is deleted before anything new is written. If a later step throws, the
-            ' Catch only logs it, and what is left on disk is either nothing or the empty skeleton
-            ' without any reports.
-            If System.IO.File.Exists(configReportFile) Then System.IO.File.Delete(configReportFile)
-            Dim writer As XmlWriter = XmlWriter.Create(configReportFile, xmlSettings)
+            ' The new document is built in a temporary file next to the config file, and the old
+            ' file is replaced only once the whole document has been saved.
+            Dim tempReportFile As String = configReportFile & ".tmp"
+            If System.IO.File.Exists(tempReportFile) Then System.IO.File.Delete(tempReportFile)
+            Dim writer As XmlWriter = XmlWriter.Create(tempReportFile, xmlSettings)
 
             writer.WriteStartDocument()
             writer.WriteStartElement("ConfigReport")
@@ -211,8 +211,8 @@ Public Class Reports
             ' The skeleton written by XmlWriter is read back so that XmlDocument can add the
             ' report nodes. writer.Close above must run first so the file is complete before it is
             ' loaded.
-            If IO.File.Exists(configReportFile) Then
-                doc.Load(configReportFile)
+            If IO.File.Exists(tempReportFile) Then
+                doc.Load(tempReportFile)
 
                 ' This is the Reports element written just above. Each Report element is appended
                 ' under it in reportListToRun order.
@@ -674,13 +674,17 @@ Public Class Reports
                     docReportGroup.AppendChild(subNodeWholeReport)
                 Next
 
-                ' Overwrites the skeleton file with the full document.
-                doc.Save(configReportFile)
+                ' Overwrites the skeleton file with the full document, then puts it in place of
+                ' the config file.
+                doc.Save(tempReportFile)
                 doc.Clone()
+                System.IO.File.Copy(tempReportFile, configReportFile, True)
+                System.IO.File.Delete(tempReportFile)
             End If
         Catch ex As Exception
-            ' Errors are only logged, and the caller is not told the save failed.
+            ' Errors are logged and reported, and the previous config file is left in place.
             glog.LogEntry(gError, ex.Message, gMyName, False)
+            NewError(ClassName, "Save", ex.Message, "")
         End Try
     End Sub
 
