@@ -552,10 +552,10 @@ Public Class SalesOrder
             'CustomerRef
             If CustomerRef_ListID = "" And CustomerRef_FullName = "" Then ErrorString &= "To add a SalesOrder, you need to enter a Customer ListID or FullName."
 
-            ' Each group line's check is handed ErrorString so its messages are gathered into the
+            ' Each line item's check is handed ErrorString so its messages are gathered into the
             ' same result.
-            If salesOrderLineGroupRetList.Count > 0 Then
-                For Each li1 As SalesOrderLineGroupRet In salesOrderLineGroupRetList
+            If salesOrderLineRetList.Count > 0 Then
+                For Each li1 As SalesOrderLineRet In salesOrderLineRetList
                     li1.CheckBeforeSend_AddRq(ErrorString)
                 Next
             End If
