@@ -160,6 +160,10 @@ Partial Public Class SalesOrders
             glog.LogEntry(gError, "Error Updating QuickBooks SalesOrder table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
+        Finally
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then
+                dataReaderObject.Close()
+            End If
         End Try
     End Function
 
