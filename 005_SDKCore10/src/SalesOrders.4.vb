@@ -120,8 +120,8 @@ Partial Public Class SalesOrders
                                 'No custom field to be added or passed TxnID is not valid
                             End If
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage + ". Custom Field: " & dataExt, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: " + "SalesOrder" + ". " + gStatusMessage + ". Custom Field: " & dataExt, gMyName, False)
+                            NewError(TableNameQB, "AddRecords", ex.Message + ". Custom Field: " & dataExt, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: " + "SalesOrder" + ". " + ex.Message + ". Custom Field: " & dataExt, gMyName, False)
                         End Try
                     Next
 
