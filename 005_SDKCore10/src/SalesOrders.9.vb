@@ -56,6 +56,7 @@ Partial Public Class SalesOrders
                     ' COUNT(*) comes back boxed from ExecuteScalar, which is why txnCount is
                     ' declared as Object. This query also needs oConnOracle to be open.
                     txnCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
 
                 End If
                 ' When the count is 0 a new row is inserted, and any positive count updates
@@ -969,6 +970,7 @@ Partial Public Class SalesOrders
                 ' A failure here skips only this order. Its child totals are not added and its
                 ' counters do not change, and the loop continues with the next order. sqlstmt
                 ' holds the statement being built when the error happened.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & aRecord.TxnID & ". " & sqlstmt & " " & exc.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", exc.Message, "")
             End Try
@@ -1085,6 +1087,7 @@ Partial Public Class SalesOrders
                         ' The order's TxnID is logged with the error. sqlstmt is not cleared
                         ' before the delete, so a failure before the first insert logs the
                         ' last statement built for an earlier record.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & aRecord.TxnID & ". " & sqlstmt & " " & exc.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", exc.Message, "")
                     End Try
@@ -1403,6 +1406,7 @@ Partial Public Class SalesOrders
                         ' A failing line insert ends this order's line pass, while the rows
                         ' already deleted and inserted for it remain. The next order
                         ' continues.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & aRecord.TxnID & ". " & sqlstmt & " " & exc.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", exc.Message, "")
                     End Try
@@ -1917,6 +1921,7 @@ Partial Public Class SalesOrders
                         ' An error in a group row or in one of its lines ends this order's
                         ' group pass. Groups and lines written before the error stay in the
                         ' database.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & aRecord.TxnID & ". " & sqlstmt & " " & exc.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", exc.Message, "")
                     End Try
