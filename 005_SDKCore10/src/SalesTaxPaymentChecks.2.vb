@@ -172,9 +172,12 @@ Partial Public Class SalesTaxPaymentChecks
                     For Each txnDeletedRetFromTheList In gTxnDeletedRetList
                         'Delete childs
                         DeleteChildRecordFromDB("salestaxpaymentchecklineret", txnDeletedRetFromTheList.TxnID)
+                        ' A delete that throws leaves its flag as passed in, so each starts False.
+                        noError = False
                         DeleteTxnRecordFromDB(TableNameDB, txnDeletedRetFromTheList.TxnID, noError)
-                        DeleteTxnRecordFromDB("transaction", txnDeletedRetFromTheList.TxnID, noError)
-                        If noError Then
+                        Dim noErrorTxn As Boolean = False
+                        DeleteTxnRecordFromDB("transaction", txnDeletedRetFromTheList.TxnID, noErrorTxn)
+                        If noError And noErrorTxn Then
                             'Log deleted transaction records here
                             glog.LogEntry(gInfo, txnDeletedRetFromTheList.PrintData, "TxnDeleted")
                         End If
