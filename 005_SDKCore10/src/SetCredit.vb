@@ -54,6 +54,8 @@ Public Class SetCredit
     ''' </summary>
     Public Sub BuildXml_AddRq()
         Try
+            Dim appliedAmountValue As Decimal
+            If AppliedAmount <> "" Then appliedAmountValue = Decimal.Parse(AppliedAmount)
             With gXmlBuilder
 
                 .OpenAggregateOnly(TableNameQB, "")
@@ -63,7 +65,7 @@ Public Class SetCredit
                 ' AppliedAmount must parse as a Decimal under the current culture, for example
                 ' "12.50". Otherwise the exception is logged below.
                 If AppliedAmount <> "" Then _
-                    .CreateElement("AppliedAmount", .QBFormatDecimalTotal(Decimal.Parse(AppliedAmount)))
+                    .CreateElement("AppliedAmount", .QBFormatDecimalTotal(appliedAmountValue))
                 If Override <> "" Then _
                     .CreateElement("Override", .QBFormatBoolean(Override))
 
