@@ -234,8 +234,8 @@ Public Class Templates
     End Sub
 
     ''' <summary>
-    ''' Access has no existence check: each template is always inserted, whether the call came from
-    ''' Populate or RefreshFromQB.
+    ''' Access writer: for each record, a COUNT(*) on ListID decides between UPDATE and INSERT
+    ''' when the flags allow the lookup.
     ''' </summary>
     Private Sub AccessPopulate()
         Dim sqlCmd As String = ""
@@ -258,6 +258,59 @@ Public Class Templates
                 sqlCmd = ""
                 RaiseEvent StatusEvent("Sending to database: Template")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
+                If gSupportUserDataField = True Or gAppendData = "" Or gTableHasRecords = True Then
+                    commandAccess = New OleDbCommand("SELECT COUNT(*) FROM template WHERE ListID = @ListID", oConnAccess)
+                    commandAccess.Parameters.AddWithValue("@ListID", If(qbTemplate.ListID, ""))
+                    rowCount = commandAccess.ExecuteScalar()
+                End If
+                If rowCount > 0 Then
+                    sqlCmd = "UPDATE template Set "
+                    commandAccess = New OleDbCommand()
+                    With commandAccess
+                        .Parameters.Clear()
+                        If qbTemplate.TimeCreated <> "" Then
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(qbTemplate.TimeCreated))
+                            sqlCmd += "TimeCreated=@TimeCreated"
+                        End If
+                        If qbTemplate.TimeModified <> "" Then
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(qbTemplate.TimeModified))
+                            sqlCmd += ",TimeModified=@TimeModified"
+                        End If
+                        If qbTemplate.EditSequence <> "" Then
+                            .Parameters.AddWithValue("@EditSequence", qbTemplate.EditSequence)
+                            sqlCmd += ",EditSequence=@EditSequence"
+                        End If
+                        If qbTemplate.Name <> "" Then
+                            .Parameters.AddWithValue("@Name", qbTemplate.Name)
+                            sqlCmd += ",Name=@Name"
+                        End If
+                        If qbTemplate.IsActive <> "" Then
+                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(qbTemplate.IsActive))
+                            sqlCmd += ",IsActive=@IsActive"
+                        End If
+                        If qbTemplate.TemplateType <> "" Then
+                            .Parameters.AddWithValue("@TemplateType", qbTemplate.TemplateType)
+                            sqlCmd += ",TemplateType=@TemplateType"
+                        End If
+                        If qbTemplate.UserData <> "" Then
+                            .Parameters.AddWithValue("@UserData", qbTemplate.UserData)
+                            sqlCmd += ",UserData=@UserData"
+                        End If
+                        sqlCmd = sqlCmd.Replace("UPDATE template Set ,", "UPDATE template Set ")
+                        If qbTemplate.ListID <> "" Then
+                            .Parameters.AddWithValue("@ListID", qbTemplate.ListID)
+                            sqlCmd += " WHERE ListID=@ListID"
+                        End If
+
+                        .Connection = oConnAccess
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlCmd
+                    End With
+                    commandAccess.ExecuteNonQuery()
+                    commandAccess.Dispose()
+                    gRowsUpdated += 1
+                    Continue For
+                End If
                 sqlInsertFields = ""
                 sqlInsertValues = ""
                 sqlCmd = "INSERT INTO template ( "
