@@ -519,7 +519,7 @@ Public Class Termss
             ' Any severity other than "Error" counts as success, provided a reply came back.
             If gStatusSeverity <> "Error" And gResponse <> "" Then
                 termsObj = New Terms
-                Call WalkTermsQueryRs(termsObj, "", False, True)
+                Call WalkTermsQueryRs(termsObj)
 
                 Call SendResponseToDatabase(termsObj)
                 gOperationResult = "Refreshed"
@@ -631,10 +631,10 @@ Public Class Termss
                         RaiseEvent StatusEvent("Record refreshed on the database...")
                     Else
                         ' Without gRefreshDatabase, the result is written only when
-                        ' gSetOperationFieldToResult is on, and it is marked on the terms table.
+                        ' gSetOperationFieldToResult is on, and it is marked on the datedriventerms table.
                         If gSetOperationFieldToResult = True Then
                             gOperationResult = "Added"
-                            Call SetOperationFieldListID(TableNameDB, _tempDateDrivenTerms.ListID)
+                            Call SetOperationFieldListID("datedriventerms", _tempDateDrivenTerms.ListID)
                         End If
                     End If
                 Else
@@ -689,7 +689,7 @@ Public Class Termss
 
             If gStatusSeverity <> "Error" And gResponse <> "" Then
                 termsObj = New Terms
-                Call WalkTermsQueryRs(termsObj, "", False, True)
+                Call WalkTermsQueryRs(termsObj)
 
                 Call SendResponseToDatabase(termsObj)
                 gOperationResult = "Refreshed"
@@ -2854,8 +2854,9 @@ Public Class Termss
 
     ''' <summary>
     ''' Parses a reply into _termsObj. An empty _Response means gResponse is read instead. The flags
-    ''' choose the wrapper element: StandardTermsAddRs, DateDrivenTermsAddRs, or TermsQueryRs when
-    ''' both are False. If both are True, the standard flag wins.
+    ''' choose the wrapper element: StandardTermsAddRs, DateDrivenTermsAddRs, or a TermsQueryRs,
+    ''' StandardTermsQueryRs or DateDrivenTermsQueryRs when both are False. If both are True, the
+    ''' standard flag wins.
     ''' </summary>
     Private Sub WalkTermsQueryRs(_termsObj As Terms, Optional ByVal _Response As String = "", Optional _AddStandardTermsRs As Boolean = False, Optional _AddDateDrivenTermsRs As Boolean = False)
         Try
@@ -2875,7 +2876,7 @@ Public Class Termss
             ElseIf _AddDateDrivenTermsRs = True Then
                 nodes = ResponseXMLDoc.GetElementsByTagName("DateDrivenTermsAddRs")
             Else
-                nodes = ResponseXMLDoc.GetElementsByTagName("TermsQueryRs")
+                nodes = ResponseXMLDoc.SelectNodes("//TermsQueryRs | //StandardTermsQueryRs | //DateDrivenTermsQueryRs")
             End If
 
 
