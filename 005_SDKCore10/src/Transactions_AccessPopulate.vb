@@ -45,6 +45,7 @@ Partial Public Class Transactions
                     commandAccess.Parameters.AddWithValue("@TxnID", If(lTransaction.TxnID, ""))
                     'Execute the query
                     nRecs = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 If nRecs > 0 Then
@@ -324,6 +325,7 @@ Partial Public Class Transactions
                     commandSQL.Parameters.AddWithValue("@TxnID", If(lTransaction.TxnID, ""))
                     'Execute the query
                     nRecs = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' SqlClient returns COUNT(*) as an Integer, and the comparison is late bound as in
@@ -592,6 +594,7 @@ Partial Public Class Transactions
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(lTransaction.TxnID, ""))
                     'Execute the query
                     nRecs = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' MySQL returns COUNT(*) as a 64-bit integer, and the late-bound comparison with 0
@@ -856,6 +859,7 @@ Partial Public Class Transactions
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", If(lTransaction.TxnID, "")))
                     'Execute the query
                     nRecs = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' ODP.NET returns COUNT(*) as a decimal, and the comparison with 0 is late bound.
