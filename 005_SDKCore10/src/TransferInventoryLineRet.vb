@@ -154,6 +154,11 @@ Public Class TransferInventoryLineRet
             ' already have the enclosing request open.
             With gXmlBuilder
 
+                Dim quantityToSend As Decimal = 0
+                If QuantityTransferred <> "" Then
+                    quantityToSend = Decimal.Parse(QuantityTransferred)
+                End If
+
                 .OpenAggregateOnly("TransferInventoryLineAdd")
 
                 ' A reference is written only when it has a ListID or a FullName. ListID takes
@@ -206,9 +211,9 @@ Public Class TransferInventoryLineRet
 
                 If QuantityTransferred <> "" Then
                     ' The field QuantityTransferred is sent as QuantityToTransfer. Decimal.Parse
-                    ' uses the current culture. Text that isn't a decimal throws, and the catch
-                    ' logs it and writes none of the elements that follow.
-                    .CreateElement("QuantityToTransfer", .QBFormatDecimal(Decimal.Parse(QuantityTransferred)))
+                    ' uses the current culture. Text that isn't a decimal throws before the line is
+                    ' opened, and the catch logs it; none of the line is written.
+                    .CreateElement("QuantityToTransfer", .QBFormatDecimal(quantityToSend))
                 End If
 
                 ' SerialNumber takes precedence; LotNumber is written only when there is no serial
@@ -235,6 +240,11 @@ Public Class TransferInventoryLineRet
         Try
 
             With gXmlBuilder
+
+                Dim quantityToSend As Decimal = 0
+                If QuantityTransferred <> "" Then
+                    quantityToSend = Decimal.Parse(QuantityTransferred)
+                End If
 
                 .OpenAggregateOnly("TransferInventoryLineMod")
 
@@ -291,9 +301,9 @@ Public Class TransferInventoryLineRet
 
 
                 If QuantityTransferred <> "" Then
-                    ' Same parsing as in the add request: a non-decimal quantity throws and stops
-                    ' the rest of this line.
-                    .CreateElement("QuantityToTransfer", .QBFormatDecimal(Decimal.Parse(QuantityTransferred)))
+                    ' Same parsing as in the add request: a non-decimal quantity throws before the
+                    ' line is opened, so none of this line is written.
+                    .CreateElement("QuantityToTransfer", .QBFormatDecimal(quantityToSend))
                 End If
 
                 If SerialNumber <> "" Then
