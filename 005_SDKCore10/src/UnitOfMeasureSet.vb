@@ -150,8 +150,8 @@ Public Class UnitOfMeasureSet
             If BaseUnitName <> "" Or BaseUnitAbbreviation <> "" Then
                 xmlBuilder.OpenAggregateOnly("BaseUnit", "", "", "")
                 If BaseUnitName <> "" Then xmlBuilder.CreateElement("Name", BaseUnitName)
-                xmlBuilder.EndAggregate("BaseUnit")
                 If BaseUnitAbbreviation <> "" Then xmlBuilder.CreateElement("Abbreviation", BaseUnitAbbreviation)
+                xmlBuilder.EndAggregate("BaseUnit")
             End If
 
             ' Lines are sorted before they are written, so the XML carries them in sequence order.
