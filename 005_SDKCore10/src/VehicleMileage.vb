@@ -60,6 +60,8 @@ Public Class VehicleMileage
             If IsDBNull(dr("CustomerRef_FullName")) Then CustomerRef_FullName = "" Else CustomerRef_FullName = dr("CustomerRef_FullName")
             If IsDBNull(dr("ItemRef_ListID")) Then ItemRef_ListID = "" Else ItemRef_ListID = dr("ItemRef_ListID")
             If IsDBNull(dr("ItemRef_FullName")) Then ItemRef_FullName = "" Else ItemRef_FullName = dr("ItemRef_FullName")
+            If IsDBNull(dr("ClassRef_ListID")) Then ClassRef_ListID = "" Else ClassRef_ListID = dr("ClassRef_ListID")
+            If IsDBNull(dr("ClassRef_FullName")) Then ClassRef_FullName = "" Else ClassRef_FullName = dr("ClassRef_FullName")
             If IsDBNull(dr("TripStartDate")) Then TripStartDate = "" Else TripStartDate = dr("TripStartDate")
             If IsDBNull(dr("TripEndDate")) Then TripEndDate = "" Else TripEndDate = dr("TripEndDate")
             If IsDBNull(dr("OdometerStart")) Then OdometerStart = "" Else OdometerStart = dr("OdometerStart")
