@@ -383,6 +383,7 @@ Public Class Vehicles
             Return True
 
         Catch ex As Exception
+            If Not dataReaderObject Is Nothing Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Vehicle table. " & ex.Message, gMyName)
             Call NewError(TableNameQB, "UpdateQB", ex.Message)
             Return False
