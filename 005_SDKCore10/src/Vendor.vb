@@ -175,6 +175,7 @@ Public Class Vendor
             If IsDBNull(dr("VendorTaxIdent")) Then VendorTaxIdent = "" Else VendorTaxIdent = dr("VendorTaxIdent")
             If IsDBNull(dr("IsVendorEligibleFor1099")) Then IsVendorEligibleFor1099 = "" Else IsVendorEligibleFor1099 = dr("IsVendorEligibleFor1099")
             If IsDBNull(dr("Balance")) Then Balance = "" Else Balance = dr("Balance")
+            If IsDBNull(dr("OpenBalanceDate")) Then OpenBalanceDate = "" Else OpenBalanceDate = dr("OpenBalanceDate")
             If IsDBNull(dr("CurrencyRef_ListID")) Then CurrencyRef_ListID = "" Else CurrencyRef_ListID = dr("CurrencyRef_ListID")
             If IsDBNull(dr("CurrencyRef_FullName")) Then CurrencyRef_FullName = "" Else CurrencyRef_FullName = dr("CurrencyRef_FullName")
             If IsDBNull(dr("BillingRateRef_ListID")) Then BillingRateRef_ListID = "" Else BillingRateRef_ListID = dr("BillingRateRef_ListID")
