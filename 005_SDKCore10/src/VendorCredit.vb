@@ -215,7 +215,6 @@ Public Class VendorCredit
             Next
             For Each itemLine In itemLineRetList
                 itemLine.CheckBeforeSend_ModRq(errormessage)
-                Exit For
             Next
 
             Return errormessage
