@@ -214,9 +214,9 @@ Partial Public Class Vendors
                             End If
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage + ". Custom Field: " + dataExt, gIDKEYUpdating)
+                            NewError(TableNameQB, "AddRecords", ex.Message + ". Custom Field: " + dataExt, gIDKEYUpdating)
                             glog.LogEntry(gError,
-                                          "Error modifying record. Table: Vendor. " + gStatusMessage + ". Custom Field: " + dataExt,
+                                          "Error modifying record. Table: Vendor. " + ex.Message + ". Custom Field: " + dataExt,
                                           gMyName, False)
                             dataExtML = dataExtStart + 1
 
@@ -239,7 +239,7 @@ Partial Public Class Vendors
 
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "Vendor is empty or not supported for your version of QuickBooks. " + gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating  Vendor   Table. " + gStatusMessage, gMyName, False)
@@ -267,7 +267,7 @@ Partial Public Class Vendors
             Else
                 ' The record failed the local check, so nothing was sent. The check message is
                 ' logged in place of a QuickBooks response.
-                gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempVendor.ListID, _checkBeforeSend_AddRq))
 
                 glog.LogEntry(gError, "Vendor table. ListID: " + _tempVendor.ListID + ". Error . " + _checkBeforeSend_AddRq, gMyName, False)
