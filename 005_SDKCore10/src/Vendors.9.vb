@@ -240,7 +240,7 @@ Partial Public Class Vendors
                             If invLineNode.SelectSingleNode("./MiddleName") IsNot Nothing Then .MiddleName = invLineNode.SelectSingleNode("./MiddleName").InnerText
                             If invLineNode.SelectSingleNode("./LastName") IsNot Nothing Then .LastName = invLineNode.SelectSingleNode("./LastName").InnerText
                             If invLineNode.SelectSingleNode("./JobTitle") IsNot Nothing Then .JobTitle = invLineNode.SelectSingleNode("./JobTitle").InnerText
-                            .SeqNum = 2
+                            .SeqNum = myCounter + 1
                         End With
 
 
