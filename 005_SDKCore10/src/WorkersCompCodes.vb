@@ -277,11 +277,11 @@ Public Class WorkersCompCodes
                 dataReaderObject.Close()
             End If
 
-            dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
             If gCancel Then
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
             If dataReaderObject IsNot Nothing Then
                 Do While dataReaderObject.Read
                     Dim _WorkersCompCode As New WorkersCompCode
