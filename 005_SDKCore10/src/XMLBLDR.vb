@@ -227,11 +227,10 @@ Public Class XMLBLDR
 		strMessage = _value
 		If strMessage = "" Then
 			ValidateString = "" 'Treat as Nullable nothing
-			ValidateString = False
 			Exit Function
 		End If
-		strMessage = Replace(strMessage, "!", "&#33;")
 		strMessage = Replace(strMessage, "&", "&amp;")
+		strMessage = Replace(strMessage, "!", "&#33;")
 		strMessage = Replace(strMessage, ">", "&gt;")
 		strMessage = Replace(strMessage, Chr(34), "&quot;")
 		strMessage = Replace(strMessage, "'", "&apos;")
