@@ -46,7 +46,7 @@ Partial Public Class QBInterface
 
             While reader.Read
                 ' A failure on one row, such as a ModifiedDateTime that DateTime.Parse rejects, is
-                ' swallowed and the scan moves on to the next row. latestDateTime keeps its
+                ' logged and the scan moves on to the next row. latestDateTime keeps its
                 ' earlier value.
                 Try
                     If Not IsDBNull(reader("TableName")) Then
@@ -63,6 +63,7 @@ Partial Public Class QBInterface
                     End If
 
                 Catch ex As Exception
+                    glog.LogEntry(gError, ex.Message + ". Method: GetLatestDateModifiedTableMySQL", gMyName, False)
                 End Try
             End While
 
@@ -128,6 +129,7 @@ Partial Public Class QBInterface
                     End If
 
                 Catch ex As Exception
+                    glog.LogEntry(gError, ex.Message + ". Method: GetLatestDateModifiedTableOracle", gMyName, False)
                 End Try
             End While
 
@@ -189,6 +191,7 @@ Partial Public Class QBInterface
                     End If
 
                 Catch ex As Exception
+                    glog.LogEntry(gError, ex.Message + ". Method: GetLatestDateModifiedTableAccess", gMyName, False)
                 End Try
             End While
 
@@ -262,10 +265,10 @@ Partial Public Class QBInterface
             End If
 
         Catch ex As Exception
-            ' Any error whose message contains the table name is taken to mean the table is
-            ' missing. The table is then created, no error is logged and the table counts as
-            ' empty. Every other error is logged and also leaves gTableHasRecords False.
-            If ex.Message.Contains(gCurrentTableNameDB) Then
+            ' A "cannot find the input table" error (3078) naming the table is taken to mean the
+            ' table is missing. The table is then created, no error is logged and the table
+            ' counts as empty. Every other error is logged and also leaves gTableHasRecords False.
+            If TypeOf ex Is OleDbException AndAlso DirectCast(ex, OleDbException).Errors.Count > 0 AndAlso DirectCast(ex, OleDbException).Errors(0).SQLState = "3078" AndAlso ex.Message.Contains(gCurrentTableNameDB) Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, gCurrentTableNameDB, gConnectionString)
                 gTableHasRecords = False
                 Return
@@ -301,7 +304,7 @@ Partial Public Class QBInterface
             End If
 
         Catch ex As Exception
-            If ex.Message.Contains(gCurrentTableNameDB) Then
+            If TypeOf ex Is SqlException AndAlso DirectCast(ex, SqlException).Number = 208 AndAlso ex.Message.Contains(gCurrentTableNameDB) Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, gCurrentTableNameDB, gConnectionString)
                 gTableHasRecords = False
                 Return
@@ -338,7 +341,7 @@ Partial Public Class QBInterface
             End If
 
         Catch ex As Exception
-            If ex.Message.Contains(gCurrentTableNameDB) Then
+            If ex.Message.Contains("ORA-00942") Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, gCurrentTableNameDB, gConnectionString)
                 gTableHasRecords = False
                 Return
@@ -375,7 +378,7 @@ Partial Public Class QBInterface
             End If
 
         Catch ex As Exception
-            If ex.Message.Contains(gCurrentTableNameDB) Then
+            If TypeOf ex Is MySqlException AndAlso DirectCast(ex, MySqlException).Number = 1146 AndAlso ex.Message.Contains(gCurrentTableNameDB) Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, gCurrentTableNameDB, gConnectionString)
                 gTableHasRecords = False
                 Return
