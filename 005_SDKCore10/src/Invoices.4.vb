@@ -144,12 +144,12 @@ Partial Public Class Invoices
                     CustomFieldsListMaker(_tempInvoice.CustomField1, _tempInvoice.CustomField2, _tempInvoice.CustomField3, _tempInvoice.CustomField4, _tempInvoice.CustomField5, _tempInvoice.CustomField6, _tempInvoice.CustomField7, _tempInvoice.CustomField8, _tempInvoice.CustomField9, _tempInvoice.CustomField10, _tempInvoice.CustomField11, _tempInvoice.CustomField12, _tempInvoice.CustomField13, _tempInvoice.CustomField14, _tempInvoice.CustomField15)
 
                     Dim count1 As Integer = 0
-                    CustomFieldList = New List(Of String)
+                    CustomFieldList = CustomFieldsListCopier()
 
                     ' The comparison baseline is the header as queried before the mod. If that
-                    ' query returned nothing, First throws and the outer Catch reports the
-                    ' record.
-                    CustomFieldList = CustomFieldsListCopier(tempInvoiceList.First.CustomField1, tempInvoiceList.First.CustomField2, tempInvoiceList.First.CustomField3, tempInvoiceList.First.CustomField4, tempInvoiceList.First.CustomField5, tempInvoiceList.First.CustomField6, tempInvoiceList.First.CustomField7, tempInvoiceList.First.CustomField8, tempInvoiceList.First.CustomField9, tempInvoiceList.First.CustomField10, tempInvoiceList.First.CustomField11, tempInvoiceList.First.CustomField12, tempInvoiceList.First.CustomField13, tempInvoiceList.First.CustomField14, tempInvoiceList.First.CustomField15)
+                    ' query returned nothing, the baseline is all "Null", so every field with a
+                    ' value is sent.
+                    If tempInvoiceList.Count > 0 Then CustomFieldList = CustomFieldsListCopier(tempInvoiceList.First.CustomField1, tempInvoiceList.First.CustomField2, tempInvoiceList.First.CustomField3, tempInvoiceList.First.CustomField4, tempInvoiceList.First.CustomField5, tempInvoiceList.First.CustomField6, tempInvoiceList.First.CustomField7, tempInvoiceList.First.CustomField8, tempInvoiceList.First.CustomField9, tempInvoiceList.First.CustomField10, tempInvoiceList.First.CustomField11, tempInvoiceList.First.CustomField12, tempInvoiceList.First.CustomField13, tempInvoiceList.First.CustomField14, tempInvoiceList.First.CustomField15)
 
                     For Each dataExtName In gCustomFieldList
                         Dim count1Before As Integer = count1
@@ -441,7 +441,7 @@ Partial Public Class Invoices
                 End If
             Else
                 'Save Request and response to Global Variables
-                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, ErrorMessage))
                 glog.LogEntry(gError, "Invoice table. TxnID: " & _tempInvoice.TxnID & ". Error . " & ErrorMessage, gMyName, False)
                 If gSetOperationFieldToResult = True Then
