@@ -76,6 +76,7 @@ Partial Public Class Invoices
                     ' rather than Nothing. The value is boxed in an Object and compared late-bound
                     ' against 0 below.
                     sWhere = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 '-- If an record exists in the Access DB then use the UPDATE command, else use the INSERT command.
