@@ -359,14 +359,14 @@ Partial Public Class Invoices
                             .Parameters.AddWithValue("@ShipMethodRef_FullName", Convert.DBNull)
                         End If
                         sqlStatement = sqlStatement + ",ShipMethodRef_FullName=@ShipMethodRef_FullName"
-                        ' Convert.ToDecimal parses with the current thread culture. Under a
-                        ' culture whose decimal separator is a comma, "1234.50" treats the dot as
-                        ' a group separator and becomes 123450 rather than 1234.50, with no error
-                        ' raised. Amounts arrive here as text, so the culture the process runs
-                        ' under decides what number is stored. Text that does not parse at all
-                        ' throws FormatException and the invoice is skipped.
+                        ' Convert.ToDecimal without a format provider parses with the current
+                        ' thread culture. Under a culture whose decimal separator is a comma,
+                        ' "1234.50" treats the dot as a group separator and becomes 123450 rather
+                        ' than 1234.50, with no error raised. Subtotal is parsed with the
+                        ' invariant culture, so dot-decimal text keeps its value. Text that does
+                        ' not parse at all throws FormatException and the invoice is skipped.
                         If entity.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(entity.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(entity.Subtotal, System.Globalization.CultureInfo.InvariantCulture))
                             sqlStatement = sqlStatement + ",Subtotal=@Subtotal"
                         End If
                         If entity.ItemSalesTaxRef_ListID <> "" Then
