@@ -72,6 +72,7 @@ Partial Public Class Invoices
                     ' COUNT(*) always returns one row, holding 0 when no invoice has this TxnID.
                     ' ExecuteScalar therefore yields a number here, not Nothing.
                     count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' Any count above 0 takes the update path. Because count is an Object, this
@@ -1048,6 +1049,7 @@ Partial Public Class Invoices
                 ' records the same message against TableNameQB.
                 glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & rec.TxnID & ". " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
         Next
 
