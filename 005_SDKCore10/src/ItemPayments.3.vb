@@ -112,7 +112,7 @@ Partial Public Class ItemPayments
                             SetOperationFieldListID(TableNameDB, itemPaymentList.First().ListID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "ItemPayment is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating  ItemPayment   Table. " & gStatusMessage, gMyName, False)
@@ -133,7 +133,7 @@ Partial Public Class ItemPayments
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemPayment.ListID, result))
                 glog.LogEntry(gError, "ItemPayment table. ListID: " & _tempItemPayment.ListID & ". Error . " & result, gMyName, False)
                 If gSetOperationFieldToResult = True Then
@@ -166,8 +166,7 @@ Partial Public Class ItemPayments
             Dim ListID As String = ""
             Dim result As String = ""
             ' Holds the QuickBooks copy from before the change, for comparing custom fields. If
-            ' that query fails, the list stays empty. First() then throws, and the outer Catch
-            ' ends the method without writing custom fields or refreshing.
+            ' that query fails, the list stays empty and every custom field with a value is sent.
             Dim TempCustomer As New List(Of ItemPayment)()
             Dim tempList As New List(Of String)()
             result = _tempItemPayment.CheckBeforeSend_ModRq()
@@ -227,10 +226,10 @@ Partial Public Class ItemPayments
                     'Custom Fields
                     CustomFieldsListMaker(_tempItemPayment.CustomField1, _tempItemPayment.CustomField2, _tempItemPayment.CustomField3, _tempItemPayment.CustomField4, _tempItemPayment.CustomField5, _tempItemPayment.CustomField6, _tempItemPayment.CustomField7, _tempItemPayment.CustomField8, _tempItemPayment.CustomField9, _tempItemPayment.CustomField10, _tempItemPayment.CustomField11, _tempItemPayment.CustomField12, _tempItemPayment.CustomField13, _tempItemPayment.CustomField14, _tempItemPayment.CustomField15)
                     Dim customFieldRequestCounter As Integer = 0
-                    tempList = New List(Of String)()
+                    tempList = CustomFieldsListCopier()
                     ' Position i in tempList lines up with position i in gCustomFieldList, so
                     ' fields are compared one to one in order.
-                    tempList = CustomFieldsListCopier(TempCustomer.First().CustomField1, TempCustomer.First().CustomField2, TempCustomer.First().CustomField3, TempCustomer.First().CustomField4, TempCustomer.First().CustomField5, TempCustomer.First().CustomField6, TempCustomer.First().CustomField7, TempCustomer.First().CustomField8, TempCustomer.First().CustomField9, TempCustomer.First().CustomField10, TempCustomer.First().CustomField11, TempCustomer.First().CustomField12, TempCustomer.First().CustomField13, TempCustomer.First().CustomField14, TempCustomer.First().CustomField15)
+                    If TempCustomer.Count > 0 Then tempList = CustomFieldsListCopier(TempCustomer.First().CustomField1, TempCustomer.First().CustomField2, TempCustomer.First().CustomField3, TempCustomer.First().CustomField4, TempCustomer.First().CustomField5, TempCustomer.First().CustomField6, TempCustomer.First().CustomField7, TempCustomer.First().CustomField8, TempCustomer.First().CustomField9, TempCustomer.First().CustomField10, TempCustomer.First().CustomField11, TempCustomer.First().CustomField12, TempCustomer.First().CustomField13, TempCustomer.First().CustomField14, TempCustomer.First().CustomField15)
 
                     For Each customField In gCustomFieldList
                         Dim customFieldStartCounter As Integer = customFieldRequestCounter
@@ -313,7 +312,7 @@ Partial Public Class ItemPayments
                 End If
             Else
 
-                gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemPayment.ListID, result))
                 glog.LogEntry(gError, "ItemPayment table. ListID: " & _tempItemPayment.ListID & ". Error . " & result, gMyName, False)
                 If gSetOperationFieldToResult = True Then
