@@ -57,6 +57,7 @@ Partial Public Class ItemPayments
 					commandOracle = New OracleCommand(SqlCount, oConnOracle)
 					commandOracle.Parameters.Add(New OracleParameter("ListID", _ItemPayment.ListID))
 					qty = commandOracle.ExecuteScalar()
+					commandOracle.Dispose()
 				End If
 
 				' qty is an Object holding the scalar from COUNT(*), so this is a late-bound
@@ -525,6 +526,7 @@ Partial Public Class ItemPayments
 				' below gtotalRecord.
 				RaiseEvent RecordEvent(GlobalVariable.gRowsAdded + GlobalVariable.gRowsUpdated, gtotalRecord)
 			Catch ex As Exception
+				If commandOracle IsNot Nothing Then commandOracle.Dispose()
 				glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" + _ItemPayment.ListID + ". " + Sql + " " + ex.Message, gMyName, False)
 				NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
 			End Try
