@@ -59,6 +59,7 @@ Partial Public Class ItemReceipts
                     ' matches rows whose TxnID is "".
                     commandAccess.Parameters.AddWithValue("@TxnID", If(receipt.TxnID, ""))
                     nRecCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
 
@@ -752,6 +753,7 @@ Partial Public Class ItemReceipts
                 itemGroupLineCount += receipt.itemGroupLineRetList.Count
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The log records the TxnID and whatever SQL text had been built when the error
                 ' occurred. That may be a partial statement, or empty if the lookup failed.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" + receipt.TxnID + ". " + DoesExist + " " + ex.Message, gMyName, False)
@@ -765,9 +767,9 @@ Partial Public Class ItemReceipts
         If gSupportSubTablesPopulate Then
 
 
-            ' Linked-transaction pass. Each receipt with at least one linked entry has its
-            ' linkedtxnret rows cleared through DeleteChildRecordFromDB with its TxnID, then
-            ' reinserted line by line.
+            ' Linked-transaction pass. Each receipt has its linkedtxnret rows cleared through
+            ' DeleteChildRecordFromDB with its TxnID, then its linked entries reinserted line by
+            ' line.
             For Each receipt In _itemReceipList
                 If (receipt.linkedTxnList.Count > 0) Then
 
@@ -882,6 +884,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + receipt.TxnID + ". " + DoesExist + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", receipt.TxnID)
                 End If
             Next
 
@@ -1161,6 +1165,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + receipt.TxnID + ". " + DoesExist + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", receipt.TxnID)
                 End If
             Next
 
@@ -1516,6 +1522,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + receipt.TxnID + ". " + DoesExist + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", receipt.TxnID)
                 End If
             Next
 
@@ -2102,6 +2110,8 @@ Partial Public Class ItemReceipts
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                         Continue For
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", receipt.TxnID)
                 End If
             Next
 
