@@ -728,9 +728,8 @@ Partial Public Class ItemReceipts
         If (gSupportSubTablesPopulate = True) Then
             Try
                 For Each itemReceip As ItemReceipt In _itemReceipList
-                    ' A child table is rewritten only when the fetched list has entries. A receipt
-                    ' whose linked-transaction list is empty skips the delete, so any rows already
-                    ' stored for it are kept.
+                    ' A receipt whose linked-transaction list is empty only has the rows already
+                    ' stored for it deleted.
                     If (itemReceip.linkedTxnList.Count > 0) Then
                         Try
                             ' Cancellation is checked once per receipt, not per line. Return
@@ -842,6 +841,8 @@ Partial Public Class ItemReceipts
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & itemReceip.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("linkedtxnret", itemReceip.TxnID)
                     End If
                 Next
             Finally
@@ -1122,6 +1123,8 @@ Partial Public Class ItemReceipts
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & itemReceip.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("expenselineret", itemReceip.TxnID)
                     End If
                 Next
             Finally
@@ -1477,6 +1480,8 @@ Partial Public Class ItemReceipts
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & itemReceip.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("itemlineret", itemReceip.TxnID)
                     End If
                 Next
             Finally
@@ -2051,6 +2056,8 @@ Partial Public Class ItemReceipts
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & itemReceip.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("itemgrouplineret", itemReceip.TxnID)
                     End If
                 Next
             Finally
