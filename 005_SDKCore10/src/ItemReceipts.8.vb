@@ -72,6 +72,7 @@ Partial Public Class ItemReceipts
                     ' is. If this call throws, cmd1 keeps its previous value and the Catch skips
                     ' the record.
                     cmd1 = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 ' The comparison is late bound because cmd1 is an Object. Any positive count takes
@@ -652,6 +653,7 @@ Partial Public Class ItemReceipts
                 ItemGroupLineRetCount = ItemGroupLineRetCount + oItemReceipt.itemGroupLineRetList.Count
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log entry carries the TxnID and the SQL text last built. Values are not in
                 ' it, because they travel as parameters rather than inside the SQL string.
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oItemReceipt.TxnID & ". " & updateCmd & " " & ex.Message, gMyName, False)
@@ -670,9 +672,9 @@ Partial Public Class ItemReceipts
             ' no itemreceipt row. The same holds for the expense, item and item group passes
             ' below.
             For Each oItemReceipt In _itemReceipList
-                ' A record whose list is empty skips the whole block, including the delete, so
-                ' rows already stored for it in linkedtxnret are left in place. The expense, item
-                ' and item group passes follow the same rule for their own tables.
+                ' A record whose list is empty only has the rows already stored for it in
+                ' linkedtxnret deleted. The expense, item and item group passes follow the same
+                ' rule for their own tables.
                 If oItemReceipt.linkedTxnList.Count > 0 Then
                     Try
                         'first delete all current child linkedTxns from linkedtxnret table
@@ -786,6 +788,8 @@ Partial Public Class ItemReceipts
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", oItemReceipt.TxnID)
                 End If
             Next
 
@@ -1042,6 +1046,8 @@ Partial Public Class ItemReceipts
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("expenselineret", oItemReceipt.TxnID)
                 End If
             Next
 
@@ -1362,6 +1368,8 @@ Partial Public Class ItemReceipts
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("itemlineret", oItemReceipt.TxnID)
                 End If
             Next
 
@@ -1892,6 +1900,8 @@ Partial Public Class ItemReceipts
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", oItemReceipt.TxnID)
                 End If
             Next
         End If
