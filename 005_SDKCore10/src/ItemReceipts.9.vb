@@ -68,6 +68,7 @@ Partial Public Class ItemReceipts
                     commandOracle = New OracleCommand(sSQLCmd, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", itemreceip.TxnID))
                     itemreceipCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' A count above zero means at least one stored row already carries this TxnID. The
@@ -650,6 +651,7 @@ Partial Public Class ItemReceipts
                 itemGroupLineRetCount = itemGroupLineRetCount + itemreceip.itemGroupLineRetList.Count
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' The log entry carries the receipt's TxnID and the statement text built so far,
                 ' so the failing receipt can be found again.
                 glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
@@ -666,8 +668,8 @@ Partial Public Class ItemReceipts
 
             For Each itemreceip In _itemReceipList
 
-                ' A receipt with no linked transactions is skipped entirely, including the delete.
-                ' Rows stored for it on an earlier run are left in place.
+                ' A receipt with no linked transactions only has the rows stored for it on an
+                ' earlier run deleted.
                 If itemreceip.linkedTxnList.Count > 0 Then
 
                     ' One Try covers all of this receipt's linked transactions. A failed insert
@@ -787,19 +789,22 @@ Partial Public Class ItemReceipts
                         RaiseEvent ChildTableEvent("")
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log entry names the receipt and quotes the last statement built for
                         ' it.
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", itemreceip.TxnID)
                 End If
 
             Next
 
             For Each itemreceip In _itemReceipList
 
-                ' As with linked transactions, an empty expense list skips the delete. Previously
-                ' stored expense lines for the receipt remain.
+                ' As with linked transactions, an empty expense list only deletes the expense
+                ' lines stored earlier for the receipt.
                 If itemreceip.expenseLineRetList.Count > 0 Then
                     ' The Try is per receipt. One bad expense line stops the remaining lines of
                     ' the same receipt only.
@@ -1077,19 +1082,22 @@ Partial Public Class ItemReceipts
                         RaiseEvent ChildTableEvent("")
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log entry names the receipt and quotes the last expense statement
                         ' built.
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", itemreceip.TxnID)
                 End If
 
             Next
 
             For Each itemreceip In _itemReceipList
 
-                ' Receipts with no top-level item lines skip this pass, including the delete of
-                ' their stored item lines.
+                ' Receipts with no top-level item lines only have their stored item lines
+                ' deleted.
                 If itemreceip.itemLineRetList.Count > 0 Then
                     ' A failure on any item line abandons the remaining item lines of this
                     ' receipt. Later receipts continue.
@@ -1448,19 +1456,22 @@ Partial Public Class ItemReceipts
 
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log entry names the receipt and quotes the last item-line statement
                         ' built.
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", itemreceip.TxnID)
                 End If
 
             Next
 
             For Each itemreceip In _itemReceipList
 
-                ' An empty group-line list skips the group delete, so group lines stored earlier
-                ' for this receipt remain.
+                ' An empty group-line list only deletes the group lines stored earlier for this
+                ' receipt.
                 If itemreceip.itemGroupLineRetList.Count > 0 Then
                     ' One Try spans every group line of the receipt and all of their nested item
                     ' lines. A failure in any of them abandons the rest of this receipt's groups.
@@ -2043,11 +2054,14 @@ Partial Public Class ItemReceipts
                         ' when every group line and nested line succeeded.
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The quoted statement may be a group insert or a nested item-line insert,
                         ' whichever was built last.
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", itemreceip.TxnID)
                 End If
 
             Next
@@ -2111,11 +2125,12 @@ Partial Public Class ItemReceipts
 
                 End With
 
-                ' The command is disposed only after a successful insert.
+                ' The command is disposed after a successful insert, or in the Catch on failure.
                 commandOracle.ExecuteNonQuery()
                 commandOracle.Dispose()
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
