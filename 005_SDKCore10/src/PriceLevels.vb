@@ -1343,7 +1343,7 @@ RedoIfError:
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
-                        RaiseEvent ChildTableEvent("PriceLevelPerItemRet")
+                        RaiseEvent ChildTableEvent("")
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & pl.ListID & ". " & sqlAction & " " & ex.Message, gMyName, False)
