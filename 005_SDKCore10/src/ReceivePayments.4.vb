@@ -46,6 +46,7 @@ Partial Public Class ReceivePayments
                     commandAccess = New OleDbCommand(countSql, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@TxnID", dr.TxnID)
                     intCheckCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' intCheckCount is declared outside the loop and is only refreshed when the lookup
@@ -799,6 +800,7 @@ Partial Public Class ReceivePayments
             Catch ex As Exception
                 ' The logged text holds the SQL with its placeholders only; parameter values are
                 ' not part of it. The loop then continues with the next payment.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & dr.TxnID & ". " & sSql & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
             End Try
@@ -957,6 +959,7 @@ Partial Public Class ReceivePayments
                         ' One catch covers all of this payment's child rows. A failure stops its
                         ' remaining inserts and logs the failing statement text, and the loop
                         ' moves on to the next payment.
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & dr.TxnID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
