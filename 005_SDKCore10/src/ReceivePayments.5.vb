@@ -48,7 +48,7 @@ Partial Public Class ReceivePayments
                 ' none holds, recordId is not reassigned for this payment. It keeps the value it
                 ' already had, which is 0 before any lookup has run. A null TxnID is counted as ""
                 ' so the query always gets a value.
-                If gSupportUserDataField Or gAppendData = "" Or gTableHasRecords Then hasit = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = @TxnID" : commandSQL = New SqlClient.SqlCommand(hasit, oConnSQL) : commandSQL.Parameters.AddWithValue("@TxnID", If(rp.TxnID, "")) : recordId = commandSQL.ExecuteScalar()
+                If gSupportUserDataField Or gAppendData = "" Or gTableHasRecords Then hasit = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = @TxnID" : commandSQL = New SqlClient.SqlCommand(hasit, oConnSQL) : commandSQL.Parameters.AddWithValue("@TxnID", If(rp.TxnID, "")) : recordId = commandSQL.ExecuteScalar() : commandSQL.Dispose()
 
                 ' recordId holds the COUNT result as an Object, and Option Strict Off allows this
                 ' late-bound comparison. Any count above zero takes the UPDATE path, including a
@@ -350,6 +350,7 @@ Partial Public Class ReceivePayments
                 ' next payment. The logged text is whatever sql held at that moment. It is empty
                 ' if the COUNT query failed, and a partial statement if a conversion threw.
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & rp.TxnID & ". " & sql & " " & ex.Message, gMyName, False) : NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
 
             End Try
 
@@ -460,6 +461,7 @@ Partial Public Class ReceivePayments
                         ' statement that was built. A failure here affects only this payment's
                         ' children, and the loop continues with the next payment.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & rp.TxnID & ". " & sql & " " & ex.Message, gMyName, False) : NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
 
                     End Try
 
