@@ -62,6 +62,7 @@ Partial Public Class ReceivePayments
                     ' takes the update path, and that UPDATE then changes every row with this
                     ' TxnID, including duplicates.
                     recordExists = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 ' Update record to database
@@ -821,6 +822,7 @@ Partial Public Class ReceivePayments
                 ' shows an empty one.
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & dr.TxnID & ". " & sqlquery & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             End Try
         Next
 
@@ -969,6 +971,7 @@ Partial Public Class ReceivePayments
                         ' over from earlier.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & dr.TxnID & ". " & sqlquery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                     End Try
                 End If
             Next
