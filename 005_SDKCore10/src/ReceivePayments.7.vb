@@ -65,6 +65,7 @@ Partial Public Class ReceivePayments
                         ' the parameter always has a value.
                         commandOracle.Parameters.Add(New OracleParameter("TxnID", If(dr.TxnID, "")))
                         result = commandOracle.ExecuteScalar()
+                        commandOracle.Dispose()
                     End If
                     'instead of using positional parameters, we'll use named parameters
                     'this makes it more obvious when there's a mismatch (look at CustomerRet TimeCreated)
@@ -903,6 +904,7 @@ Partial Public Class ReceivePayments
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & dr.TxnID & ". " & sSQLcmd_update & " " & ex.Message, gMyName, False)
                 'capture the appropriate info for our dashboard
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
 
         Next
@@ -1082,6 +1084,7 @@ Partial Public Class ReceivePayments
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & dr.TxnID & ". " & sSQLcmd_update & " " & ex.Message, gMyName, False)
                         'capture the appropriate info for our dashboard
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     End Try
 
                 End If
