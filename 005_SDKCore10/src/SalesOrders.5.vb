@@ -154,6 +154,8 @@ Partial Public Class SalesOrders
                     Dim countMOD As Integer = 0
                     Dim customFieldStringList1 As List(Of String) = New List(Of String)
 
+                    ' When the first query brought nothing, the modify reply stands in for it.
+                    If ModRecordsList.Count = 0 Then ModRecordsList.Add(salesOrderList.First)
                     customFieldStringList1 = CustomFieldsListCopier(ModRecordsList.First.CustomField1, ModRecordsList.First.CustomField2, ModRecordsList.First.CustomField3, ModRecordsList.First.CustomField4, ModRecordsList.First.CustomField5, ModRecordsList.First.CustomField6, ModRecordsList.First.CustomField7, ModRecordsList.First.CustomField8, ModRecordsList.First.CustomField9, ModRecordsList.First.CustomField10, ModRecordsList.First.CustomField11, ModRecordsList.First.CustomField12, ModRecordsList.First.CustomField13, ModRecordsList.First.CustomField14, ModRecordsList.First.CustomField15)
 
                     ' Header custom fields are compared slot by slot with the values read before
@@ -211,8 +213,8 @@ Partial Public Class SalesOrders
                         Catch ex As Exception
                             ' Advance the counter once from where this field started, so the
                             ' fields after a failed one keep their slot numbers.
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & level, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & gStatusMessage & ". Custom Field: " & level, gMyName, False)
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & level, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & ex.Message & ". Custom Field: " & level, gMyName, False)
 
                             countMOD = countMODBefore + 1
                         End Try
@@ -369,8 +371,8 @@ Partial Public Class SalesOrders
                                         End If
 
                                     Catch ex As Exception
-                                        NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & level, gIDKEYUpdating)
-                                        glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & gStatusMessage & ". TxnLineID: " & lineRet.TxnLineID & ". Custom Field: " & level, gMyName, False)
+                                        NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & level, gIDKEYUpdating)
+                                        glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & ex.Message & ". TxnLineID: " & lineRet.TxnLineID & ". Custom Field: " & level, gMyName, False)
                                         ' Keeps the line slot numbering aligned after a failure,
                                         ' in the same way as the header loop.
                                         countLine = countLineBefore + 1
