@@ -62,6 +62,7 @@ Partial Public Class SalesOrders
                     ' Only rows stored with an empty TxnID would match it.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(itm.TxnID, ""))
                     recordcnt = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' With Option Strict off, the boxed count from ExecuteScalar is compared
