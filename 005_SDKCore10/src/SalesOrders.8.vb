@@ -49,6 +49,7 @@ Partial Public Class SalesOrders
                     commandMySQL = New MySqlCommand(Sqlcmd, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", CD.TxnID)
                     RecordCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 ' A count of one or more means a row with this TxnID exists, so it is updated in
@@ -1003,6 +1004,7 @@ Partial Public Class SalesOrders
                 childRowsLineAdded += CD.salesOrderLineRetList.Count
                 childRowsLineGroupAdded += CD.salesOrderLineGroupRetList.Count
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' SqlString holds placeholders, not values, so the log shows the statement without
                 ' data. A conversion error is thrown while the statement is still being built, so
                 ' the logged text then ends just before the field that failed.
@@ -1105,6 +1107,7 @@ Partial Public Class SalesOrders
                         ' the current order.
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & mySalesOrder.TxnID & ". " & SqlString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
@@ -1406,6 +1409,7 @@ Partial Public Class SalesOrders
                         Next
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' An error affects only this order's lines. The other orders in the list
                         ' are still processed.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & mySalesOrder.TxnID & ". " & SqlString & " " & ex.Message, gMyName, False)
@@ -1893,6 +1897,7 @@ Partial Public Class SalesOrders
                         Next
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & mySalesOrder.TxnID & ". " & SqlString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
