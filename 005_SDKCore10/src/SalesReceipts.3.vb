@@ -247,8 +247,8 @@ Partial Public Class SalesReceipts
                             GlobalVariable.gResponseXmlList.Add(Tuple.Create(newTxnID, gResponse & gResponseQBError))
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & cfName, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & gStatusMessage & ". Custom Field: " & cfName, gMyName)
+                            NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & cfName, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & ex.Message & ". Custom Field: " & cfName, gMyName)
                         End Try
                     Next
 
