@@ -121,6 +121,8 @@ tryagain:
                         _index = 0
                         Dim _TempCustomField As New List(Of String)
 
+                        ' When the first query brought nothing, the modify reply stands in for it.
+                        If _tempSalesReceiptList.Count = 0 Then _tempSalesReceiptList.Add(salesReceiptList.First)
                         'Build and send dataextmodrq to serially Add/remove each custom field
                         'Do the Dataext add and remove only if the value needs to be added or removed.
                         _TempCustomField = CustomFieldsListCopier(_tempSalesReceiptList.First.CustomField1, _tempSalesReceiptList.First.CustomField2, _tempSalesReceiptList.First.CustomField3, _tempSalesReceiptList.First.CustomField4, _tempSalesReceiptList.First.CustomField5, _tempSalesReceiptList.First.CustomField6, _tempSalesReceiptList.First.CustomField7, _tempSalesReceiptList.First.CustomField8, _tempSalesReceiptList.First.CustomField9, _tempSalesReceiptList.First.CustomField10, _tempSalesReceiptList.First.CustomField11, _tempSalesReceiptList.First.CustomField12, _tempSalesReceiptList.First.CustomField13, _tempSalesReceiptList.First.CustomField14, _tempSalesReceiptList.First.CustomField15)
@@ -183,8 +185,8 @@ tryagain:
                                     gResponseXmlList.Add(Tuple.Create(_queryTxnID, gResponse & gResponseQBError))
                                 End If
                             Catch ex As Exception
-                                NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & CF, gIDKEYUpdating)
-                                glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & gStatusMessage & ". Custom Field: " & CF, gMyName, False)
+                                NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & CF, gIDKEYUpdating)
+                                glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & ex.Message & ". Custom Field: " & CF, gMyName, False)
                                 _index = _indexBefore + 1
                             End Try
 
@@ -338,8 +340,8 @@ tryagain:
                                             gResponseXmlList.Add(Tuple.Create(_queryTxnID, gResponse & gResponseQBError))
 
                                         Catch ex As Exception
-                                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & CF, gIDKEYUpdating)
-                                            glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & gStatusMessage & ". TxnLineID: " & TempLine.TxnLineID & ". Custom Field: " & CF, gMyName, False)
+                                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & CF, gIDKEYUpdating)
+                                            glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & ex.Message & ". TxnLineID: " & TempLine.TxnLineID & ". Custom Field: " & CF, gMyName, False)
                                             _index = _indexBefore + 1
                                         End Try
                                     Next
