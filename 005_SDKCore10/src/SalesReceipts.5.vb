@@ -1286,6 +1286,18 @@ Partial Public Class SalesReceipts
                             valueList = valueList & ",@CCTRI_ClientTransID"
                         End If
 
+                        If dt.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", dt.Other)
+                            fieldList = fieldList & ",Other"
+                            valueList = valueList & ",@Other"
+                        End If
+
+                        If dt.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", dt.ExternalGUID)
+                            fieldList = fieldList & ",ExternalGUID"
+                            valueList = valueList & ",@ExternalGUID"
+                        End If
+
                         ' The fifteen custom fields are always in the INSERT, as NULL when empty.
                         ' Every column above is left out when empty and gets whatever the table
                         ' gives it by default.
