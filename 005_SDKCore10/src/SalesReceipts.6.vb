@@ -1335,6 +1335,18 @@ Partial Public Class SalesReceipts
                             sqlValue &= ",@CCTRI_ClientTransID"
                         End If
 
+                        If rec.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", rec.Other)
+                            sqlWhere &= ",Other"
+                            sqlValue &= ",@Other"
+                        End If
+
+                        If rec.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", rec.ExternalGUID)
+                            sqlWhere &= ",ExternalGUID"
+                            sqlValue &= ",@ExternalGUID"
+                        End If
+
 
                         ' Custom fields are always listed, with DBNull when empty. The column
                         ' therefore receives an explicit NULL, which overrides any default defined
