@@ -1083,6 +1083,16 @@ Partial Public Class SalesReceipts
                             tempSQLFieldStr &= ",CCTRI_ClientTransID"
                             tempSQLValueStr &= ",@CCTRI_ClientTransID"
                         End If
+                        If dataRecord.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", dataRecord.Other)
+                            tempSQLFieldStr &= ",Other"
+                            tempSQLValueStr &= ",@Other"
+                        End If
+                        If dataRecord.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", dataRecord.ExternalGUID)
+                            tempSQLFieldStr &= ",ExternalGUID"
+                            tempSQLValueStr &= ",@ExternalGUID"
+                        End If
                         ' CustomField1 to CustomField15 are always in the INSERT column list. An
                         ' empty value is sent as NULL rather than left to the column default.
                         If dataRecord.CustomField1 <> "" Then
