@@ -57,6 +57,7 @@ Partial Public Class SalesReceipts
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sSQLW, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", oSalesReceipt.TxnID))
                     vExists = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' vExists is an Object, so this comparison is late-bound. COUNT(*) always returns
@@ -1264,6 +1265,20 @@ Partial Public Class SalesReceipts
                             sSQLV = sSQLV & ",:CCTRI_ClientTransID"
                         End If
 
+                        If oSalesReceipt.Other <> "" Then
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Other", oSalesReceipt.Other))
+
+                            sSQLI = sSQLI & ",Other"
+                            sSQLV = sSQLV & ",:Other"
+                        End If
+
+                        If oSalesReceipt.ExternalGUID <> "" Then
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExternalGUID", oSalesReceipt.ExternalGUID))
+
+                            sSQLI = sSQLI & ",ExternalGUID"
+                            sSQLV = sSQLV & ",:ExternalGUID"
+                        End If
+
                         If oSalesReceipt.CustomField1 <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField1", oSalesReceipt.CustomField1))
                         Else
@@ -1425,6 +1440,7 @@ Partial Public Class SalesReceipts
                 tGroupLineCount = tGroupLineCount + oSalesReceipt.salesReceiptLineGroupRetList.Count
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' Logs the TxnID together with sSQLL as it stood when the error occurred. If a
                 ' value failed to convert, that is a partly built statement.
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oSalesReceipt.TxnID & ". " & sSQLL & " " & ex.Message, gMyName, False)
