@@ -47,6 +47,7 @@ Partial Public Class SalesTaxPaymentChecks
                     ' TxnID instead of binding a null value.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(xSalesTaxPaymentCheck.TxnID, ""))
                     foundCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 If foundCount > 0 Then
@@ -439,6 +440,7 @@ Partial Public Class SalesTaxPaymentChecks
                 ' total is what ChildRecordEvent reports.
                 childRecordCount = childRecordCount + xSalesTaxPaymentCheck.salesTaxPaymentCheckLineRetList.Count
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The logged statement shows placeholders, not the bound values.
                 glog.LogEntry(gError, "Error Populating Access db. " & "TxnID:" & xSalesTaxPaymentCheck.TxnID & ". " & sTableAction & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
@@ -547,6 +549,7 @@ Partial Public Class SalesTaxPaymentChecks
                         ' An empty name signals that this check's line items are done.
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. " & "TxnID:" & xSalesTaxPaymentCheck.TxnID & ". " & sTableAction & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
