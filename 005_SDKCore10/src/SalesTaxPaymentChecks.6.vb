@@ -51,6 +51,7 @@ Partial Public Class SalesTaxPaymentChecks
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(lSQLString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", dr.TxnID)
                     lRecCnt = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' Any count above zero means a row with this TxnID already exists, and the record
@@ -408,6 +409,8 @@ Partial Public Class SalesTaxPaymentChecks
                 lChildRecCnt += dr.salesTaxPaymentCheckLineRetList.Count
 
             Catch ex As Exception
+
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
 
                 ' The log entry includes the SQL text built so far for this record. Parameter
                 ' names appear in it, but their values do not.
