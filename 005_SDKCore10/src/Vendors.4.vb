@@ -144,8 +144,8 @@ Partial Public Class Vendors
                             End If
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _customField, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: Vendor. " & gStatusMessage & ". Custom Field: " & _customField, gMyName)
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & _customField, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: Vendor. " & ex.Message & ". Custom Field: " & _customField, gMyName)
                             ' Keeps later fields aligned with their old values after an exception.
                             _customFieldIndex = _customFieldStart + 1
                         End Try
@@ -193,7 +193,7 @@ Partial Public Class Vendors
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVendor.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVendor.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempVendor.ListID, _checkvariable))
                 glog.LogEntry(gError, "Vendor table. ListID: " & _tempVendor.ListID & ". Error . " & _checkvariable, gMyName)
 
