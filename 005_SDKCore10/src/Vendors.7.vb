@@ -459,7 +459,7 @@ Partial Public Class Vendors
                             sSQLCmdMySQL = sSQLCmdMySQL & ",IsVendorEligibleFor1099=@IsVendorEligibleFor1099"
                         End If
                         If ven.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(ven.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(ven.Balance, InvariantCulture))
                             sSQLCmdMySQL = sSQLCmdMySQL & ",Balance=@Balance"
                         End If
                         If ven.BillingRateRef_ListID <> "" Then
@@ -1028,7 +1028,7 @@ Partial Public Class Vendors
                             fieldValues = fieldValues & ",@IsVendorEligibleFor1099"
                         End If
                         If ven.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(ven.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(ven.Balance, InvariantCulture))
                             fieldNames = fieldNames & ",Balance"
                             fieldValues = fieldValues & ",@Balance"
                         End If
