@@ -52,6 +52,7 @@ Partial Public Class Vendors
                     ' check still runs instead of failing while the parameter is built.
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(pVendor.ListID, "")))
                     cnt = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 ' This comparison is late-bound on an Object, which compiles only with Option
                 ' Strict Off. COUNT(*) always returns exactly one row, so after the query cnt
@@ -1057,6 +1058,7 @@ Partial Public Class Vendors
                 contactsRetCount += pVendor.contactsRetList.Count
                 prefillAccountRetCount += pVendor.prefillAccountRetList.Count
             Catch ex As Exception
+                commandOracle.Dispose()
                 ' The log includes whatever SQL text was built for this vendor. sSql is reset at
                 ' the top of each iteration, so it never carries an earlier vendor's statement. It
                 ' is empty when the failure came from the existence check or from parsing before
@@ -1147,6 +1149,7 @@ Partial Public Class Vendors
                         RaiseEvent ChildTableEvent("")
 
                     Catch ex As Exception
+                        commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -1312,6 +1315,7 @@ Partial Public Class Vendors
                         RaiseEvent ChildTableEvent("")
 
                     Catch ex As Exception
+                        commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -1390,6 +1394,7 @@ Partial Public Class Vendors
                         RaiseEvent ChildTableEvent("")
 
                     Catch ex As Exception
+                        commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -1458,9 +1463,10 @@ Partial Public Class Vendors
                             commandOracle.Dispose()
 
                         Next
-                        RaiseEvent ChildTableEvent("PrefillAccountRef")
+                        RaiseEvent ChildTableEvent("")
 
                     Catch ex As Exception
+                        commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objVendor.ListID & ". " & sSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
