@@ -45,14 +45,14 @@ Partial Public Class QBInterface
             ' because the shared field is the only route for the code.
             AccessCodeRet = _AccessCode
             If gSetWaitingToConnectToQuickBooksThread Then
-                ' Only the waiting thread is joined below. The connect thread is not joined, so
-                ' gConnected is read as soon as the waiting thread returns, whether or not the
-                ' connect thread has finished.
+                ' Both the waiting thread and the connect thread are joined below, so gConnected
+                ' is read only once the connect attempt has finished.
                 Dim threadConnectToQB = New Thread(AddressOf ConnectToQuickBooks)
                 threadConnectToQB.Start()
                 WaitingToConnectToQuickBooksThread = New Thread(AddressOf WaitingToConnectToQuickBooks)
                 WaitingToConnectToQuickBooksThread.Start()
                 WaitingToConnectToQuickBooksThread.Join()
+                threadConnectToQB.Join()
                 ' The threaded path overwrites gConnectionErrorMessage with a fixed text and,
                 ' unlike the direct path, does not call NewError.
                 If Not gConnected Then
@@ -189,10 +189,8 @@ Partial Public Class QBInterface
                         End If
                     End If
 
-                    ' The literal is Date.MinValue as the en-US culture formats it. This is how
-                    ' the code tells that no latest modified date was found. The match depends on
-                    ' the current culture formatting dates this way.
-                    If gLatestDatetime.ToString = "1/1/0001 12:00:00 AM" Then
+                    ' Date.MinValue means no latest modified date was found for the table.
+                    If gLatestDatetime = Date.MinValue Then
                         glog.LogEntry(gInfo, "IxlaTraDesktop didn't find record that the table " & gCurrentTableNameDB & " was populated. You will need to run a Populate from QuickBooks task before being able to use the Update and Refresh task operation to refresh ." & gCurrentTableNameDB & " . The Update to QuickBooks operation is the only one that will be run at this time.", gMyName, False)
                         gLatestDatetimeFound = False
                     Else
@@ -937,8 +935,11 @@ Partial Public Class QBInterface
                     ' tables keep the previous table's end time.
                     gTableEndTime = Date.Now
                 Catch ex As Exception
-                    ' A failing table is skipped without a history row, report line or cancel
-                    ' check. Only errors outside this inner Try reach the outer Catch.
+                    ' A failing table is logged and added to the error list, then skipped without a
+                    ' history row, report line or cancel check. Only errors outside this inner Try
+                    ' reach the outer Catch.
+                    glog.LogEntry(gError, ex.Message & ". Table: " & _TableName & ". Method: UpdateQuickBooks", gMyName, False)
+                    NewError(_TableName, "Method: UpdateQuickBooks", ex.Message, "")
                     Continue For
                 End Try
                 ' The status text is built from the two result flags. On success it reads, for
@@ -958,7 +959,6 @@ Partial Public Class QBInterface
                             End If
                         End If
                     Next
-                    _status = _status & "Update Success."
                 End If
                 If gTaskOperationRefreshWhileUpdating Then
                     _status = _status & ".Refresh Success"
@@ -971,7 +971,6 @@ Partial Public Class QBInterface
                             End If
                         End If
                     Next
-                    _status = _status & ".Refresh Success"
                 End If
                 ' A refresh history row and a TableCompleted event are written only when the
                 ' refresh reported success and at least one row was added, updated or deleted. A
