@@ -3,8 +3,8 @@ Imports Xunit
 Imports Enumerations
 
 ' PopulateDatabase and RefreshDatabase runs (RunTask as the console starts it) on MariaDB through the QuickBooks
-' stand-in, over a paged list (Customer), ItemInventory, Deposit, a card refund and a check; databases start with
-' t_e2e_pop_.
+' stand-in, over a paged list (Customer), ItemInventory, Deposit, a card refund, a check and an item receipt;
+' databases start with t_e2e_pop_.
 <Collection("AppDataFiles")>
 Public Class EnginePopulateRefreshTests
 
@@ -150,9 +150,10 @@ Public Class EnginePopulateRefreshTests
         Assert.Equal({"deposit|Populate from QuickBooks|2|0|0", "iteminventory|Populate from QuickBooks|2|0|0"}, run.Raised("TableCompleted").OrderBy(Function(e) e))
     End Sub
 
-    ' A refund's card details sit in CreditCardTxnInfo; a line of an item group names the group line.
+    ' A refund's card details sit in CreditCardTxnInfo; a line of an item group names the group line; a sales receipt
+    ' carries Other and ExternalGUID; a vendor's contacts are numbered in their order.
     <Fact>
-    Public Sub PopulateBringsTheCardDetailsOfRefundsAndTheGroupOfGroupedCheckLines()
+    Public Sub PopulateBringsTheCardDetailsOfRefundsTheGroupOfGroupedCheckLinesTheExtrasOfSalesReceiptsAndTheOrderOfVendorContacts()
         Dim db As String = "t_e2e_pop_refundcheck"
         FreshDatabase(db)
         Dim company As String = CompanyCopy(db)
@@ -191,13 +192,29 @@ Public Class EnginePopulateRefreshTests
                         <Amount>60.00</Amount>
                     </ItemLineRet>
                 </ItemGroupLineRet>
-            </CheckRet>))
-        NewRun(db, company, TaskOperation.Populate, 100, "AR Refund Credit Card", "Check").Run()
+            </CheckRet>,
+            <SalesReceiptRet>
+                <TxnID>54-1764600000</TxnID>
+                <TimeCreated>2026-12-04T10:00:00-05:00</TimeCreated>
+                <TimeModified>2026-12-04T10:00:00-05:00</TimeModified>
+                <EditSequence>1764860400</EditSequence>
+                <CustomerRef><ListID>80000008-1760000000</ListID><FullName>Birch Cafe</FullName></CustomerRef>
+                <TxnDate>2026-12-04</TxnDate>
+                <Other>Till 2</Other>
+                <ExternalGUID>{6B29FC40-CA47-1067-B31D-00DD010662DA}</ExternalGUID>
+            </SalesReceiptRet>))
+        EditCompany(company, Sub(doc) Record(doc, "Vendor", "8000000A-1760000000").Add(
+            <ContactsRet><ListID>60-1764600000</ListID><FirstName>Ann</FirstName></ContactsRet>,
+            <ContactsRet><ListID>61-1764600000</ListID><FirstName>Bo</FirstName></ContactsRet>))
+        NewRun(db, company, TaskOperation.Populate, 100, "AR Refund Credit Card", "Check", "Sales Receipt", "Vendor").Run()
 
         Assert.Equal({"50-1764600000|xxxxxxxxxxxx1111|Ann Lee|0|APPROVED"},
                      Column(db, "SELECT TxnID, CCTII_CreditCardNumber, CCTII_NameOnCard, CCTRI_ResultCode, CCTRI_ResultMessage FROM arrefundcreditcard"))
         Assert.Equal({"53-1764600000|51-1764600000|52-1764600000|Hinge"},
                      Column(db, "SELECT TxnLineID, PARENT_IDKEY, GroupPARENT_IDKEY, ItemRef_FullName FROM itemlineret"))
+        ' A new sales receipt keeps its Other and ExternalGUID.
+        Assert.Equal({"54-1764600000|Till 2|{6B29FC40-CA47-1067-B31D-00DD010662DA}"}, Column(db, "SELECT TxnID, Other, ExternalGUID FROM salesreceipt"))
+        Assert.Equal({"Ann|1", "Bo|2"}, Column(db, "SELECT FirstName, SeqNum FROM contactsret ORDER BY FirstName"))
     End Sub
 
     ' Append keeps rows QuickBooks does not hold and updates the rest; otherwise the table is written anew.
@@ -232,6 +249,38 @@ Public Class EnginePopulateRefreshTests
         Dim run = NewRun(db, company, TaskOperation.Refresh, 100, "Invoice", "Item Inventory").Run()
         Assert.Equal(10D, CDec(Scalar(db, "SELECT QuantityOnHand FROM iteminventory WHERE ListID = @p0", "8000000D-1760000000")))
         Assert.Equal({"invoice|Refresh from QuickBooks|0|1|0"}, run.Raised("TableCompleted"))
+    End Sub
+
+    ' A receipt that no longer has an expense line loses the stored one on refresh.
+    <Fact>
+    Public Sub RefreshClearsTheStoredLinesOfAReceiptThatHasNoneLeft()
+        Dim db As String = "t_e2e_pop_receipt"
+        FreshDatabase(db)
+        Dim company As String = CompanyCopy(db)
+        EditCompany(company, Sub(doc) Record(doc, "Deposit", "4-1764600000").AddAfterSelf(
+            <ItemReceiptRet>
+                <TxnID>60-1764600000</TxnID>
+                <TimeCreated>2026-12-04T10:00:00-05:00</TimeCreated>
+                <TimeModified>2026-12-04T10:00:00-05:00</TimeModified>
+                <EditSequence>1764860400</EditSequence>
+                <VendorRef><ListID>8000000A-1760000000</ListID><FullName>Coastal Fasteners</FullName></VendorRef>
+                <TxnDate>2026-12-04</TxnDate>
+                <TotalAmount>60.00</TotalAmount>
+                <ExpenseLineRet><TxnLineID>61-1764600000</TxnLineID><AccountRef><FullName>Sales</FullName></AccountRef><Amount>20.00</Amount></ExpenseLineRet>
+                <ItemLineRet><TxnLineID>62-1764600000</TxnLineID><ItemRef><ListID>8000000D-1760000000</ListID><FullName>Hinge</FullName></ItemRef><Quantity>10</Quantity><Amount>40.00</Amount></ItemLineRet>
+            </ItemReceiptRet>))
+        NewRun(db, company, TaskOperation.Populate, 100, "Item Receipt").Run()
+        Assert.Equal({"60-1764600000|61-1764600000"}, Column(db, "SELECT PARENT_IDKEY, TxnLineID FROM expenselineret"))
+        EditCompany(company, Sub(doc)
+                                 Dim receipt = Record(doc, "ItemReceipt", "60-1764600000")
+                                 receipt.Element("ExpenseLineRet").Remove()
+                                 receipt.Element("TimeModified").Value = Stamp()
+                             End Sub)
+
+        NewRun(db, company, TaskOperation.Refresh, 100, "Item Receipt").Run()
+
+        Assert.Empty(Column(db, "SELECT TxnLineID FROM expenselineret"))
+        Assert.Equal({"60-1764600000|62-1764600000"}, Column(db, "SELECT PARENT_IDKEY, TxnLineID FROM itemlineret"))
     End Sub
 
     ' Deleted records kept in the tables and listed in listdeleted/txndeleted when the settings say so; a table

@@ -58,6 +58,20 @@ Public Class EngineReportTests
         Assert.Equal({"col1", "col2", "col3", "col4", "col5"}, Columns(db, "pl_report"))
         Assert.Equal({"Sales|775.00|Data Row|account|Sales", "Total Income|775.00|Total Row|None|", "Net Income|775.00|Total Row|None|"},
                      Cells(db, "SELECT * FROM pl_report"))
+
+        ' Standardized in date chunks, with a third report column: the row columns take col4 to col6.
+        EditCompany(run.CompanyPath, Sub(doc) doc.Descendants("ColDesc").Last().AddAfterSelf(
+            New XElement("ColDesc", New XAttribute("colID", "3"), New XElement("ColTitle", New XAttribute("value", "PY")), New XElement("ColType", "Total"))))
+        SaveReport(run, "pl_report", edit:=Sub(f)
+                                               f.UseStandardizeColumns = True
+                                               f.ReportDateMacro = qbReportDateMacro.Custom
+                                               f.FromReportDate = "2026-01-01"
+                                               f.ToReportDate = "2026-01-10"
+                                               f.NumberOfDayInChunk = 30
+                                           End Sub)
+        run.Run()
+        Assert.Equal({"col1", "col2", "col3", "col4", "col5", "col6"}, Columns(db, "pl_report"))
+        Assert.Equal("Sales|775.00||Data Row|account|Sales", Cells(db, "SELECT * FROM pl_report").First())
     End Sub
 
     ' A report table is made again on every run unless AppendReportToExistingTables keeps it; then only
@@ -100,6 +114,18 @@ Public Class EngineReportTests
         run.Run()
         Assert.Single(run.Raised("TaskError"))
         Assert.Empty(Columns(db, "ytd_report"))
+
+        ' Once QuickBooks holds it up to today, a passed-days run asks for the period ending today and gets it.
+        EditCompany(run.CompanyPath, Sub(doc)
+                                         Dim copy As New XElement(doc.Descendants("ReportRet").First())
+                                         copy.SetAttributeValue("reportType", "ProfitAndLossByClass")
+                                         copy.SetAttributeValue("toReportDate", Date.Now.ToString("yyyy-MM-dd"))
+                                         doc.Descendants("ReportRet").First().AddAfterSelf(copy)
+                                     End Sub)
+        SaveReport(run, "ytd_report", qbReportName.ProfitAndLossByClass, Sub(f) f.RunPassedDays = 7)
+        run.Run()
+        Assert.Empty(run.Raised("TaskError"))
+        Assert.Equal(3, CInt(Scalar(db, "SELECT COUNT(*) FROM ytd_report")))
     End Sub
 
     ' A cancel before the request or while the rows are sent ends the run as cancelled, not as failed.

@@ -1,3 +1,4 @@
+Imports System.IO
 Imports Xunit
 Imports Enumerations
 
@@ -110,8 +111,16 @@ Public Class EngineUpdateTests
         run.Task.Tables.Add("Bill")
         Exec(run.DbName, "INSERT INTO bill (TxnID, VendorRef_FullName, TxnDate, Operation) VALUES ('BILL-1', 'Nobody', '2026-12-10', 'add'), ('BILL-2', 'Coastal Fasteners', '2026-12-10', 'add')")
         Exec(run.DbName, "INSERT INTO expenselineret (PARENT_IDKEY, SeqNum, AccountRef_FullName, Amount) VALUES ('BILL-1', 1, 'Sales', 10), ('BILL-2', 1, 'Sales', 12)")
+        ' An invoice with no customer, refused by the checks: its request log holds no request.
+        run.Task.Tables.Add("Invoice")
+        Exec(run.DbName, "INSERT INTO invoice (TxnID, TxnDate, Operation) VALUES ('INV-1', '2026-12-10', 'add')")
+        run.Config.SaveXmlRsUpdateTask = True
+        Dim requestLog As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "IxlaTra", "IxlaTraDesktop", "Log Files", "Invoice_UpdateRqRs.txt")
+        File.Delete(requestLog)
 
         run.Run()
+
+        Assert.Contains("INV-1->" & Environment.NewLine, File.ReadAllText(requestLog))
 
         Assert.StartsWith("Completed with errors", Assert.Single(run.Raised("TaskCompleted")))
         Assert.Equal("Error", Cell(run, "SELECT Operation FROM iteminventory WHERE ListID = 'NEW-2'"))
@@ -129,18 +138,52 @@ Public Class EngineUpdateTests
     End Sub
 
     <Fact>
-    Public Sub ANewCustomerReachesQuickBooksWithItsOpeningBalanceAndItsDate()
+    Public Sub NewCustomersVendorsAndJournalEntriesReachQuickBooksWithTheirOpeningBalancesDatesAndFlags()
         Dim db As String = "t_e2e_upd_openbalance"
         FreshDatabase(db)
-        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.UpdateQuickBooks, 100, "Customer")
-        Exec(db, "INSERT INTO customer (ListID, Name, Balance, OpenBalanceDate, Operation) VALUES ('NEW-C1', 'Delta Diner', 50, '2026-01-15', 'add')")
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.UpdateQuickBooks, 100, "Customer", "Vendor", "Journal Entry")
+        Exec(db, "INSERT INTO customer (ListID, Name, Balance, OpenBalanceDate, Operation) VALUES ('NEW-C1', 'Delta Diner!', 50, '2026-01-15', 'add')")
+        Exec(db, "INSERT INTO vendor (ListID, Name, Balance, OpenBalanceDate, Operation) VALUES ('NEW-V1', 'Harbor Supply', 30, '2026-02-01', 'add')")
+        ' A new adjusting journal entry.
+        Exec(db, "INSERT INTO journalentry (TxnID, TxnDate, RefNumber, IsAdjustment, Operation) VALUES ('NEW-J1', '2026-12-10', 'ADJ-1', 1, 'add')")
+        Exec(db, "INSERT INTO journaldebitlineret (PARENT_IDKEY, AccountRef_FullName, Amount) VALUES ('NEW-J1', 'Sales', 15)")
+        Exec(db, "INSERT INTO journalcreditlineret (PARENT_IDKEY, AccountRef_FullName, Amount) VALUES ('NEW-J1', 'Checking', 15)")
 
         run.Run()
 
-        Dim delta = QBRecord(run, "Customer", "Name", "Delta Diner")
+        ' The "!" reaches QuickBooks as itself, not as the text of its escape.
+        Dim delta = QBRecord(run, "Customer", "Name", "Delta Diner!")
+        Assert.NotNull(delta)
         Assert.Equal("50.00", CStr(delta.Element("OpenBalance")))
         Assert.Equal("2026-01-15", CStr(delta.Element("OpenBalanceDate")))
         Assert.Equal("Added", Cell(run, "SELECT Operation FROM customer WHERE ListID = 'NEW-C1'"))
+        Dim harbor = QBRecord(run, "Vendor", "Name", "Harbor Supply")
+        Assert.Equal("30.00", CStr(harbor.Element("OpenBalance")))
+        Assert.Equal("2026-02-01", CStr(harbor.Element("OpenBalanceDate")))
+        Assert.Equal("true", CStr(QBRecord(run, "JournalEntry", "RefNumber", "ADJ-1").Element("IsAdjustment")))
+    End Sub
+
+    ' Terms rows marked refresh are read back from QuickBooks by their ListID; an added term takes its result,
+    ' and an added unit set sends its base unit's abbreviation inside BaseUnit.
+    <Fact>
+    Public Sub TermsAndUnitSetRowsReachQuickBooksAndAreReadBack()
+        Dim db As String = "t_e2e_upd_terms"
+        FreshDatabase(db)
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.UpdateQuickBooks, 100, "Date Driven Terms", "Unit Of Measure Set")
+        EditCompany(run.CompanyPath, Sub(doc) doc.Root.Element("QBXMLMsgsRs").Add(
+            <DateDrivenTermsRet><ListID>80000030-1760000000</ListID><EditSequence>1760000005</EditSequence><Name>10th Net</Name><DayOfMonthDue>10</DayOfMonthDue></DateDrivenTermsRet>,
+            <StandardTermsRet><ListID>80000031-1760000000</ListID><EditSequence>1760000006</EditSequence><Name>Net 30</Name><StdDueDays>30</StdDueDays></StandardTermsRet>))
+        Exec(db, "INSERT INTO datedriventerms (ListID, Name, Operation) VALUES ('80000030-1760000000', 'Tenth', 'refresh')")
+        Exec(db, "INSERT INTO standardterms (ListID, Name, Operation) VALUES ('80000031-1760000000', 'Thirty', 'refresh')")
+        Exec(db, "INSERT INTO datedriventerms (ListID, Name, DayOfMonthDue, Operation) VALUES ('NEW-T1', '15th Net', 15, 'add')")
+        Exec(db, "INSERT INTO unitofmeasureset (ListID, Name, UnitOfMeasureType, BaseUnitName, BaseUnitAbbreviation, Operation) VALUES ('NEW-U1', 'Each', 'Count', 'Each', 'ea', 'add')")
+
+        run.Run()
+
+        Assert.Equal("10th Net|1760000005|Refreshed", String.Join("|", EngineSetup.Rows(db, "SELECT Name, EditSequence, Operation FROM datedriventerms WHERE ListID = '80000030-1760000000'").Rows(0).ItemArray))
+        Assert.Equal("Net 30|1760000006|Refreshed", String.Join("|", EngineSetup.Rows(db, "SELECT Name, EditSequence, Operation FROM standardterms").Rows(0).ItemArray))
+        Assert.Equal("Added", Cell(run, "SELECT Operation FROM datedriventerms WHERE ListID = 'NEW-T1'"))
+        Assert.Equal("ea", CStr(QBRecord(run, "UnitOfMeasureSet", "Name", "Each").Element("BaseUnit").Element("Abbreviation")))
     End Sub
 
     <Fact>
