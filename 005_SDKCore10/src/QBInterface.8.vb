@@ -166,10 +166,9 @@ Partial Public Class QBInterface
 
                         End If
 
-                        ' Compared with how a default (Nothing) DateTime prints under the current
-                        ' culture. It means no modification date was found, so the table counts as
-                        ' never populated.
-                        If gLatestDatetime.ToString = DateTime.MinValue.ToString Then
+                        ' A default (Nothing) DateTime means no modification date was found, so the
+                        ' table counts as never populated.
+                        If gLatestDatetime = Date.MinValue Then
                             glog.LogEntry(gInfo, "IxlaTraDesktop didn't find record that the table " & gCurrentTableNameDB & " was populated. So, IxlaTraDesktop will run a full populate operation on the table.", gMyName, False)
                             gLatestDatetimeFound = False
                         Else
