@@ -27,7 +27,7 @@ Friend Class ConsoleRun
 
     Public Function Run(ByVal args As String) As String
         Dim exe As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
-            "..", "..", "..", "004_LSConsole", "src", "bin", "Debug", "LSConsole.exe"))
+            "..", "..", "..", "LSConsole", "src", "bin", "Debug", "LSConsole.exe"))
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & args) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         info.EnvironmentVariables("XDG_DATA_HOME") = mAppData
