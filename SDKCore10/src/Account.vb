@@ -77,7 +77,7 @@ Public Class Account
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.Azure
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")

@@ -9,7 +9,7 @@ Partial Public Class BillPaymentChecks
 
     Public Const TableNameDB As String = "billpaymentcheck"
 
-    Public Const EnumTableName As qbTableName = qbTableName.billpaymentcheck
+    Public Const EnumTableName As qbTableName = qbTableName.BillPaymentCheck
 
     Public Const InsertAllows = True
     Public Const UpdateAllows = True
@@ -191,7 +191,7 @@ Partial Public Class BillPaymentChecks
 
             ' For a macro other than ALL or None, the range comes from FromDataMacroToDateRange
             ' rather than from the task's dates.
-            If DateMacro <> qbReportDateMacro.ALL And DateMacro <> qbReportDateMacro.Custom Then
+            If DateMacro <> qbReportDateMacro.All And DateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(DateMacro, FromDate, EndDate)
             End If
 

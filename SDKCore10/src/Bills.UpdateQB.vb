@@ -197,7 +197,7 @@ Partial Public Class Bills
             If gCancel Then
                 RaiseEvent CancelEvent() : Return
             Else
-                SendRequestToQB_TxnID(TableNameQB, qbTableName.bill, gIDKEYUpdating)
+                SendRequestToQB_TxnID(TableNameQB, qbTableName.Bill, gIDKEYUpdating)
                 GetAttributes(TableNameQB)
 
                 ' A refresh counts only when the severity is not "Error" and a response came back.

@@ -23,7 +23,7 @@ Partial Public Class BuildAssemblies
 
     Public Const TableNameQB As String = "BuildAssembly"
     Public Const TableNameDB As String = "buildassembly"
-    Public Const EnumTableName As qbTableName = qbTableName.BUILDASSEMBLY
+    Public Const EnumTableName As qbTableName = qbTableName.BuildAssembly
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True

@@ -179,7 +179,7 @@ Partial Public Class Checks
             Dim aToDate As String = gTask.ToDate
             ' CUSTOM and TODAY keep the task's own FromDate and ToDate. Every other macro is
             ' turned into an explicit range first.
-            If aMacro <> qbReportDateMacro.CUSTOM And aMacro <> qbReportDateMacro.TODAY Then
+            If aMacro <> qbReportDateMacro.Custom And aMacro <> qbReportDateMacro.Today Then
                 FromDataMacroToDateRange(aMacro, aFromDate, aToDate)
             End If
 

@@ -204,10 +204,10 @@ Public Class Company
     Private Sub SendResponseToDatabase()
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.ACCESS
+                Case DatabaseType.Access
                     AccessPopulate()
 
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
 
                 Case DatabaseType.Azure
@@ -216,7 +216,7 @@ Public Class Company
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()
 
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

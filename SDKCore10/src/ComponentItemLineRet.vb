@@ -69,7 +69,7 @@ Public Class ComponentItemLineRet
             Select Case gDatabaseSchema.DbType
                 ' The description column is Desc here but Description for MySQL and Oracle. A
                 ' database type not listed in this Select leaves Desc unchanged.
-                Case Enumerations.DatabaseType.MYSQL
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else
@@ -93,7 +93,7 @@ Public Class ComponentItemLineRet
                     Else
                         Desc = dr("Desc")
                     End If
-                Case Enumerations.DatabaseType.ORACLE
+                Case Enumerations.DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

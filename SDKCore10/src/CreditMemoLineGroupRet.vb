@@ -109,7 +109,7 @@ Public Class CreditMemoLineGroupRet
                     Else
                         Me.Desc = CType(dr("Desc"), String)
                     End If
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then
                         Me.Desc = ""
                     Else

@@ -114,7 +114,7 @@ Public Class CreditMemoLineRet
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case Enumerations.DatabaseType.MYSQL
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.Azure
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")

@@ -707,7 +707,7 @@ Public Class Currencies
                     SQLServerPopulate()
                 Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case DatabaseType.Oracle
                     OraclePopulate()

@@ -75,13 +75,13 @@ Public Class InvoiceLineGroupRet
             ' for MySql, CSV and Oracle. Any other DbType leaves Desc unchanged.
             With gDatabaseSchema
                 Select Case .DbType
-                    Case DatabaseType.MySql
+                    Case DatabaseType.MySQL
                         If IsDBNull(dr("Description")) Then
                             Desc = ""
                         Else
                             Desc = dr("Description")
                         End If
-                    Case DatabaseType.SqlServer
+                    Case DatabaseType.SQLServer
                         If IsDBNull(dr("Desc")) Then
                             Desc = ""
                         Else

@@ -16,9 +16,9 @@ Partial Public Class Invoices
                 ' SQL Server 2012 uses the same routine as SQL Server.
                 Case DatabaseType.Azure
                     SQLServerPopulate(_invoiceList)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_invoiceList)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     OraclePopulate(_invoiceList)
 
             End Select

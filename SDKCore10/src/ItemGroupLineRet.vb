@@ -86,7 +86,7 @@ Public Class ItemGroupLineRet
             ' its own case here.
             Select Case gDatabaseSchema.DbType
 
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
 
                     If IsDBNull(dr("Description")) Then
                         Me.Desc = ""
@@ -94,7 +94,7 @@ Public Class ItemGroupLineRet
                         Me.Desc = dr("Description")
                     End If
 
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
 
                     If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
@@ -118,7 +118,7 @@ Public Class ItemGroupLineRet
                         Me.Desc = dr("Desc")
                     End If
 
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
 
                     If IsDBNull(dr("Description")) Then
                         Me.Desc = ""

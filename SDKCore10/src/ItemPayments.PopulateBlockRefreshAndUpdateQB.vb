@@ -35,7 +35,7 @@ Partial Public Class ItemPayments
             End If
             ''''''''''''''''''''''''''''''''''''''''''''''''
             '  SDK Query
-            GetRecordAndDataStart(TableNameQB, qbTableName.itempayment, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.ItemPayment, True, "")
             ''''''''''''''''''''''''''''''''''''''''''''''''
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -100,7 +100,7 @@ Partial Public Class ItemPayments
                 End If
                 ''''''''''''''''''''''''''''''''''''''''''''''''
                 '  SDK Query
-                GetRecordAndDataStart(TableNameQB, qbTableName.itempayment, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.ItemPayment, False, gIteratorID)
                 ''''''''''''''''''''''''''''''''''''''''''''''''
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
@@ -170,7 +170,7 @@ Partial Public Class ItemPayments
 
             ''''''''''''''''''''''''''''''''''''''''''''''
             ' Queries data from QuickBooks
-            SendRequestToQB_RefreshOperation(TableNameQB, Enumerations.qbTableName.itempayment)
+            SendRequestToQB_RefreshOperation(TableNameQB, Enumerations.qbTableName.ItemPayment)
             ''''''''''''''''''''''''''''''''''''''''''''''
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -248,7 +248,7 @@ Partial Public Class ItemPayments
 
         Try
 
-            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.itempayment)
+            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.ItemPayment)
 
             GetAttributesListDeleted()
 
@@ -447,7 +447,7 @@ Partial Public Class ItemPayments
                 Return
             End If
 
-            SendRequestToQB_ListID(TableNameQB, qbTableName.itempayment, gIDKEYUpdating)
+            SendRequestToQB_ListID(TableNameQB, qbTableName.ItemPayment, gIDKEYUpdating)
 
             GetAttributes(TableNameQB)
 

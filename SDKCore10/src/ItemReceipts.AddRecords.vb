@@ -113,7 +113,7 @@ Partial Public Class ItemReceipts
                     If gRefreshDatabase Then
                         ' The receipt is queried again after the custom fields are written, so the
                         ' stored copy includes them and uses the new TxnID.
-                        SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.itemReceipt, vTxnID)
+                        SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.ItemReceipt, vTxnID)
                         GetAttributes(TableNameQB)
 
                         If gStatusSeverity <> "Error" And gResponse <> "" Then

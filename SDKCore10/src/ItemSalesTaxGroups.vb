@@ -1138,7 +1138,7 @@ Public Class ItemSalesTaxGroups
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_itemSalesTaxGroupList)
-                Case Enumerations.DatabaseType.SqlServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_itemSalesTaxGroupList)
                 Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_itemSalesTaxGroupList)

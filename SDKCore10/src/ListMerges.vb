@@ -206,10 +206,10 @@ Public Class ListMerges
                 Case DatabaseType.SQLServer, DatabaseType.Azure
                     SQLServerPopulate(_tempMergeRecord)
 
-                Case DatabaseType.mysql
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_tempMergeRecord)
 
-                Case DatabaseType.oracle
+                Case DatabaseType.Oracle
                     OraclePopulate(_tempMergeRecord)
 
             End Select

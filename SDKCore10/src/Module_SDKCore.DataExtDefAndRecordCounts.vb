@@ -118,7 +118,7 @@ Partial Module Module_SDKCore
                     DataExtDefPopulateSql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
                 Case DatabaseType.Azure
                     DataExtDefPopulateSql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     DataExtDefPopulateMySql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
                 Case DatabaseType.Oracle
                     DataExtDefPopulateOracle(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)

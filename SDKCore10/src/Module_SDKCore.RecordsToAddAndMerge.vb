@@ -86,7 +86,7 @@ Partial Module Module_SDKCore
                 ' Azure uses the same SqlClient path as SQL Server.
                 Case DatabaseType.Azure
                     Return SelectCountRecordsToUpdateByTableNameSql(_tableNameDB)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     Return SelectCountRecordsToUpdateByTableNameMySql(_tableNameDB)
                 Case DatabaseType.Oracle
                     Return SelectCountRecordsToUpdateByTableNameOracle(_tableNameDB)
@@ -264,7 +264,7 @@ Partial Module Module_SDKCore
                     Return GetDataRecordsToMergeToQBSql()
                 Case DatabaseType.Azure
                     Return GetDataRecordsToMergeToQBSql()
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     Return GetDataRecordsToMergeToQBMySql()
                 Case DatabaseType.Oracle
                     Return GetDataRecordsToMergeToQBOracle()
@@ -406,7 +406,7 @@ Partial Module Module_SDKCore
                     Return GetDataRecordsToAddByTableNameSql(_tableNameDB)
                 Case DatabaseType.Azure
                     Return GetDataRecordsToAddByTableNameSql(_tableNameDB)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     Return GetDataRecordsToAddByTableNameMySql(_tableNameDB)
                 Case DatabaseType.Oracle
                     Return GetDataRecordsToAddByTableNameOracle(_tableNameDB)
@@ -576,7 +576,7 @@ Partial Module Module_SDKCore
                     Return SelectCountRecordsToAddByTableNameSql(_tableNameDB)
                 Case DatabaseType.Azure
                     Return SelectCountRecordsToAddByTableNameSql(_tableNameDB)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     Return SelectCountRecordsToAddByTableNameMySql(_tableNameDB)
                 Case DatabaseType.Oracle
                     Return SelectCountRecordsToAddByTableNameOracle(_tableNameDB)

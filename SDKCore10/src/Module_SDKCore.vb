@@ -608,7 +608,7 @@ Partial Module Module_SDKCore
                     PopulateErrorTablesAccess()
                 Case DatabaseType.Azure
                     PopulateErrorTablesSqlServer()
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     PopulateErrorTablesSqlServer()
                 Case DatabaseType.MySQL
                     PopulateErrorTablesMySQLServer()

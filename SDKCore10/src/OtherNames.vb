@@ -894,7 +894,7 @@ RetryOtherNameMod:
                 Case DatabaseType.Access : AccessPopulate()
                 Case DatabaseType.SQLServer : SQLServerPopulate()
                 Case DatabaseType.Azure : SQLServerPopulate()
-                Case DatabaseType.Mysql : MySQLServerPopulate()
+                Case DatabaseType.MySQL : MySQLServerPopulate()
                 Case DatabaseType.Oracle : OraclePopulate()
             End Select
 

@@ -731,7 +731,7 @@ Public Class PaymentMethods
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
                 Case DatabaseType.Azure
                     SQLServerPopulate()

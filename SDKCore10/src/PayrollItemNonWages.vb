@@ -21,7 +21,7 @@ Public Class PayrollItemNonWages
 #Region "Public Constants"
 	Public Const TableNameQB As String = "PayrollItemNonWage"
 	Public Const TableNameDB As String = "payrollitemnonwage"
-	Public Const EnumTableName  As qbTableName = qbTableName.payrollitemnonwage
+	Public Const EnumTableName  As qbTableName = qbTableName.PayrollItemNonWage
 	''' <summary>
 	''' No member of this class reads these flags.
 	''' </summary>
@@ -279,7 +279,7 @@ Public Class PayrollItemNonWages
 			' SQLServer and Azure share one writer. Any other DbType writes nothing and raises no
 			' error.
 			Select Case (gDatabaseSchema.DbType)
-				Case DatabaseType.ACCESS
+				Case DatabaseType.Access
 					AccessPopulate()
 				Case DatabaseType.SQLServer
 					SQLServerPopulate()
@@ -287,7 +287,7 @@ Public Class PayrollItemNonWages
 					SQLServerPopulate()
 				Case DatabaseType.MySQL
 					MySQLServerPopulate()
-				Case DatabaseType.ORACLE
+				Case DatabaseType.Oracle
 					OraclePopulate()
 			End Select
 		Catch ex As Exception

@@ -78,7 +78,7 @@ Public Class PurchaseOrderLineGroupRet
             ' SQL Server and Azure name the column "Desc", while MySQL, QBFC and API rows name it
             ' "Description". A DbType not listed here leaves Desc at its previous value.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     'automatic check for null values
                     If IsDBNull(dr("Description")) Then
                         Desc = ""

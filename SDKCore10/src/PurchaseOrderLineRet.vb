@@ -219,7 +219,7 @@ Public Class PurchaseOrderLineRet
             ' other databases in "Desc"; both land in Desc. If DbType matches none of these cases,
             ' Desc keeps whatever value it held before this call.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     If IsDBNull(dr.Item("Desc")) Then
                         Desc = ""
                     Else

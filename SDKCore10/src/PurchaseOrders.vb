@@ -180,7 +180,7 @@ Partial Public Class PurchaseOrders
             Dim ToDateStr = gTask.ToDate
             ' Custom and All keep the task's own dates. Any other macro overwrites fromDate
             ' and ToDateStr with its computed range.
-            If oTmp <> qbReportDateMacro.CUSTOM And oTmp <> qbReportDateMacro.All Then
+            If oTmp <> qbReportDateMacro.Custom And oTmp <> qbReportDateMacro.All Then
                 Call FromDataMacroToDateRange(oTmp, fromDate, ToDateStr)
             End If
             Do While True

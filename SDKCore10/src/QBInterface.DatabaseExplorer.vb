@@ -50,7 +50,7 @@ Partial Public Class QBInterface
             gConnectionString = gDatabaseSchema.ConnectionString()
           End If
 
-        Case DatabaseType.MySql 'MySql
+        Case DatabaseType.MySQL 'MySql
           If oConnMySQL.State = ConnectionState.Closed Then
             oConnMySQL = New MySqlConnection(gDatabaseSchema.ConnectionString() + ";database=" + gDatabaseSchema.DbName)
             oConnMySQL.Open()
@@ -86,7 +86,7 @@ Partial Public Class QBInterface
         Case DatabaseType.Azure 'SqlServer
           oConnSQL.Close()
 
-        Case DatabaseType.MySql 'MySql
+        Case DatabaseType.MySQL 'MySql
           oConnMySQL.Close()
 
         Case DatabaseType.Oracle 'Oracle
@@ -126,7 +126,7 @@ Partial Public Class QBInterface
         Case DatabaseType.Azure 'Sql Server
           GetAddUpdateDeleteRecordCountSql(_Tables)
 
-        Case DatabaseType.MySql 'MySql
+        Case DatabaseType.MySQL 'MySql
           GetAddUpdateDeleteRecordCountMySql(_Tables)
 
         Case DatabaseType.Oracle 'Oracle

@@ -13,7 +13,7 @@ End Class
 Public Class ReportRow
 
     Public rowCategory As qbRowCategory
-    Public rowType As qbRowType = qbRowType.NONE
+    Public rowType As qbRowType = qbRowType.None
     Public rowValue As String = ""
     ''' <summary>
     ''' -1 is the default for a row whose number has not been set.
@@ -31,7 +31,7 @@ End Class
 
 Public Class ReportColumn
     Public colID As Integer
-    Public dataType As qbColumnsDataType = qbColumnsDataType.NONE
+    Public dataType As qbColumnsDataType = qbColumnsDataType.None
     ''' <summary>
     ''' -1 is the default when no title row has been set.
     ''' </summary>

@@ -59,13 +59,13 @@ Public Class SalesOrPurchaseRet
                     Else
                         Me.Desc = CStr(dr("Desc"))
                     End If
-                Case Enumerations.DatabaseType.MYSQL
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) = True Then
                         Me.Desc = ""
                     Else
                         Me.Desc = CStr(dr("Description"))
                     End If
-                Case Enumerations.DatabaseType.ORACLE
+                Case Enumerations.DatabaseType.Oracle
                     If IsDBNull(dr("Description")) = True Then
                         Me.Desc = ""
                     Else

@@ -93,7 +93,7 @@ Public Class SalesOrderLineRet
             ' for PostgreSQL, SQLServer and Azure. A DbType outside these five leaves Desc holding whatever it
             ' held before the call.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

@@ -127,7 +127,7 @@ Partial Public Class SalesOrders
 
                     If gRefreshDatabase Then
                         'Simple refresh
-                        SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.salesorder, _newSalesOrderTxnID)
+                        SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.SalesOrder, _newSalesOrderTxnID)
                         GetAttributes(TableNameQB)
                         If Not gStatusSeverity = "Error" And Not gResponse = "" Then
                             salesOrderList = New List(Of SalesOrder)

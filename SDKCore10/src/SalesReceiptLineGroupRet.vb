@@ -78,7 +78,7 @@ Public Class SalesReceiptLineGroupRet
             ' case, so Desc keeps its previous value, which is "" on a new object. A new database
             ' type needs its own case here.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

@@ -93,11 +93,11 @@ Public Class SalesReceiptLineRet
             ' The description column is "Desc" for SqlServer, Access and Azure, and "Description"
             ' for MySql and Oracle. Any other DbType leaves Desc at its previous value.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
                 Case Enumerations.DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
-                Case Enumerations.DatabaseType.SqlServer
+                Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case Enumerations.DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")

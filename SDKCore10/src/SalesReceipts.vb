@@ -20,7 +20,7 @@ Partial Public Class SalesReceipts
     ''' </summary>
     Public Const TableNameQB As String = "SalesReceipt"
     Public Const TableNameDB As String = "salesreceipt"
-    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.salesReceipt
+    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.SalesReceipt
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
@@ -82,7 +82,7 @@ Partial Public Class SalesReceipts
                 Return PopulateBlockDateInChunk()
             End If
 
-            GetRecordCount(TableNameQB, Enumerations.qbTableName.salesReceipt)
+            GetRecordCount(TableNameQB, Enumerations.qbTableName.SalesReceipt)
 
             ' A zero count skips straight to the status check at the end of the function, which
             ' returns True.
@@ -110,7 +110,7 @@ Partial Public Class SalesReceipts
                     Return False
                 End If
 
-                SendRequestToQB(TableNameQB, Enumerations.qbTableName.salesReceipt)
+                SendRequestToQB(TableNameQB, Enumerations.qbTableName.SalesReceipt)
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
                 If gCancel Then
@@ -256,7 +256,7 @@ Partial Public Class SalesReceipts
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.salesReceipt, tempFromDate, dateTime1)
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.SalesReceipt, tempFromDate, dateTime1)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -415,7 +415,7 @@ Partial Public Class SalesReceipts
     Private Sub GetRecordsFromQb()
         Dim mSalesReceiptList As New List(Of SalesReceipt)
         Try
-            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.salesReceipt, True, "")
+            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.SalesReceipt, True, "")
             mResponseQueue.Enqueue(gResponse)
             ' Total is the records returned plus those still left in the iterator, e.g. 1000
             ' returned and 1500 remaining gives 2500.
@@ -443,7 +443,7 @@ Partial Public Class SalesReceipts
                 End If
 
                 'Request next block
-                GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.salesReceipt, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.SalesReceipt, False, gIteratorID)
                 mResponseQueue.Enqueue(gResponse)
 
                 'Process result

@@ -722,7 +722,7 @@ Letsgoagain:
                     AccessPopulate()
                 Case Enumerations.DatabaseType.SQLServer, Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()

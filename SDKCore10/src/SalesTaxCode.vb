@@ -78,7 +78,7 @@ Public Class SalesTaxCode
                     Else
                         Desc = dr("Desc")
                     End If
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

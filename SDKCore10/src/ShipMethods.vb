@@ -726,7 +726,7 @@ Public Class ShipMethods
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()

@@ -22,7 +22,7 @@ Public Class Templates
     Public Const TableNameDB As String = "template"
 
     '*** Table Constants ***
-    Public Const EnumTableName As qbTableName = qbTableName.template
+    Public Const EnumTableName As qbTableName = qbTableName.Template
 
     '*** Allow Constants ***
     Public Const InsertAllows As Boolean = False
@@ -63,7 +63,7 @@ Public Class Templates
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            SendRequestToQB(TableNameQB, qbTableName.template)
+            SendRequestToQB(TableNameQB, qbTableName.Template)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
                 RaiseEvent CancelEvent()
@@ -148,7 +148,7 @@ Public Class Templates
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.template)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.Template)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
                 RaiseEvent CancelEvent()

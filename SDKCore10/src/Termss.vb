@@ -36,7 +36,7 @@ Public Class Termss
 
     'Database constants
     Public Const TableNameDB As String = "terms"
-    Public Const EnumTableName As qbTableName = qbTableName.terms
+    Public Const EnumTableName As qbTableName = qbTableName.Terms
 
     'Process constants
     Public Const InsertAllows As Boolean = True

@@ -223,7 +223,7 @@ Public Class TimeTrackings
             vToDate = gTask.ToDate
             ' For ALL or NONE, the task's own FromDate and ToDate are used as given. Other macros
             ' derive the range through FromDataMacroToDateRange.
-            If vDateMacro <> qbReportDateMacro.ALL And vDateMacro <> qbReportDateMacro.Custom Then
+            If vDateMacro <> qbReportDateMacro.All And vDateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(vDateMacro, vFromDate, vToDate)
             End If
             Do
