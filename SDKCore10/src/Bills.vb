@@ -248,9 +248,9 @@ Partial Public Class Bills
             Dim fromDate As String = gTask.FromDate
             Dim toDatet As String = gTask.ToDate
 
-            ' Macros 0 and 1 keep the task's own FromDate and ToDate; any other macro is converted
-            ' into a date range first.
-            If dtype <> 0 And dtype <> 1 Then
+            ' The Custom and All macros keep the task's own FromDate and ToDate; any other macro is
+            ' converted into a date range first.
+            If dtype <> Enumerations.qbReportDateMacro.Custom And dtype <> Enumerations.qbReportDateMacro.All Then
                 FromDataMacroToDateRange(dtype, fromDate, toDatet)
             End If
 
