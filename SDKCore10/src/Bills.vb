@@ -335,7 +335,7 @@ Partial Public Class Bills
 
     ''' <summary>
     '''  This function is used to populate the Bill Table in block when the number of bills
-    '''   are larger than the gTask.amountRecordsperQuery
+    '''   are larger than the gTask.AmountRecordsPerQuery
     '''   
     ''' The Total of Bill returned will depend on the gRetCount obtained in the Populate method. 
     ''' </summary>
@@ -408,7 +408,7 @@ Partial Public Class Bills
                 End If
                 'decrease teh bill total left to know when the proces will stop and stablishing the counts to show 
                 ' the status of the cycle. 
-                TotalRecordLeft -= gTask.amountRecordsperQuery
+                TotalRecordLeft -= gTask.AmountRecordsPerQuery
                 'get the bills.
                 billList = mBillParsedQueue.Dequeue()
 

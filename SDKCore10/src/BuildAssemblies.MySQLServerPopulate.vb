@@ -43,19 +43,19 @@ Partial Public Class BuildAssemblies
                     gTableHasRecords Then
                     ' This SDK does not support the UserData field so if we are appending data then we don't care if it already exists in the table
                     Filter = "SELECT COUNT(*) FROM buildassembly WHERE TxnID = @TxnID"
-                    commandMySql = New MySqlCommand(Filter, oConnMySql)
-                    commandMySql.Parameters.AddWithValue("@TxnID", term.TxnID)
+                    commandMySQL = New MySqlCommand(Filter, oConnMySQL)
+                    commandMySQL.Parameters.AddWithValue("@TxnID", term.TxnID)
                     ' COUNT(*) returns a number, not a row id. Any value above zero leads to the
                     ' UPDATE branch.
-                    dbID = commandMySql.ExecuteScalar
+                    dbID = commandMySQL.ExecuteScalar
                 End If
 
                 ' dbID is an Object, so this comparison is resolved at run time against the boxed
                 ' count.
                 If dbID > 0 Then
                     Update = "UPDATE buildassembly Set "
-                    commandMySql = New MySqlCommand
-                    With commandMySql
+                    commandMySQL = New MySqlCommand
+                    With commandMySQL
                         .Parameters.Clear()
 
                         ' This column is appended without a leading comma. Every later SET column
@@ -208,14 +208,14 @@ Partial Public Class BuildAssemblies
                             Update = Update + " WHERE TxnID=@TxnID"
                         End If
 
-                        .Connection = oConnMySql
+                        .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = Update
 
                     End With
                     ' gRowsUpdated is counted only after the statement runs without throwing. A
                     ' failed record is counted in neither total.
-                    commandMySql.ExecuteNonQuery()
+                    commandMySQL.ExecuteNonQuery()
                     gRowsUpdated += 1
                 Else
                     Field = ""
@@ -224,8 +224,8 @@ Partial Public Class BuildAssemblies
                     ' defaults apply to those columns.
                     Update = "INSERT INTO buildassembly ( "
 
-                    commandMySql = New MySqlCommand
-                    With commandMySql
+                    commandMySQL = New MySqlCommand
+                    With commandMySQL
                         .Parameters.Clear()
 
                         ' TxnID has no leading comma because it is the first column. If it is
@@ -371,12 +371,12 @@ Partial Public Class BuildAssemblies
                         ' For example, with TxnID and TxnDate set this builds "INSERT INTO
                         ' buildassembly ( TxnID,TxnDate ) VALUES ( @TxnID,@TxnDate )".
                         Update = Update & Field & " ) VALUES ( " & Values & " )"
-                        .Connection = oConnMySql
+                        .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = Update
 
                     End With
-                    commandMySql.ExecuteNonQuery()
+                    commandMySQL.ExecuteNonQuery()
                     gRowsAdded += 1
 
                 End If
@@ -434,8 +434,8 @@ Partial Public Class BuildAssemblies
                             Values = ""
                             Update = "INSERT INTO componentitemlineret ( "
 
-                            commandMySql = New MySqlCommand
-                            With commandMySql
+                            commandMySQL = New MySqlCommand
+                            With commandMySQL
                                 .Parameters.Clear()
 
                                 ' ItemRef_ListID is the first column and has no leading comma.
@@ -523,14 +523,14 @@ Partial Public Class BuildAssemblies
                                 End If
 
                                 Update = Update & Field & " ) VALUES ( " & Values & " )"
-                                .Connection = oConnMySql
+                                .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
                                 .CommandText = Update
 
                             End With
                             ' A failed line is logged below, and the remaining lines for this
                             ' parent are still inserted.
-                            commandMySql.ExecuteNonQuery()
+                            commandMySQL.ExecuteNonQuery()
 
                         Catch ex As Exception
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & term.TxnID & ". " & Update & " " & ex.Message, gMyName, False)
