@@ -168,7 +168,7 @@ Partial Public Class ARRefundCreditCards
             Dim DateMacro As Enumerations.qbReportDateMacro = gTask.DateMacro
             Dim fromDate As String = gTask.FromDate
             Dim ToDateMacro As String = gTask.ToDate
-            ' All and None keep the task's own FromDate and ToDate. Any other macro is turned into
+            ' All and Custom keep the task's own FromDate and ToDate. Any other macro is turned into
             ' a date range here.
             If DateMacro <> qbReportDateMacro.All And DateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(DateMacro, fromDate, ToDateMacro)

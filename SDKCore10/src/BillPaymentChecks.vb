@@ -189,7 +189,7 @@ Partial Public Class BillPaymentChecks
             Dim FromDate As String = gTask.FromDate
             Dim EndDate As String = gTask.ToDate
 
-            ' For a macro other than ALL or None, the range comes from FromDataMacroToDateRange
+            ' For a macro other than All or Custom, the range comes from FromDataMacroToDateRange
             ' rather than from the task's dates.
             If DateMacro <> qbReportDateMacro.All And DateMacro <> qbReportDateMacro.Custom Then
                 FromDataMacroToDateRange(DateMacro, FromDate, EndDate)

@@ -252,7 +252,7 @@ Partial Public Class BuildAssemblies
             Dim fromDate As String = gTask.FromDate
             Dim toDateOriginal As String = gTask.ToDate
 
-            ' None and All carry no range of their own, so only other macros go through the date
+            ' Custom and All carry no range of their own, so only other macros go through the date
             ' conversion.
             If qbReportDateMacro <> qbReportDateMacro.Custom And qbReportDateMacro <> qbReportDateMacro.All Then
                 FromDataMacroToDateRange(qbReportDateMacro, fromDate, toDateOriginal)
