@@ -167,11 +167,11 @@ Partial Public Class ARRefundCreditCards
             Dim NumberOfDayPlus As Long = gTask.NumberOfDayInChunk
             Dim DateMacro As Enumerations.qbReportDateMacro = gTask.DateMacro
             Dim fromDate As String = gTask.FromDate
-            Dim ToDateMacro As String = gTask.ToDate
+            Dim endDate As String = gTask.ToDate
             ' All and Custom keep the task's own FromDate and ToDate. Any other macro is turned into
             ' a date range here.
             If DateMacro <> qbReportDateMacro.All And DateMacro <> qbReportDateMacro.Custom Then
-                FromDataMacroToDateRange(DateMacro, fromDate, ToDateMacro)
+                FromDataMacroToDateRange(DateMacro, fromDate, endDate)
             End If
 
             Do While (True)
@@ -209,7 +209,7 @@ Partial Public Class ARRefundCreditCards
                 End If
                 ' The loop ends once a chunk's end date reaches or passes ToDate, so the last
                 ' chunk can run past ToDate.
-                If Date.Compare(Date.Parse(todate), Date.Parse(ToDateMacro)) >= 0 Then
+                If Date.Compare(Date.Parse(todate), Date.Parse(endDate)) >= 0 Then
                     Return True
                 End If
                 fromDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, Date.Parse(todate)).ToString())

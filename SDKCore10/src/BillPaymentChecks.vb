@@ -326,7 +326,7 @@ Partial Public Class BillPaymentChecks
     ''' until the total is reached or the run is cancelled.
     ''' </summary>
     Private Sub GetRecordsFromQb()
-        Dim billPaymentCheckListThreat As New List(Of BillPaymentCheck)
+        Dim parsedBillPaymentCheckList As New List(Of BillPaymentCheck)
         Try
             GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
             mResponseQueue.Enqueue(gResponse)
@@ -336,9 +336,9 @@ Partial Public Class BillPaymentChecks
             mRecordCount = Integer.Parse(gRetCount)
             ' Peek before Dequeue, so the trace records the same response that is parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
-            WalkBillPaymentCheckQueryRs(billPaymentCheckListThreat, mResponseQueue.Dequeue(), False, False)
-            mBillPaymentCheckParsedQueue.Enqueue(billPaymentCheckListThreat)
-            billPaymentCheckListThreat = New List(Of BillPaymentCheck)
+            WalkBillPaymentCheckQueryRs(parsedBillPaymentCheckList, mResponseQueue.Dequeue(), False, False)
+            mBillPaymentCheckParsedQueue.Enqueue(parsedBillPaymentCheckList)
+            parsedBillPaymentCheckList = New List(Of BillPaymentCheck)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -359,10 +359,10 @@ Partial Public Class BillPaymentChecks
                 ' left in gIteratorID.
                 GetRecordAndDataStart(TableNameQB, EnumTableName, False, gIteratorID)
                 mResponseQueue.Enqueue(gResponse)
-                billPaymentCheckListThreat = New List(Of BillPaymentCheck)
+                parsedBillPaymentCheckList = New List(Of BillPaymentCheck)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
-                WalkBillPaymentCheckQueryRs(billPaymentCheckListThreat, mResponseQueue.Dequeue(), False, False)
-                mBillPaymentCheckParsedQueue.Enqueue(billPaymentCheckListThreat)
+                WalkBillPaymentCheckQueryRs(parsedBillPaymentCheckList, mResponseQueue.Dequeue(), False, False)
+                mBillPaymentCheckParsedQueue.Enqueue(parsedBillPaymentCheckList)
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
             End While

@@ -243,31 +243,31 @@ Partial Public Class BillPaymentCreditCards
 
             ' The fetch thread starts before the database connection opens, so QuickBooks
             ' requests overlap with connecting.
-            Dim GQBT As New Threading.Thread(AddressOf GetRecordsFromQb)
-            GQBT.Start()
+            Dim fetchThread As New Threading.Thread(AddressOf GetRecordsFromQb)
+            fetchThread.Start()
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating BillPaymentCreditCard Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
             End If
-getRecord8:
+waitForPage:
             If gCancel Then
                 ' Aborting stops the fetch thread, which exits without logging when it sees
                 ' the abort.
-                GQBT.Abort()
+                fetchThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
             ' Once the fetch thread has ended and its last page is taken, the loop ends.
-            If Not GQBT.IsAlive AndAlso mBillPaymentCreditCardParsedQueue.Count = 0 Then Return True
+            If Not fetchThread.IsAlive AndAlso mBillPaymentCreditCardParsedQueue.Count = 0 Then Return True
             ' Waits until the fetch thread has parsed at least one page.
             If mBillPaymentCreditCardParsedQueue.Count = 0 Then
-                GoTo getRecord8
+                GoTo waitForPage
             Else
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
-                    GQBT.Abort()
+                    fetchThread.Abort()
                     RaiseEvent CancelEvent()
                     Return False
                 End If
@@ -280,7 +280,7 @@ getRecord8:
                 billPaymentCreditCardList = New List(Of BillPaymentCreditCard)
             End If
             If rowsLeft > 0 Then
-                GoTo getRecord8
+                GoTo waitForPage
             End If
 
             Return True

@@ -243,15 +243,15 @@ Partial Public Class Bills
             End If
 
             Dim toDate As String = "", daysaddedtodate As Long = gTask.NumberOfDayInChunk
-            Dim dtype As Enumerations.qbReportDateMacro = gTask.DateMacro
+            Dim dateMacro As Enumerations.qbReportDateMacro = gTask.DateMacro
 
             Dim fromDate As String = gTask.FromDate
-            Dim toDatet As String = gTask.ToDate
+            Dim endDate As String = gTask.ToDate
 
             ' The Custom and All macros keep the task's own FromDate and ToDate; any other macro is
             ' converted into a date range first.
-            If dtype <> Enumerations.qbReportDateMacro.Custom And dtype <> Enumerations.qbReportDateMacro.All Then
-                FromDataMacroToDateRange(dtype, fromDate, toDatet)
+            If dateMacro <> Enumerations.qbReportDateMacro.Custom And dateMacro <> Enumerations.qbReportDateMacro.All Then
+                FromDataMacroToDateRange(dateMacro, fromDate, endDate)
             End If
 
             Do
@@ -315,7 +315,7 @@ Partial Public Class Bills
 
                 ' The loop stops after the first window whose end reaches or passes the range end,
                 ' so the last window can extend beyond it.
-                If DateTime.Parse(toDate) >= DateTime.Parse(toDatet) Then
+                If DateTime.Parse(toDate) >= DateTime.Parse(endDate) Then
                     Return True
                 End If
 

@@ -248,14 +248,14 @@ Partial Public Class BuildAssemblies
 
             Dim numOfday As Long = gTask.NumberOfDayInChunk
 
-            Dim qbReportDateMacro As qbReportDateMacro = gTask.DateMacro
+            Dim dateMacro As qbReportDateMacro = gTask.DateMacro
             Dim fromDate As String = gTask.FromDate
             Dim toDateOriginal As String = gTask.ToDate
 
             ' Custom and All carry no range of their own, so only other macros go through the date
             ' conversion.
-            If qbReportDateMacro <> qbReportDateMacro.Custom And qbReportDateMacro <> qbReportDateMacro.All Then
-                FromDataMacroToDateRange(qbReportDateMacro, fromDate, toDateOriginal)
+            If dateMacro <> qbReportDateMacro.Custom And dateMacro <> qbReportDateMacro.All Then
+                FromDataMacroToDateRange(dateMacro, fromDate, toDateOriginal)
             End If
 
             Do
@@ -335,12 +335,12 @@ Partial Public Class BuildAssemblies
 
     ''' <summary>
     ''' Producer/consumer paging: a worker thread fetches and parses pages into
-    ''' mBuildAssemblyParsedQueue while this thread saves them. intFromRecord starts at the record
+    ''' mBuildAssemblyParsedQueue while this thread saves them. recordsLeft starts at the record
     ''' count that Populate parsed into gtotalRecord.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim fromDate = ""
-        Dim intFromRecord As Int32 = gtotalRecord
+        Dim recordsLeft As Int32 = gtotalRecord
 
         Try
             mResponseQueue = New Queue(Of String)
@@ -402,14 +402,14 @@ Partial Public Class BuildAssemblies
                     ' Each dequeued page counts as one full page of AmountRecordsPerQuery. For
                     ' example, 2500 records at 1000 per query leave 1500, then 500, then -500, so
                     ' the loop stops after three pages.
-                    intFromRecord = intFromRecord - gTask.AmountRecordsPerQuery
+                    recordsLeft = recordsLeft - gTask.AmountRecordsPerQuery
                     buildAssemblyList = mBuildAssemblyParsedQueue.Dequeue()
 
                     SendResponseToDatabase(buildAssemblyList)
                     ' A fresh list keeps the saved page from sharing a list with the next one.
                     buildAssemblyList = New List(Of BuildAssembly)
 
-                    If intFromRecord <= 0 Then
+                    If recordsLeft <= 0 Then
 
                         Exit While
                     End If
@@ -435,7 +435,7 @@ Partial Public Class BuildAssemblies
     ''' call continues it through gIteratorID.
     ''' </summary>
     Private Sub GetRecordsFromQb()
-        Dim buildAssemblyQueue As List(Of BuildAssembly) = New List(Of BuildAssembly)
+        Dim parsedBuildAssemblyList As List(Of BuildAssembly) = New List(Of BuildAssembly)
 
         Try
 
@@ -449,10 +449,10 @@ Partial Public Class BuildAssemblies
             gtotalRecord = Int32.Parse(gRetCount) + Int32.Parse(gIteratorRemainingCount)
             mRecordCount = Int32.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
-            WalkBuildAssemblyQueryRs(buildAssemblyQueue, mResponseQueue.Dequeue)
+            WalkBuildAssemblyQueryRs(parsedBuildAssemblyList, mResponseQueue.Dequeue)
 
-            mBuildAssemblyParsedQueue.Enqueue(buildAssemblyQueue)
-            buildAssemblyQueue = New List(Of BuildAssembly)
+            mBuildAssemblyParsedQueue.Enqueue(parsedBuildAssemblyList)
+            parsedBuildAssemblyList = New List(Of BuildAssembly)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -480,10 +480,10 @@ Partial Public Class BuildAssemblies
                 GetRecordAndDataStart(TableNameQB, EnumTableName, False, gIteratorID)
 
                 mResponseQueue.Enqueue(gResponse)
-                buildAssemblyQueue = New List(Of BuildAssembly)
+                parsedBuildAssemblyList = New List(Of BuildAssembly)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
-                WalkBuildAssemblyQueryRs(buildAssemblyQueue, mResponseQueue.Dequeue)
-                mBuildAssemblyParsedQueue.Enqueue(buildAssemblyQueue)
+                WalkBuildAssemblyQueryRs(parsedBuildAssemblyList, mResponseQueue.Dequeue)
+                mBuildAssemblyParsedQueue.Enqueue(parsedBuildAssemblyList)
                 mRecordCount += Int32.Parse(gRetCount)
                 If Int32.Parse(gRetCount) = 0 Then Exit While
             End While
