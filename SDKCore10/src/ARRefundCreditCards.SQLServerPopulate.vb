@@ -26,7 +26,7 @@ Partial Public Class ARRefundCreditCards
         Dim iCount As Long
         ' Summed in the first pass after RecordEvent. A refund that fails before that point adds
         ' nothing here, though its children are still written in the second pass.
-        Dim zcount As Long = 0
+        Dim appliedToTxnTotal As Long = 0
         For Each dr As ARRefundCreditCard In _aRRefundCreditCardtList 'loop for db update/insert
 
             Try
@@ -727,7 +727,7 @@ Partial Public Class ARRefundCreditCards
                 '********************************************************************SubTables**********************************************************************************
                 '********************************************************************SubTables**********************************************************************************
 
-                zcount += dr.appliedToTxnRetList.Count
+                appliedToTxnTotal += dr.appliedToTxnRetList.Count
             Catch ex As Exception
                 ' sqlInsert is reassigned only when the update or insert path starts. An error in
                 ' the existence check therefore logs the statement text left over from the
@@ -761,7 +761,7 @@ Partial Public Class ARRefundCreditCards
                         Try
                             iCount += 1
                             ' iCount restarts at 1 for every refund.
-                            RaiseEvent ChildRecordEvent(iCount, zcount)
+                            RaiseEvent ChildRecordEvent(iCount, appliedToTxnTotal)
                             sqlField = ""
                             sqlValues = ""
                             sqlInsert = "INSERT INTO appliedtotxnret ( "

@@ -189,40 +189,40 @@ Partial Public Class ARRefundCreditCards
 
                 ' When the refund has no RefundAppliedToTxnRet elements, the loop body never runs
                 ' and the refund's applied-to list gets nothing from this record.
-                Dim aRRDatasourceSourceList As XmlNodeList = ARRefundCreditCardRet.SelectNodes("./RefundAppliedToTxnRet")
+                Dim appliedToTxnNodeList As XmlNodeList = ARRefundCreditCardRet.SelectNodes("./RefundAppliedToTxnRet")
 
-                If aRRDatasourceSourceList IsNot Nothing Then
+                If appliedToTxnNodeList IsNot Nothing Then
 
                     Dim iTemp As Integer = 0
-                    Dim tARRDsObj As New AppliedToTxnRet
+                    Dim appliedToTxn As New AppliedToTxnRet
 
-                    For iTemp = 0 To aRRDatasourceSourceList.Count - 1
-                        Dim tNodeSourceList As XmlNode = aRRDatasourceSourceList.Item(iTemp)
+                    For iTemp = 0 To appliedToTxnNodeList.Count - 1
+                        Dim appliedToTxnNode As XmlNode = appliedToTxnNodeList.Item(iTemp)
                         ' A new instance is needed for every applied-to element. Reusing one
                         ' object would add the same reference repeatedly, and every entry in the
                         ' list would show the last element's values.
-                        tARRDsObj = New AppliedToTxnRet
+                        appliedToTxn = New AppliedToTxnRet
 
-                        With tARRDsObj
-                            If tNodeSourceList.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = tNodeSourceList.SelectSingleNode("./TxnID").InnerText
-                            If tNodeSourceList.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = tNodeSourceList.SelectSingleNode("./TxnType").InnerText
+                        With appliedToTxn
+                            If appliedToTxnNode.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = appliedToTxnNode.SelectSingleNode("./TxnID").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = appliedToTxnNode.SelectSingleNode("./TxnType").InnerText
                             ' Unlike the refund's own dates, which go through DTFQTDB, this date
                             ' is stored as the raw element text.
-                            If tNodeSourceList.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = tNodeSourceList.SelectSingleNode("./TxnDate").InnerText
-                            If tNodeSourceList.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = tNodeSourceList.SelectSingleNode("./RefNumber").InnerText
-                            If tNodeSourceList.SelectSingleNode("./CreditRemaining") IsNot Nothing Then .CreditRemaining = tNodeSourceList.SelectSingleNode("./CreditRemaining").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = appliedToTxnNode.SelectSingleNode("./TxnDate").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = appliedToTxnNode.SelectSingleNode("./RefNumber").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./CreditRemaining") IsNot Nothing Then .CreditRemaining = appliedToTxnNode.SelectSingleNode("./CreditRemaining").InnerText
                             ' The XML element is RefundAmount, but it is stored in the Amount
                             ' property.
-                            If tNodeSourceList.SelectSingleNode("./RefundAmount") IsNot Nothing Then .Amount = tNodeSourceList.SelectSingleNode("./RefundAmount").InnerText
-                            If tNodeSourceList.SelectSingleNode("./CreditRemainingInHomeCurrency") IsNot Nothing Then .CreditRemainingInHomeCurrency = tNodeSourceList.SelectSingleNode("./CreditRemainingInHomeCurrency").InnerText
-                            If tNodeSourceList.SelectSingleNode("./RefundAmountInHomeCurrency") IsNot Nothing Then .RefundAmountInHomeCurrency = tNodeSourceList.SelectSingleNode("./RefundAmountInHomeCurrency").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./RefundAmount") IsNot Nothing Then .Amount = appliedToTxnNode.SelectSingleNode("./RefundAmount").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./CreditRemainingInHomeCurrency") IsNot Nothing Then .CreditRemainingInHomeCurrency = appliedToTxnNode.SelectSingleNode("./CreditRemainingInHomeCurrency").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./RefundAmountInHomeCurrency") IsNot Nothing Then .RefundAmountInHomeCurrency = appliedToTxnNode.SelectSingleNode("./RefundAmountInHomeCurrency").InnerText
 
                         End With
 
                         ' The inner With has closed, so the leading dot refers to the refund
                         ' object from the outer With. Each applied-to record ends up in that
                         ' refund's own list.
-                        .appliedToTxnRetList.Add(tARRDsObj)
+                        .appliedToTxnRetList.Add(appliedToTxn)
                     Next
 
                 End If

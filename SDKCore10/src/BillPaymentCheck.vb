@@ -463,29 +463,29 @@ Public Class BillPaymentCheck
     ''' </summary>
     Public Function CheckBeforeSend_AddRq() As String
         Try
-            Dim myresulfofcheck As String = ""
+            Dim checkResult As String = ""
 
             ' A payee is required for an add. Either ListID or FullName is enough, because the
             ' builder sends only one of them.
             If PayeeEntityRef_ListID = "" And _
               PayeeEntityRef_FullName = "" Then
-                myresulfofcheck = myresulfofcheck & "To add a BillPaymentCheck, you need to enter a PayeeEntityRef ListID or FullName."
+                checkResult = checkResult & "To add a BillPaymentCheck, you need to enter a PayeeEntityRef ListID or FullName."
             End If
 
             ' An add needs at least one applied line. The modify check has no such rule, so a
             ' modify may carry no lines.
             If appliedToTxnRetList.Count = 0 Then
-                myresulfofcheck = myresulfofcheck & "To add a BillPaymentCheck record, you need to add at least one AppliedToTxnRet."
+                checkResult = checkResult & "To add a BillPaymentCheck record, you need to add at least one AppliedToTxnRet."
             End If
 
             '/*LINERET - SET-DOWN FOR EACH SALES LINE GROUP*/
             For Each appliedtotxnitem As AppliedToTxnRet In appliedToTxnRetList
                 ' Lines are checked in their current list order, before any sort by SeqNum, so
                 ' their messages follow that order.
-                appliedtotxnitem.CheckBeforeSend_AddRq(myresulfofcheck)
+                appliedtotxnitem.CheckBeforeSend_AddRq(checkResult)
             Next
 
-            Return myresulfofcheck
+            Return checkResult
 
         Catch ex As Exception
 
@@ -501,22 +501,22 @@ Public Class BillPaymentCheck
     ''' </summary>
     Public Function CheckBeforeSend_ModRq() As String
         Try
-            Dim myresulfofcheck As String = ""
+            Dim checkResult As String = ""
 
             If TxnID = "" Then
-                myresulfofcheck = myresulfofcheck & "To update a BillPaymentCheck record, you have to provide a valid TxnID."
+                checkResult = checkResult & "To update a BillPaymentCheck record, you have to provide a valid TxnID."
             End If
 
             If EditSequence = "" Then
-                myresulfofcheck = myresulfofcheck & "To update a BillPaymentCheck record, you have to provide a valid EditSequence."
+                checkResult = checkResult & "To update a BillPaymentCheck record, you have to provide a valid EditSequence."
             End If
 
             '/*LINERET - SET-DOWN FOR EACH SALES LINE GROUP*/
             For Each appliedtotxnitem As AppliedToTxnRet In appliedToTxnRetList
-                appliedtotxnitem.CheckBeforeSend_ModRq(myresulfofcheck)
+                appliedtotxnitem.CheckBeforeSend_ModRq(checkResult)
             Next
 
-            Return myresulfofcheck
+            Return checkResult
 
         Catch ex As Exception
 

@@ -12,7 +12,7 @@ Partial Public Class BillPaymentCreditCards
         ' Declared as Object because it holds the raw ExecuteScalar result, so the "count > 0"
         ' test below is late-bound.
         Dim count As Object = 0
-        Dim gChildRecordCount As Long = 0
+        Dim childRecordTotal As Long = 0
 
         For Each dr As BillPaymentCreditCard In _billPaymentCreditCardList
             Try
@@ -293,7 +293,7 @@ Partial Public Class BillPaymentCreditCards
                 ' Reached only after the payment row was written without an exception. Child rows
                 ' of a failed payment are therefore not added to this total, which is the
                 ' denominator of ChildRecordEvent.
-                gChildRecordCount += dr.appliedToTxnRetList.Count
+                childRecordTotal += dr.appliedToTxnRetList.Count
 
             Catch ex As Exception
                 ' The log holds the SQL text built so far, with parameter names and not their
@@ -323,15 +323,15 @@ Partial Public Class BillPaymentCreditCards
                     RaiseEvent ChildTableEvent("AppliedToTxnRet")
                     RaiseEvent StatusEvent("Sending to database: AppliedToTxnRet")
                     ' Restarts at 1 for each payment's child list.
-                    Dim gChildRecordNumber As Long = 0
+                    Dim childRecordNumber As Long = 0
 
                     For Each drSub As AppliedToTxnRet In dr.appliedToTxnRetList
 
                         Try
-                            gChildRecordNumber += 1
+                            childRecordNumber += 1
                             ' CInt throws OverflowException for values above Int32.MaxValue. That
                             ' is caught below, and the child row is then skipped.
-                            RaiseEvent ChildRecordEvent(CInt(gChildRecordNumber), CInt(gChildRecordCount))
+                            RaiseEvent ChildRecordEvent(CInt(childRecordNumber), CInt(childRecordTotal))
 
                             sSqlInsert1 = ""
                             sSqlInsert2 = ""

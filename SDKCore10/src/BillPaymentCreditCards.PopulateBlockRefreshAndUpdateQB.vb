@@ -224,12 +224,12 @@ Partial Public Class BillPaymentCreditCards
                         'Load the children.
                         dataReaderObject = GetDataRecordsByTableChildName("appliedtotxnret", tempBillPaymentCreditCard.TxnID)
 
-                        Dim yAppliedToTxnRet As AppliedToTxnRet
+                        Dim appliedToTxnRetFromDB As AppliedToTxnRet
 
                         Do While dataReaderObject.Read
-                            yAppliedToTxnRet = New AppliedToTxnRet
-                            yAppliedToTxnRet.SetDataFromDB(dataReaderObject)
-                            tempBillPaymentCreditCard.appliedToTxnRetList.Add(yAppliedToTxnRet)
+                            appliedToTxnRetFromDB = New AppliedToTxnRet
+                            appliedToTxnRetFromDB.SetDataFromDB(dataReaderObject)
+                            tempBillPaymentCreditCard.appliedToTxnRetList.Add(appliedToTxnRetFromDB)
                         Loop
                         dataReaderObject.Close()
 
@@ -239,11 +239,11 @@ Partial Public Class BillPaymentCreditCards
                             'Load the 2nd level children.
                             dataReaderObject = GetDataRecordsByTableChildName("linkedtxnret", tempappliedToTxnRet.TxnID)
 
-                            Dim ylinkedTxn As LinkedTxn
+                            Dim linkedTxnFromDB As LinkedTxn
                             Do While dataReaderObject.Read
-                                ylinkedTxn = New LinkedTxn
-                                ylinkedTxn.SetDataFromDB(dataReaderObject)
-                                tempappliedToTxnRet.linkedTxnList.Add(ylinkedTxn)
+                                linkedTxnFromDB = New LinkedTxn
+                                linkedTxnFromDB.SetDataFromDB(dataReaderObject)
+                                tempappliedToTxnRet.linkedTxnList.Add(linkedTxnFromDB)
                             Loop
                             dataReaderObject.Close()
                         Next

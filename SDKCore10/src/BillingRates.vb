@@ -1552,11 +1552,11 @@ Public Class BillingRates
 
 				For i = 0 To tempbillingRatePerItemRetList.Count - 1
 					Dim tempbillingRatePerItemRet As New BillingRatePerItemRet
-					Dim bae As XmlNode = tempbillingRatePerItemRetList.Item(i)
-					If bae.SelectSingleNode("./ItemRef/ListID") IsNot Nothing Then tempbillingRatePerItemRet.ItemRef_ListID = bae.SelectSingleNode("./ItemRef/ListID").InnerText
-					If bae.SelectSingleNode("./ItemRef/FullName") IsNot Nothing Then tempbillingRatePerItemRet.ItemRef_FullName = bae.SelectSingleNode("./ItemRef/FullName").InnerText
-					If bae.SelectSingleNode("./CustomRate") IsNot Nothing Then tempbillingRatePerItemRet.CustomRate = bae.SelectSingleNode("./CustomRate").InnerText
-					If bae.SelectSingleNode("./CustomRatePercent") IsNot Nothing Then tempbillingRatePerItemRet.CustomRatePercent = bae.SelectSingleNode("./CustomRatePercent").InnerText
+					Dim perItemRetNode As XmlNode = tempbillingRatePerItemRetList.Item(i)
+					If perItemRetNode.SelectSingleNode("./ItemRef/ListID") IsNot Nothing Then tempbillingRatePerItemRet.ItemRef_ListID = perItemRetNode.SelectSingleNode("./ItemRef/ListID").InnerText
+					If perItemRetNode.SelectSingleNode("./ItemRef/FullName") IsNot Nothing Then tempbillingRatePerItemRet.ItemRef_FullName = perItemRetNode.SelectSingleNode("./ItemRef/FullName").InnerText
+					If perItemRetNode.SelectSingleNode("./CustomRate") IsNot Nothing Then tempbillingRatePerItemRet.CustomRate = perItemRetNode.SelectSingleNode("./CustomRate").InnerText
+					If perItemRetNode.SelectSingleNode("./CustomRatePercent") IsNot Nothing Then tempbillingRatePerItemRet.CustomRatePercent = perItemRetNode.SelectSingleNode("./CustomRatePercent").InnerText
 					' Children are tied to their rate by its ListID, which the child delete and
 					' child query also use.
 					tempbillingRatePerItemRet.PARENT_IDKEY = .ListID

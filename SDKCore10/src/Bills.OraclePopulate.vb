@@ -539,13 +539,13 @@ Partial Public Class Bills
 
                     ' The counter starts again at 0 for each child table of each bill, so
                     ' ChildRecordEvent reports the position within this table only.
-                    Dim childDroneCounter As Long = 0
+                    Dim childRecordNumber As Long = 0
                     For Each linkedTxnItem As LinkedTxn In bill.linkedTxnList
                         Try
-                            childDroneCounter = childDroneCounter + 1
+                            childRecordNumber = childRecordNumber + 1
                             ' The first event for a table reports (1, n), where n is this bill's
                             ' line count taken from the running total.
-                            RaiseEvent ChildRecordEvent(childDroneCounter, totalLinkedTxn)
+                            RaiseEvent ChildRecordEvent(childRecordNumber, totalLinkedTxn)
                             LEFTSQLcmd = ""
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO linkedtxnret ( "
@@ -641,11 +641,11 @@ Partial Public Class Bills
                     RaiseEvent ChildTableEvent("ExpenseLineRet")
                     RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
 
-                    Dim childDroneCounter As Long = 0
+                    Dim childRecordNumber As Long = 0
                     For Each expenseLine As ExpenseLineRet In bill.expenseLineRetList
                         Try
-                            childDroneCounter = childDroneCounter + 1
-                            RaiseEvent ChildRecordEvent(childDroneCounter, totalExpenseLineRet)
+                            childRecordNumber = childRecordNumber + 1
+                            RaiseEvent ChildRecordEvent(childRecordNumber, totalExpenseLineRet)
                             LEFTSQLcmd = ""
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO expenselineret ( "
@@ -852,11 +852,11 @@ Partial Public Class Bills
                     RaiseEvent ChildTableEvent("ItemLineRet")
                     RaiseEvent StatusEvent("Sending to database: ItemLineRet")
 
-                    Dim childDroneCounter As Long = 0
+                    Dim childRecordNumber As Long = 0
                     For Each itemLine As ItemLineRet In bill.itemLineRetList
                         Try
-                            childDroneCounter = childDroneCounter + 1
-                            RaiseEvent ChildRecordEvent(childDroneCounter, totalItemLineRet)
+                            childRecordNumber = childRecordNumber + 1
+                            RaiseEvent ChildRecordEvent(childRecordNumber, totalItemLineRet)
                             LEFTSQLcmd = ""
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO itemlineret ( "
@@ -1137,11 +1137,11 @@ Partial Public Class Bills
                     RaiseEvent ChildTableEvent("ItemGroupLine")
                     RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
 
-                    Dim childDroneCounter As Long = 0
+                    Dim childRecordNumber As Long = 0
                     For Each itemGroupLine As ItemGroupLineRet In bill.itemGroupLineRetList
                         Try
-                            childDroneCounter = childDroneCounter + 1
-                            RaiseEvent ChildRecordEvent(childDroneCounter, totalItemGroupLineRet)
+                            childRecordNumber = childRecordNumber + 1
+                            RaiseEvent ChildRecordEvent(childRecordNumber, totalItemGroupLineRet)
                             LEFTSQLcmd = ""
                             RIGHTSQLcmd = ""
                             SQLcmd = "INSERT INTO itemgrouplineret ( "

@@ -258,7 +258,7 @@ Partial Public Class Bills
                 End If
             Next
 
-            Dim builListFromDB As New List(Of Bill)
+            Dim billListFromDB As New List(Of Bill)
             For Each ele As String In _txnListDeletedFromQB
                 ' This Bill holds only item lines and no TxnID, because it is used just to gather
                 ' item IDs.
@@ -271,10 +271,10 @@ Partial Public Class Bills
                 Loop
 
                 dataReaderObject.Close()
-                builListFromDB.Add(_Bill)
+                billListFromDB.Add(_Bill)
             Next
 
-            For Each compare As Bill In builListFromDB
+            For Each compare As Bill In billListFromDB
                 For Each itemlinereceipt As ItemLineRet In compare.itemLineRetList
                     If gTxnLineItemIDKEY.Contains(itemlinereceipt.ItemRef_ListID) = False Then
                         gTxnLineItemIDKEY.Add(itemlinereceipt.ItemRef_ListID)

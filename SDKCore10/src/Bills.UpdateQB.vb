@@ -231,7 +231,7 @@ Partial Public Class Bills
     End Sub
 
     Private Sub DeleteRecords(_tempBill As Bill)
-        Dim LState As Boolean
+        Dim recordDeleted As Boolean
 
         Try
             ' In trial mode a delete only logs a warning. No error is recorded and the operation
@@ -259,7 +259,7 @@ Partial Public Class Bills
                     ' When gRefreshDatabase is off, the change goes only to QuickBooks and the
                     ' local rows stay as they are.
                     If gRefreshDatabase = True Then
-                        DeleteTxnRecordFromDB(TableNameDB, _tempBill.TxnID, LState)
+                        DeleteTxnRecordFromDB(TableNameDB, _tempBill.TxnID, recordDeleted)
                         DeleteChildRecordFromDB("linkedtxnret", _tempBill.TxnID)
                         DeleteChildRecordFromDB("expenselineret", _tempBill.TxnID)
                         DeleteChildRecordFromDB("itemlineret", _tempBill.TxnID)
@@ -297,7 +297,7 @@ Partial Public Class Bills
 
     Private Sub AddRecords(_tempBill As Bill, _requestID As Integer)
         Dim resultCheck As String
-        Dim LState As Boolean
+        Dim recordDeleted As Boolean
 
         Try
             RaiseEvent StatusEvent("Adding records to QuickBooks")
@@ -350,7 +350,7 @@ Partial Public Class Bills
 
                         If gRefreshDatabase = True Then
                             'First delete record
-                            DeleteTxnRecordFromDB(TableNameDB, _tempBill.TxnID, LState)
+                            DeleteTxnRecordFromDB(TableNameDB, _tempBill.TxnID, recordDeleted)
                             DeleteChildRecordFromDB("linkedtxnret", _tempBill.TxnID)
                             DeleteChildRecordFromDB("expenselineret", _tempBill.TxnID)
                             DeleteChildRecordFromDB("itemlineret", _tempBill.TxnID)
