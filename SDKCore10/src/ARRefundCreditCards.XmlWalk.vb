@@ -194,7 +194,7 @@ Partial Public Class ARRefundCreditCards
                 If appliedToTxnNodeList IsNot Nothing Then
 
                     Dim iTemp As Integer = 0
-                    Dim appliedToTxn As New AppliedToTxnRet
+                    Dim appliedToTxn As AppliedToTxnRet
 
                     For iTemp = 0 To appliedToTxnNodeList.Count - 1
                         Dim appliedToTxnNode As XmlNode = appliedToTxnNodeList.Item(iTemp)

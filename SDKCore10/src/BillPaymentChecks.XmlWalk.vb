@@ -132,7 +132,7 @@ Partial Public Class BillPaymentChecks
                 Dim AppliedToTxnRetNodeList As Xml.XmlNodeList = BillPaymentCheckRet.SelectNodes("./AppliedToTxnRet")
                 If AppliedToTxnRetNodeList IsNot Nothing Then
                     Dim ix As Integer = 0
-                    Dim _appliedToTxnRet As New AppliedToTxnRet
+                    Dim _appliedToTxnRet As AppliedToTxnRet
                     For ix = 0 To AppliedToTxnRetNodeList.Count - 1
                         ' A new instance on every pass keeps list entries from sharing one object.
                         ' The instance created before the loop is never added.
@@ -157,7 +157,7 @@ Partial Public Class BillPaymentChecks
 
                             Dim LinkedTxnNodeList As Xml.XmlNodeList = AppliedToTxnRetNode.SelectNodes("./LinkedTxn")
                             If LinkedTxnNodeList IsNot Nothing Then
-                                Dim LinkedTxn As New LinkedTxn
+                                Dim LinkedTxn As LinkedTxn
                                 Dim k As Integer = 0
                                 For k = 0 To LinkedTxnNodeList.Count - 1
                                     LinkedTxn = New LinkedTxn

@@ -61,7 +61,7 @@ Partial Public Class BillPaymentCreditCards
                 Dim AppliedToTxnRetList As XmlNodeList = BillPaymentCreditCardRet.SelectNodes("./AppliedToTxnRet")
                 If Not AppliedToTxnRetList Is Nothing Then
                     Dim i As Integer = 0
-                    Dim AppliedToTxnRet As New AppliedToTxnRet
+                    Dim AppliedToTxnRet As AppliedToTxnRet
                     For i = 0 To AppliedToTxnRetList.Count - 1
                         ' A fresh instance is needed on every pass. Reusing one object would make
                         ' every list entry the same record, holding the last node's values.
@@ -81,7 +81,7 @@ Partial Public Class BillPaymentCreditCards
                             End If
                             Dim LinkedTxnList As XmlNodeList = AppliedToTxnRetNode.SelectNodes("./LinkedTxn")
                             If Not LinkedTxnList Is Nothing Then
-                                Dim LinkedTxn As New LinkedTxn
+                                Dim LinkedTxn As LinkedTxn
                                 Dim j As Integer = 0
                                 For j = 0 To LinkedTxnList.Count - 1
                                     ' A fresh instance is needed for the same reason: the list

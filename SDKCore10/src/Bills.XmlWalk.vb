@@ -154,7 +154,7 @@ Partial Public Class Bills
                 ' linkedTxnList stays as the new Bill created it.
                 If LinkedTxnList IsNot Nothing Then
                     Dim iterator1 As Integer = 0
-                    Dim newEntry As New LinkedTxn
+                    Dim newEntry As LinkedTxn
                     For iterator1 = 0 To LinkedTxnList.Count - 1
                         ' A fresh instance is needed on each pass. Reusing the object created
                         ' above would put the same record into the list several times, all holding
@@ -185,7 +185,7 @@ Partial Public Class Bills
                 Dim ExpenseLineRetList As XmlNodeList = BillRet.SelectNodes("./ExpenseLineRet")
                 If ExpenseLineRetList IsNot Nothing Then
                     Dim iterator1 As Integer = 0
-                    Dim newEntry As New ExpenseLineRet
+                    Dim newEntry As ExpenseLineRet
                     For iterator1 = 0 To ExpenseLineRetList.Count - 1
                         newEntry = New ExpenseLineRet
                         Dim ExpenseLineRet As XmlNode = ExpenseLineRetList.Item(iterator1)
@@ -242,7 +242,7 @@ Partial Public Class Bills
                 Dim ItemLineRetList As XmlNodeList = BillRet.SelectNodes("./ItemLineRet")
                 If ItemLineRetList IsNot Nothing Then
                     Dim iterator1 As Integer = 0
-                    Dim newEntry As New ItemLineRet
+                    Dim newEntry As ItemLineRet
                     For iterator1 = 0 To ItemLineRetList.Count - 1
                         newEntry = New ItemLineRet
                         Dim ItemLineRet As XmlNode = ItemLineRetList.Item(iterator1)
@@ -312,7 +312,7 @@ Partial Public Class Bills
 
                 If ItemGroupLineRetList IsNot Nothing Then
                     Dim iterator1 As Integer = 0
-                    Dim newEntry As New ItemGroupLineRet
+                    Dim newEntry As ItemGroupLineRet
                     For iterator1 = 0 To ItemGroupLineRetList.Count - 1
                         newEntry = New ItemGroupLineRet
                         Dim ItemGroupLineRet As XmlNode = ItemGroupLineRetList.Item(iterator1)
@@ -341,7 +341,7 @@ Partial Public Class Bills
                         'sub loop
                         Dim subLineItemList As XmlNodeList = ItemGroupLineRet.SelectNodes("./ItemLineRet")
                         If subLineItemList IsNot Nothing Then
-                            Dim newSubLine As New ItemLineRet
+                            Dim newSubLine As ItemLineRet
                             Dim iterator As Integer = 0
                             ' This counter is separate from the group counter, so sub-line SeqNum
                             ' restarts at 1 in each group. A bill with two groups of two lines

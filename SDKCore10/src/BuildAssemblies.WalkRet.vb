@@ -56,7 +56,7 @@ Partial Public Class BuildAssemblies
                 If dNodeList IsNot Nothing Then
                     Dim dNode As XmlNode
                     Dim _subCount As Integer = 0
-                    Dim _subDBObject As New ComponentItemLineRet
+                    Dim _subDBObject As ComponentItemLineRet
                     For _subCount = 0 To dNodeList.Count - 1
                         ' A new object is made on each pass so each list entry is its own record.
                         ' Reusing one object would add the same reference for every line.
