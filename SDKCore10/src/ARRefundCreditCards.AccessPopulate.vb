@@ -14,14 +14,14 @@ Partial Public Class ARRefundCreditCards
     ''' each refund's appliedtotxnret rows. A failure on one refund or child is logged and the loop
     ''' continues. A cancel leaves earlier writes in place.
     ''' </summary>
-    Private Sub AccessPopulate(_aRRefundCreditCardtList As List(Of ARRefundCreditCard))
+    Private Sub AccessPopulate(_aRRefundCreditCardList As List(Of ARRefundCreditCard))
         Dim sSQLCount As String = ""
         Dim sSQLString As String = ""
         Dim sSQLFieldList As String = ""
         Dim sSQLValueList As String = ""
         Dim nCount As Object = 0
         Dim nRecordChildCount As Long = 0
-        For Each dr In _aRRefundCreditCardtList
+        For Each dr In _aRRefundCreditCardList
             Try
                 ' Cancellation is checked once per refund, before any database work for it.
                 ' Refunds written before the cancel stay written. Exit Sub also skips the whole
@@ -687,7 +687,7 @@ Partial Public Class ARRefundCreditCards
         ' The child pass starts only after every refund has been handled. It walks the whole list
         ' again, including refunds whose own row failed to write.
         If gSupportSubTablesPopulate Then
-            For Each dr In _aRRefundCreditCardtList
+            For Each dr In _aRRefundCreditCardList
                 ' A refund with no applied transactions is skipped here. Its existing
                 ' appliedtotxnret rows are therefore not removed by this pass.
                 If dr.appliedToTxnRetList.Count > 0 Then

@@ -169,19 +169,19 @@ Partial Public Class ARRefundCreditCards
     ''' Azure shares the SQL Server path. Any other DbType writes nothing. Failures here are only
     ''' logged, with no NewError entry.
     ''' </summary>
-    Private Sub SendResponseToDatabase(ByVal _aRRefundCreditCardtList As List(Of ARRefundCreditCard))
+    Private Sub SendResponseToDatabase(ByVal _aRRefundCreditCardList As List(Of ARRefundCreditCard))
         Try
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
-                    AccessPopulate(_aRRefundCreditCardtList)
+                    AccessPopulate(_aRRefundCreditCardList)
                 Case Enumerations.DatabaseType.SQLServer
-                    SQLServerPopulate(_aRRefundCreditCardtList)
+                    SQLServerPopulate(_aRRefundCreditCardList)
                 Case Enumerations.DatabaseType.Azure
-                    SQLServerPopulate(_aRRefundCreditCardtList)
+                    SQLServerPopulate(_aRRefundCreditCardList)
                 Case Enumerations.DatabaseType.MySQL
-                    MySQLServerPopulate(_aRRefundCreditCardtList)
+                    MySQLServerPopulate(_aRRefundCreditCardList)
                 Case Enumerations.DatabaseType.Oracle
-                    OraclePopulate(_aRRefundCreditCardtList)
+                    OraclePopulate(_aRRefundCreditCardList)
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ARRefundCreditCard Response to database. " & ex.Message, gMyName, False)

@@ -12,7 +12,7 @@ Partial Public Class ARRefundCreditCards
     ''' appliedtotxnret. All statements go through the connection in oConnMySQL. Errors are logged
     ''' per record or per line and do not stop the loop.
     ''' </summary>
-    Private Sub MySQLServerPopulate(_aRRefundCreditCardtList As List(Of ARRefundCreditCard))
+    Private Sub MySQLServerPopulate(_aRRefundCreditCardList As List(Of ARRefundCreditCard))
         Dim queryString As String = ""
         Dim queryInsertInto1 As String = ""
         Dim queryInsertInto2 As String = ""
@@ -21,7 +21,7 @@ Partial Public Class ARRefundCreditCards
         ' whenever the lookup below is skipped.
         Dim queryCount As Object = 0
         Dim totalSubitems As Int64 = 0
-        For Each dr As ARRefundCreditCard In _aRRefundCreditCardtList
+        For Each dr As ARRefundCreditCard In _aRRefundCreditCardList
             Try
                 ' Cancellation is checked once per record, before any statement for it is sent.
                 ' Exit Sub here also skips the whole second pass, so no applied lines are written
@@ -691,7 +691,7 @@ Partial Public Class ARRefundCreditCards
         Next
 
         ' CHILD TABLE - None - FOR LOOP
-        For Each dr As ARRefundCreditCard In _aRRefundCreditCardtList
+        For Each dr As ARRefundCreditCard In _aRRefundCreditCardList
             ' This pass starts only after every refund has been written. It walks the whole list
             ' again, including refunds whose own write failed above. Nothing here runs unless
             ' gSupportSubTablesPopulate is set.

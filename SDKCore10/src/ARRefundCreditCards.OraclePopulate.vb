@@ -5,7 +5,7 @@ Partial Public Class ARRefundCreditCards
     ''' appliedtotxnret. A failure on one row is logged and recorded through NewError, and the loop
     ''' moves on to the next row, so one bad record never stops the batch.
     ''' </summary>
-    Private Sub OraclePopulate(_aRRefundCreditCardtList As List(Of ARRefundCreditCard))
+    Private Sub OraclePopulate(_aRRefundCreditCardList As List(Of ARRefundCreditCard))
         ' cmd is declared outside the Try blocks so that each Catch can include the statement text
         ' in its log entry.
         Dim cmdCount As String = ""
@@ -18,7 +18,7 @@ Partial Public Class ARRefundCreditCards
         ' total is a Long because it accumulates child counts across the whole list rather than
         ' per parent.
         Dim total As Long = 0
-        For Each dr As ARRefundCreditCard In _aRRefundCreditCardtList
+        For Each dr As ARRefundCreditCard In _aRRefundCreditCardList
             Try
                 ' Cancellation is checked once before each parent row. Rows already written are
                 ' not undone by this method. Exit Sub also skips the second pass, so a cancel here
@@ -645,7 +645,7 @@ Partial Public Class ARRefundCreditCards
         ' The second pass starts only after every parent has been attempted, so no child row goes
         ' in before its parent's upsert. It walks the same list, including parents whose own write
         ' failed.
-        For Each dr As ARRefundCreditCard In _aRRefundCreditCardtList
+        For Each dr As ARRefundCreditCard In _aRRefundCreditCardList
             ' The flag is read per parent, so when it is off this loop still runs through the list
             ' but sends nothing.
             If gSupportSubTablesPopulate = True Then

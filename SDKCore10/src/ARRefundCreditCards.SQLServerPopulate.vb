@@ -13,7 +13,7 @@ Partial Public Class ARRefundCreditCards
     ''' and the loop moves on to the next one. This method does not open oConnSQL; every command
     ''' here runs on the connection as it is.
     ''' </summary>
-    Private Sub SQLServerPopulate(ByVal _aRRefundCreditCardtList As System.Collections.Generic.List(Of ARRefundCreditCard))
+    Private Sub SQLServerPopulate(ByVal _aRRefundCreditCardList As System.Collections.Generic.List(Of ARRefundCreditCard))
 
         Dim sqlquery As String = ""
         Dim sqlInsert As String = ""
@@ -27,7 +27,7 @@ Partial Public Class ARRefundCreditCards
         ' Summed in the first pass after RecordEvent. A refund that fails before that point adds
         ' nothing here, though its children are still written in the second pass.
         Dim appliedToTxnTotal As Long = 0
-        For Each dr As ARRefundCreditCard In _aRRefundCreditCardtList 'loop for db update/insert
+        For Each dr As ARRefundCreditCard In _aRRefundCreditCardList 'loop for db update/insert
 
             Try
                 ' Cancel is checked before each refund. Refunds already written stay written. Exit
@@ -737,7 +737,7 @@ Partial Public Class ARRefundCreditCards
             End Try
         Next
 
-        For Each dr As ARRefundCreditCard In _aRRefundCreditCardtList 'loop for AppliedToTxnRetList
+        For Each dr As ARRefundCreditCard In _aRRefundCreditCardList 'loop for AppliedToTxnRetList
             If gSupportSubTablesPopulate Then
                 ' A refund with an empty applied-to list is skipped entirely, so any child rows
                 ' already stored for it are left in place. This pass also runs for refunds whose
