@@ -12,7 +12,7 @@ Partial Public Class Customers
     Public customerListToUpd As New List(Of Customer)
     Public Const TableNameQB As String = "Customer"
     Public Const TableNameDB As String = "customer"
-    Public Const EnumTableName As qbTableName = 14
+    Public Const EnumTableName As qbTableName = qbTableName.Customer
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
