@@ -204,7 +204,7 @@ Partial Public Class CreditCardCredits
                 gResponse = ""
                 ' The chunk end is fromDate plus numday days. With 30 days, a chunk starting on
                 ' day D ends on day D+30.
-                resp2 = gXmlBuilder.QbFormatDate(DateAdd(DateInterval.Day, numday, Date.Parse(fromDate)).ToString)
+                resp2 = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, numday, Date.Parse(fromDate)).ToString)
                 RaiseEvent StatusEvent("Querying QuickBooks")
 
                 If gCancel Then
@@ -239,7 +239,7 @@ Partial Public Class CreditCardCredits
                 If DateTime.Parse(resp2) >= DateTime.Parse(toDate) Then Return True
                 ' The next chunk starts the day after this chunk's end (D+31 in the example
                 ' above), so consecutive ranges do not overlap.
-                fromDate = gXmlBuilder.QbFormatDate(DateAdd(DateInterval.Day, 1, DateTime.Parse(resp2)).ToString)
+                fromDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, DateTime.Parse(resp2)).ToString)
             Loop
         Catch e As Exception
             glog.LogEntry(gError, "Error Populating Block Date In ChunkCreditCardCredit  Table. " & e.Message, gMyName, False)
