@@ -19,7 +19,7 @@ Partial Public Class Checks
         ' Declared Object because ExecuteScalar returns Object, so the comparison with zero below
         ' is late-bound. This value survives from one check to the next and is only refreshed when
         ' the lookup runs.
-        Dim check10Count As Object = 0
+        Dim existingCount As Object = 0
         ' These hold the child-row totals across all checks. They are summed during the header
         ' pass and passed as the total to ChildRecordEvent.
         Dim linkedTxnCount As Long = 0, expenseLineRetCount As Long = 0, itemLineRetCount As Long = 0, itemGroupLineRetCount As Long = 0
@@ -40,12 +40,12 @@ Partial Public Class Checks
                     sSQLIndex = "SELECT COUNT(*) FROM checks WHERE TxnID = :TxnID"
                     commandOracle = New OracleCommand(sSQLIndex, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", chk.TxnID))
-                    check10Count = commandOracle.ExecuteScalar()
+                    existingCount = commandOracle.ExecuteScalar()
                     commandOracle.Dispose()
                 End If
                 ' Any count above zero takes the update path. The update's WHERE clause matches
                 ' every row with this TxnID.
-                If check10Count > 0 Then
+                If existingCount > 0 Then
                     ' Only non-empty fields become SET items. On update, an empty string leaves
                     ' the stored column as it is rather than clearing it.
                     sSQLCmd = "UPDATE checks Set "

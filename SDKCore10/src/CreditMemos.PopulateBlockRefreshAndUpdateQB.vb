@@ -309,7 +309,7 @@ Partial Public Class CreditMemos
                 WalkTxnDeletedRetQueryRs()
 
                 'Create a list of   object to work with. From the txndeleted table
-                Dim new_txtDeletedList As List(Of TxnDeletedRet) = New List(Of TxnDeletedRet)
+                Dim txnDeletedListFromDB As List(Of TxnDeletedRet) = New List(Of TxnDeletedRet)
 
                 'Read db records from txndeleted table. 
                 'grab all records from the txndeleted table, fill an object if found and add in into a new object list
@@ -317,23 +317,23 @@ Partial Public Class CreditMemos
                 While dataReaderObject.Read
                     new_txnDeletedRet = New TxnDeletedRet
                     new_txnDeletedRet.SetDataFromDB(dataReaderObject)
-                    new_txtDeletedList.Add(new_txnDeletedRet)
+                    txnDeletedListFromDB.Add(new_txnDeletedRet)
                 End While
                 dataReaderObject.Close()
 
                 'list stores ID to be used by the getDatarecordsbychild command
                 creditMemoIdList = New List(Of String)
                 'find records that are in the xml file but not in the table.
-                For Each txnDeletedRetDB In gTxnDeletedRetList
+                For Each txnDeletedRetQB In gTxnDeletedRetList
                     ' A matching TxnID jumps to label 100 and skips the Add, so only IDs not yet
                     ' in the txndeleted table reach creditMemoIdList.
-                    For Each new_txnDeletedRet In new_txtDeletedList
-                        If txnDeletedRetDB.TxnID = new_txnDeletedRet.TxnID Then
+                    For Each new_txnDeletedRet In txnDeletedListFromDB
+                        If txnDeletedRetQB.TxnID = new_txnDeletedRet.TxnID Then
                             GoTo 100
                         End If
                     Next
                     'add ID into creditMemoIdList if txn not found
-                    creditMemoIdList.Add(txnDeletedRetDB.TxnID)
+                    creditMemoIdList.Add(txnDeletedRetQB.TxnID)
 100:
                 Next
 

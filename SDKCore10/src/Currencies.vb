@@ -1728,7 +1728,7 @@ Public Class Currencies
     Private Sub WalkCurrencyQueryRs(ByVal _tempCurrency As List(Of Currency), Optional _Response As String = "", Optional ByVal _AddRs As Boolean = False, Optional ByVal _ModRs As Boolean = False)
         Try
 
-            Dim ToInt As Integer = 0
+            Dim i As Integer = 0
             Dim CurrencyRecordList As XmlNodeList
             Dim CurrencyRecord As XmlNode
             Dim xmlDOMDoc As New XmlDocument
@@ -1764,10 +1764,10 @@ Public Class Currencies
                     ' only under gResponseNode. Every CurrencyRet anywhere in the response becomes
                     ' a record, whichever Rs element it sits in.
                     CurrencyRecordList = gResponseNode.SelectNodes("//CurrencyRet")
-                    For ToInt = 0 To CurrencyRecordList.Count - 1 Step 1
-                        CurrencyRecord = CurrencyRecordList.Item(ToInt)
+                    For i = 0 To CurrencyRecordList.Count - 1 Step 1
+                        CurrencyRecord = CurrencyRecordList.Item(i)
                         WalkCurrencyRet(CurrencyRecord, _tempCurrency)
-                    Next ToInt
+                    Next i
                 End If
             End If
 

@@ -25,7 +25,7 @@ Partial Public Class Customers
                 Exit Sub
             End If
             Dim check As String = ""
-            Dim errName As String = ""
+            Dim qbListID As String = ""
 
             'Check to make sure all required fields are filled. And valid. 
             check = _tempCustomer.CheckBeforeSend_AddRq()
@@ -78,22 +78,22 @@ Partial Public Class Customers
                         customerList = New List(Of Customer)
                         WalkCustomerQueryRs(customerList, gResponse, True, False, False)
 
-                        ' errName is the ListID QuickBooks assigned on the add. The custom field
+                        ' qbListID is the ListID QuickBooks assigned on the add. The custom field
                         ' requests and the refresh query use it, not the database ListID.
-                        errName = (From ret0 In customerList Select ret0.ListID).First
+                        qbListID = (From ret0 In customerList Select ret0.ListID).First
 
                         'Make custom field list. 
                         CustomFieldsListMaker(_tempCustomer.CustomField1, _tempCustomer.CustomField2, _tempCustomer.CustomField3, _tempCustomer.CustomField4, _tempCustomer.CustomField5, _tempCustomer.CustomField6, _tempCustomer.CustomField7, _tempCustomer.CustomField8, _tempCustomer.CustomField9, _tempCustomer.CustomField10, _tempCustomer.CustomField11, _tempCustomer.CustomField12, _tempCustomer.CustomField13, _tempCustomer.CustomField14, _tempCustomer.CustomField15)
 
                         'Send each custom field to QuickBooks. 
-                        Dim xx As Integer = 0
+                        Dim fieldNumber As Integer = 0
                         For Each customfieldx As String In gCustomFieldList
                             Try
-                                xx += 1
-                                ' xx is the 1-based custom field number. It serves as both the
+                                fieldNumber += 1
+                                ' fieldNumber is the 1-based custom field number. It serves as both the
                                 ' request ID and the field position passed to BuildDataExtAdd.
-                                BuildXmlTableHeaderModRq("DataExt", xx)
-                                If BuildDataExtAdd(customfieldx, xx, TableNameQB, errName, "", "", "", "") = True Then
+                                BuildXmlTableHeaderModRq("DataExt", fieldNumber)
+                                If BuildDataExtAdd(customfieldx, fieldNumber, TableNameQB, qbListID, "", "", "", "") = True Then
                                     'Added a new footer that only adds the refernce table for todays data
                                     BuildXmlTableFooterModRq("DataExt")
                                     gResponse = gXmlBuilder.NewSendRequest
@@ -105,8 +105,8 @@ Partial Public Class Customers
                                         NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customfieldx, gIDKEYUpdating)
                                         glog.LogEntry(gError, "Error modifying record. Table: Customer. " & gStatusMessage & ". Custom Field: " & customfieldx, gMyName, False)
                                     End If
-                                    gRequestXmlList.Add(Tuple.Create(errName, gXmlBuilder.GetXmlRequest))
-                                    gResponseXmlList.Add(Tuple.Create(errName, gResponse + gResponseQBError))
+                                    gRequestXmlList.Add(Tuple.Create(qbListID, gXmlBuilder.GetXmlRequest))
+                                    gResponseXmlList.Add(Tuple.Create(qbListID, gResponse + gResponseQBError))
                                 End If
                                 'send mod response to quickbooks to update related lookup table.
                             Catch ex As Exception
@@ -121,7 +121,7 @@ Partial Public Class Customers
 
                         ' Populate record after the add has completed
                         ' Create a new response from qb for the database 
-                        SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, errName)
+                        SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, qbListID)
                         Call GetAttributes(TableNameQB)
 
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
@@ -217,15 +217,15 @@ Partial Public Class Customers
             End If
 
             Dim check As String = ""
-            Dim errName As String = ""
-            Dim lists2x As New List(Of Customer)
-            Dim lists3x As New List(Of String)
+            Dim qbListID As String = ""
+            Dim qbCustomerList As New List(Of Customer)
+            Dim qbCustomFieldList As New List(Of String)
 
             'Check to make sure all required fields are filled. And valid. 
             check = _tempCustomer.CheckBeforeSend_ModRq()
 
             If check = "" Then
-                ' Reads the record as it now stands in QuickBooks into lists2x before modifying
+                ' Reads the record as it now stands in QuickBooks into qbCustomerList before modifying
                 ' it. Its custom fields are what each database value is compared against further
                 ' down.
                 SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, _tempCustomer.ListID)
@@ -234,7 +234,7 @@ Partial Public Class Customers
                 'If the status severity is not error and there is a response from quickbooks then walk the response. 
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
                     'Walk customer Query Rs
-                    WalkCustomerQueryRs(lists2x, gResponse, False, False, False)
+                    WalkCustomerQueryRs(qbCustomerList, gResponse, False, False, False)
                 End If
 
                 ' Retries the Mod request while QuickBooks answers with status code 3200 (stale
@@ -254,11 +254,11 @@ Partial Public Class Customers
                         If gStatusCode = "3200" Then
                             ' The 3200 response carries the current record; its first entry
                             ' supplies the EditSequence for the next pass.
-                            Dim listsX As New List(Of Customer)
+                            Dim currentCustomerList As New List(Of Customer)
                             'Walk customer Query Rs
-                            WalkCustomerQueryRs(listsX, gResponse, False, True, False)
+                            WalkCustomerQueryRs(currentCustomerList, gResponse, False, True, False)
                             'Edit Sequence
-                            _tempCustomer.EditSequence = (From ret0 In listsX Select ret0.EditSequence).First
+                            _tempCustomer.EditSequence = (From ret0 In currentCustomerList Select ret0.EditSequence).First
                         Else
                             Exit Do
                         End If
@@ -292,7 +292,7 @@ Partial Public Class Customers
                     'Walk customer Query Rs
                     WalkCustomerQueryRs(customerList, gResponse, False, True, False)
                     'Set The ListID to be the ListID Returned from QuickBOoks. so Updates can be called. 
-                    errName = (From ret0 In customerList Select ret0.ListID).First
+                    qbListID = (From ret0 In customerList Select ret0.ListID).First
 
                     'Make custom field list. 
                     CustomFieldsListMaker(_tempCustomer.CustomField1, _tempCustomer.CustomField2, _tempCustomer.CustomField3, _tempCustomer.CustomField4, _tempCustomer.CustomField5, _tempCustomer.CustomField6, _tempCustomer.CustomField7, _tempCustomer.CustomField8, _tempCustomer.CustomField9, _tempCustomer.CustomField10, _tempCustomer.CustomField11, _tempCustomer.CustomField12, _tempCustomer.CustomField13, _tempCustomer.CustomField14, _tempCustomer.CustomField15)
@@ -300,12 +300,12 @@ Partial Public Class Customers
                     'Some of the custom fields from the database may be the same as the existing record on QuickBooks 
                     'Get the information from the list first into a list from the add Rs to see the actual content of the quickbooks custom fields. 
                     Dim x As Integer = 0
-                    lists3x = New List(Of String)
-                    ' lists3x holds the QuickBooks custom fields in the same order as
+                    qbCustomFieldList = New List(Of String)
+                    ' qbCustomFieldList holds the QuickBooks custom fields in the same order as
                     ' gCustomFieldList, so both are read by the same position x. If the earlier
-                    ' read returned nothing, lists3x stays empty and every field is sent.
-                    If lists2x.Count > 0 Then
-                        lists3x = CustomFieldsListCopier((From ret In lists2x Select ret.CustomField1).First, (From ret In lists2x Select ret.CustomField2).First, (From ret In lists2x Select ret.CustomField3).First, (From ret In lists2x Select ret.CustomField4).First, (From ret In lists2x Select ret.CustomField5).First, (From ret In lists2x Select ret.CustomField6).First, (From ret In lists2x Select ret.CustomField7).First, (From ret In lists2x Select ret.CustomField8).First, (From ret In lists2x Select ret.CustomField9).First, (From ret In lists2x Select ret.CustomField10).First, (From ret In lists2x Select ret.CustomField11).First, (From ret In lists2x Select ret.CustomField12).First, (From ret In lists2x Select ret.CustomField13).First, (From ret In lists2x Select ret.CustomField14).First, (From ret In lists2x Select ret.CustomField15).First)
+                    ' read returned nothing, qbCustomFieldList stays empty and every field is sent.
+                    If qbCustomerList.Count > 0 Then
+                        qbCustomFieldList = CustomFieldsListCopier((From ret In qbCustomerList Select ret.CustomField1).First, (From ret In qbCustomerList Select ret.CustomField2).First, (From ret In qbCustomerList Select ret.CustomField3).First, (From ret In qbCustomerList Select ret.CustomField4).First, (From ret In qbCustomerList Select ret.CustomField5).First, (From ret In qbCustomerList Select ret.CustomField6).First, (From ret In qbCustomerList Select ret.CustomField7).First, (From ret In qbCustomerList Select ret.CustomField8).First, (From ret In qbCustomerList Select ret.CustomField9).First, (From ret In qbCustomerList Select ret.CustomField10).First, (From ret In qbCustomerList Select ret.CustomField11).First, (From ret In qbCustomerList Select ret.CustomField12).First, (From ret In qbCustomerList Select ret.CustomField13).First, (From ret In qbCustomerList Select ret.CustomField14).First, (From ret In qbCustomerList Select ret.CustomField15).First)
                     End If
                     For Each customfieldx As String In gCustomFieldList
                         Try
@@ -313,7 +313,7 @@ Partial Public Class Customers
                             ' advanced first, so it equals the 1-based field number used
                             ' in the request below.
                             x += 1
-                            If x <= lists3x.Count AndAlso customfieldx = lists3x(x - 1) Then
+                            If x <= qbCustomFieldList.Count AndAlso customfieldx = qbCustomFieldList(x - 1) Then
                                 Continue For
                             End If
                             'if the database is empty and the value is different than the one from quickbooks you will 
@@ -324,7 +324,7 @@ Partial Public Class Customers
                             Else
                                 BuildXmlTableHeaderModRq("DataExt", x)
                             End If
-                            If BuildDataExtMod(customfieldx, x, TableNameQB, errName, "", "", "", "") = True Then
+                            If BuildDataExtMod(customfieldx, x, TableNameQB, qbListID, "", "", "", "") = True Then
                                 'Added a new footer that only adds the refernce table for todays data
                                 If customfieldx = "Null" Then
                                     'Build the Delete Request Footer.
@@ -343,8 +343,8 @@ Partial Public Class Customers
                                     NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customfieldx, gIDKEYUpdating)
                                     glog.LogEntry(gError, "Error modifying record. Table: Customer. " & gStatusMessage & ". Custom Field: " & customfieldx, gMyName, False)
                                 End If
-                                gRequestXmlList.Add(Tuple.Create(errName, gXmlBuilder.GetXmlRequest))
-                                gResponseXmlList.Add(Tuple.Create(errName, gResponse + gResponseQBError))
+                                gRequestXmlList.Add(Tuple.Create(qbListID, gXmlBuilder.GetXmlRequest))
+                                gResponseXmlList.Add(Tuple.Create(qbListID, gResponse + gResponseQBError))
 
                             End If
                             'send mod response to quickbooks to update related lookup table.
@@ -359,7 +359,7 @@ Partial Public Class Customers
 
                     ' Populate record after the add has completed
                     ' Create a new response from qb for the database 
-                    SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, errName)
+                    SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, qbListID)
                     Call GetAttributes(TableNameQB)
 
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
@@ -375,7 +375,7 @@ Partial Public Class Customers
                             gOperationResult = "Updated"
                             ' Same rule as in AddRecords: the refreshed row is found by the
                             ' QuickBooks ListID, and the unrefreshed row by the database ListID.
-                            SetOperationFieldListID(TableNameDB, errName)
+                            SetOperationFieldListID(TableNameDB, qbListID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
 
@@ -387,8 +387,8 @@ Partial Public Class Customers
                         End If
                         ' Also records the refresh query's request and response under the
                         ' QuickBooks ListID.
-                        gRequestXmlList.Add(Tuple.Create(errName, gXmlBuilder.GetXmlRequest))
-                        gResponseXmlList.Add(Tuple.Create(errName, gResponse + gResponseQBError))
+                        gRequestXmlList.Add(Tuple.Create(qbListID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(qbListID, gResponse + gResponseQBError))
                     Else
                         ' Exact text match, as in AddRecords; other messages get only the error
                         ' entry.
