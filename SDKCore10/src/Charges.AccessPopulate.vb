@@ -18,7 +18,7 @@ Partial Public Class Charges
         Dim insert As String = ""
         Dim insertData As String = ""
         Dim Count As Object = 0
-        Dim SubTotatalRecord As Long = 0
+        Dim subTotalRecord As Long = 0
         ' The first pass writes each charge row. Linked transactions are written in a separate
         ' pass after every charge has been tried.
         For Each dr In _chargeList
@@ -516,7 +516,7 @@ Partial Public Class Charges
                 ' This sums the linked transactions of the charges written so far and serves as
                 ' the denominator for child progress. For example, charges with 2, 0 and 5 links
                 ' give 7.
-                SubTotatalRecord = SubTotatalRecord + dr.linkedTxnList.Count
+                subTotalRecord = subTotalRecord + dr.linkedTxnList.Count
 
             Catch ex As Exception
                 ' The logged SQL holds placeholders only, not values, so the TxnID is what
@@ -555,7 +555,7 @@ Partial Public Class Charges
                             ' subCount restarts for each charge, so the first linked transaction
                             ' of every charge reports 1.
                             subCount += 1
-                            RaiseEvent ChildRecordEvent(subCount, SubTotatalRecord)
+                            RaiseEvent ChildRecordEvent(subCount, subTotalRecord)
                             insert = ""
                             insertData = ""
                             sql = "INSERT INTO linkedtxnret ( "

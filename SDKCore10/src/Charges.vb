@@ -271,7 +271,7 @@ Partial Public Class Charges
     Private Function PopulateBlockMultiThreat()
         Dim IteratorID = ""
         ' Starts from the count set by GetRecordCount before this method was called.
-        Dim reasssignedTotalRecord = gtotalRecord
+        Dim remainingRecords = gtotalRecord
         Try
 
             mResponseQueue = New Queue(Of String)
@@ -324,13 +324,13 @@ Partial Public Class Charges
                 ' Counts down by one page per batch taken from the queue. For example, 2500
                 ' records at 1000 per query leave 1500, then 500, then -500, so the loop ends
                 ' after the third batch.
-                reasssignedTotalRecord -= gTask.AmountRecordsPerQuery
+                remainingRecords -= gTask.AmountRecordsPerQuery
 
                 chargeList = mChargeParsedQueue.Dequeue
                 SendResponseToDatabase(chargeList)
                 chargeList = New List(Of Charge)
 
-                If reasssignedTotalRecord <= 0 Then
+                If remainingRecords <= 0 Then
                     Exit While
                 End If
             End While

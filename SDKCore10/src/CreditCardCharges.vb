@@ -173,14 +173,14 @@ Partial Public Class CreditCardCharges
 
             Dim inProgressFromDate As String = ""
             Dim chunk = gTask.NumberOfDayInChunk
-            Dim dateMarco = gTask.DateMacro
+            Dim dateMacro = gTask.DateMacro
             Dim fromDate = gTask.FromDate
             Dim toDate = gTask.ToDate
 
             ' A date macro other than unmatched or None is turned into the range; otherwise the
             ' task's FromDate and ToDate are used as given.
-            If dateMarco <> Enumerations.qbReportDateMacro.All And dateMarco <> Enumerations.qbReportDateMacro.Custom Then
-                FromDataMacroToDateRange(dateMarco, fromDate, toDate)
+            If dateMacro <> Enumerations.qbReportDateMacro.All And dateMacro <> Enumerations.qbReportDateMacro.Custom Then
+                FromDataMacroToDateRange(dateMacro, fromDate, toDate)
             End If
 
             While True
@@ -271,8 +271,8 @@ Partial Public Class CreditCardCharges
             End If
             ' The reader thread starts before the database connection opens, so the first request
             ' overlaps with connecting.
-            Dim dataReciver = New Thread(AddressOf GetRecordsFromQb)
-            dataReciver.Start()
+            Dim dataReceiver = New Thread(AddressOf GetRecordsFromQb)
+            dataReceiver.Start()
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating CreditCardCharge Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
@@ -283,13 +283,13 @@ Partial Public Class CreditCardCharges
             While True
                 If gCancel Then
                     ' The reader is aborted on cancel so it stops requesting further pages.
-                    dataReciver.Abort()
+                    dataReceiver.Abort()
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
 
                 ' Once the reader thread has ended and its last batch is taken, the loop ends.
-                If Not dataReciver.IsAlive AndAlso mCreditCardChargeParsedQueue.Count = 0 Then Exit While
+                If Not dataReceiver.IsAlive AndAlso mCreditCardChargeParsedQueue.Count = 0 Then Exit While
                 ' No parsed batch is ready yet; poll again.
                 If mCreditCardChargeParsedQueue.Count = 0 Then
                     Continue While
@@ -297,7 +297,7 @@ Partial Public Class CreditCardCharges
 
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
-                    dataReciver.Abort()
+                    dataReceiver.Abort()
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
