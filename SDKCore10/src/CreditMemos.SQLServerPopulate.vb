@@ -1113,7 +1113,7 @@ Partial Class CreditMemos
                     ' Reports inserts plus updates so far against gtotalRecord; after 3 inserts
                     ' and 2 updates it reports 5. A record that fails before this line raises no
                     ' RecordEvent.
-                    RaiseEvent RecordEvent(CInt(gRowsAdded + gRowsUpdated), gtotalRecord)
+                    RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gtotalRecord)
 
                     ' Totals grow only for records that reached this line. A parent whose own
                     ' write failed adds nothing to them, though the child passes below still write

@@ -326,7 +326,7 @@ Public Class DataExtDef
                 Dim arAssignToObject() As String = Split(AssignToObject, ":")
                 Dim arAssignToObjectx As String
                 For Each arAssignToObjectx In arAssignToObject
-                    If arAssignToObjectx <> "" And arAssignToObjectx <> ":" Then .CreateElement("AssignToObject", CStr(arAssignToObjectx))
+                    If arAssignToObjectx <> "" And arAssignToObjectx <> ":" Then .CreateElement("AssignToObject", arAssignToObjectx)
                 Next
 
                 If DataExtListRequire <> "" Then .CreateElement("DataExtListRequire", .QBFormatBoolean(DataExtListRequire))
@@ -359,7 +359,7 @@ Public Class DataExtDef
                 Dim arAssignToObject() As String = Split(AssignToObject, ":")
                 Dim arAssignToObjectx As String
                 For Each arAssignToObjectx In arAssignToObject
-                    If arAssignToObjectx <> "" And arAssignToObjectx <> ":" Then .CreateElement("AssignToObject", CStr(arAssignToObjectx))
+                    If arAssignToObjectx <> "" And arAssignToObjectx <> ":" Then .CreateElement("AssignToObject", arAssignToObjectx)
                 Next
 
                 ' Uses the same colon-separated format as AssignToObject. An empty
@@ -367,7 +367,7 @@ Public Class DataExtDef
                 Dim arRemoveFromObject() As String = Split(RemoveFromObject, ":")
                 Dim arRemoveFromObjectx As String
                 For Each arRemoveFromObjectx In arRemoveFromObject
-                    If arRemoveFromObjectx <> "" And arRemoveFromObjectx <> ":" Then .CreateElement("RemoveFromObject", CStr(arRemoveFromObjectx))
+                    If arRemoveFromObjectx <> "" And arRemoveFromObjectx <> ":" Then .CreateElement("RemoveFromObject", arRemoveFromObjectx)
                 Next
 
                 If DataExtListRequire <> "" Then .CreateElement("DataExtListRequire", .QBFormatBoolean(DataExtListRequire))
