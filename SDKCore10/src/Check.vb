@@ -402,7 +402,7 @@ Public Operation As String = ""
     ''' </summary>
     Private Sub SortExpenseLineRetBySeqNum()
         Try
-            Dim SortedList As New List(Of ExpenseLineRet)
+            Dim SortedList As List(Of ExpenseLineRet)
             SortedList = (From ExpenseLineRet In expenseLineRetList
                           Select ExpenseLineRet).OrderBy(Function(ExpenseLineRet) ExpenseLineRet.SeqNum).ToList
 
@@ -430,7 +430,7 @@ Public Operation As String = ""
     ''' </summary>
     Private Sub SortItemLineRetBySeqNum()
         Try
-            Dim SortedList As New List(Of ItemLineRet)
+            Dim SortedList As List(Of ItemLineRet)
             SortedList = (From ItemLineRet In itemLineRetList
                           Select ItemLineRet).OrderBy(Function(ItemLineRet) ItemLineRet.SeqNum).ToList
 
@@ -456,7 +456,7 @@ Public Operation As String = ""
     ''' </summary>
     Private Sub SortApplyCheckToTxnAddBySeqNum()
         Try
-            Dim SortedList As New List(Of AppliedToTxnRet)
+            Dim SortedList As List(Of AppliedToTxnRet)
             SortedList = (From AppliedToTxnRet In appliedToTxnRetList
                           Select AppliedToTxnRet).OrderBy(Function(AppliedToTxnRet) AppliedToTxnRet.SeqNum).ToList
 

@@ -447,7 +447,7 @@ Public Class CreditCardCharge
     ''' </summary>
     Private Sub SortExpenseLineRetBySeqNum()
         Try
-            Dim listInSeqOrder As New List(Of ExpenseLineRet)
+            Dim listInSeqOrder As List(Of ExpenseLineRet)
             listInSeqOrder = (From ExpenseLineRet In expenseLineRetList Order By ExpenseLineRet.SeqNum).ToList
             ' A new list is created, so any other holder of the old list reference does not see
             ' the new order.
@@ -478,7 +478,7 @@ Public Class CreditCardCharge
     ''' </summary>
     Private Sub SortItemLineRetBySeqNum()
         Try
-            Dim listInSeqOrder As New List(Of ItemLineRet)
+            Dim listInSeqOrder As List(Of ItemLineRet)
             listInSeqOrder = (From ItemLineRet In itemLineRetList Order By ItemLineRet.SeqNum).ToList
             itemLineRetList = New List(Of ItemLineRet)
             For Each Line In listInSeqOrder

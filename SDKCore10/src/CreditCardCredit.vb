@@ -248,7 +248,7 @@ Public Class CreditCardCredit
 #End Region
     Private Sub SortExpenseLineRetBySeqNum()
         Try
-            Dim sortedList As New List(Of ExpenseLineRet)
+            Dim sortedList As List(Of ExpenseLineRet)
             ' OrderBy is a stable sort, so lines with equal SeqNum keep their list order. The two
             ' passes then move every line whose SeqNum is -1 or whose TxnLineID is "-1" to the
             ' end, still in sorted order. For example, SeqNums 3, -1, 1 come out as 1, 3, -1.
@@ -270,7 +270,7 @@ Public Class CreditCardCredit
     End Sub
     Private Sub SortItemLineRetBySeqNum()
         Try
-            Dim sortedList As New List(Of ItemLineRet)
+            Dim sortedList As List(Of ItemLineRet)
             ' Same stable ordering as the expense lines: SeqNum order first, then the -1 lines at
             ' the end in their sorted order.
             sortedList = itemLineRetList.OrderBy(Function(ItemLineRet) ItemLineRet.SeqNum).ToList

@@ -1115,7 +1115,7 @@ Public Class CreditMemo
     ''' </summary>
     Private Sub SortCreditMemoLineRetBySeqNum()
         Try
-            Dim CreditMemoLineRetListSorted As New List(Of CreditMemoLineRet)
+            Dim CreditMemoLineRetListSorted As List(Of CreditMemoLineRet)
             CreditMemoLineRetListSorted = creditMemoLineRetList.OrderBy(Function(CreditMemoLineRet) CreditMemoLineRet.SeqNum).ToList
 
             ' This replaces the list with a new object instead of reordering the old one. Any code

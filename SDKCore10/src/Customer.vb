@@ -1168,7 +1168,7 @@ Public Class Customer
     ''' </summary>
     Private Sub SortshipToAddressRetBySeqNum()
         Try
-            Dim oSortRecords As New List(Of ShipToAddressRet)
+            Dim oSortRecords As List(Of ShipToAddressRet)
             'sort according to record number
             oSortRecords = (From shipToAddressRet In shipToAddressRetList Order By shipToAddressRet.SeqNum Ascending).ToList
             ' The field gets a new list rather than being cleared in place. Any reference to the
@@ -1199,7 +1199,7 @@ Public Class Customer
     ''' </summary>
     Private Sub SortContactsRetBySeqNum()
         Try
-            Dim oSortRecords As New List(Of ContactsRet)
+            Dim oSortRecords As List(Of ContactsRet)
             'sort according to record number
             oSortRecords = (From ContactsRet In contactsRetList Order By ContactsRet.SeqNum Ascending).ToList
             contactsRetList = New List(Of ContactsRet)
@@ -1224,7 +1224,7 @@ Public Class Customer
     ''' </summary>
     Private Sub SortAdditionalContactRetBySeqNum()
         Try
-            Dim oSortRecords As New List(Of AdditionalContact)
+            Dim oSortRecords As List(Of AdditionalContact)
             'sort according to record number
             oSortRecords = (From AdditionalContact In additionalContactList Order By AdditionalContact.SeqNum Ascending).ToList
             additionalContactList = New List(Of AdditionalContact)
@@ -1249,7 +1249,7 @@ Public Class Customer
     ''' </summary>
     Private Sub SortAdditionalNotesRetBySeqNum()
         Try
-            Dim oSortRecords As New List(Of AdditionalNotesRet)
+            Dim oSortRecords As List(Of AdditionalNotesRet)
             'sort according to record number
             oSortRecords = (From AdditionalNotesRet In additionalNotesRetList Order By AdditionalNotesRet.SeqNum Ascending).ToList
             additionalNotesRetList = New List(Of AdditionalNotesRet)
