@@ -262,7 +262,7 @@ Partial Public Class Checks
 
                 WalkTxnDeletedRetQueryRs()
 
-                Dim tdlTmp As New List(Of TxnDeletedRet)
+                Dim txnDeletedListFromDB As New List(Of TxnDeletedRet)
 
                 ' Deleted IDs already stored in the txndeleted table are read so that only new
                 ' ones are used for the item lookup below.
@@ -270,7 +270,7 @@ Partial Public Class Checks
                 While dataReaderObject.Read
                     Dim obj As TxnDeletedRet = New TxnDeletedRet
                     obj.SetDataFromDB(dataReaderObject)
-                    tdlTmp.Add(obj)
+                    txnDeletedListFromDB.Add(obj)
                 End While
                 dataReaderObject.Close()
 
@@ -280,7 +280,7 @@ Partial Public Class Checks
                 ' An ID matching a stored row jumps past the Add, so txnDeletedListToAdd holds
                 ' only IDs not yet stored.
                 For Each txnDeleted As TxnDeletedRet In gTxnDeletedRetList
-                    For Each chk As TxnDeletedRet In tdlTmp
+                    For Each chk As TxnDeletedRet In txnDeletedListFromDB
                         If (txnDeleted.TxnID = chk.TxnID) Then GoTo SkipTxnDeleted
                     Next
                     txnDeletedListToAdd.Add(txnDeleted.TxnID)
@@ -312,7 +312,7 @@ SkipTxnDeleted:
 
                 '======== Lets delete.
                 If gDeleteDeletedRecordsFromDatabase Then
-                    Dim GotTriggerForSale As Boolean = True
+                    Dim recDeletedOK As Boolean = True
                     ' This loop covers every deleted ID from the query, not only the new ones.
                     For Each chk As TxnDeletedRet In gTxnDeletedRetList
 
@@ -356,11 +356,11 @@ SkipTxnDeleted:
                         DeleteChildRecordFromDB("itemlineret", chk.TxnID)
                         DeleteChildRecordFromDB("itemgrouplineret", chk.TxnID)
 
-                        DeleteTxnRecordFromDB(TableNameDB, chk.TxnID, GotTriggerForSale)
-                        DeleteTxnRecordFromDB("transaction", chk.TxnID, GotTriggerForSale)
-                        ' The deletion is logged only when GotTriggerForSale is still True after
+                        DeleteTxnRecordFromDB(TableNameDB, chk.TxnID, recDeletedOK)
+                        DeleteTxnRecordFromDB("transaction", chk.TxnID, recDeletedOK)
+                        ' The deletion is logged only when recDeletedOK is still True after
                         ' both deletes.
-                        If GotTriggerForSale Then glog.LogEntry(gInfo, CStr(chk.PrintData()), "TxnDeleted", False)
+                        If recDeletedOK Then glog.LogEntry(gInfo, CStr(chk.PrintData()), "TxnDeleted", False)
 
                     Next
                 End If

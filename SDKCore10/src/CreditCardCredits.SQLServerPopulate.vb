@@ -26,9 +26,9 @@ Partial Public Class CreditCardCredits
         Dim insertSQL As String = ""
         Dim colSQL As String = ""
         Dim valSQL As String = ""
-        ' Ordinal is held as Object because ExecuteScalar returns Object. Before any lookup has
+        ' existingCount is held as Object because ExecuteScalar returns Object. Before any lookup has
         ' run, its starting value 0 sends a credit to the insert branch.
-        Dim Ordinal As Object = 0
+        Dim existingCount As Object = 0
         ' These totals sum the line counts of the credits whose upsert got through. They are the
         ' denominator passed to ChildRecordEvent for progress.
         Dim totalExpenselineretAdded As Long = 0
@@ -62,12 +62,12 @@ Partial Public Class CreditCardCredits
                     ' query throw. A missing TxnID is therefore sent as an empty string and counts
                     ' only rows stored with an empty TxnID.
                     commandSQL.Parameters.AddWithValue("@TxnID", If(obj.TxnID, ""))
-                    Ordinal = commandSQL.ExecuteScalar()
+                    existingCount = commandSQL.ExecuteScalar()
                 End If
 
                 ' COUNT(*) comes back boxed as an Integer and is compared late-bound. Any count
                 ' above zero, duplicates included, takes the update branch.
-                If Ordinal > 0 Then
+                If existingCount > 0 Then
                     ' Do an update
                     insertSQL = "UPDATE creditcardcredit Set "
                     commandSQL = New SqlCommand
