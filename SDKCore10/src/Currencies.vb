@@ -585,7 +585,6 @@ Public Class Currencies
             End If
 
             'This function will check if the data on the table are proper an ready to send to QuickBooks
-            Dim _updThis = ""
             Dim _bizRuleException As String = ""
             ' An empty string means the record may be sent; any other text is the reason it was
             ' refused.
