@@ -23,13 +23,13 @@ Partial Public Class Estimates
         Dim vCount As Object = 0
         ' Running totals of child rows across the estimates processed so far. They serve as the
         ' second argument of ChildRecordEvent in the child passes.
-        Dim LinkgLinkedTxnCount As Long = 0
-        Dim EstimateLineRetgEstimateLineRetCount As Long = 0
-        Dim EstimateLineGroupRetgEstimateLineGroupRetCount As Long = 0
+        Dim totalLinkedTxnCount As Long = 0
+        Dim totalEstimateLineRetCount As Long = 0
+        Dim totalEstimateLineGroupRetCount As Long = 0
 
         ' Each estimate is wrapped in its own Try, so one bad value or failed statement skips only
         ' that estimate.
-        For Each iESt In _estimateList
+        For Each iEst In _estimateList
             Try
                 ' Cancel is checked before each estimate. Exit Sub leaves the estimates already
                 ' written in place and skips all three child-table passes. A run cancelled here
@@ -52,7 +52,7 @@ Partial Public Class Estimates
                     ' A Nothing TxnID is sent as an empty string so that the parameter always
                     ' carries a value. Such an estimate then matches only rows whose TxnID is
                     ' empty.
-                    commandAccess.Parameters.AddWithValue("@TxnID", If(iESt.TxnID, ""))
+                    commandAccess.Parameters.AddWithValue("@TxnID", If(iEst.TxnID, ""))
                     ' ExecuteScalar returns the first column of the first row. COUNT(*) always
                     ' yields exactly one row, so vCount is a number, 0 when no row matches.
                     vCount = commandAccess.ExecuteScalar
@@ -79,32 +79,32 @@ Partial Public Class Estimates
                         ' it. Fifty-five columns are written on every update. With all seventeen
                         ' optional values present, the SET list has 72 columns and the command
                         ' binds 73 parameters, counting @TxnID.
-                        If iESt.TimeCreated <> "" Then
+                        If iEst.TimeCreated <> "" Then
                             ' Convert.ToDateTime reads the text with the current culture, so day
                             ' and month order depends on the machine's regional settings. Text
                             ' that cannot be read throws FormatException. That exception lands in
                             ' the Catch below, and this estimate is logged and skipped while the
                             ' loop continues.
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(iESt.TimeCreated))
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(iEst.TimeCreated))
                             strSQLUpdate = strSQLUpdate & "TimeCreated=@TimeCreated"
                         End If
                         ' Dates, numbers, booleans and EditSequence are written only when the
                         ' source has text. An empty value leaves the stored column untouched
                         ' instead of nulling it. This is the opposite of the reference and address
                         ' columns, which are always written.
-                        If iESt.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(iESt.TimeModified))
+                        If iEst.TimeModified <> "" Then
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(iEst.TimeModified))
                             strSQLUpdate = strSQLUpdate & ",TimeModified=@TimeModified"
                         End If
-                        If iESt.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", iESt.EditSequence)
+                        If iEst.EditSequence <> "" Then
+                            .Parameters.AddWithValue("@EditSequence", iEst.EditSequence)
                             strSQLUpdate = strSQLUpdate & ",EditSequence=@EditSequence"
                         End If
-                        If iESt.TxnNumber <> "" Then
+                        If iEst.TxnNumber <> "" Then
                             ' Int32.Parse accepts only a whole number that fits in 32 bits. "12.0"
                             ' throws FormatException and "3000000000" throws OverflowException,
                             ' and either one skips the whole estimate through the Catch.
-                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(iESt.TxnNumber))
+                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(iEst.TxnNumber))
                             strSQLUpdate = strSQLUpdate & ",TxnNumber=@TxnNumber"
                         End If
                         ' Reference, address, memo and custom columns are written on every update.
@@ -112,273 +112,273 @@ Partial Public Class Estimates
                         ' cleared here too. The SET fragment sits outside the If because both
                         ' branches add a parameter, and the column must appear exactly once either
                         ' way.
-                        If iESt.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", iESt.CustomerRef_ListID)
+                        If iEst.CustomerRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_ListID", iEst.CustomerRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomerRef_ListID=@CustomerRef_ListID"
-                        If iESt.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", iESt.CustomerRef_FullName)
+                        If iEst.CustomerRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_FullName", iEst.CustomerRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomerRef_FullName=@CustomerRef_FullName"
-                        If iESt.ClassRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_ListID", iESt.ClassRef_ListID)
+                        If iEst.ClassRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_ListID", iEst.ClassRef_ListID)
                         Else
                             .Parameters.AddWithValue("@ClassRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ClassRef_ListID=@ClassRef_ListID"
-                        If iESt.ClassRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_FullName", iESt.ClassRef_FullName)
+                        If iEst.ClassRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_FullName", iEst.ClassRef_FullName)
                         Else
                             .Parameters.AddWithValue("@ClassRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ClassRef_FullName=@ClassRef_FullName"
-                        If iESt.TemplateRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_ListID", iESt.TemplateRef_ListID)
+                        If iEst.TemplateRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_ListID", iEst.TemplateRef_ListID)
                         Else
                             .Parameters.AddWithValue("@TemplateRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",TemplateRef_ListID=@TemplateRef_ListID"
-                        If iESt.TemplateRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_FullName", iESt.TemplateRef_FullName)
+                        If iEst.TemplateRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_FullName", iEst.TemplateRef_FullName)
                         Else
                             .Parameters.AddWithValue("@TemplateRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",TemplateRef_FullName=@TemplateRef_FullName"
-                        If iESt.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(iESt.TxnDate))
+                        If iEst.TxnDate <> "" Then
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(iEst.TxnDate))
                             strSQLUpdate = strSQLUpdate & ",TxnDate=@TxnDate"
                         End If
-                        If iESt.RefNumber <> "" Then
-                            .Parameters.AddWithValue("@RefNumber", iESt.RefNumber)
+                        If iEst.RefNumber <> "" Then
+                            .Parameters.AddWithValue("@RefNumber", iEst.RefNumber)
                         Else
                             .Parameters.AddWithValue("@RefNumber", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",RefNumber=@RefNumber"
-                        If iESt.BillAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr1", iESt.BillAddress_Addr1)
+                        If iEst.BillAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr1", iEst.BillAddress_Addr1)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr1", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_Addr1=@BillAddress_Addr1"
-                        If iESt.BillAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr2", iESt.BillAddress_Addr2)
+                        If iEst.BillAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr2", iEst.BillAddress_Addr2)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr2", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_Addr2=@BillAddress_Addr2"
-                        If iESt.BillAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr3", iESt.BillAddress_Addr3)
+                        If iEst.BillAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr3", iEst.BillAddress_Addr3)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr3", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_Addr3=@BillAddress_Addr3"
-                        If iESt.BillAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr4", iESt.BillAddress_Addr4)
+                        If iEst.BillAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr4", iEst.BillAddress_Addr4)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr4", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_Addr4=@BillAddress_Addr4"
-                        If iESt.BillAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr5", iESt.BillAddress_Addr5)
+                        If iEst.BillAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr5", iEst.BillAddress_Addr5)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr5", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_Addr5=@BillAddress_Addr5"
-                        If iESt.BillAddress_City <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_City", iESt.BillAddress_City)
+                        If iEst.BillAddress_City <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_City", iEst.BillAddress_City)
                         Else
                             .Parameters.AddWithValue("@BillAddress_City", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_City=@BillAddress_City"
-                        If iESt.BillAddress_State <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_State", iESt.BillAddress_State)
+                        If iEst.BillAddress_State <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_State", iEst.BillAddress_State)
                         Else
                             .Parameters.AddWithValue("@BillAddress_State", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_State=@BillAddress_State"
-                        If iESt.BillAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_PostalCode", iESt.BillAddress_PostalCode)
+                        If iEst.BillAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_PostalCode", iEst.BillAddress_PostalCode)
                         Else
                             .Parameters.AddWithValue("@BillAddress_PostalCode", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_PostalCode=@BillAddress_PostalCode"
-                        If iESt.BillAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Country", iESt.BillAddress_Country)
+                        If iEst.BillAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Country", iEst.BillAddress_Country)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Country", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_Country=@BillAddress_Country"
-                        If iESt.BillAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Note", iESt.BillAddress_Note)
+                        If iEst.BillAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Note", iEst.BillAddress_Note)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Note", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",BillAddress_Note=@BillAddress_Note"
-                        If iESt.ShipAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr1", iESt.ShipAddress_Addr1)
+                        If iEst.ShipAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr1", iEst.ShipAddress_Addr1)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr1", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_Addr1=@ShipAddress_Addr1"
-                        If iESt.ShipAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr2", iESt.ShipAddress_Addr2)
+                        If iEst.ShipAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr2", iEst.ShipAddress_Addr2)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr2", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_Addr2=@ShipAddress_Addr2"
-                        If iESt.ShipAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr3", iESt.ShipAddress_Addr3)
+                        If iEst.ShipAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr3", iEst.ShipAddress_Addr3)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr3", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_Addr3=@ShipAddress_Addr3"
-                        If iESt.ShipAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr4", iESt.ShipAddress_Addr4)
+                        If iEst.ShipAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr4", iEst.ShipAddress_Addr4)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr4", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_Addr4=@ShipAddress_Addr4"
-                        If iESt.ShipAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr5", iESt.ShipAddress_Addr5)
+                        If iEst.ShipAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr5", iEst.ShipAddress_Addr5)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr5", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_Addr5=@ShipAddress_Addr5"
-                        If iESt.ShipAddress_City <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_City", iESt.ShipAddress_City)
+                        If iEst.ShipAddress_City <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_City", iEst.ShipAddress_City)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_City", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_City=@ShipAddress_City"
-                        If iESt.ShipAddress_State <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_State", iESt.ShipAddress_State)
+                        If iEst.ShipAddress_State <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_State", iEst.ShipAddress_State)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_State", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_State=@ShipAddress_State"
-                        If iESt.ShipAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_PostalCode", iESt.ShipAddress_PostalCode)
+                        If iEst.ShipAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_PostalCode", iEst.ShipAddress_PostalCode)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_PostalCode", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_PostalCode=@ShipAddress_PostalCode"
-                        If iESt.ShipAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Country", iESt.ShipAddress_Country)
+                        If iEst.ShipAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Country", iEst.ShipAddress_Country)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Country", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_Country=@ShipAddress_Country"
-                        If iESt.ShipAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Note", iESt.ShipAddress_Note)
+                        If iEst.ShipAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Note", iEst.ShipAddress_Note)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Note", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ShipAddress_Note=@ShipAddress_Note"
-                        If iESt.IsActive <> "" Then
+                        If iEst.IsActive <> "" Then
                             ' Convert.ToBoolean on a string accepts only "True" or "False", in any
                             ' case and with surrounding spaces. "1", "0", "Y" or "N" throw
                             ' FormatException and skip the estimate.
-                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(iESt.IsActive))
+                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(iEst.IsActive))
                             strSQLUpdate = strSQLUpdate & ",IsActive=@IsActive"
                         End If
-                        If iESt.PONumber <> "" Then
-                            .Parameters.AddWithValue("@PONumber", iESt.PONumber)
+                        If iEst.PONumber <> "" Then
+                            .Parameters.AddWithValue("@PONumber", iEst.PONumber)
                         Else
                             .Parameters.AddWithValue("@PONumber", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",PONumber=@PONumber"
-                        If iESt.TermsRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_ListID", iESt.TermsRef_ListID)
+                        If iEst.TermsRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_ListID", iEst.TermsRef_ListID)
                         Else
                             .Parameters.AddWithValue("@TermsRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",TermsRef_ListID=@TermsRef_ListID"
-                        If iESt.TermsRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_FullName", iESt.TermsRef_FullName)
+                        If iEst.TermsRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_FullName", iEst.TermsRef_FullName)
                         Else
                             .Parameters.AddWithValue("@TermsRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",TermsRef_FullName=@TermsRef_FullName"
-                        If iESt.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(iESt.DueDate))
+                        If iEst.DueDate <> "" Then
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(iEst.DueDate))
                             strSQLUpdate = strSQLUpdate & ",DueDate=@DueDate"
                         End If
-                        If iESt.SalesRepRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_ListID", iESt.SalesRepRef_ListID)
+                        If iEst.SalesRepRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_ListID", iEst.SalesRepRef_ListID)
                         Else
                             .Parameters.AddWithValue("@SalesRepRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",SalesRepRef_ListID=@SalesRepRef_ListID"
-                        If iESt.SalesRepRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_FullName", iESt.SalesRepRef_FullName)
+                        If iEst.SalesRepRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_FullName", iEst.SalesRepRef_FullName)
                         Else
                             .Parameters.AddWithValue("@SalesRepRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",SalesRepRef_FullName=@SalesRepRef_FullName"
-                        If iESt.FOB <> "" Then
-                            .Parameters.AddWithValue("@FOB", iESt.FOB)
+                        If iEst.FOB <> "" Then
+                            .Parameters.AddWithValue("@FOB", iEst.FOB)
                         Else
                             .Parameters.AddWithValue("@FOB", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",FOB=@FOB"
-                        If iESt.Subtotal <> "" Then
+                        If iEst.Subtotal <> "" Then
                             ' Convert.ToDecimal uses the current culture. Under a culture whose
                             ' decimal separator is a period, "1,5" is read as 15 because the comma
                             ' counts as a thousands separator. Under a culture with a comma
                             ' separator, the same text is read as 1.5.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(iESt.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(iEst.Subtotal))
                             strSQLUpdate = strSQLUpdate & ",Subtotal=@Subtotal"
                         End If
-                        If iESt.ItemSalesTaxRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", iESt.ItemSalesTaxRef_ListID)
+                        If iEst.ItemSalesTaxRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", iEst.ItemSalesTaxRef_ListID)
                         Else
                             .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ItemSalesTaxRef_ListID=@ItemSalesTaxRef_ListID"
-                        If iESt.ItemSalesTaxRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", iESt.ItemSalesTaxRef_FullName)
+                        If iEst.ItemSalesTaxRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", iEst.ItemSalesTaxRef_FullName)
                         Else
                             .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
-                        If iESt.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(iESt.SalesTaxPercentage))
+                        If iEst.SalesTaxPercentage <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(iEst.SalesTaxPercentage))
                             strSQLUpdate = strSQLUpdate & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
-                        If iESt.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(iESt.SalesTaxTotal))
+                        If iEst.SalesTaxTotal <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(iEst.SalesTaxTotal))
                             strSQLUpdate = strSQLUpdate & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
-                        If iESt.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(iESt.TotalAmount))
+                        If iEst.TotalAmount <> "" Then
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(iEst.TotalAmount))
                             strSQLUpdate = strSQLUpdate & ",TotalAmount=@TotalAmount"
                         End If
-                        If iESt.CurrencyRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_ListID", iESt.CurrencyRef_ListID)
+                        If iEst.CurrencyRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_ListID", iEst.CurrencyRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CurrencyRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CurrencyRef_ListID=@CurrencyRef_ListID"
-                        If iESt.CurrencyRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_FullName", iESt.CurrencyRef_FullName)
+                        If iEst.CurrencyRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_FullName", iEst.CurrencyRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CurrencyRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CurrencyRef_FullName=@CurrencyRef_FullName"
-                        If iESt.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(iESt.ExchangeRate))
+                        If iEst.ExchangeRate <> "" Then
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(iEst.ExchangeRate))
                             strSQLUpdate = strSQLUpdate & ",ExchangeRate=@ExchangeRate"
                         End If
-                        If iESt.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(iESt.TotalAmountInHomeCurrency))
+                        If iEst.TotalAmountInHomeCurrency <> "" Then
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(iEst.TotalAmountInHomeCurrency))
                             strSQLUpdate = strSQLUpdate & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
-                        If iESt.Memo <> "" Then
-                            .Parameters.AddWithValue("@FooMemo", iESt.Memo)
+                        If iEst.Memo <> "" Then
+                            .Parameters.AddWithValue("@FooMemo", iEst.Memo)
                         Else
                             .Parameters.AddWithValue("@FooMemo", Convert.DBNull)
                         End If
@@ -386,127 +386,127 @@ Partial Public Class Estimates
                         ' The parameter is named @FooMemo. Because binding is positional, its name
                         ' only has to sit in the same place as its placeholder.
                         strSQLUpdate = strSQLUpdate & ",[Memo]=@FooMemo"
-                        If iESt.CustomerMsgRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", iESt.CustomerMsgRef_ListID)
+                        If iEst.CustomerMsgRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", iEst.CustomerMsgRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CustomerMsgRef_ListID", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomerMsgRef_ListID=@CustomerMsgRef_ListID"
-                        If iESt.CustomerMsgRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", iESt.CustomerMsgRef_FullName)
+                        If iEst.CustomerMsgRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", iEst.CustomerMsgRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CustomerMsgRef_FullName", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomerMsgRef_FullName=@CustomerMsgRef_FullName"
-                        If iESt.IsToBeEmailed <> "" Then
-                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(iESt.IsToBeEmailed))
+                        If iEst.IsToBeEmailed <> "" Then
+                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(iEst.IsToBeEmailed))
                             strSQLUpdate = strSQLUpdate & ",IsToBeEmailed=@IsToBeEmailed"
                         End If
-                        If iESt.IsTaxIncluded <> "" Then
-                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(iESt.IsTaxIncluded))
+                        If iEst.IsTaxIncluded <> "" Then
+                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(iEst.IsTaxIncluded))
                             strSQLUpdate = strSQLUpdate & ",IsTaxIncluded=@IsTaxIncluded"
                         End If
                         ' Unlike the other text columns, ExternalGUID is written only when
                         ' non-empty. An empty ExternalGUID on an update never clears the value
                         ' already stored.
-                        If iESt.ExternalGUID <> "" Then
-                            .Parameters.AddWithValue("@ExternalGUID", iESt.ExternalGUID)
+                        If iEst.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", iEst.ExternalGUID)
                             strSQLUpdate = strSQLUpdate & ",ExternalGUID=@ExternalGUID"
                         End If
-                        If iESt.CustomField1 <> "" Then
-                            .Parameters.AddWithValue("@CustomField1", iESt.CustomField1)
+                        If iEst.CustomField1 <> "" Then
+                            .Parameters.AddWithValue("@CustomField1", iEst.CustomField1)
                         Else
                             .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField1=@CustomField1"
-                        If iESt.CustomField2 <> "" Then
-                            .Parameters.AddWithValue("@CustomField2", iESt.CustomField2)
+                        If iEst.CustomField2 <> "" Then
+                            .Parameters.AddWithValue("@CustomField2", iEst.CustomField2)
                         Else
                             .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField2=@CustomField2"
-                        If iESt.CustomField3 <> "" Then
-                            .Parameters.AddWithValue("@CustomField3", iESt.CustomField3)
+                        If iEst.CustomField3 <> "" Then
+                            .Parameters.AddWithValue("@CustomField3", iEst.CustomField3)
                         Else
                             .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField3=@CustomField3"
-                        If iESt.CustomField4 <> "" Then
-                            .Parameters.AddWithValue("@CustomField4", iESt.CustomField4)
+                        If iEst.CustomField4 <> "" Then
+                            .Parameters.AddWithValue("@CustomField4", iEst.CustomField4)
                         Else
                             .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField4=@CustomField4"
-                        If iESt.CustomField5 <> "" Then
-                            .Parameters.AddWithValue("@CustomField5", iESt.CustomField5)
+                        If iEst.CustomField5 <> "" Then
+                            .Parameters.AddWithValue("@CustomField5", iEst.CustomField5)
                         Else
                             .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField5=@CustomField5"
-                        If iESt.CustomField6 <> "" Then
-                            .Parameters.AddWithValue("@CustomField6", iESt.CustomField6)
+                        If iEst.CustomField6 <> "" Then
+                            .Parameters.AddWithValue("@CustomField6", iEst.CustomField6)
                         Else
                             .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField6=@CustomField6"
-                        If iESt.CustomField7 <> "" Then
-                            .Parameters.AddWithValue("@CustomField7", iESt.CustomField7)
+                        If iEst.CustomField7 <> "" Then
+                            .Parameters.AddWithValue("@CustomField7", iEst.CustomField7)
                         Else
                             .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField7=@CustomField7"
-                        If iESt.CustomField8 <> "" Then
-                            .Parameters.AddWithValue("@CustomField8", iESt.CustomField8)
+                        If iEst.CustomField8 <> "" Then
+                            .Parameters.AddWithValue("@CustomField8", iEst.CustomField8)
                         Else
                             .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField8=@CustomField8"
-                        If iESt.CustomField9 <> "" Then
-                            .Parameters.AddWithValue("@CustomField9", iESt.CustomField9)
+                        If iEst.CustomField9 <> "" Then
+                            .Parameters.AddWithValue("@CustomField9", iEst.CustomField9)
                         Else
                             .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField9=@CustomField9"
-                        If iESt.CustomField10 <> "" Then
-                            .Parameters.AddWithValue("@CustomField10", iESt.CustomField10)
+                        If iEst.CustomField10 <> "" Then
+                            .Parameters.AddWithValue("@CustomField10", iEst.CustomField10)
                         Else
                             .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField10=@CustomField10"
-                        If iESt.CustomField11 <> "" Then
-                            .Parameters.AddWithValue("@CustomField11", iESt.CustomField11)
+                        If iEst.CustomField11 <> "" Then
+                            .Parameters.AddWithValue("@CustomField11", iEst.CustomField11)
                         Else
                             .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField11=@CustomField11"
-                        If iESt.CustomField12 <> "" Then
-                            .Parameters.AddWithValue("@CustomField12", iESt.CustomField12)
+                        If iEst.CustomField12 <> "" Then
+                            .Parameters.AddWithValue("@CustomField12", iEst.CustomField12)
                         Else
                             .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField12=@CustomField12"
-                        If iESt.CustomField13 <> "" Then
-                            .Parameters.AddWithValue("@CustomField13", iESt.CustomField13)
+                        If iEst.CustomField13 <> "" Then
+                            .Parameters.AddWithValue("@CustomField13", iEst.CustomField13)
                         Else
                             .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField13=@CustomField13"
-                        If iESt.CustomField14 <> "" Then
-                            .Parameters.AddWithValue("@CustomField14", iESt.CustomField14)
+                        If iEst.CustomField14 <> "" Then
+                            .Parameters.AddWithValue("@CustomField14", iEst.CustomField14)
                         Else
                             .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField14=@CustomField14"
-                        If iESt.CustomField15 <> "" Then
-                            .Parameters.AddWithValue("@CustomField15", iESt.CustomField15)
+                        If iEst.CustomField15 <> "" Then
+                            .Parameters.AddWithValue("@CustomField15", iEst.CustomField15)
                         Else
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
                         strSQLUpdate = strSQLUpdate & ",CustomField15=@CustomField15"
                         ' UserData follows the optional pattern: it is set only when the estimate
                         ' carries a value, so an empty one keeps what the row already has.
-                        If iESt.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", iESt.UserData)
+                        If iEst.UserData <> "" Then
+                            .Parameters.AddWithValue("@UserData", iEst.UserData)
                             strSQLUpdate = strSQLUpdate & ",UserData=@UserData"
                         End If
                         strSQLUpdate = strSQLUpdate.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
@@ -514,8 +514,8 @@ Partial Public Class Estimates
                         ' after every SET placeholder. Under positional binding, adding it
                         ' anywhere earlier would bind the id to a SET column and leave the WHERE
                         ' with some other value.
-                        If iESt.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", iESt.TxnID)
+                        If iEst.TxnID <> "" Then
+                            .Parameters.AddWithValue("@TxnID", iEst.TxnID)
                             strSQLUpdate = strSQLUpdate & " WHERE TxnID=@TxnID"
                         End If
                         .Connection = oConnAccess
@@ -547,28 +547,28 @@ Partial Public Class Estimates
                         ' TxnID is the only insert column appended without a leading comma. Every
                         ' later column begins with one, so TxnID must stay the first block in both
                         ' strFields and strValues.
-                        If iESt.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", iESt.TxnID)
+                        If iEst.TxnID <> "" Then
+                            .Parameters.AddWithValue("@TxnID", iEst.TxnID)
                             strFields = strFields & "TxnID"
                             strValues = strValues & "@TxnID"
                         End If
-                        If iESt.TimeCreated <> "" Then
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(iESt.TimeCreated))
+                        If iEst.TimeCreated <> "" Then
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(iEst.TimeCreated))
                             strFields = strFields & ",TimeCreated"
                             strValues = strValues & ",@TimeCreated"
                         End If
-                        If iESt.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(iESt.TimeModified))
+                        If iEst.TimeModified <> "" Then
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(iEst.TimeModified))
                             strFields = strFields & ",TimeModified"
                             strValues = strValues & ",@TimeModified"
                         End If
-                        If iESt.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", iESt.EditSequence)
+                        If iEst.EditSequence <> "" Then
+                            .Parameters.AddWithValue("@EditSequence", iEst.EditSequence)
                             strFields = strFields & ",EditSequence"
                             strValues = strValues & ",@EditSequence"
                         End If
-                        If iESt.TxnNumber <> "" Then
-                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(iESt.TxnNumber))
+                        If iEst.TxnNumber <> "" Then
+                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(iEst.TxnNumber))
                             strFields = strFields & ",TxnNumber"
                             strValues = strValues & ",@TxnNumber"
                         End If
@@ -576,396 +576,396 @@ Partial Public Class Estimates
                         ' rather than sending DBNull. The column then receives whatever default
                         ' the estimate table defines. Only the fifteen custom fields are always
                         ' listed.
-                        If iESt.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", iESt.CustomerRef_ListID)
+                        If iEst.CustomerRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_ListID", iEst.CustomerRef_ListID)
                             strFields = strFields & ",CustomerRef_ListID"
                             strValues = strValues & ",@CustomerRef_ListID"
                         End If
-                        If iESt.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", iESt.CustomerRef_FullName)
+                        If iEst.CustomerRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_FullName", iEst.CustomerRef_FullName)
                             strFields = strFields & ",CustomerRef_FullName"
                             strValues = strValues & ",@CustomerRef_FullName"
                         End If
-                        If iESt.ClassRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_ListID", iESt.ClassRef_ListID)
+                        If iEst.ClassRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_ListID", iEst.ClassRef_ListID)
                             strFields = strFields & ",ClassRef_ListID"
                             strValues = strValues & ",@ClassRef_ListID"
                         End If
-                        If iESt.ClassRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_FullName", iESt.ClassRef_FullName)
+                        If iEst.ClassRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_FullName", iEst.ClassRef_FullName)
                             strFields = strFields & ",ClassRef_FullName"
                             strValues = strValues & ",@ClassRef_FullName"
                         End If
-                        If iESt.TemplateRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_ListID", iESt.TemplateRef_ListID)
+                        If iEst.TemplateRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_ListID", iEst.TemplateRef_ListID)
                             strFields = strFields & ",TemplateRef_ListID"
                             strValues = strValues & ",@TemplateRef_ListID"
                         End If
-                        If iESt.TemplateRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_FullName", iESt.TemplateRef_FullName)
+                        If iEst.TemplateRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_FullName", iEst.TemplateRef_FullName)
                             strFields = strFields & ",TemplateRef_FullName"
                             strValues = strValues & ",@TemplateRef_FullName"
                         End If
-                        If iESt.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(iESt.TxnDate))
+                        If iEst.TxnDate <> "" Then
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(iEst.TxnDate))
                             strFields = strFields & ",TxnDate"
                             strValues = strValues & ",@TxnDate"
                         End If
-                        If iESt.RefNumber <> "" Then
-                            .Parameters.AddWithValue("@RefNumber", iESt.RefNumber)
+                        If iEst.RefNumber <> "" Then
+                            .Parameters.AddWithValue("@RefNumber", iEst.RefNumber)
                             strFields = strFields & ",RefNumber"
                             strValues = strValues & ",@RefNumber"
                         End If
-                        If iESt.BillAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr1", iESt.BillAddress_Addr1)
+                        If iEst.BillAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr1", iEst.BillAddress_Addr1)
                             strFields = strFields & ",BillAddress_Addr1"
                             strValues = strValues & ",@BillAddress_Addr1"
                         End If
-                        If iESt.BillAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr2", iESt.BillAddress_Addr2)
+                        If iEst.BillAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr2", iEst.BillAddress_Addr2)
                             strFields = strFields & ",BillAddress_Addr2"
                             strValues = strValues & ",@BillAddress_Addr2"
                         End If
-                        If iESt.BillAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr3", iESt.BillAddress_Addr3)
+                        If iEst.BillAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr3", iEst.BillAddress_Addr3)
                             strFields = strFields & ",BillAddress_Addr3"
                             strValues = strValues & ",@BillAddress_Addr3"
                         End If
-                        If iESt.BillAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr4", iESt.BillAddress_Addr4)
+                        If iEst.BillAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr4", iEst.BillAddress_Addr4)
                             strFields = strFields & ",BillAddress_Addr4"
                             strValues = strValues & ",@BillAddress_Addr4"
                         End If
-                        If iESt.BillAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr5", iESt.BillAddress_Addr5)
+                        If iEst.BillAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr5", iEst.BillAddress_Addr5)
                             strFields = strFields & ",BillAddress_Addr5"
                             strValues = strValues & ",@BillAddress_Addr5"
                         End If
-                        If iESt.BillAddress_City <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_City", iESt.BillAddress_City)
+                        If iEst.BillAddress_City <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_City", iEst.BillAddress_City)
                             strFields = strFields & ",BillAddress_City"
                             strValues = strValues & ",@BillAddress_City"
                         End If
-                        If iESt.BillAddress_State <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_State", iESt.BillAddress_State)
+                        If iEst.BillAddress_State <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_State", iEst.BillAddress_State)
                             strFields = strFields & ",BillAddress_State"
                             strValues = strValues & ",@BillAddress_State"
                         End If
-                        If iESt.BillAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_PostalCode", iESt.BillAddress_PostalCode)
+                        If iEst.BillAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_PostalCode", iEst.BillAddress_PostalCode)
                             strFields = strFields & ",BillAddress_PostalCode"
                             strValues = strValues & ",@BillAddress_PostalCode"
                         End If
-                        If iESt.BillAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Country", iESt.BillAddress_Country)
+                        If iEst.BillAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Country", iEst.BillAddress_Country)
                             strFields = strFields & ",BillAddress_Country"
                             strValues = strValues & ",@BillAddress_Country"
                         End If
-                        If iESt.BillAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Note", iESt.BillAddress_Note)
+                        If iEst.BillAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Note", iEst.BillAddress_Note)
                             strFields = strFields & ",BillAddress_Note"
                             strValues = strValues & ",@BillAddress_Note"
                         End If
-                        If iESt.ShipAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr1", iESt.ShipAddress_Addr1)
+                        If iEst.ShipAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr1", iEst.ShipAddress_Addr1)
                             strFields = strFields & ",ShipAddress_Addr1"
                             strValues = strValues & ",@ShipAddress_Addr1"
                         End If
-                        If iESt.ShipAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr2", iESt.ShipAddress_Addr2)
+                        If iEst.ShipAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr2", iEst.ShipAddress_Addr2)
                             strFields = strFields & ",ShipAddress_Addr2"
                             strValues = strValues & ",@ShipAddress_Addr2"
                         End If
-                        If iESt.ShipAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr3", iESt.ShipAddress_Addr3)
+                        If iEst.ShipAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr3", iEst.ShipAddress_Addr3)
                             strFields = strFields & ",ShipAddress_Addr3"
                             strValues = strValues & ",@ShipAddress_Addr3"
                         End If
-                        If iESt.ShipAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr4", iESt.ShipAddress_Addr4)
+                        If iEst.ShipAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr4", iEst.ShipAddress_Addr4)
                             strFields = strFields & ",ShipAddress_Addr4"
                             strValues = strValues & ",@ShipAddress_Addr4"
                         End If
-                        If iESt.ShipAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr5", iESt.ShipAddress_Addr5)
+                        If iEst.ShipAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr5", iEst.ShipAddress_Addr5)
                             strFields = strFields & ",ShipAddress_Addr5"
                             strValues = strValues & ",@ShipAddress_Addr5"
                         End If
-                        If iESt.ShipAddress_City <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_City", iESt.ShipAddress_City)
+                        If iEst.ShipAddress_City <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_City", iEst.ShipAddress_City)
                             strFields = strFields & ",ShipAddress_City"
                             strValues = strValues & ",@ShipAddress_City"
                         End If
-                        If iESt.ShipAddress_State <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_State", iESt.ShipAddress_State)
+                        If iEst.ShipAddress_State <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_State", iEst.ShipAddress_State)
                             strFields = strFields & ",ShipAddress_State"
                             strValues = strValues & ",@ShipAddress_State"
                         End If
-                        If iESt.ShipAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_PostalCode", iESt.ShipAddress_PostalCode)
+                        If iEst.ShipAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_PostalCode", iEst.ShipAddress_PostalCode)
                             strFields = strFields & ",ShipAddress_PostalCode"
                             strValues = strValues & ",@ShipAddress_PostalCode"
                         End If
-                        If iESt.ShipAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Country", iESt.ShipAddress_Country)
+                        If iEst.ShipAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Country", iEst.ShipAddress_Country)
                             strFields = strFields & ",ShipAddress_Country"
                             strValues = strValues & ",@ShipAddress_Country"
                         End If
-                        If iESt.ShipAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Note", iESt.ShipAddress_Note)
+                        If iEst.ShipAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Note", iEst.ShipAddress_Note)
                             strFields = strFields & ",ShipAddress_Note"
                             strValues = strValues & ",@ShipAddress_Note"
                         End If
-                        If iESt.IsActive <> "" Then
-                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(iESt.IsActive))
+                        If iEst.IsActive <> "" Then
+                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(iEst.IsActive))
                             strFields = strFields & ",IsActive"
                             strValues = strValues & ",@IsActive"
                         End If
-                        If iESt.PONumber <> "" Then
-                            .Parameters.AddWithValue("@PONumber", iESt.PONumber)
+                        If iEst.PONumber <> "" Then
+                            .Parameters.AddWithValue("@PONumber", iEst.PONumber)
                             strFields = strFields & ",PONumber"
                             strValues = strValues & ",@PONumber"
                         End If
-                        If iESt.TermsRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_ListID", iESt.TermsRef_ListID)
+                        If iEst.TermsRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_ListID", iEst.TermsRef_ListID)
                             strFields = strFields & ",TermsRef_ListID"
                             strValues = strValues & ",@TermsRef_ListID"
                         End If
-                        If iESt.TermsRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_FullName", iESt.TermsRef_FullName)
+                        If iEst.TermsRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_FullName", iEst.TermsRef_FullName)
                             strFields = strFields & ",TermsRef_FullName"
                             strValues = strValues & ",@TermsRef_FullName"
                         End If
-                        If iESt.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(iESt.DueDate))
+                        If iEst.DueDate <> "" Then
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(iEst.DueDate))
                             strFields = strFields & ",DueDate"
                             strValues = strValues & ",@DueDate"
                         End If
-                        If iESt.SalesRepRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_ListID", iESt.SalesRepRef_ListID)
+                        If iEst.SalesRepRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_ListID", iEst.SalesRepRef_ListID)
                             strFields = strFields & ",SalesRepRef_ListID"
                             strValues = strValues & ",@SalesRepRef_ListID"
                         End If
-                        If iESt.SalesRepRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_FullName", iESt.SalesRepRef_FullName)
+                        If iEst.SalesRepRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_FullName", iEst.SalesRepRef_FullName)
                             strFields = strFields & ",SalesRepRef_FullName"
                             strValues = strValues & ",@SalesRepRef_FullName"
                         End If
-                        If iESt.FOB <> "" Then
-                            .Parameters.AddWithValue("@FOB", iESt.FOB)
+                        If iEst.FOB <> "" Then
+                            .Parameters.AddWithValue("@FOB", iEst.FOB)
                             strFields = strFields & ",FOB"
                             strValues = strValues & ",@FOB"
                         End If
-                        If iESt.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(iESt.Subtotal))
+                        If iEst.Subtotal <> "" Then
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(iEst.Subtotal))
                             strFields = strFields & ",Subtotal"
                             strValues = strValues & ",@Subtotal"
                         End If
-                        If iESt.ItemSalesTaxRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", iESt.ItemSalesTaxRef_ListID)
+                        If iEst.ItemSalesTaxRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", iEst.ItemSalesTaxRef_ListID)
                             strFields = strFields & ",ItemSalesTaxRef_ListID"
                             strValues = strValues & ",@ItemSalesTaxRef_ListID"
                         End If
-                        If iESt.ItemSalesTaxRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", iESt.ItemSalesTaxRef_FullName)
+                        If iEst.ItemSalesTaxRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", iEst.ItemSalesTaxRef_FullName)
                             strFields = strFields & ",ItemSalesTaxRef_FullName"
                             strValues = strValues & ",@ItemSalesTaxRef_FullName"
                         End If
-                        If iESt.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(iESt.SalesTaxPercentage))
+                        If iEst.SalesTaxPercentage <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(iEst.SalesTaxPercentage))
                             strFields = strFields & ",SalesTaxPercentage"
                             strValues = strValues & ",@SalesTaxPercentage"
                         End If
-                        If iESt.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(iESt.SalesTaxTotal))
+                        If iEst.SalesTaxTotal <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(iEst.SalesTaxTotal))
                             strFields = strFields & ",SalesTaxTotal"
                             strValues = strValues & ",@SalesTaxTotal"
                         End If
-                        If iESt.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(iESt.TotalAmount))
+                        If iEst.TotalAmount <> "" Then
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(iEst.TotalAmount))
                             strFields = strFields & ",TotalAmount"
                             strValues = strValues & ",@TotalAmount"
                         End If
-                        If iESt.CurrencyRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_ListID", iESt.CurrencyRef_ListID)
+                        If iEst.CurrencyRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_ListID", iEst.CurrencyRef_ListID)
                             strFields = strFields & ",CurrencyRef_ListID"
                             strValues = strValues & ",@CurrencyRef_ListID"
                         End If
-                        If iESt.CurrencyRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_FullName", iESt.CurrencyRef_FullName)
+                        If iEst.CurrencyRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_FullName", iEst.CurrencyRef_FullName)
                             strFields = strFields & ",CurrencyRef_FullName"
                             strValues = strValues & ",@CurrencyRef_FullName"
                         End If
-                        If iESt.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(iESt.ExchangeRate))
+                        If iEst.ExchangeRate <> "" Then
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(iEst.ExchangeRate))
                             strFields = strFields & ",ExchangeRate"
                             strValues = strValues & ",@ExchangeRate"
                         End If
-                        If iESt.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(iESt.TotalAmountInHomeCurrency))
+                        If iEst.TotalAmountInHomeCurrency <> "" Then
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(iEst.TotalAmountInHomeCurrency))
                             strFields = strFields & ",TotalAmountInHomeCurrency"
                             strValues = strValues & ",@TotalAmountInHomeCurrency"
                         End If
-                        If iESt.Memo <> "" Then
-                            .Parameters.AddWithValue("@FooMemo", iESt.Memo)
+                        If iEst.Memo <> "" Then
+                            .Parameters.AddWithValue("@FooMemo", iEst.Memo)
                             ' Memo is bracketed here for the same reason as in the update. Leaving
                             ' out the brackets makes the INSERT fail to parse.
                             strFields = strFields & ",[Memo]"
                             strValues = strValues & ",@FooMemo"
                         End If
-                        If iESt.CustomerMsgRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", iESt.CustomerMsgRef_ListID)
+                        If iEst.CustomerMsgRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", iEst.CustomerMsgRef_ListID)
                             strFields = strFields & ",CustomerMsgRef_ListID"
                             strValues = strValues & ",@CustomerMsgRef_ListID"
                         End If
-                        If iESt.CustomerMsgRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", iESt.CustomerMsgRef_FullName)
+                        If iEst.CustomerMsgRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", iEst.CustomerMsgRef_FullName)
                             strFields = strFields & ",CustomerMsgRef_FullName"
                             strValues = strValues & ",@CustomerMsgRef_FullName"
                         End If
-                        If iESt.IsToBeEmailed <> "" Then
-                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(iESt.IsToBeEmailed))
+                        If iEst.IsToBeEmailed <> "" Then
+                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(iEst.IsToBeEmailed))
                             strFields = strFields & ",IsToBeEmailed"
                             strValues = strValues & ",@IsToBeEmailed"
                         End If
-                        If iESt.IsTaxIncluded <> "" Then
-                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(iESt.IsTaxIncluded))
+                        If iEst.IsTaxIncluded <> "" Then
+                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(iEst.IsTaxIncluded))
                             strFields = strFields & ",IsTaxIncluded"
                             strValues = strValues & ",@IsTaxIncluded"
                         End If
-                        If iESt.ExternalGUID <> "" Then
-                            .Parameters.AddWithValue("@ExternalGUID", iESt.ExternalGUID)
+                        If iEst.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", iEst.ExternalGUID)
                             strFields = strFields & ",ExternalGUID"
                             strValues = strValues & ",@ExternalGUID"
                         End If
                         ' CustSalesTaxCodeRef_ListID, CustSalesTaxCodeRef_FullName and Other have
                         ' blocks only in the insert. The update branch never writes them, so an
                         ' existing row keeps the values it was inserted with.
-                        If iESt.CustSalesTaxCodeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", iESt.CustSalesTaxCodeRef_ListID)
+                        If iEst.CustSalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", iEst.CustSalesTaxCodeRef_ListID)
                             strFields = strFields & ",CustSalesTaxCodeRef_ListID"
                             strValues = strValues & ",@CustSalesTaxCodeRef_ListID"
                         End If
-                        If iESt.CustSalesTaxCodeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", iESt.CustSalesTaxCodeRef_FullName)
+                        If iEst.CustSalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", iEst.CustSalesTaxCodeRef_FullName)
                             strFields = strFields & ",CustSalesTaxCodeRef_FullName"
                             strValues = strValues & ",@CustSalesTaxCodeRef_FullName"
                         End If
-                        If iESt.Other <> "" Then
-                            .Parameters.AddWithValue("@Other", iESt.Other)
+                        If iEst.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", iEst.Other)
                             strFields = strFields & ",Other"
                             strValues = strValues & ",@Other"
                         End If
                         ' The custom fields are always listed, with DBNull for an empty value. An
                         ' estimate carrying only a TxnID therefore still inserts 16 columns with
                         ' 16 parameters: TxnID plus CustomField1 to CustomField15.
-                        If iESt.CustomField1 <> "" Then
-                            .Parameters.AddWithValue("@CustomField1", iESt.CustomField1)
+                        If iEst.CustomField1 <> "" Then
+                            .Parameters.AddWithValue("@CustomField1", iEst.CustomField1)
                         Else
                             .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField1"
                         strValues = strValues & ",@CustomField1"
-                        If iESt.CustomField2 <> "" Then
-                            .Parameters.AddWithValue("@CustomField2", iESt.CustomField2)
+                        If iEst.CustomField2 <> "" Then
+                            .Parameters.AddWithValue("@CustomField2", iEst.CustomField2)
                         Else
                             .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField2"
                         strValues = strValues & ",@CustomField2"
-                        If iESt.CustomField3 <> "" Then
-                            .Parameters.AddWithValue("@CustomField3", iESt.CustomField3)
+                        If iEst.CustomField3 <> "" Then
+                            .Parameters.AddWithValue("@CustomField3", iEst.CustomField3)
                         Else
                             .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField3"
                         strValues = strValues & ",@CustomField3"
-                        If iESt.CustomField4 <> "" Then
-                            .Parameters.AddWithValue("@CustomField4", iESt.CustomField4)
+                        If iEst.CustomField4 <> "" Then
+                            .Parameters.AddWithValue("@CustomField4", iEst.CustomField4)
                         Else
                             .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField4"
                         strValues = strValues & ",@CustomField4"
-                        If iESt.CustomField5 <> "" Then
-                            .Parameters.AddWithValue("@CustomField5", iESt.CustomField5)
+                        If iEst.CustomField5 <> "" Then
+                            .Parameters.AddWithValue("@CustomField5", iEst.CustomField5)
                         Else
                             .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField5"
                         strValues = strValues & ",@CustomField5"
-                        If iESt.CustomField6 <> "" Then
-                            .Parameters.AddWithValue("@CustomField6", iESt.CustomField6)
+                        If iEst.CustomField6 <> "" Then
+                            .Parameters.AddWithValue("@CustomField6", iEst.CustomField6)
                         Else
                             .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField6"
                         strValues = strValues & ",@CustomField6"
-                        If iESt.CustomField7 <> "" Then
-                            .Parameters.AddWithValue("@CustomField7", iESt.CustomField7)
+                        If iEst.CustomField7 <> "" Then
+                            .Parameters.AddWithValue("@CustomField7", iEst.CustomField7)
                         Else
                             .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField7"
                         strValues = strValues & ",@CustomField7"
-                        If iESt.CustomField8 <> "" Then
-                            .Parameters.AddWithValue("@CustomField8", iESt.CustomField8)
+                        If iEst.CustomField8 <> "" Then
+                            .Parameters.AddWithValue("@CustomField8", iEst.CustomField8)
                         Else
                             .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField8"
                         strValues = strValues & ",@CustomField8"
-                        If iESt.CustomField9 <> "" Then
-                            .Parameters.AddWithValue("@CustomField9", iESt.CustomField9)
+                        If iEst.CustomField9 <> "" Then
+                            .Parameters.AddWithValue("@CustomField9", iEst.CustomField9)
                         Else
                             .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField9"
                         strValues = strValues & ",@CustomField9"
-                        If iESt.CustomField10 <> "" Then
-                            .Parameters.AddWithValue("@CustomField10", iESt.CustomField10)
+                        If iEst.CustomField10 <> "" Then
+                            .Parameters.AddWithValue("@CustomField10", iEst.CustomField10)
                         Else
                             .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField10"
                         strValues = strValues & ",@CustomField10"
-                        If iESt.CustomField11 <> "" Then
-                            .Parameters.AddWithValue("@CustomField11", iESt.CustomField11)
+                        If iEst.CustomField11 <> "" Then
+                            .Parameters.AddWithValue("@CustomField11", iEst.CustomField11)
                         Else
                             .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField11"
                         strValues = strValues & ",@CustomField11"
-                        If iESt.CustomField12 <> "" Then
-                            .Parameters.AddWithValue("@CustomField12", iESt.CustomField12)
+                        If iEst.CustomField12 <> "" Then
+                            .Parameters.AddWithValue("@CustomField12", iEst.CustomField12)
                         Else
                             .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField12"
                         strValues = strValues & ",@CustomField12"
-                        If iESt.CustomField13 <> "" Then
-                            .Parameters.AddWithValue("@CustomField13", iESt.CustomField13)
+                        If iEst.CustomField13 <> "" Then
+                            .Parameters.AddWithValue("@CustomField13", iEst.CustomField13)
                         Else
                             .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField13"
                         strValues = strValues & ",@CustomField13"
-                        If iESt.CustomField14 <> "" Then
-                            .Parameters.AddWithValue("@CustomField14", iESt.CustomField14)
+                        If iEst.CustomField14 <> "" Then
+                            .Parameters.AddWithValue("@CustomField14", iEst.CustomField14)
                         Else
                             .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField14"
                         strValues = strValues & ",@CustomField14"
-                        If iESt.CustomField15 <> "" Then
-                            .Parameters.AddWithValue("@CustomField15", iESt.CustomField15)
+                        If iEst.CustomField15 <> "" Then
+                            .Parameters.AddWithValue("@CustomField15", iEst.CustomField15)
                         Else
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
                         strFields = strFields & ",CustomField15"
                         strValues = strValues & ",@CustomField15"
-                        If iESt.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", iESt.UserData)
+                        If iEst.UserData <> "" Then
+                            .Parameters.AddWithValue("@UserData", iEst.UserData)
                             strFields = strFields & ",UserData"
                             strValues = strValues & ",@UserData"
                         End If
@@ -990,20 +990,20 @@ Partial Public Class Estimates
                 ' These running totals grow only for estimates whose header write succeeded,
                 ' because a throw skips these lines. They are passed as the second argument of
                 ' ChildRecordEvent in the child passes.
-                LinkgLinkedTxnCount += iESt.linkedTxnList.Count
-                EstimateLineRetgEstimateLineRetCount += iESt.estimateLineRetList.Count
-                EstimateLineGroupRetgEstimateLineGroupRetCount += iESt.estimateLineGroupRetList.Count
+                totalLinkedTxnCount += iEst.linkedTxnList.Count
+                totalEstimateLineRetCount += iEst.estimateLineRetList.Count
+                totalEstimateLineGroupRetCount += iEst.estimateLineGroupRetList.Count
             Catch ex As Exception
                 ' The log carries whatever SQL text was built before the failure. strSQLUpdate is
                 ' emptied at the top of each estimate, so a failure in the count query logs empty
                 ' SQL. A Nothing TxnID concatenates as an empty string.
-                glog.LogEntry(gError, "Error Populating Access db. TxnID:" & iESt.TxnID & ". " & strSQLUpdate & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating Access db. TxnID:" & iEst.TxnID & ". " & strSQLUpdate & " " & ex.Message, gMyName, False)
                 ' Each failed estimate records one error and the loop continues. An empty or
                 ' closed connection therefore yields one error per estimate rather than a single
                 ' stop.
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
             End Try
-        Next iESt
+        Next iEst
 
         ' Child rows are written only after every header row has been processed. They are written
         ' in three separate passes over the whole list: linked transactions, then lines, then line
@@ -1033,11 +1033,11 @@ Partial Public Class Estimates
                         RaiseEvent ChildTableEvent("LinkedTxn")
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
                         iC = 0
-                        For Each ilinkedTxnList In iEst.linkedTxnList
+                        For Each iLinkedTxn In iEst.linkedTxnList
                             iC += 1
                             ' iC restarts at 1 for each estimate. The second argument is the
                             ' running total built in the header loop.
-                            RaiseEvent ChildRecordEvent(iC, LinkgLinkedTxnCount)
+                            RaiseEvent ChildRecordEvent(iC, totalLinkedTxnCount)
                             ' Cleared for every row, since each linked transaction gets its own
                             ' INSERT built from only its non-empty values.
                             strFields = ""
@@ -1047,41 +1047,41 @@ Partial Public Class Estimates
                             commandAccess = New OleDbCommand
                             With commandAccess
                                 .Parameters.Clear()
-                                If ilinkedTxnList.TxnID <> "" Then
-                                    .Parameters.AddWithValue("@TxnID", ilinkedTxnList.TxnID)
+                                If iLinkedTxn.TxnID <> "" Then
+                                    .Parameters.AddWithValue("@TxnID", iLinkedTxn.TxnID)
                                     strFields = strFields & "TxnID"
                                     strValues = strValues & "@TxnID"
                                 End If
-                                If ilinkedTxnList.TxnType <> "" Then
-                                    .Parameters.AddWithValue("@TxnType", ilinkedTxnList.TxnType)
+                                If iLinkedTxn.TxnType <> "" Then
+                                    .Parameters.AddWithValue("@TxnType", iLinkedTxn.TxnType)
                                     strFields = strFields & ",TxnType"
                                     strValues = strValues & ",@TxnType"
                                 End If
-                                If ilinkedTxnList.TxnDate <> "" Then
-                                    .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(ilinkedTxnList.TxnDate))
+                                If iLinkedTxn.TxnDate <> "" Then
+                                    .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(iLinkedTxn.TxnDate))
                                     strFields = strFields & ",TxnDate"
                                     strValues = strValues & ",@TxnDate"
                                 End If
-                                If ilinkedTxnList.RefNumber <> "" Then
-                                    .Parameters.AddWithValue("@RefNumber", ilinkedTxnList.RefNumber)
+                                If iLinkedTxn.RefNumber <> "" Then
+                                    .Parameters.AddWithValue("@RefNumber", iLinkedTxn.RefNumber)
                                     strFields = strFields & ",RefNumber"
                                     strValues = strValues & ",@RefNumber"
                                 End If
-                                If ilinkedTxnList.LinkType <> "" Then
-                                    .Parameters.AddWithValue("@LinkType", ilinkedTxnList.LinkType)
+                                If iLinkedTxn.LinkType <> "" Then
+                                    .Parameters.AddWithValue("@LinkType", iLinkedTxn.LinkType)
                                     strFields = strFields & ",LinkType"
                                     strValues = strValues & ",@LinkType"
                                 End If
-                                If ilinkedTxnList.Amount <> "" Then
+                                If iLinkedTxn.Amount <> "" Then
                                     ' Amount goes through Convert.ToDecimal with the current
                                     ' culture. Unreadable text throws and stops this estimate's
                                     ' remaining linked transactions.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ilinkedTxnList.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(iLinkedTxn.Amount))
                                     strFields = strFields & ",Amount"
                                     strValues = strValues & ",@Amount"
                                 End If
-                                If ilinkedTxnList.PARENT_IDKEY <> "" Then
-                                    .Parameters.AddWithValue("@PARENT_IDKEY", ilinkedTxnList.PARENT_IDKEY)
+                                If iLinkedTxn.PARENT_IDKEY <> "" Then
+                                    .Parameters.AddWithValue("@PARENT_IDKEY", iLinkedTxn.PARENT_IDKEY)
                                     strFields = strFields & ",PARENT_IDKEY"
                                     strValues = strValues & ",@PARENT_IDKEY"
                                 End If
@@ -1090,8 +1090,8 @@ Partial Public Class Estimates
                                 ' value, including 0, is written. It is sent as its string form,
                                 ' so the parameter travels as text, and Access converts it to the
                                 ' column's type.
-                                If ilinkedTxnList.SeqNum <> -1 Then
-                                    .Parameters.AddWithValue("@SeqNum", ilinkedTxnList.SeqNum.ToString)
+                                If iLinkedTxn.SeqNum <> -1 Then
+                                    .Parameters.AddWithValue("@SeqNum", iLinkedTxn.SeqNum.ToString)
                                     strFields = strFields & ",SeqNum"
                                     strValues = strValues & ",@SeqNum"
                                 End If
@@ -1106,7 +1106,7 @@ Partial Public Class Estimates
                             End With
                             commandAccess.ExecuteNonQuery()
                             commandAccess.Dispose()
-                        Next ilinkedTxnList
+                        Next iLinkedTxn
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & iEst.TxnID & ". " & strSQLUpdate & " " & ex.Message, gMyName, False)
@@ -1132,9 +1132,9 @@ Partial Public Class Estimates
                         RaiseEvent ChildTableEvent("EstimateLineRet")
                         RaiseEvent StatusEvent("Sending to database: EstimateLineRet")
                         iC = 0
-                        For Each iestimateLineRetList In iEst.estimateLineRetList
+                        For Each iEstimateLineRet In iEst.estimateLineRetList
                             iC += 1
-                            RaiseEvent ChildRecordEvent(iC, EstimateLineRetgEstimateLineRetCount)
+                            RaiseEvent ChildRecordEvent(iC, totalEstimateLineRetCount)
                             strFields = ""
                             strValues = ""
                             'insert Code
@@ -1142,233 +1142,233 @@ Partial Public Class Estimates
                             commandAccess = New OleDbCommand
                             With commandAccess
                                 .Parameters.Clear()
-                                If iestimateLineRetList.TxnLineID <> "" Then
-                                    .Parameters.AddWithValue("@TxnLineID", iestimateLineRetList.TxnLineID)
+                                If iEstimateLineRet.TxnLineID <> "" Then
+                                    .Parameters.AddWithValue("@TxnLineID", iEstimateLineRet.TxnLineID)
                                     strFields = strFields & "TxnLineID"
                                     strValues = strValues & "@TxnLineID"
                                 End If
-                                If iestimateLineRetList.ItemRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@ItemRef_ListID", iestimateLineRetList.ItemRef_ListID)
+                                If iEstimateLineRet.ItemRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@ItemRef_ListID", iEstimateLineRet.ItemRef_ListID)
                                     strFields = strFields & ",ItemRef_ListID"
                                     strValues = strValues & ",@ItemRef_ListID"
                                 End If
-                                If iestimateLineRetList.ItemRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@ItemRef_FullName", iestimateLineRetList.ItemRef_FullName)
+                                If iEstimateLineRet.ItemRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@ItemRef_FullName", iEstimateLineRet.ItemRef_FullName)
                                     strFields = strFields & ",ItemRef_FullName"
                                     strValues = strValues & ",@ItemRef_FullName"
                                 End If
-                                If iestimateLineRetList.Desc <> "" Then
-                                    .Parameters.AddWithValue("@FooDesc", iestimateLineRetList.Desc)
+                                If iEstimateLineRet.Desc <> "" Then
+                                    .Parameters.AddWithValue("@FooDesc", iEstimateLineRet.Desc)
                                     ' Desc is a reserved word in Access SQL (it is the descending
                                     ' sort keyword), so the column name is bracketed. The
                                     ' parameter is named @FooDesc instead of @Desc.
                                     strFields = strFields & ",[Desc]"
                                     strValues = strValues & ",@FooDesc"
                                 End If
-                                If iestimateLineRetList.Quantity <> "" Then
+                                If iEstimateLineRet.Quantity <> "" Then
                                     ' Quantity, Rate, RatePercent, Amount, TaxAmount, MarkupRate
                                     ' and MarkupRatePercent are parsed with the current culture.
                                     ' One unreadable value throws and stops the rest of this
                                     ' estimate's lines.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(iestimateLineRetList.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(iEstimateLineRet.Quantity))
                                     strFields = strFields & ",Quantity"
                                     strValues = strValues & ",@Quantity"
                                 End If
-                                If iestimateLineRetList.UnitOfMeasure <> "" Then
-                                    .Parameters.AddWithValue("@UnitOfMeasure", iestimateLineRetList.UnitOfMeasure)
+                                If iEstimateLineRet.UnitOfMeasure <> "" Then
+                                    .Parameters.AddWithValue("@UnitOfMeasure", iEstimateLineRet.UnitOfMeasure)
                                     strFields = strFields & ",UnitOfMeasure"
                                     strValues = strValues & ",@UnitOfMeasure"
                                 End If
-                                If iestimateLineRetList.OverrideUOMSetRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@OverrideUOMSetRef_ListID", iestimateLineRetList.OverrideUOMSetRef_ListID)
+                                If iEstimateLineRet.OverrideUOMSetRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@OverrideUOMSetRef_ListID", iEstimateLineRet.OverrideUOMSetRef_ListID)
                                     strFields = strFields & ",OverrideUOMSetRef_ListID"
                                     strValues = strValues & ",@OverrideUOMSetRef_ListID"
                                 End If
-                                If iestimateLineRetList.OverrideUOMSetRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@OverrideUOMSetRef_FullName", iestimateLineRetList.OverrideUOMSetRef_FullName)
+                                If iEstimateLineRet.OverrideUOMSetRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@OverrideUOMSetRef_FullName", iEstimateLineRet.OverrideUOMSetRef_FullName)
                                     strFields = strFields & ",OverrideUOMSetRef_FullName"
                                     strValues = strValues & ",@OverrideUOMSetRef_FullName"
                                 End If
-                                If iestimateLineRetList.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(iestimateLineRetList.Rate))
+                                If iEstimateLineRet.Rate <> "" Then
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(iEstimateLineRet.Rate))
                                     strFields = strFields & ",Rate"
                                     strValues = strValues & ",@Rate"
                                 End If
-                                If iestimateLineRetList.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(iestimateLineRetList.RatePercent))
+                                If iEstimateLineRet.RatePercent <> "" Then
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(iEstimateLineRet.RatePercent))
                                     strFields = strFields & ",RatePercent"
                                     strValues = strValues & ",@RatePercent"
                                 End If
-                                If iestimateLineRetList.ClassRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@ClassRef_ListID", iestimateLineRetList.ClassRef_ListID)
+                                If iEstimateLineRet.ClassRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@ClassRef_ListID", iEstimateLineRet.ClassRef_ListID)
                                     strFields = strFields & ",ClassRef_ListID"
                                     strValues = strValues & ",@ClassRef_ListID"
                                 End If
-                                If iestimateLineRetList.ClassRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@ClassRef_FullName", iestimateLineRetList.ClassRef_FullName)
+                                If iEstimateLineRet.ClassRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@ClassRef_FullName", iEstimateLineRet.ClassRef_FullName)
                                     strFields = strFields & ",ClassRef_FullName"
                                     strValues = strValues & ",@ClassRef_FullName"
                                 End If
-                                If iestimateLineRetList.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(iestimateLineRetList.Amount))
+                                If iEstimateLineRet.Amount <> "" Then
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(iEstimateLineRet.Amount))
                                     strFields = strFields & ",Amount"
                                     strValues = strValues & ",@Amount"
                                 End If
-                                If iestimateLineRetList.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(iestimateLineRetList.TaxAmount))
+                                If iEstimateLineRet.TaxAmount <> "" Then
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(iEstimateLineRet.TaxAmount))
                                     strFields = strFields & ",TaxAmount"
                                     strValues = strValues & ",@TaxAmount"
                                 End If
-                                If iestimateLineRetList.InvSiteRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@InvSiteRef_ListID", iestimateLineRetList.InvSiteRef_ListID)
+                                If iEstimateLineRet.InvSiteRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@InvSiteRef_ListID", iEstimateLineRet.InvSiteRef_ListID)
                                     strFields = strFields & ",InvSiteRef_ListID"
                                     strValues = strValues & ",@InvSiteRef_ListID"
                                 End If
-                                If iestimateLineRetList.InvSiteRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@InvSiteRef_FullName", iestimateLineRetList.InvSiteRef_FullName)
+                                If iEstimateLineRet.InvSiteRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@InvSiteRef_FullName", iEstimateLineRet.InvSiteRef_FullName)
                                     strFields = strFields & ",InvSiteRef_FullName"
                                     strValues = strValues & ",@InvSiteRef_FullName"
                                 End If
-                                If iestimateLineRetList.InvSiteLocRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@InvSiteLocRef_ListID", iestimateLineRetList.InvSiteLocRef_ListID)
+                                If iEstimateLineRet.InvSiteLocRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@InvSiteLocRef_ListID", iEstimateLineRet.InvSiteLocRef_ListID)
                                     strFields = strFields & ",InvSiteLocRef_ListID"
                                     strValues = strValues & ",@InvSiteLocRef_ListID"
                                 End If
-                                If iestimateLineRetList.InvSiteLocRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@InvSiteLocRef_FullName", iestimateLineRetList.InvSiteLocRef_FullName)
+                                If iEstimateLineRet.InvSiteLocRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@InvSiteLocRef_FullName", iEstimateLineRet.InvSiteLocRef_FullName)
                                     strFields = strFields & ",InvSiteLocRef_FullName"
                                     strValues = strValues & ",@InvSiteLocRef_FullName"
                                 End If
-                                If iestimateLineRetList.SalesTaxCodeRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", iestimateLineRetList.SalesTaxCodeRef_ListID)
+                                If iEstimateLineRet.SalesTaxCodeRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", iEstimateLineRet.SalesTaxCodeRef_ListID)
                                     strFields = strFields & ",SalesTaxCodeRef_ListID"
                                     strValues = strValues & ",@SalesTaxCodeRef_ListID"
                                 End If
-                                If iestimateLineRetList.SalesTaxCodeRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", iestimateLineRetList.SalesTaxCodeRef_FullName)
+                                If iEstimateLineRet.SalesTaxCodeRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", iEstimateLineRet.SalesTaxCodeRef_FullName)
                                     strFields = strFields & ",SalesTaxCodeRef_FullName"
                                     strValues = strValues & ",@SalesTaxCodeRef_FullName"
                                 End If
-                                If iestimateLineRetList.MarkupRate <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(iestimateLineRetList.MarkupRate))
+                                If iEstimateLineRet.MarkupRate <> "" Then
+                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(iEstimateLineRet.MarkupRate))
                                     strFields = strFields & ",MarkupRate"
                                     strValues = strValues & ",@MarkupRate"
                                 End If
-                                If iestimateLineRetList.MarkupRatePercent <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(iestimateLineRetList.MarkupRatePercent))
+                                If iEstimateLineRet.MarkupRatePercent <> "" Then
+                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(iEstimateLineRet.MarkupRatePercent))
                                     strFields = strFields & ",MarkupRatePercent"
                                     strValues = strValues & ",@MarkupRatePercent"
                                 End If
-                                If iestimateLineRetList.Other1 <> "" Then
-                                    .Parameters.AddWithValue("@Other1", iestimateLineRetList.Other1)
+                                If iEstimateLineRet.Other1 <> "" Then
+                                    .Parameters.AddWithValue("@Other1", iEstimateLineRet.Other1)
                                     strFields = strFields & ",Other1"
                                     strValues = strValues & ",@Other1"
                                 End If
-                                If iestimateLineRetList.Other2 <> "" Then
-                                    .Parameters.AddWithValue("@Other2", iestimateLineRetList.Other2)
+                                If iEstimateLineRet.Other2 <> "" Then
+                                    .Parameters.AddWithValue("@Other2", iEstimateLineRet.Other2)
                                     strFields = strFields & ",Other2"
                                     strValues = strValues & ",@Other2"
                                 End If
-                                If iestimateLineRetList.CustomField1 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField1", iestimateLineRetList.CustomField1)
+                                If iEstimateLineRet.CustomField1 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField1", iEstimateLineRet.CustomField1)
                                 Else
                                     .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField1"
                                 strValues = strValues & ",@CustomField1"
-                                If iestimateLineRetList.CustomField2 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField2", iestimateLineRetList.CustomField2)
+                                If iEstimateLineRet.CustomField2 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField2", iEstimateLineRet.CustomField2)
                                 Else
                                     .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField2"
                                 strValues = strValues & ",@CustomField2"
-                                If iestimateLineRetList.CustomField3 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField3", iestimateLineRetList.CustomField3)
+                                If iEstimateLineRet.CustomField3 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField3", iEstimateLineRet.CustomField3)
                                 Else
                                     .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField3"
                                 strValues = strValues & ",@CustomField3"
-                                If iestimateLineRetList.CustomField4 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField4", iestimateLineRetList.CustomField4)
+                                If iEstimateLineRet.CustomField4 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField4", iEstimateLineRet.CustomField4)
                                 Else
                                     .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField4"
                                 strValues = strValues & ",@CustomField4"
-                                If iestimateLineRetList.CustomField5 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField5", iestimateLineRetList.CustomField5)
+                                If iEstimateLineRet.CustomField5 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField5", iEstimateLineRet.CustomField5)
                                 Else
                                     .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField5"
                                 strValues = strValues & ",@CustomField5"
-                                If iestimateLineRetList.CustomField6 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField6", iestimateLineRetList.CustomField6)
+                                If iEstimateLineRet.CustomField6 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField6", iEstimateLineRet.CustomField6)
                                 Else
                                     .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField6"
                                 strValues = strValues & ",@CustomField6"
-                                If iestimateLineRetList.CustomField7 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField7", iestimateLineRetList.CustomField7)
+                                If iEstimateLineRet.CustomField7 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField7", iEstimateLineRet.CustomField7)
                                 Else
                                     .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField7"
                                 strValues = strValues & ",@CustomField7"
-                                If iestimateLineRetList.CustomField8 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField8", iestimateLineRetList.CustomField8)
+                                If iEstimateLineRet.CustomField8 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField8", iEstimateLineRet.CustomField8)
                                 Else
                                     .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField8"
                                 strValues = strValues & ",@CustomField8"
-                                If iestimateLineRetList.CustomField9 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField9", iestimateLineRetList.CustomField9)
+                                If iEstimateLineRet.CustomField9 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField9", iEstimateLineRet.CustomField9)
                                 Else
                                     .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField9"
                                 strValues = strValues & ",@CustomField9"
-                                If iestimateLineRetList.CustomField10 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField10", iestimateLineRetList.CustomField10)
+                                If iEstimateLineRet.CustomField10 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField10", iEstimateLineRet.CustomField10)
                                 Else
                                     .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField10"
                                 strValues = strValues & ",@CustomField10"
-                                If iestimateLineRetList.CustomField11 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField11", iestimateLineRetList.CustomField11)
+                                If iEstimateLineRet.CustomField11 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField11", iEstimateLineRet.CustomField11)
                                 Else
                                     .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField11"
                                 strValues = strValues & ",@CustomField11"
-                                If iestimateLineRetList.CustomField12 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField12", iestimateLineRetList.CustomField12)
+                                If iEstimateLineRet.CustomField12 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField12", iEstimateLineRet.CustomField12)
                                 Else
                                     .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField12"
                                 strValues = strValues & ",@CustomField12"
-                                If iestimateLineRetList.CustomField13 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField13", iestimateLineRetList.CustomField13)
+                                If iEstimateLineRet.CustomField13 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField13", iEstimateLineRet.CustomField13)
                                 Else
                                     .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField13"
                                 strValues = strValues & ",@CustomField13"
-                                If iestimateLineRetList.CustomField14 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField14", iestimateLineRetList.CustomField14)
+                                If iEstimateLineRet.CustomField14 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField14", iEstimateLineRet.CustomField14)
                                 Else
                                     .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField14"
                                 strValues = strValues & ",@CustomField14"
-                                If iestimateLineRetList.CustomField15 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField15", iestimateLineRetList.CustomField15)
+                                If iEstimateLineRet.CustomField15 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField15", iEstimateLineRet.CustomField15)
                                 Else
                                     .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                                 End If
@@ -1379,18 +1379,18 @@ Partial Public Class Estimates
                                 ' fifteen custom fields in both the column list and the parameter
                                 ' collection. Reordering one without the other breaks the
                                 ' positional binding.
-                                If iestimateLineRetList.PARENT_IDKEY <> "" Then
-                                    .Parameters.AddWithValue("@PARENT_IDKEY", iestimateLineRetList.PARENT_IDKEY)
+                                If iEstimateLineRet.PARENT_IDKEY <> "" Then
+                                    .Parameters.AddWithValue("@PARENT_IDKEY", iEstimateLineRet.PARENT_IDKEY)
                                     strFields = strFields & ",PARENT_IDKEY"
                                     strValues = strValues & ",@PARENT_IDKEY"
                                 End If
-                                If iestimateLineRetList.GroupPARENT_IDKEY <> "" Then
-                                    .Parameters.AddWithValue("@GroupPARENT_IDKEY", iestimateLineRetList.GroupPARENT_IDKEY)
+                                If iEstimateLineRet.GroupPARENT_IDKEY <> "" Then
+                                    .Parameters.AddWithValue("@GroupPARENT_IDKEY", iEstimateLineRet.GroupPARENT_IDKEY)
                                     strFields = strFields & ",GroupPARENT_IDKEY"
                                     strValues = strValues & ",@GroupPARENT_IDKEY"
                                 End If
-                                If iestimateLineRetList.SeqNum <> -1 Then
-                                    .Parameters.AddWithValue("@SeqNum", iestimateLineRetList.SeqNum.ToString)
+                                If iEstimateLineRet.SeqNum <> -1 Then
+                                    .Parameters.AddWithValue("@SeqNum", iEstimateLineRet.SeqNum.ToString)
                                     strFields = strFields & ",SeqNum"
                                     strValues = strValues & ",@SeqNum"
                                 End If
@@ -1403,7 +1403,7 @@ Partial Public Class Estimates
                             End With
                             commandAccess.ExecuteNonQuery()
                             commandAccess.Dispose()
-                        Next iestimateLineRetList
+                        Next iEstimateLineRet
                         RaiseEvent ChildTableEvent("")
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & iEst.TxnID & ". " & strSQLUpdate & " " & ex.Message, gMyName, False)
@@ -1427,9 +1427,9 @@ Partial Public Class Estimates
                         RaiseEvent ChildTableEvent("EstimateLineGroupRet")
                         RaiseEvent StatusEvent("Sending to database: EstimateLineGroupRet")
                         iC = 0
-                        For Each iestimateLineGroupRetList In iEst.estimateLineGroupRetList
+                        For Each iEstimateLineGroupRet In iEst.estimateLineGroupRetList
                             iC += 1
-                            RaiseEvent ChildRecordEvent(iC, EstimateLineGroupRetgEstimateLineGroupRetCount)
+                            RaiseEvent ChildRecordEvent(iC, totalEstimateLineGroupRetCount)
                             strFields = ""
                             strValues = ""
                             'insert Code
@@ -1437,179 +1437,179 @@ Partial Public Class Estimates
                             commandAccess = New OleDbCommand
                             With commandAccess
                                 .Parameters.Clear()
-                                If iestimateLineGroupRetList.TxnLineID <> "" Then
-                                    .Parameters.AddWithValue("@TxnLineID", iestimateLineGroupRetList.TxnLineID)
+                                If iEstimateLineGroupRet.TxnLineID <> "" Then
+                                    .Parameters.AddWithValue("@TxnLineID", iEstimateLineGroupRet.TxnLineID)
                                     strFields = strFields & "TxnLineID"
                                     strValues = strValues & "@TxnLineID"
                                 End If
-                                If iestimateLineGroupRetList.ItemGroupRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@ItemGroupRef_ListID", iestimateLineGroupRetList.ItemGroupRef_ListID)
+                                If iEstimateLineGroupRet.ItemGroupRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@ItemGroupRef_ListID", iEstimateLineGroupRet.ItemGroupRef_ListID)
                                     strFields = strFields & ",ItemGroupRef_ListID"
                                     strValues = strValues & ",@ItemGroupRef_ListID"
                                 End If
-                                If iestimateLineGroupRetList.ItemGroupRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@ItemGroupRef_FullName", iestimateLineGroupRetList.ItemGroupRef_FullName)
+                                If iEstimateLineGroupRet.ItemGroupRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@ItemGroupRef_FullName", iEstimateLineGroupRet.ItemGroupRef_FullName)
                                     strFields = strFields & ",ItemGroupRef_FullName"
                                     strValues = strValues & ",@ItemGroupRef_FullName"
                                 End If
-                                If iestimateLineGroupRetList.Desc <> "" Then
-                                    .Parameters.AddWithValue("@FooDesc", iestimateLineGroupRetList.Desc)
+                                If iEstimateLineGroupRet.Desc <> "" Then
+                                    .Parameters.AddWithValue("@FooDesc", iEstimateLineGroupRet.Desc)
                                     ' Desc is bracketed here for the same reason as in the line
                                     ' table. The group row uses the same parameter name, @FooDesc.
                                     strFields = strFields & ",[Desc]"
                                     strValues = strValues & ",@FooDesc"
                                 End If
-                                If iestimateLineGroupRetList.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(iestimateLineGroupRetList.Quantity))
+                                If iEstimateLineGroupRet.Quantity <> "" Then
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(iEstimateLineGroupRet.Quantity))
                                     strFields = strFields & ",Quantity"
                                     strValues = strValues & ",@Quantity"
                                 End If
-                                If iestimateLineGroupRetList.UnitOfMeasure <> "" Then
-                                    .Parameters.AddWithValue("@UnitOfMeasure", iestimateLineGroupRetList.UnitOfMeasure)
+                                If iEstimateLineGroupRet.UnitOfMeasure <> "" Then
+                                    .Parameters.AddWithValue("@UnitOfMeasure", iEstimateLineGroupRet.UnitOfMeasure)
                                     strFields = strFields & ",UnitOfMeasure"
                                     strValues = strValues & ",@UnitOfMeasure"
                                 End If
-                                If iestimateLineGroupRetList.OverrideUOMSetRef_ListID <> "" Then
-                                    .Parameters.AddWithValue("@OverrideUOMSetRef_ListID", iestimateLineGroupRetList.OverrideUOMSetRef_ListID)
+                                If iEstimateLineGroupRet.OverrideUOMSetRef_ListID <> "" Then
+                                    .Parameters.AddWithValue("@OverrideUOMSetRef_ListID", iEstimateLineGroupRet.OverrideUOMSetRef_ListID)
                                     strFields = strFields & ",OverrideUOMSetRef_ListID"
                                     strValues = strValues & ",@OverrideUOMSetRef_ListID"
                                 End If
-                                If iestimateLineGroupRetList.OverrideUOMSetRef_FullName <> "" Then
-                                    .Parameters.AddWithValue("@OverrideUOMSetRef_FullName", iestimateLineGroupRetList.OverrideUOMSetRef_FullName)
+                                If iEstimateLineGroupRet.OverrideUOMSetRef_FullName <> "" Then
+                                    .Parameters.AddWithValue("@OverrideUOMSetRef_FullName", iEstimateLineGroupRet.OverrideUOMSetRef_FullName)
                                     strFields = strFields & ",OverrideUOMSetRef_FullName"
                                     strValues = strValues & ",@OverrideUOMSetRef_FullName"
                                 End If
-                                If iestimateLineGroupRetList.IsPrintItemsInGroup <> "" Then
+                                If iEstimateLineGroupRet.IsPrintItemsInGroup <> "" Then
                                     ' IsPrintItemsInGroup accepts only "True" or "False" text. Any
                                     ' other non-empty value throws and stops this estimate's
                                     ' remaining groups.
-                                    .Parameters.AddWithValue("@IsPrintItemsInGroup", Convert.ToBoolean(iestimateLineGroupRetList.IsPrintItemsInGroup))
+                                    .Parameters.AddWithValue("@IsPrintItemsInGroup", Convert.ToBoolean(iEstimateLineGroupRet.IsPrintItemsInGroup))
                                     strFields = strFields & ",IsPrintItemsInGroup"
                                     strValues = strValues & ",@IsPrintItemsInGroup"
                                 End If
-                                If iestimateLineGroupRetList.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(iestimateLineGroupRetList.TotalAmount))
+                                If iEstimateLineGroupRet.TotalAmount <> "" Then
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(iEstimateLineGroupRet.TotalAmount))
                                     strFields = strFields & ",TotalAmount"
                                     strValues = strValues & ",@TotalAmount"
                                 End If
-                                If iestimateLineGroupRetList.CustomField1 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField1", iestimateLineGroupRetList.CustomField1)
+                                If iEstimateLineGroupRet.CustomField1 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField1", iEstimateLineGroupRet.CustomField1)
                                 Else
                                     .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField1"
                                 strValues = strValues & ",@CustomField1"
-                                If iestimateLineGroupRetList.CustomField2 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField2", iestimateLineGroupRetList.CustomField2)
+                                If iEstimateLineGroupRet.CustomField2 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField2", iEstimateLineGroupRet.CustomField2)
                                 Else
                                     .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField2"
                                 strValues = strValues & ",@CustomField2"
-                                If iestimateLineGroupRetList.CustomField3 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField3", iestimateLineGroupRetList.CustomField3)
+                                If iEstimateLineGroupRet.CustomField3 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField3", iEstimateLineGroupRet.CustomField3)
                                 Else
                                     .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField3"
                                 strValues = strValues & ",@CustomField3"
-                                If iestimateLineGroupRetList.CustomField4 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField4", iestimateLineGroupRetList.CustomField4)
+                                If iEstimateLineGroupRet.CustomField4 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField4", iEstimateLineGroupRet.CustomField4)
                                 Else
                                     .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField4"
                                 strValues = strValues & ",@CustomField4"
-                                If iestimateLineGroupRetList.CustomField5 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField5", iestimateLineGroupRetList.CustomField5)
+                                If iEstimateLineGroupRet.CustomField5 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField5", iEstimateLineGroupRet.CustomField5)
                                 Else
                                     .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField5"
                                 strValues = strValues & ",@CustomField5"
-                                If iestimateLineGroupRetList.CustomField6 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField6", iestimateLineGroupRetList.CustomField6)
+                                If iEstimateLineGroupRet.CustomField6 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField6", iEstimateLineGroupRet.CustomField6)
                                 Else
                                     .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField6"
                                 strValues = strValues & ",@CustomField6"
-                                If iestimateLineGroupRetList.CustomField7 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField7", iestimateLineGroupRetList.CustomField7)
+                                If iEstimateLineGroupRet.CustomField7 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField7", iEstimateLineGroupRet.CustomField7)
                                 Else
                                     .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField7"
                                 strValues = strValues & ",@CustomField7"
-                                If iestimateLineGroupRetList.CustomField8 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField8", iestimateLineGroupRetList.CustomField8)
+                                If iEstimateLineGroupRet.CustomField8 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField8", iEstimateLineGroupRet.CustomField8)
                                 Else
                                     .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField8"
                                 strValues = strValues & ",@CustomField8"
-                                If iestimateLineGroupRetList.CustomField9 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField9", iestimateLineGroupRetList.CustomField9)
+                                If iEstimateLineGroupRet.CustomField9 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField9", iEstimateLineGroupRet.CustomField9)
                                 Else
                                     .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField9"
                                 strValues = strValues & ",@CustomField9"
-                                If iestimateLineGroupRetList.CustomField10 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField10", iestimateLineGroupRetList.CustomField10)
+                                If iEstimateLineGroupRet.CustomField10 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField10", iEstimateLineGroupRet.CustomField10)
                                 Else
                                     .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField10"
                                 strValues = strValues & ",@CustomField10"
-                                If iestimateLineGroupRetList.CustomField11 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField11", iestimateLineGroupRetList.CustomField11)
+                                If iEstimateLineGroupRet.CustomField11 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField11", iEstimateLineGroupRet.CustomField11)
                                 Else
                                     .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField11"
                                 strValues = strValues & ",@CustomField11"
-                                If iestimateLineGroupRetList.CustomField12 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField12", iestimateLineGroupRetList.CustomField12)
+                                If iEstimateLineGroupRet.CustomField12 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField12", iEstimateLineGroupRet.CustomField12)
                                 Else
                                     .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField12"
                                 strValues = strValues & ",@CustomField12"
-                                If iestimateLineGroupRetList.CustomField13 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField13", iestimateLineGroupRetList.CustomField13)
+                                If iEstimateLineGroupRet.CustomField13 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField13", iEstimateLineGroupRet.CustomField13)
                                 Else
                                     .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField13"
                                 strValues = strValues & ",@CustomField13"
-                                If iestimateLineGroupRetList.CustomField14 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField14", iestimateLineGroupRetList.CustomField14)
+                                If iEstimateLineGroupRet.CustomField14 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField14", iEstimateLineGroupRet.CustomField14)
                                 Else
                                     .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField14"
                                 strValues = strValues & ",@CustomField14"
-                                If iestimateLineGroupRetList.CustomField15 <> "" Then
-                                    .Parameters.AddWithValue("@CustomField15", iestimateLineGroupRetList.CustomField15)
+                                If iEstimateLineGroupRet.CustomField15 <> "" Then
+                                    .Parameters.AddWithValue("@CustomField15", iEstimateLineGroupRet.CustomField15)
                                 Else
                                     .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                                 End If
                                 strFields = strFields & ",CustomField15"
                                 strValues = strValues & ",@CustomField15"
 
-                                If iestimateLineGroupRetList.PARENT_IDKEY <> "" Then
-                                    .Parameters.AddWithValue("@PARENT_IDKEY", iestimateLineGroupRetList.PARENT_IDKEY)
+                                If iEstimateLineGroupRet.PARENT_IDKEY <> "" Then
+                                    .Parameters.AddWithValue("@PARENT_IDKEY", iEstimateLineGroupRet.PARENT_IDKEY)
                                     strFields = strFields & ",PARENT_IDKEY"
                                     strValues = strValues & ",@PARENT_IDKEY"
                                 End If
-                                If iestimateLineGroupRetList.GroupPARENT_IDKEY <> "" Then
-                                    .Parameters.AddWithValue("@GroupPARENT_IDKEY", iestimateLineGroupRetList.GroupPARENT_IDKEY)
+                                If iEstimateLineGroupRet.GroupPARENT_IDKEY <> "" Then
+                                    .Parameters.AddWithValue("@GroupPARENT_IDKEY", iEstimateLineGroupRet.GroupPARENT_IDKEY)
                                     strFields = strFields & ",GroupPARENT_IDKEY"
                                     strValues = strValues & ",@GroupPARENT_IDKEY"
                                 End If
-                                If iestimateLineGroupRetList.SeqNum <> -1 Then
-                                    .Parameters.AddWithValue("@SeqNum", iestimateLineGroupRetList.SeqNum.ToString)
+                                If iEstimateLineGroupRet.SeqNum <> -1 Then
+                                    .Parameters.AddWithValue("@SeqNum", iEstimateLineGroupRet.SeqNum.ToString)
                                     strFields = strFields & ",SeqNum"
                                     strValues = strValues & ",@SeqNum"
                                 End If
@@ -1631,11 +1631,11 @@ Partial Public Class Estimates
                             ' is called with the estimatelineret table and the group's TxnLineID.
                             ' The whole group pass runs after the standalone line pass, so this
                             ' call comes after those line inserts.
-                            Module_SDKCore.DeleteChildGroupRecordFromDB("estimatelineret", iestimateLineGroupRetList.TxnLineID)
+                            Module_SDKCore.DeleteChildGroupRecordFromDB("estimatelineret", iEstimateLineGroupRet.TxnLineID)
                             ' Nested lines go into the same estimatelineret table as the
                             ' standalone lines. Each is built with the same column list and
                             ' positional order as the standalone line insert.
-                            For Each iestimateLineRetList In iestimateLineGroupRetList.estimateLineRetList
+                            For Each iEstimateLineRet In iEstimateLineGroupRet.estimateLineRetList
                                 strFields = ""
                                 strValues = ""
                                 ' Reuses strSQLUpdate for the nested line, so the log shows the
@@ -1644,244 +1644,244 @@ Partial Public Class Estimates
                                 commandAccess = New OleDbCommand
                                 With commandAccess
                                     .Parameters.Clear()
-                                    If iestimateLineRetList.TxnLineID <> "" Then
-                                        .Parameters.AddWithValue("@TxnLineID", iestimateLineRetList.TxnLineID)
+                                    If iEstimateLineRet.TxnLineID <> "" Then
+                                        .Parameters.AddWithValue("@TxnLineID", iEstimateLineRet.TxnLineID)
                                         strFields = strFields & "TxnLineID"
                                         strValues = strValues & "@TxnLineID"
                                     End If
-                                    If iestimateLineRetList.ItemRef_ListID <> "" Then
-                                        .Parameters.AddWithValue("@ItemRef_ListID", iestimateLineRetList.ItemRef_ListID)
+                                    If iEstimateLineRet.ItemRef_ListID <> "" Then
+                                        .Parameters.AddWithValue("@ItemRef_ListID", iEstimateLineRet.ItemRef_ListID)
                                         strFields = strFields & ",ItemRef_ListID"
                                         strValues = strValues & ",@ItemRef_ListID"
                                     End If
-                                    If iestimateLineRetList.ItemRef_FullName <> "" Then
-                                        .Parameters.AddWithValue("@ItemRef_FullName", iestimateLineRetList.ItemRef_FullName)
+                                    If iEstimateLineRet.ItemRef_FullName <> "" Then
+                                        .Parameters.AddWithValue("@ItemRef_FullName", iEstimateLineRet.ItemRef_FullName)
                                         strFields = strFields & ",ItemRef_FullName"
                                         strValues = strValues & ",@ItemRef_FullName"
                                     End If
-                                    If iestimateLineRetList.Desc <> "" Then
-                                        .Parameters.AddWithValue("@FooDesc", iestimateLineRetList.Desc)
+                                    If iEstimateLineRet.Desc <> "" Then
+                                        .Parameters.AddWithValue("@FooDesc", iEstimateLineRet.Desc)
                                         strFields = strFields & ",[Desc]"
                                         strValues = strValues & ",@FooDesc"
                                     End If
-                                    If iestimateLineRetList.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(iestimateLineRetList.Quantity))
+                                    If iEstimateLineRet.Quantity <> "" Then
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(iEstimateLineRet.Quantity))
                                         strFields = strFields & ",Quantity"
                                         strValues = strValues & ",@Quantity"
                                     End If
-                                    If iestimateLineRetList.UnitOfMeasure <> "" Then
-                                        .Parameters.AddWithValue("@UnitOfMeasure", iestimateLineRetList.UnitOfMeasure)
+                                    If iEstimateLineRet.UnitOfMeasure <> "" Then
+                                        .Parameters.AddWithValue("@UnitOfMeasure", iEstimateLineRet.UnitOfMeasure)
                                         strFields = strFields & ",UnitOfMeasure"
                                         strValues = strValues & ",@UnitOfMeasure"
                                     End If
-                                    If iestimateLineRetList.OverrideUOMSetRef_ListID <> "" Then
-                                        .Parameters.AddWithValue("@OverrideUOMSetRef_ListID", iestimateLineRetList.OverrideUOMSetRef_ListID)
+                                    If iEstimateLineRet.OverrideUOMSetRef_ListID <> "" Then
+                                        .Parameters.AddWithValue("@OverrideUOMSetRef_ListID", iEstimateLineRet.OverrideUOMSetRef_ListID)
                                         strFields = strFields & ",OverrideUOMSetRef_ListID"
                                         strValues = strValues & ",@OverrideUOMSetRef_ListID"
                                     End If
-                                    If iestimateLineRetList.OverrideUOMSetRef_FullName <> "" Then
-                                        .Parameters.AddWithValue("@OverrideUOMSetRef_FullName", iestimateLineRetList.OverrideUOMSetRef_FullName)
+                                    If iEstimateLineRet.OverrideUOMSetRef_FullName <> "" Then
+                                        .Parameters.AddWithValue("@OverrideUOMSetRef_FullName", iEstimateLineRet.OverrideUOMSetRef_FullName)
                                         strFields = strFields & ",OverrideUOMSetRef_FullName"
                                         strValues = strValues & ",@OverrideUOMSetRef_FullName"
                                     End If
-                                    If iestimateLineRetList.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(iestimateLineRetList.Rate))
+                                    If iEstimateLineRet.Rate <> "" Then
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(iEstimateLineRet.Rate))
                                         strFields = strFields & ",Rate"
                                         strValues = strValues & ",@Rate"
                                     End If
-                                    If iestimateLineRetList.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(iestimateLineRetList.RatePercent))
+                                    If iEstimateLineRet.RatePercent <> "" Then
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(iEstimateLineRet.RatePercent))
                                         strFields = strFields & ",RatePercent"
                                         strValues = strValues & ",@RatePercent"
                                     End If
-                                    If iestimateLineRetList.ClassRef_ListID <> "" Then
-                                        .Parameters.AddWithValue("@ClassRef_ListID", iestimateLineRetList.ClassRef_ListID)
+                                    If iEstimateLineRet.ClassRef_ListID <> "" Then
+                                        .Parameters.AddWithValue("@ClassRef_ListID", iEstimateLineRet.ClassRef_ListID)
                                         strFields = strFields & ",ClassRef_ListID"
                                         strValues = strValues & ",@ClassRef_ListID"
                                     End If
-                                    If iestimateLineRetList.ClassRef_FullName <> "" Then
-                                        .Parameters.AddWithValue("@ClassRef_FullName", iestimateLineRetList.ClassRef_FullName)
+                                    If iEstimateLineRet.ClassRef_FullName <> "" Then
+                                        .Parameters.AddWithValue("@ClassRef_FullName", iEstimateLineRet.ClassRef_FullName)
                                         strFields = strFields & ",ClassRef_FullName"
                                         strValues = strValues & ",@ClassRef_FullName"
                                     End If
-                                    If iestimateLineRetList.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(iestimateLineRetList.Amount))
+                                    If iEstimateLineRet.Amount <> "" Then
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(iEstimateLineRet.Amount))
                                         strFields = strFields & ",Amount"
                                         strValues = strValues & ",@Amount"
                                     End If
-                                    If iestimateLineRetList.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(iestimateLineRetList.TaxAmount))
+                                    If iEstimateLineRet.TaxAmount <> "" Then
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(iEstimateLineRet.TaxAmount))
                                         strFields = strFields & ",TaxAmount"
                                         strValues = strValues & ",@TaxAmount"
                                     End If
-                                    If iestimateLineRetList.InvSiteRef_ListID <> "" Then
-                                        .Parameters.AddWithValue("@InvSiteRef_ListID", iestimateLineRetList.InvSiteRef_ListID)
+                                    If iEstimateLineRet.InvSiteRef_ListID <> "" Then
+                                        .Parameters.AddWithValue("@InvSiteRef_ListID", iEstimateLineRet.InvSiteRef_ListID)
                                         strFields = strFields & ",InvSiteRef_ListID"
                                         strValues = strValues & ",@InvSiteRef_ListID"
                                     End If
-                                    If iestimateLineRetList.InvSiteRef_FullName <> "" Then
-                                        .Parameters.AddWithValue("@InvSiteRef_FullName", iestimateLineRetList.InvSiteRef_FullName)
+                                    If iEstimateLineRet.InvSiteRef_FullName <> "" Then
+                                        .Parameters.AddWithValue("@InvSiteRef_FullName", iEstimateLineRet.InvSiteRef_FullName)
                                         strFields = strFields & ",InvSiteRef_FullName"
                                         strValues = strValues & ",@InvSiteRef_FullName"
                                     End If
-                                    If iestimateLineRetList.InvSiteLocRef_ListID <> "" Then
-                                        .Parameters.AddWithValue("@InvSiteLocRef_ListID", iestimateLineRetList.InvSiteLocRef_ListID)
+                                    If iEstimateLineRet.InvSiteLocRef_ListID <> "" Then
+                                        .Parameters.AddWithValue("@InvSiteLocRef_ListID", iEstimateLineRet.InvSiteLocRef_ListID)
                                         strFields = strFields & ",InvSiteLocRef_ListID"
                                         strValues = strValues & ",@InvSiteLocRef_ListID"
                                     End If
-                                    If iestimateLineRetList.InvSiteLocRef_FullName <> "" Then
-                                        .Parameters.AddWithValue("@InvSiteLocRef_FullName", iestimateLineRetList.InvSiteLocRef_FullName)
+                                    If iEstimateLineRet.InvSiteLocRef_FullName <> "" Then
+                                        .Parameters.AddWithValue("@InvSiteLocRef_FullName", iEstimateLineRet.InvSiteLocRef_FullName)
                                         strFields = strFields & ",InvSiteLocRef_FullName"
                                         strValues = strValues & ",@InvSiteLocRef_FullName"
                                     End If
-                                    If iestimateLineRetList.SalesTaxCodeRef_ListID <> "" Then
-                                        .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", iestimateLineRetList.SalesTaxCodeRef_ListID)
+                                    If iEstimateLineRet.SalesTaxCodeRef_ListID <> "" Then
+                                        .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", iEstimateLineRet.SalesTaxCodeRef_ListID)
                                         strFields = strFields & ",SalesTaxCodeRef_ListID"
                                         strValues = strValues & ",@SalesTaxCodeRef_ListID"
                                     End If
-                                    If iestimateLineRetList.SalesTaxCodeRef_FullName <> "" Then
-                                        .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", iestimateLineRetList.SalesTaxCodeRef_FullName)
+                                    If iEstimateLineRet.SalesTaxCodeRef_FullName <> "" Then
+                                        .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", iEstimateLineRet.SalesTaxCodeRef_FullName)
                                         strFields = strFields & ",SalesTaxCodeRef_FullName"
                                         strValues = strValues & ",@SalesTaxCodeRef_FullName"
                                     End If
-                                    If iestimateLineRetList.MarkupRate <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(iestimateLineRetList.MarkupRate))
+                                    If iEstimateLineRet.MarkupRate <> "" Then
+                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(iEstimateLineRet.MarkupRate))
                                         strFields = strFields & ",MarkupRate"
                                         strValues = strValues & ",@MarkupRate"
                                     End If
-                                    If iestimateLineRetList.MarkupRatePercent <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(iestimateLineRetList.MarkupRatePercent))
+                                    If iEstimateLineRet.MarkupRatePercent <> "" Then
+                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(iEstimateLineRet.MarkupRatePercent))
                                         strFields = strFields & ",MarkupRatePercent"
                                         strValues = strValues & ",@MarkupRatePercent"
                                     End If
-                                    If iestimateLineRetList.Other1 <> "" Then
-                                        .Parameters.AddWithValue("@Other1", iestimateLineRetList.Other1)
+                                    If iEstimateLineRet.Other1 <> "" Then
+                                        .Parameters.AddWithValue("@Other1", iEstimateLineRet.Other1)
                                         strFields = strFields & ",Other1"
                                         strValues = strValues & ",@Other1"
                                     End If
-                                    If iestimateLineRetList.Other2 <> "" Then
-                                        .Parameters.AddWithValue("@Other2", iestimateLineRetList.Other2)
+                                    If iEstimateLineRet.Other2 <> "" Then
+                                        .Parameters.AddWithValue("@Other2", iEstimateLineRet.Other2)
                                         strFields = strFields & ",Other2"
                                         strValues = strValues & ",@Other2"
                                     End If
-                                    If iestimateLineRetList.CustomField1 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField1", iestimateLineRetList.CustomField1)
+                                    If iEstimateLineRet.CustomField1 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField1", iEstimateLineRet.CustomField1)
                                     Else
                                         .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField1"
                                     strValues = strValues & ",@CustomField1"
-                                    If iestimateLineRetList.CustomField2 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField2", iestimateLineRetList.CustomField2)
+                                    If iEstimateLineRet.CustomField2 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField2", iEstimateLineRet.CustomField2)
                                     Else
                                         .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField2"
                                     strValues = strValues & ",@CustomField2"
-                                    If iestimateLineRetList.CustomField3 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField3", iestimateLineRetList.CustomField3)
+                                    If iEstimateLineRet.CustomField3 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField3", iEstimateLineRet.CustomField3)
                                     Else
                                         .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField3"
                                     strValues = strValues & ",@CustomField3"
-                                    If iestimateLineRetList.CustomField4 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField4", iestimateLineRetList.CustomField4)
+                                    If iEstimateLineRet.CustomField4 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField4", iEstimateLineRet.CustomField4)
                                     Else
                                         .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField4"
                                     strValues = strValues & ",@CustomField4"
-                                    If iestimateLineRetList.CustomField5 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField5", iestimateLineRetList.CustomField5)
+                                    If iEstimateLineRet.CustomField5 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField5", iEstimateLineRet.CustomField5)
                                     Else
                                         .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField5"
                                     strValues = strValues & ",@CustomField5"
-                                    If iestimateLineRetList.CustomField6 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField6", iestimateLineRetList.CustomField6)
+                                    If iEstimateLineRet.CustomField6 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField6", iEstimateLineRet.CustomField6)
                                     Else
                                         .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField6"
                                     strValues = strValues & ",@CustomField6"
-                                    If iestimateLineRetList.CustomField7 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField7", iestimateLineRetList.CustomField7)
+                                    If iEstimateLineRet.CustomField7 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField7", iEstimateLineRet.CustomField7)
                                     Else
                                         .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField7"
                                     strValues = strValues & ",@CustomField7"
-                                    If iestimateLineRetList.CustomField8 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField8", iestimateLineRetList.CustomField8)
+                                    If iEstimateLineRet.CustomField8 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField8", iEstimateLineRet.CustomField8)
                                     Else
                                         .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField8"
                                     strValues = strValues & ",@CustomField8"
-                                    If iestimateLineRetList.CustomField9 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField9", iestimateLineRetList.CustomField9)
+                                    If iEstimateLineRet.CustomField9 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField9", iEstimateLineRet.CustomField9)
                                     Else
                                         .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField9"
                                     strValues = strValues & ",@CustomField9"
-                                    If iestimateLineRetList.CustomField10 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField10", iestimateLineRetList.CustomField10)
+                                    If iEstimateLineRet.CustomField10 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField10", iEstimateLineRet.CustomField10)
                                     Else
                                         .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField10"
                                     strValues = strValues & ",@CustomField10"
-                                    If iestimateLineRetList.CustomField11 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField11", iestimateLineRetList.CustomField11)
+                                    If iEstimateLineRet.CustomField11 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField11", iEstimateLineRet.CustomField11)
                                     Else
                                         .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField11"
                                     strValues = strValues & ",@CustomField11"
-                                    If iestimateLineRetList.CustomField12 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField12", iestimateLineRetList.CustomField12)
+                                    If iEstimateLineRet.CustomField12 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField12", iEstimateLineRet.CustomField12)
                                     Else
                                         .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField12"
                                     strValues = strValues & ",@CustomField12"
-                                    If iestimateLineRetList.CustomField13 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField13", iestimateLineRetList.CustomField13)
+                                    If iEstimateLineRet.CustomField13 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField13", iEstimateLineRet.CustomField13)
                                     Else
                                         .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField13"
                                     strValues = strValues & ",@CustomField13"
-                                    If iestimateLineRetList.CustomField14 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField14", iestimateLineRetList.CustomField14)
+                                    If iEstimateLineRet.CustomField14 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField14", iEstimateLineRet.CustomField14)
                                     Else
                                         .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField14"
                                     strValues = strValues & ",@CustomField14"
-                                    If iestimateLineRetList.CustomField15 <> "" Then
-                                        .Parameters.AddWithValue("@CustomField15", iestimateLineRetList.CustomField15)
+                                    If iEstimateLineRet.CustomField15 <> "" Then
+                                        .Parameters.AddWithValue("@CustomField15", iEstimateLineRet.CustomField15)
                                     Else
                                         .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                                     End If
                                     strFields = strFields & ",CustomField15"
                                     strValues = strValues & ",@CustomField15"
 
-                                    If iestimateLineRetList.PARENT_IDKEY <> "" Then
-                                        .Parameters.AddWithValue("@PARENT_IDKEY", iestimateLineRetList.PARENT_IDKEY)
+                                    If iEstimateLineRet.PARENT_IDKEY <> "" Then
+                                        .Parameters.AddWithValue("@PARENT_IDKEY", iEstimateLineRet.PARENT_IDKEY)
                                         strFields = strFields & ",PARENT_IDKEY"
                                         strValues = strValues & ",@PARENT_IDKEY"
                                     End If
-                                    If iestimateLineRetList.GroupPARENT_IDKEY <> "" Then
-                                        .Parameters.AddWithValue("@GroupPARENT_IDKEY", iestimateLineRetList.GroupPARENT_IDKEY)
+                                    If iEstimateLineRet.GroupPARENT_IDKEY <> "" Then
+                                        .Parameters.AddWithValue("@GroupPARENT_IDKEY", iEstimateLineRet.GroupPARENT_IDKEY)
                                         strFields = strFields & ",GroupPARENT_IDKEY"
                                         strValues = strValues & ",@GroupPARENT_IDKEY"
                                     End If
-                                    If iestimateLineRetList.SeqNum <> -1 Then
-                                        .Parameters.AddWithValue("@SeqNum", iestimateLineRetList.SeqNum.ToString)
+                                    If iEstimateLineRet.SeqNum <> -1 Then
+                                        .Parameters.AddWithValue("@SeqNum", iEstimateLineRet.SeqNum.ToString)
                                         strFields = strFields & ",SeqNum"
                                         strValues = strValues & ",@SeqNum"
                                     End If
@@ -1893,8 +1893,8 @@ Partial Public Class Estimates
                                 commandAccess.ExecuteNonQuery()
                                 commandAccess.Dispose()
 
-                            Next iestimateLineRetList
-                        Next iestimateLineGroupRetList
+                            Next iEstimateLineRet
+                        Next iEstimateLineGroupRet
                         ' Raised after every group and nested line of this estimate has been
                         ' written, mirroring the end of the other two passes.
                         RaiseEvent ChildTableEvent("")
