@@ -42,16 +42,16 @@ Partial Public Class Estimates
             If Convert.ToInt32(gStatusCode) >= 0 Then
 
                 'Get each EstimateRet node.
-                Dim myBillRetNodeList As XmlNodeList = gResponseNode.SelectNodes("//EstimateRet")
+                Dim myEstimateRetNodeList As XmlNodeList = gResponseNode.SelectNodes("//EstimateRet")
 
                 ' The "//" path searches the whole document, not just gResponseNode, so every
                 ' EstimateRet in the reply is walked.
-                For i As Integer = 0 To myBillRetNodeList.Count - 1
+                For i As Integer = 0 To myEstimateRetNodeList.Count - 1
                     ' Cancelling mid-loop keeps the estimates already added to the list.
                     If gCancel Then Exit Sub
-                    Dim myBillRetNode As XmlNode = myBillRetNodeList.Item(i)
+                    Dim myEstimateRetNode As XmlNode = myEstimateRetNodeList.Item(i)
 
-                    WalkEstimateRet(myBillRetNode, _estimateList)
+                    WalkEstimateRet(myEstimateRetNode, _estimateList)
                 Next
 
             End If
