@@ -281,7 +281,7 @@ Public Class DataExtDefs
         'Delete data
         DeleteRecordFromDB(TableNameDB, True)
 
-        For Each _datatable As DataExtDef In dataExtDefList
+        For Each _dataExtDef As DataExtDef In dataExtDefList
             Try
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -305,66 +305,66 @@ Public Class DataExtDefs
                 _ID = _ID + 1
                 With commandAccess
                     .Parameters.Clear()
-                    If _datatable.DataExtID = "" Then
-                        _datatable.DataExtID = CStr(_ID)
+                    If _dataExtDef.DataExtID = "" Then
+                        _dataExtDef.DataExtID = CStr(_ID)
                     End If
                     ' After the fallback above this test is always true, so DataExtID is always
                     ' the first column. It is the only field added without a leading comma, and
                     ' the comma placement of the other fields depends on that.
-                    If _datatable.DataExtID <> "" Then
-                        .Parameters.AddWithValue("@DataExtID", _datatable.DataExtID)
+                    If _dataExtDef.DataExtID <> "" Then
+                        .Parameters.AddWithValue("@DataExtID", _dataExtDef.DataExtID)
                         _strfield = _strfield & "DataExtID"
                         _strValues = _strValues & "@DataExtID"
                     End If
 
                     ' Empty fields are left out of both lists, so the column gets its database
                     ' default.
-                    If _datatable.OwnerID <> "" Then
-                        .Parameters.AddWithValue("@OwnerID", _datatable.OwnerID)
+                    If _dataExtDef.OwnerID <> "" Then
+                        .Parameters.AddWithValue("@OwnerID", _dataExtDef.OwnerID)
                         _strfield = _strfield & ",OwnerID"
                         _strValues = _strValues & ",@OwnerID"
                     End If
 
-                    If _datatable.DataExtName <> "" Then
-                        .Parameters.AddWithValue("@DataExtName", _datatable.DataExtName)
+                    If _dataExtDef.DataExtName <> "" Then
+                        .Parameters.AddWithValue("@DataExtName", _dataExtDef.DataExtName)
                         _strfield = _strfield & ",DataExtName"
                         _strValues = _strValues & ",@DataExtName"
                     End If
 
-                    If _datatable.DataExtType <> "" Then
-                        .Parameters.AddWithValue("@DataExtType", _datatable.DataExtType)
+                    If _dataExtDef.DataExtType <> "" Then
+                        .Parameters.AddWithValue("@DataExtType", _dataExtDef.DataExtType)
                         _strfield = _strfield & ",DataExtType"
                         _strValues = _strValues & ",@DataExtType"
                     End If
 
-                    If _datatable.AssignToObject <> "" Then
-                        .Parameters.AddWithValue("@AssignToObject", _datatable.AssignToObject)
+                    If _dataExtDef.AssignToObject <> "" Then
+                        .Parameters.AddWithValue("@AssignToObject", _dataExtDef.AssignToObject)
                         _strfield = _strfield & ",AssignToObject"
                         _strValues = _strValues & ",@AssignToObject"
                     End If
 
-                    If _datatable.RemoveFromObject <> "" Then
-                        .Parameters.AddWithValue("@RemoveFromObject", _datatable.RemoveFromObject)
+                    If _dataExtDef.RemoveFromObject <> "" Then
+                        .Parameters.AddWithValue("@RemoveFromObject", _dataExtDef.RemoveFromObject)
                         _strfield = _strfield & ",RemoveFromObject"
                         _strValues = _strValues & ",@RemoveFromObject"
                     End If
 
-                    If _datatable.DataExtListRequire <> "" Then
+                    If _dataExtDef.DataExtListRequire <> "" Then
                         ' Convert.ToBoolean accepts only "true" or "false", in any case. Other
                         ' text throws, and the catch skips this row.
-                        .Parameters.AddWithValue("@DataExtListRequire", Convert.ToBoolean(_datatable.DataExtListRequire))
+                        .Parameters.AddWithValue("@DataExtListRequire", Convert.ToBoolean(_dataExtDef.DataExtListRequire))
                         _strfield = _strfield & ",DataExtListRequire"
                         _strValues = _strValues & ",@DataExtListRequire"
                     End If
 
-                    If _datatable.DataExtTxnRequire <> "" Then
-                        .Parameters.AddWithValue("@DataExtTxnRequire", Convert.ToBoolean(_datatable.DataExtTxnRequire))
+                    If _dataExtDef.DataExtTxnRequire <> "" Then
+                        .Parameters.AddWithValue("@DataExtTxnRequire", Convert.ToBoolean(_dataExtDef.DataExtTxnRequire))
                         _strfield = _strfield & ",DataExtTxnRequire"
                         _strValues = _strValues & ",@DataExtTxnRequire"
                     End If
 
-                    If _datatable.DataExtFormatString <> "" Then
-                        .Parameters.AddWithValue("@DataExtFormatString", _datatable.DataExtFormatString)
+                    If _dataExtDef.DataExtFormatString <> "" Then
+                        .Parameters.AddWithValue("@DataExtFormatString", _dataExtDef.DataExtFormatString)
                         _strfield = _strfield & ",DataExtFormatString"
                         _strValues = _strValues & ",@DataExtFormatString"
                     End If
@@ -380,7 +380,7 @@ Public Class DataExtDefs
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
                 'Save error 
-                glog.LogEntry(gError, "Error Populating Access db. DataExtID:" & _datatable.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating Access db. DataExtID:" & _dataExtDef.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
                 Continue For
             End Try
@@ -397,7 +397,7 @@ Public Class DataExtDefs
         'Delete data
         DeleteRecordFromDB(TableNameDB, True)
 
-        For Each _datatable As DataExtDef In dataExtDefList
+        For Each _dataExtDef As DataExtDef In dataExtDefList
             Try
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -416,59 +416,59 @@ Public Class DataExtDefs
                 _ID = _ID + 1
                 With commandSQL
                     .Parameters.Clear()
-                    If _datatable.DataExtID = "" Then
-                        _datatable.DataExtID = CStr(_ID)
+                    If _dataExtDef.DataExtID = "" Then
+                        _dataExtDef.DataExtID = CStr(_ID)
                     End If
-                    If _datatable.DataExtID <> "" Then
-                        .Parameters.AddWithValue("@DataExtID", _datatable.DataExtID)
+                    If _dataExtDef.DataExtID <> "" Then
+                        .Parameters.AddWithValue("@DataExtID", _dataExtDef.DataExtID)
                         _strfield = _strfield & "DataExtID"
                         _strValues = _strValues & "@DataExtID"
                     End If
 
-                    If _datatable.OwnerID <> "" Then
-                        .Parameters.AddWithValue("@OwnerID", _datatable.OwnerID)
+                    If _dataExtDef.OwnerID <> "" Then
+                        .Parameters.AddWithValue("@OwnerID", _dataExtDef.OwnerID)
                         _strfield = _strfield & ",OwnerID"
                         _strValues = _strValues & ",@OwnerID"
                     End If
 
-                    If _datatable.DataExtName <> "" Then
-                        .Parameters.AddWithValue("@DataExtName", _datatable.DataExtName)
+                    If _dataExtDef.DataExtName <> "" Then
+                        .Parameters.AddWithValue("@DataExtName", _dataExtDef.DataExtName)
                         _strfield = _strfield & ",DataExtName"
                         _strValues = _strValues & ",@DataExtName"
                     End If
 
-                    If _datatable.DataExtType <> "" Then
-                        .Parameters.AddWithValue("@DataExtType", _datatable.DataExtType)
+                    If _dataExtDef.DataExtType <> "" Then
+                        .Parameters.AddWithValue("@DataExtType", _dataExtDef.DataExtType)
                         _strfield = _strfield & ",DataExtType"
                         _strValues = _strValues & ",@DataExtType"
                     End If
 
-                    If _datatable.AssignToObject <> "" Then
-                        .Parameters.AddWithValue("@AssignToObject", _datatable.AssignToObject)
+                    If _dataExtDef.AssignToObject <> "" Then
+                        .Parameters.AddWithValue("@AssignToObject", _dataExtDef.AssignToObject)
                         _strfield = _strfield & ",AssignToObject"
                         _strValues = _strValues & ",@AssignToObject"
                     End If
 
-                    If _datatable.RemoveFromObject <> "" Then
-                        .Parameters.AddWithValue("@RemoveFromObject", _datatable.RemoveFromObject)
+                    If _dataExtDef.RemoveFromObject <> "" Then
+                        .Parameters.AddWithValue("@RemoveFromObject", _dataExtDef.RemoveFromObject)
                         _strfield = _strfield & ",RemoveFromObject"
                         _strValues = _strValues & ",@RemoveFromObject"
                     End If
 
-                    If _datatable.DataExtListRequire <> "" Then
-                        .Parameters.AddWithValue("@DataExtListRequire", Convert.ToBoolean(_datatable.DataExtListRequire))
+                    If _dataExtDef.DataExtListRequire <> "" Then
+                        .Parameters.AddWithValue("@DataExtListRequire", Convert.ToBoolean(_dataExtDef.DataExtListRequire))
                         _strfield = _strfield & ",DataExtListRequire"
                         _strValues = _strValues & ",@DataExtListRequire"
                     End If
 
-                    If _datatable.DataExtTxnRequire <> "" Then
-                        .Parameters.AddWithValue("@DataExtTxnRequire", Convert.ToBoolean(_datatable.DataExtTxnRequire))
+                    If _dataExtDef.DataExtTxnRequire <> "" Then
+                        .Parameters.AddWithValue("@DataExtTxnRequire", Convert.ToBoolean(_dataExtDef.DataExtTxnRequire))
                         _strfield = _strfield & ",DataExtTxnRequire"
                         _strValues = _strValues & ",@DataExtTxnRequire"
                     End If
 
-                    If _datatable.DataExtFormatString <> "" Then
-                        .Parameters.AddWithValue("@DataExtFormatString", _datatable.DataExtFormatString)
+                    If _dataExtDef.DataExtFormatString <> "" Then
+                        .Parameters.AddWithValue("@DataExtFormatString", _dataExtDef.DataExtFormatString)
                         _strfield = _strfield & ",DataExtFormatString"
                         _strValues = _strValues & ",@DataExtFormatString"
                     End If
@@ -483,7 +483,7 @@ Public Class DataExtDefs
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
                 'Save error
-                glog.LogEntry(gError, "Error Populating Sql server db. DataExtID:" & _datatable.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating Sql server db. DataExtID:" & _dataExtDef.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                 Continue For
             End Try
@@ -500,7 +500,7 @@ Public Class DataExtDefs
         'Delete data
         DeleteRecordFromDB(TableNameDB, True)
 
-        For Each _datatable As DataExtDef In dataExtDefList
+        For Each _dataExtDef As DataExtDef In dataExtDefList
             Try
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -519,59 +519,59 @@ Public Class DataExtDefs
                 _ID = _ID + 1
                 With commandMySQL
                     .Parameters.Clear()
-                    If _datatable.DataExtID = "" Then
-                        _datatable.DataExtID = CStr(_ID)
+                    If _dataExtDef.DataExtID = "" Then
+                        _dataExtDef.DataExtID = CStr(_ID)
                     End If
-                    If _datatable.DataExtID <> "" Then
-                        .Parameters.AddWithValue("@DataExtID", _datatable.DataExtID)
+                    If _dataExtDef.DataExtID <> "" Then
+                        .Parameters.AddWithValue("@DataExtID", _dataExtDef.DataExtID)
                         _strfield = _strfield & "DataExtID"
                         _strValues = _strValues & "@DataExtID"
                     End If
 
-                    If _datatable.OwnerID <> "" Then
-                        .Parameters.AddWithValue("@OwnerID", _datatable.OwnerID)
+                    If _dataExtDef.OwnerID <> "" Then
+                        .Parameters.AddWithValue("@OwnerID", _dataExtDef.OwnerID)
                         _strfield = _strfield & ",OwnerID"
                         _strValues = _strValues & ",@OwnerID"
                     End If
 
-                    If _datatable.DataExtName <> "" Then
-                        .Parameters.AddWithValue("@DataExtName", _datatable.DataExtName)
+                    If _dataExtDef.DataExtName <> "" Then
+                        .Parameters.AddWithValue("@DataExtName", _dataExtDef.DataExtName)
                         _strfield = _strfield & ",DataExtName"
                         _strValues = _strValues & ",@DataExtName"
                     End If
 
-                    If _datatable.DataExtType <> "" Then
-                        .Parameters.AddWithValue("@DataExtType", _datatable.DataExtType)
+                    If _dataExtDef.DataExtType <> "" Then
+                        .Parameters.AddWithValue("@DataExtType", _dataExtDef.DataExtType)
                         _strfield = _strfield & ",DataExtType"
                         _strValues = _strValues & ",@DataExtType"
                     End If
 
-                    If _datatable.AssignToObject <> "" Then
-                        .Parameters.AddWithValue("@AssignToObject", _datatable.AssignToObject)
+                    If _dataExtDef.AssignToObject <> "" Then
+                        .Parameters.AddWithValue("@AssignToObject", _dataExtDef.AssignToObject)
                         _strfield = _strfield & ",AssignToObject"
                         _strValues = _strValues & ",@AssignToObject"
                     End If
 
-                    If _datatable.RemoveFromObject <> "" Then
-                        .Parameters.AddWithValue("@RemoveFromObject", _datatable.RemoveFromObject)
+                    If _dataExtDef.RemoveFromObject <> "" Then
+                        .Parameters.AddWithValue("@RemoveFromObject", _dataExtDef.RemoveFromObject)
                         _strfield = _strfield & ",RemoveFromObject"
                         _strValues = _strValues & ",@RemoveFromObject"
                     End If
 
-                    If _datatable.DataExtListRequire <> "" Then
-                        .Parameters.AddWithValue("@DataExtListRequire", Convert.ToBoolean(_datatable.DataExtListRequire))
+                    If _dataExtDef.DataExtListRequire <> "" Then
+                        .Parameters.AddWithValue("@DataExtListRequire", Convert.ToBoolean(_dataExtDef.DataExtListRequire))
                         _strfield = _strfield & ",DataExtListRequire"
                         _strValues = _strValues & ",@DataExtListRequire"
                     End If
 
-                    If _datatable.DataExtTxnRequire <> "" Then
-                        .Parameters.AddWithValue("@DataExtTxnRequire", Convert.ToBoolean(_datatable.DataExtTxnRequire))
+                    If _dataExtDef.DataExtTxnRequire <> "" Then
+                        .Parameters.AddWithValue("@DataExtTxnRequire", Convert.ToBoolean(_dataExtDef.DataExtTxnRequire))
                         _strfield = _strfield & ",DataExtTxnRequire"
                         _strValues = _strValues & ",@DataExtTxnRequire"
                     End If
 
-                    If _datatable.DataExtFormatString <> "" Then
-                        .Parameters.AddWithValue("@DataExtFormatString", _datatable.DataExtFormatString)
+                    If _dataExtDef.DataExtFormatString <> "" Then
+                        .Parameters.AddWithValue("@DataExtFormatString", _dataExtDef.DataExtFormatString)
                         _strfield = _strfield & ",DataExtFormatString"
                         _strValues = _strValues & ",@DataExtFormatString"
                     End If
@@ -586,7 +586,7 @@ Public Class DataExtDefs
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
                 'Save error
-                glog.LogEntry(gError, "Error Populating MySQL db. DataExtID:" & _datatable.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating MySQL db. DataExtID:" & _dataExtDef.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL db", ex.Message, "")
                 Continue For
             End Try
@@ -603,7 +603,7 @@ Public Class DataExtDefs
         'Delete data
         DeleteRecordFromDB(TableNameDB, True)
 
-        For Each _datatable As DataExtDef In dataExtDefList
+        For Each _dataExtDef As DataExtDef In dataExtDefList
             Try
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -622,63 +622,63 @@ Public Class DataExtDefs
                 _ID = _ID + 1
                 With commandOracle
                     .Parameters.Clear()
-                    If _datatable.DataExtID = "" Then
-                        _datatable.DataExtID = CStr(_ID)
+                    If _dataExtDef.DataExtID = "" Then
+                        _dataExtDef.DataExtID = CStr(_ID)
                     End If
-                    If _datatable.DataExtID <> "" Then
+                    If _dataExtDef.DataExtID <> "" Then
                         ' Placeholders use the Oracle ":" prefix. OracleCommand binds by position
                         ' unless BindByName is set, so the Add order must match the VALUES order.
-                        .Parameters.Add(New OracleParameter("DataExtID", _datatable.DataExtID))
+                        .Parameters.Add(New OracleParameter("DataExtID", _dataExtDef.DataExtID))
                         _strfield = _strfield & "DataExtID"
                         _strValues = _strValues & ":DataExtID"
                     End If
 
-                    If _datatable.OwnerID <> "" Then
-                        .Parameters.Add(New OracleParameter("OwnerID", _datatable.OwnerID))
+                    If _dataExtDef.OwnerID <> "" Then
+                        .Parameters.Add(New OracleParameter("OwnerID", _dataExtDef.OwnerID))
                         _strfield = _strfield & ",OwnerID"
                         _strValues = _strValues & ",:OwnerID"
                     End If
 
-                    If _datatable.DataExtName <> "" Then
-                        .Parameters.Add(New OracleParameter("DataExtName", _datatable.DataExtName))
+                    If _dataExtDef.DataExtName <> "" Then
+                        .Parameters.Add(New OracleParameter("DataExtName", _dataExtDef.DataExtName))
                         _strfield = _strfield & ",DataExtName"
                         _strValues = _strValues & ",:DataExtName"
                     End If
 
-                    If _datatable.DataExtType <> "" Then
-                        .Parameters.Add(New OracleParameter("DataExtType", _datatable.DataExtType))
+                    If _dataExtDef.DataExtType <> "" Then
+                        .Parameters.Add(New OracleParameter("DataExtType", _dataExtDef.DataExtType))
                         _strfield = _strfield & ",DataExtType"
                         _strValues = _strValues & ",:DataExtType"
                     End If
 
-                    If _datatable.AssignToObject <> "" Then
-                        .Parameters.Add(New OracleParameter("AssignToObject", _datatable.AssignToObject))
+                    If _dataExtDef.AssignToObject <> "" Then
+                        .Parameters.Add(New OracleParameter("AssignToObject", _dataExtDef.AssignToObject))
                         _strfield = _strfield & ",AssignToObject"
                         _strValues = _strValues & ",:AssignToObject"
                     End If
 
-                    If _datatable.RemoveFromObject <> "" Then
-                        .Parameters.Add(New OracleParameter("RemoveFromObject", _datatable.RemoveFromObject))
+                    If _dataExtDef.RemoveFromObject <> "" Then
+                        .Parameters.Add(New OracleParameter("RemoveFromObject", _dataExtDef.RemoveFromObject))
                         _strfield = _strfield & ",RemoveFromObject"
                         _strValues = _strValues & ",:RemoveFromObject"
                     End If
 
-                    If _datatable.DataExtListRequire <> "" Then
+                    If _dataExtDef.DataExtListRequire <> "" Then
                         ' The requirement flags are passed as text here, not converted to Boolean
                         ' as they are for the other databases.
-                        .Parameters.Add(New OracleParameter("DataExtListRequire", _datatable.DataExtListRequire))
+                        .Parameters.Add(New OracleParameter("DataExtListRequire", _dataExtDef.DataExtListRequire))
                         _strfield = _strfield & ",DataExtListRequire"
                         _strValues = _strValues & ",:DataExtListRequire"
                     End If
 
-                    If _datatable.DataExtTxnRequire <> "" Then
-                        .Parameters.Add(New OracleParameter("DataExtTxnRequire", _datatable.DataExtTxnRequire))
+                    If _dataExtDef.DataExtTxnRequire <> "" Then
+                        .Parameters.Add(New OracleParameter("DataExtTxnRequire", _dataExtDef.DataExtTxnRequire))
                         _strfield = _strfield & ",DataExtTxnRequire"
                         _strValues = _strValues & ",:DataExtTxnRequire"
                     End If
 
-                    If _datatable.DataExtFormatString <> "" Then
-                        .Parameters.Add(New OracleParameter("DataExtFormatString", _datatable.DataExtFormatString))
+                    If _dataExtDef.DataExtFormatString <> "" Then
+                        .Parameters.Add(New OracleParameter("DataExtFormatString", _dataExtDef.DataExtFormatString))
                         _strfield = _strfield & ",DataExtFormatString"
                         _strValues = _strValues & ",:DataExtFormatString"
                     End If
@@ -693,7 +693,7 @@ Public Class DataExtDefs
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
                 'Save error 
-                glog.LogEntry(gError, "Error Populating Oracle  db. DataExtID:" & _datatable.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating Oracle  db. DataExtID:" & _dataExtDef.DataExtID & ". " & _insertStmt & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 Continue For
             End Try
@@ -924,10 +924,10 @@ Public Class DataExtDefs
                 End If
                 ' The leading // makes the search start at the document root, not at
                 ' gResponseNode, so every DataExtDefRet in the response is walked.
-                Dim countrALL As Xml.XmlNodeList = gResponseNode.SelectNodes("//DataExtDefRet")
+                Dim dataExtDefRetNodes As Xml.XmlNodeList = gResponseNode.SelectNodes("//DataExtDefRet")
                 Dim i As Integer
-                For i = 0 To countrALL.Count - 1
-                    Dim DataExtDefReturn As Xml.XmlNode = countrALL.Item(i)
+                For i = 0 To dataExtDefRetNodes.Count - 1
+                    Dim DataExtDefReturn As Xml.XmlNode = dataExtDefRetNodes.Item(i)
                     WalkDataExtDefRet(DataExtDefReturn)
                 Next
             End If
