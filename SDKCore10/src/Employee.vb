@@ -912,24 +912,23 @@ Public Class Employee
     ''' </summary>
     Private Sub SortEarningsBySeqNum()
         Try
-            Dim SortByEmployeeList = earningsList.OrderBy(Function(Earnings) Earnings.SeqNum.CompareTo(Earnings.SeqNum)).ToList()
-            Dim SortByEmployeeList2 As New List(Of Earnings)
+            Dim sortedEarnings As List(Of Earnings)
             ' Example: SeqNum values 3, -1, 1, -1, 2 come out of OrderBy as -1, -1, 1, 2, 3, and
             ' the two loops below turn that into 1, 2, 3, -1, -1. OrderBy is a stable sort, so
             ' earnings with the same SeqNum keep their original order, and so do the -1 entries
             ' when they move to the end.
-            SortByEmployeeList2 = earningsList.OrderBy(Function(Earnings) Earnings.SeqNum).ToList()
+            sortedEarnings = earningsList.OrderBy(Function(Earnings) Earnings.SeqNum).ToList()
             ' earningsList is replaced with a new list, not reordered in place, so code still
             ' holding the old list will not see the new order. If OrderBy throws first, for
             ' example on a Nothing element, this line is never reached and the original list is
             ' left as it was.
             earningsList = New List(Of Earnings)
-            For Each ERN As Earnings In SortByEmployeeList2
+            For Each ERN As Earnings In sortedEarnings
                 ' Only the value -1 is moved to the end. Any other negative SeqNum stays in
                 ' numeric order ahead of the positive ones.
                 If Not ERN.SeqNum = -1 Then earningsList.Add(ERN)
             Next
-            For Each ERN As Earnings In SortByEmployeeList2
+            For Each ERN As Earnings In sortedEarnings
                 If ERN.SeqNum = -1 Then earningsList.Add(ERN)
             Next
         Catch ex As Exception

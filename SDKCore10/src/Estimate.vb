@@ -562,7 +562,7 @@ Public Class Estimate
 
         Try
 
-            Dim lEstimateLineRetList As New List(Of EstimateLineRet)
+            Dim lEstimateLineRetList As List(Of EstimateLineRet)
             lEstimateLineRetList = estimateLineRetList.OrderBy(Function(EstimateLineRet) EstimateLineRet.SeqNum).ToList
             ' The field now points to an empty list that the two loops refill. If an exception
             ' occurs during the refill, the field keeps only the lines added so far, and the
