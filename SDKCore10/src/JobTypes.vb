@@ -269,19 +269,19 @@ Public Class JobTypes
                 ' recorded in it, or both.
                 If gDeleteDeletedRecordsFromDatabase Then
                     Dim wasDeleted As Boolean = True
-                    For Each gListDeletedRet As ListDeletedRet In gListDeletedRetList
-                        DeleteListRecordFromDB(TableNameDB, gListDeletedRet.ListID, wasDeleted)
+                    For Each deletedRecord As ListDeletedRet In gListDeletedRetList
+                        DeleteListRecordFromDB(TableNameDB, deletedRecord.ListID, wasDeleted)
                         ' Only deletions for which wasDeleted is True after the call are logged
                         ' under "ListDeleted".
                         If wasDeleted Then
-                            glog.LogEntry(gInfo, gListDeletedRet.PrintData, "ListDeleted", False)
+                            glog.LogEntry(gInfo, deletedRecord.PrintData, "ListDeleted", False)
                         End If
                     Next
                 End If
 
                 If gSendDeletedRecordsToDatabase Then
-                    For Each gListDeletedRet As ListDeletedRet In gListDeletedRetList
-                        SendListDeletedRecordsToDatabase(gListDeletedRet)
+                    For Each deletedRecord As ListDeletedRet In gListDeletedRetList
+                        SendListDeletedRecordsToDatabase(deletedRecord)
                     Next
                 End If
             End If
