@@ -18,9 +18,9 @@ Partial Public Class Employees
     Private Sub ModRecords(ByVal _tempEmployee As Employee, ByVal _requestID As Integer)
         'List
         Dim _parentListID As String
-        Dim _rms As String
-        Dim _qbArray As List(Of Employee)
-        Dim _myEmployeeList As List(Of String)
+        Dim _checkResult As String
+        Dim _originalEmployeeList As List(Of Employee)
+        Dim _originalCustomFields As List(Of String)
 
         Try
             RaiseEvent StatusEvent("Modifying records to QuickBooks")
@@ -32,23 +32,23 @@ Partial Public Class Employees
             End If
 
             _parentListID = ""
-            _rms = ""
+            _checkResult = ""
 
             ' An empty result means the record passed the pre-send check. Any other text is the
             ' message that is logged and stored as the error, and then no request is sent.
-            _rms = _tempEmployee.CheckBeforeSend_ModRq
-            _qbArray = New List(Of Employee)
-            _myEmployeeList = New List(Of String)
+            _checkResult = _tempEmployee.CheckBeforeSend_ModRq
+            _originalEmployeeList = New List(Of Employee)
+            _originalCustomFields = New List(Of String)
 
-            If _rms = "" Then
+            If _checkResult = "" Then
                 'Send GET request to get Qb Original Record
                 SendRequestToQB_ListID(TableNameQB, qbTableName.Employee, _tempEmployee.ListID)
-                ' This fetches the record as it was before the edit. If the query fails, _qbArray
-                ' stays empty and the custom field step cannot compare against it.
+                ' This fetches the record as it was before the edit. If the query fails,
+                ' _originalEmployeeList stays empty and the custom field step cannot compare against it.
                 GetAttributes(TableNameQB)
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
                     'Walk through the returned XML for the original record
-                    WalkEmployeeQueryRs(_qbArray, gResponse, False, False)
+                    WalkEmployeeQueryRs(_originalEmployeeList, gResponse, False, False)
                 End If
 
                 ' A response with status 3200 carries the current EditSequence. It is copied onto
@@ -59,8 +59,8 @@ Partial Public Class Employees
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
                     'Build mod request
-                    _rms = _tempEmployee.BuildXml_ModRq
-                    If _rms <> "" Then
+                    _checkResult = _tempEmployee.BuildXml_ModRq
+                    If _checkResult <> "" Then
                         ' A non-empty build result (BuildXml_ModRq has logged and recorded the
                         ' error) ends the method with no request sent, and the row is marked like a
                         ' failed modify.
@@ -113,32 +113,30 @@ Partial Public Class Employees
                     '------------Custom Fields-----------
 
                     CustomFieldsListMaker(_tempEmployee.CustomField1, _tempEmployee.CustomField2, _tempEmployee.CustomField3, _tempEmployee.CustomField4, _tempEmployee.CustomField5, _tempEmployee.CustomField6, _tempEmployee.CustomField7, _tempEmployee.CustomField8, _tempEmployee.CustomField9, _tempEmployee.CustomField10, _tempEmployee.CustomField11, _tempEmployee.CustomField12, _tempEmployee.CustomField13, _tempEmployee.CustomField14, _tempEmployee.CustomField15)
-                    Dim _maxCount As New Integer
-                    _maxCount = 0
-                    _myEmployeeList = New List(Of String)
+                    Dim _fieldPosition As Integer = 0
                     ' If the pre-edit query returned nothing, First throws here and the outer
                     ' Catch skips all custom fields.
-                    _myEmployeeList = CustomFieldsListCopier(_qbArray.First.CustomField1, _qbArray.First.CustomField2, _qbArray.First.CustomField3, _qbArray.First.CustomField4, _qbArray.First.CustomField5, _qbArray.First.CustomField6, _qbArray.First.CustomField7, _qbArray.First.CustomField8, _qbArray.First.CustomField9, _qbArray.First.CustomField10, _qbArray.First.CustomField11, _qbArray.First.CustomField12, _qbArray.First.CustomField13, _qbArray.First.CustomField14, _qbArray.First.CustomField15)
+                    _originalCustomFields = CustomFieldsListCopier(_originalEmployeeList.First.CustomField1, _originalEmployeeList.First.CustomField2, _originalEmployeeList.First.CustomField3, _originalEmployeeList.First.CustomField4, _originalEmployeeList.First.CustomField5, _originalEmployeeList.First.CustomField6, _originalEmployeeList.First.CustomField7, _originalEmployeeList.First.CustomField8, _originalEmployeeList.First.CustomField9, _originalEmployeeList.First.CustomField10, _originalEmployeeList.First.CustomField11, _originalEmployeeList.First.CustomField12, _originalEmployeeList.First.CustomField13, _originalEmployeeList.First.CustomField14, _originalEmployeeList.First.CustomField15)
 
-                    ' Fields are compared by position against the pre-edit values. _maxCount is
+                    ' Fields are compared by position against the pre-edit values. _fieldPosition is
                     ' incremented before use, so it is the 1-based position of the field, and that
                     ' number is also the request ID. For example, a difference in the third field
                     ' sends request 3. Matching fields send nothing, and "Null" sends a delete
                     ' instead of a modify.
                     For Each CustomFieldName As String In gCustomFieldList
-                        Dim _maxCountBefore As Integer = _maxCount
+                        Dim _fieldPositionBefore As Integer = _fieldPosition
                         Try
-                            If CustomFieldName = _myEmployeeList(_maxCount) Then
-                                _maxCount += 1
+                            If CustomFieldName = _originalCustomFields(_fieldPosition) Then
+                                _fieldPosition += 1
                                 Continue For
                             Else
-                                _maxCount += 1
+                                _fieldPosition += 1
                                 If CustomFieldName = "Null" Then
-                                    BuildXmlTableHeaderDelRq("DataExt", _maxCount)
+                                    BuildXmlTableHeaderDelRq("DataExt", _fieldPosition)
                                 Else
-                                    BuildXmlTableHeaderModRq("DataExt", _maxCount)
+                                    BuildXmlTableHeaderModRq("DataExt", _fieldPosition)
                                 End If
-                                If BuildDataExtMod(CustomFieldName, _maxCount, TableNameQB, _parentListID, "", "", "", "") = False Then
+                                If BuildDataExtMod(CustomFieldName, _fieldPosition, TableNameQB, _parentListID, "", "", "", "") = False Then
                                     Continue For
                                 Else
                                     If CustomFieldName = "Null" Then
@@ -166,9 +164,9 @@ Partial Public Class Employees
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & CustomFieldName, gIDKEYUpdating)
                             glog.LogEntry(gError, "Error modifying record. Table: Employee. " & gStatusMessage & ". Custom Field: " & CustomFieldName, gMyName, False)
                             ' This keeps the position advancing once when a comparison or send
-                            ' throws, for example when _myEmployeeList is shorter than
+                            ' throws, for example when _originalCustomFields is shorter than
                             ' gCustomFieldList.
-                            _maxCount = _maxCountBefore + 1
+                            _fieldPosition = _fieldPositionBefore + 1
                         End Try
                     Next
 
@@ -221,13 +219,13 @@ Partial Public Class Employees
                 End If
             Else
                 gRequestXmlList.Add(Tuple.Create(_tempEmployee.ListID, gXmlBuilder.GetXmlRequest))
-                gResponseXmlList.Add(Tuple.Create(_tempEmployee.ListID, _rms))
-                glog.LogEntry(gError, "Employee table. ListID: " & _tempEmployee.ListID & ". Error . " & _rms, gMyName, False)
+                gResponseXmlList.Add(Tuple.Create(_tempEmployee.ListID, _checkResult))
+                glog.LogEntry(gError, "Employee table. ListID: " & _tempEmployee.ListID & ". Error . " & _checkResult, gMyName, False)
                 If gSetOperationFieldToResult = True Then
                     gOperationResult = "Error"
                     SetOperationFieldListID(TableNameDB, _tempEmployee.ListID)
                 End If
-                NewError(TableNameQB, "ModRecords", _rms, gIDKEYUpdating)
+                NewError(TableNameQB, "ModRecords", _checkResult, gIDKEYUpdating)
                 RaiseEvent StatusEvent("Error parsing record from database...")
             End If
 
