@@ -21,11 +21,11 @@ Partial Public Class Estimates
                 RaiseEvent CancelEvent()
                 Exit Sub
             End If
-            Dim checkEXLEditSeq As String = ""
+            Dim modifiedTxnID As String = ""
             Dim checkString As String = ""
             Dim additionalFields As Integer = 0
 
-            Dim estimateListEXL As New List(Of Estimate)
+            Dim existingEstimateList As New List(Of Estimate)
             Dim estimateLineModRetList As New List(Of EstimateLineRet)
             Dim customFieldListCopy As New List(Of String)
 
@@ -42,10 +42,10 @@ Partial Public Class Estimates
                 ' request is still attempted.
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
                     'Lines that already exists in QB
-                    WalkEstimateQueryRs(estimateListEXL, gResponse, False, False)
+                    WalkEstimateQueryRs(existingEstimateList, gResponse, False, False)
                     ' Keeps only edited lines whose TxnLineID already exists on the saved
                     ' estimate. Existing lines end up first, in the saved estimate's line order.
-                    For Each eL In estimateListEXL.First.estimateLineRetList
+                    For Each eL In existingEstimateList.First.estimateLineRetList
                         For Each newEL In _tempEstimate.estimateLineRetList
                             If eL.TxnLineID = newEL.TxnLineID Then
                                 estimateLineModRetList.Add(newEL)
@@ -112,17 +112,16 @@ Partial Public Class Estimates
                     RaiseEvent RecordEvent(gRecordUpdated, gRecordUpdateCount)
                     estimateList = New List(Of Estimate)
                     WalkEstimateQueryRs(estimateList, gResponse, False, True)
-                    ' Despite its name, checkEXLEditSeq holds the TxnID from the modify response.
-                    ' It keys every later DataExt request and log entry.
-                    checkEXLEditSeq = estimateList.First.TxnID
+                    ' The TxnID from the modify response keys every later DataExt request and log
+                    ' entry.
+                    modifiedTxnID = estimateList.First.TxnID
 
                     CustomFieldsListMaker(_tempEstimate.CustomField1, _tempEstimate.CustomField2, _tempEstimate.CustomField3, _tempEstimate.CustomField4, _tempEstimate.CustomField5, _tempEstimate.CustomField6, _tempEstimate.CustomField7, _tempEstimate.CustomField8, _tempEstimate.CustomField9, _tempEstimate.CustomField10, _tempEstimate.CustomField11, _tempEstimate.CustomField12, _tempEstimate.CustomField13, _tempEstimate.CustomField14, _tempEstimate.CustomField15)
 
                     Dim counter As Integer = 0
-                    customFieldListCopy = New List(Of String)
                     ' Old values come from the read made before the modify, so the comparison is
                     ' against what was saved before this push.
-                    customFieldListCopy = CustomFieldsListCopier(estimateListEXL.First.customField1, estimateListEXL.First.customField2, estimateListEXL.First.customField3, estimateListEXL.First.customField4, estimateListEXL.First.customField5, estimateListEXL.First.customField6, estimateListEXL.First.customField7, estimateListEXL.First.customField8, estimateListEXL.First.customField9, estimateListEXL.First.customField10, estimateListEXL.First.customField11, estimateListEXL.First.customField12, estimateListEXL.First.customField13, estimateListEXL.First.customField14, estimateListEXL.First.customField15)
+                    customFieldListCopy = CustomFieldsListCopier(existingEstimateList.First.CustomField1, existingEstimateList.First.CustomField2, existingEstimateList.First.CustomField3, existingEstimateList.First.CustomField4, existingEstimateList.First.CustomField5, existingEstimateList.First.CustomField6, existingEstimateList.First.CustomField7, existingEstimateList.First.CustomField8, existingEstimateList.First.CustomField9, existingEstimateList.First.CustomField10, existingEstimateList.First.CustomField11, existingEstimateList.First.CustomField12, existingEstimateList.First.CustomField13, existingEstimateList.First.CustomField14, existingEstimateList.First.CustomField15)
 
                     For Each newCF As String In gCustomFieldList
                         Dim counterBefore As Integer = counter
@@ -141,7 +140,7 @@ Partial Public Class Estimates
                                 End If
                                 ' When BuildDataExtMod returns False, nothing is sent for this
                                 ' field.
-                                If BuildDataExtMod(newCF, counter, "", "", "", TableNameQB, checkEXLEditSeq, "") Then
+                                If BuildDataExtMod(newCF, counter, "", "", "", TableNameQB, modifiedTxnID, "") Then
                                     If newCF = "Null" Then
                                         BuildXmlTableFooterDelRq("DataExt")
                                     Else
@@ -159,8 +158,8 @@ Partial Public Class Estimates
                                         NewError(TableNameQB, "ModRecords", gStatusMessage + ". Custom Field: " + newCF, gIDKEYUpdating)
                                         glog.LogEntry(gError, "Error modifying record. Table: Estimate. " + gStatusMessage + ". Custom Field: " + newCF, gMyName, False)
                                     End If
-                                    gRequestXmlList.Add(Tuple.Create(checkEXLEditSeq, gXmlBuilder.GetXmlRequest))
-                                    gResponseXmlList.Add(Tuple.Create(checkEXLEditSeq, gResponse + gResponseQBError))
+                                    gRequestXmlList.Add(Tuple.Create(modifiedTxnID, gXmlBuilder.GetXmlRequest))
+                                    gResponseXmlList.Add(Tuple.Create(modifiedTxnID, gResponse + gResponseQBError))
 
                                 End If
                             End If
@@ -175,7 +174,7 @@ Partial Public Class Estimates
                     Next
 
                     'Lines
-                    SendRequestToQB_TxnID(TableNameQB, qbTableName.Estimate, checkEXLEditSeq)
+                    SendRequestToQB_TxnID(TableNameQB, qbTableName.Estimate, modifiedTxnID)
                     GetAttributes(TableNameQB)
                     ' Reads the estimate again after the modify, so lines added by it have
                     ' TxnLineIDs.
@@ -196,7 +195,7 @@ Partial Public Class Estimates
                                     ' lines in the order of estimateLineModRetList. For example, a
                                     ' new line third in that list gets the third returned line's
                                     ' ID.
-                                    tempLine.TxnLineID = estimateList.First.estimateLineRetList(newLineCheck).txnLineID
+                                    tempLine.TxnLineID = estimateList.First.estimateLineRetList(newLineCheck).TxnLineID
                                 Else
                                     newLineBool = False
                                 End If
@@ -209,7 +208,7 @@ Partial Public Class Estimates
                                 If newLineBool = False Then
                                     For Each EL In estimateList.First.estimateLineRetList
                                         If EL.TxnLineID = tempLine.TxnLineID Then
-                                            customFieldListCopy = CustomFieldsListCopier(EL.customField1, EL.customField2, EL.customField3, EL.customField4, EL.customField5, EL.customField6, EL.customField7, EL.customField8, EL.customField9, EL.customField10, EL.customField11, EL.customField12, EL.customField13, EL.customField14, EL.customField15)
+                                            customFieldListCopy = CustomFieldsListCopier(EL.CustomField1, EL.CustomField2, EL.CustomField3, EL.CustomField4, EL.CustomField5, EL.CustomField6, EL.CustomField7, EL.CustomField8, EL.CustomField9, EL.CustomField10, EL.CustomField11, EL.CustomField12, EL.CustomField13, EL.CustomField14, EL.CustomField15)
                                         End If
                                     Next
                                 End If
@@ -239,7 +238,7 @@ Partial Public Class Estimates
                                                     ' deleted at its position. If the delete cannot be
                                                     ' built, the field is skipped.
                                                     BuildXmlTableHeaderDelRq("DataExt", counterLine)
-                                                    If BuildDataExtMod("Null", counterLine, "", "", "", TableNameQB, checkEXLEditSeq, tempLine.TxnLineID) Then
+                                                    If BuildDataExtMod("Null", counterLine, "", "", "", TableNameQB, modifiedTxnID, tempLine.TxnLineID) Then
                                                         BuildXmlTableFooterDelRq("DataExt")
                                                         gResponse = gXmlBuilder.NewSendRequest()
                                                         GetAttributesFromDelRs("DataExt")
@@ -247,8 +246,8 @@ Partial Public Class Estimates
                                                             NewError(TableNameQB, "ModRecords Line Custom Field", gStatusMessage + ". TxnLineID: " + tempLine.TxnLineID + " Value: " + nLCF, gIDKEYUpdating)
                                                             glog.LogEntry(gError, "Error modifying record. Table: Estimate. " + gStatusMessage + ". TxnLineID: " + tempLine.TxnLineID + ". Custom Field: " + nLCF, gMyName, False)
                                                         End If
-                                                        gRequestXmlList.Add(Tuple.Create(checkEXLEditSeq, gXmlBuilder.GetXmlRequest))
-                                                        gResponseXmlList.Add(Tuple.Create(checkEXLEditSeq, gResponse + gResponseQBError))
+                                                        gRequestXmlList.Add(Tuple.Create(modifiedTxnID, gXmlBuilder.GetXmlRequest))
+                                                        gResponseXmlList.Add(Tuple.Create(modifiedTxnID, gResponse + gResponseQBError))
                                                         ' After the delete, a new value of "Null" needs
                                                         ' nothing more. Any other value falls through to a
                                                         ' modify.
@@ -266,7 +265,7 @@ Partial Public Class Estimates
                                                 BuildXmlTableHeaderModRq("DataExt", counterLine)
                                             End If
 
-                                            If BuildDataExtMod(nLCF, counterLine, "", "", "", TableNameQB, checkEXLEditSeq, tempLine.TxnLineID) Then
+                                            If BuildDataExtMod(nLCF, counterLine, "", "", "", TableNameQB, modifiedTxnID, tempLine.TxnLineID) Then
                                                 If nLCF = "Null" Then
                                                     BuildXmlTableFooterDelRq("DataExt")
                                                 Else
@@ -284,8 +283,8 @@ Partial Public Class Estimates
                                                     NewError(TableNameQB, "ModRecords Line Custom Field", gStatusMessage + ". TxnLineID: " + tempLine.TxnLineID + " Value: " + nLCF, gIDKEYUpdating)
                                                     glog.LogEntry(gError, "Error modifying record. Table: Estimate. " + gStatusMessage + ". TxnLineID: " + tempLine.TxnLineID + ". Custom Field: " + nLCF, gMyName, False)
                                                 End If
-                                                gRequestXmlList.Add(Tuple.Create(checkEXLEditSeq, gXmlBuilder.GetXmlRequest))
-                                                gResponseXmlList.Add(Tuple.Create(checkEXLEditSeq, gResponse + gResponseQBError))
+                                                gRequestXmlList.Add(Tuple.Create(modifiedTxnID, gXmlBuilder.GetXmlRequest))
+                                                gResponseXmlList.Add(Tuple.Create(modifiedTxnID, gResponse + gResponseQBError))
 
                                             End If
                                         End If
@@ -303,14 +302,14 @@ Partial Public Class Estimates
                         ' Re-reads once more because line custom fields were written after the
                         ' last read. The database then receives the final state.
                         If gRefreshDatabase Then
-                            SendRequestToQB_TxnID(TableNameQB, qbTableName.Estimate, checkEXLEditSeq)
+                            SendRequestToQB_TxnID(TableNameQB, qbTableName.Estimate, modifiedTxnID)
                             GetAttributes(TableNameQB)
                             estimateList = New List(Of Estimate)
                             WalkEstimateQueryRs(estimateList, gResponse, False, False)
                             estimateList.First.UserData = gUserData
                             SendResponseToDatabase(estimateList)
                             gOperationResult = "Updated"
-                            SetOperationFieldTxnID(TableNameDB, checkEXLEditSeq)
+                            SetOperationFieldTxnID(TableNameDB, modifiedTxnID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
                             ' Without a refresh, the operation field is marked only when
@@ -322,8 +321,8 @@ Partial Public Class Estimates
                         End If
 
                         ' Logs the last request built and response received under this TxnID.
-                        gRequestXmlList.Add(Tuple.Create(checkEXLEditSeq, gXmlBuilder.GetXmlRequest))
-                        gResponseXmlList.Add(Tuple.Create(checkEXLEditSeq, gResponse + gResponseQBError))
+                        gRequestXmlList.Add(Tuple.Create(modifiedTxnID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(modifiedTxnID, gResponse + gResponseQBError))
                     Else
                         ' This message adds a warning before the error.
                         If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
