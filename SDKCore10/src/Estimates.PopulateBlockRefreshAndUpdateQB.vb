@@ -227,7 +227,7 @@ Partial Public Class Estimates
 
                 If gDeleteDeletedRecordsFromDatabase Then
 
-                    Dim txnDeletedRefresingProgress As Boolean = True
+                    Dim wasDeleted As Boolean = True
 
                     ' Child rows are removed before the estimate row and then the transaction row.
                     ' The flag is declared once for all items and is not reset per item.
@@ -235,9 +235,9 @@ Partial Public Class Estimates
                         DeleteChildRecordFromDB("linkedtxnret", itemTxnDeletedRet.TxnID)
                         DeleteChildRecordFromDB("estimatelineret", itemTxnDeletedRet.TxnID)
                         DeleteChildRecordFromDB("estimatelinegroupret", itemTxnDeletedRet.TxnID)
-                        DeleteTxnRecordFromDB(TableNameDB, itemTxnDeletedRet.TxnID, txnDeletedRefresingProgress)
-                        DeleteTxnRecordFromDB("transaction", itemTxnDeletedRet.TxnID, txnDeletedRefresingProgress)
-                        If txnDeletedRefresingProgress Then
+                        DeleteTxnRecordFromDB(TableNameDB, itemTxnDeletedRet.TxnID, wasDeleted)
+                        DeleteTxnRecordFromDB("transaction", itemTxnDeletedRet.TxnID, wasDeleted)
+                        If wasDeleted Then
                             glog.LogEntry(gInfo, CStr(itemTxnDeletedRet.PrintData()), "TxnDeleted", False)
                         End If
                     Next
