@@ -52,8 +52,7 @@ Partial Public Class Estimates
 
             If gTask.NumberOfDayInChunk > 0 Then
 
-                Dim chunkPopulate = PopulateBlockDateInChunk()
-                Return chunkPopulate
+                Return PopulateBlockDateInChunk()
 
 
             End If
@@ -69,11 +68,9 @@ Partial Public Class Estimates
                 If success Then
                     If gtotalRecord > gTask.AmountRecordsPerQuery Then
                         If gPopulateMultiThreading = True Then
-                            Dim blockMulti = PopulateBlockMultiThreat()
-                            Return blockMulti
+                            Return PopulateBlockMultiThreat()
                         Else
-                            Dim pBlock = PopulateBlock()
-                            Return pBlock
+                            Return PopulateBlock()
 
                         End If
 
