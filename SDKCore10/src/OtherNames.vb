@@ -3065,8 +3065,8 @@ RetryOtherNameMod:
                 Return
 
             Else
-                Dim OtherNameRet0 As New OtherName
-                With OtherNameRet0
+                Dim newOtherName As New OtherName
+                With newOtherName
 
                     If OtherNameRet.SelectSingleNode("./ListID") Is Nothing = False Then .ListID = OtherNameRet.SelectSingleNode("./ListID").InnerText
 
@@ -3145,7 +3145,7 @@ RetryOtherNameMod:
                 End With
                 ' Added only after every field is read, so a record whose parsing throws is not
                 ' added.
-                _otherNameList.Add(OtherNameRet0)
+                _otherNameList.Add(newOtherName)
             End If
 
         Catch ex As Exception
