@@ -22,11 +22,11 @@ Partial Public Class Employees
         Dim vsql As String = ""
         Dim vsql2 As String = ""
 
-        ' qFieldListDoub and qValueListDoub are built in step. Each column added to one gets its
+        ' sqlColumns and sqlValues are built in step. Each column added to one gets its
         ' matching placeholder at the same position in the other: "ListID,Name" pairs with
         ' "@ListID,@Name".
-        Dim qFieldListDoub As String = ""
-        Dim qValueListDoub As String = ""
+        Dim sqlColumns As String = ""
+        Dim sqlValues As String = ""
         ' vCount is declared once for the whole method and is only assigned when the count query
         ' runs. While the condition below stays false, vCount keeps 0 from this declaration, so
         ' every employee takes the INSERT branch and no lookup is made.
@@ -666,8 +666,8 @@ Partial Public Class Employees
                 Else
                     ' Both lists are shared variables declared once for the method, so they are
                     ' reset here for every employee.
-                    qFieldListDoub = ""
-                    qValueListDoub = ""
+                    sqlColumns = ""
+                    sqlValues = ""
                     vsql = "INSERT INTO employee ( "
                     commandSQL = New SqlCommand
                     With commandSQL
@@ -680,405 +680,405 @@ Partial Public Class Employees
                         ' @ListID,@Name,@CustomField1,...,@CustomField15 )".
                         If employee.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", employee.ListID)
-                            qFieldListDoub = qFieldListDoub & "ListID"
-                            qValueListDoub = qValueListDoub & "@ListID"
+                            sqlColumns = sqlColumns & "ListID"
+                            sqlValues = sqlValues & "@ListID"
                         End If
                         If employee.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(employee.TimeCreated))
-                            qFieldListDoub = qFieldListDoub & ",TimeCreated"
-                            qValueListDoub = qValueListDoub & ",@TimeCreated"
+                            sqlColumns = sqlColumns & ",TimeCreated"
+                            sqlValues = sqlValues & ",@TimeCreated"
                         End If
                         If employee.TimeModified <> "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(employee.TimeModified))
-                            qFieldListDoub = qFieldListDoub & ",TimeModified"
-                            qValueListDoub = qValueListDoub & ",@TimeModified"
+                            sqlColumns = sqlColumns & ",TimeModified"
+                            sqlValues = sqlValues & ",@TimeModified"
                         End If
                         If employee.EditSequence <> "" Then
                             .Parameters.AddWithValue("@EditSequence", employee.EditSequence)
-                            qFieldListDoub = qFieldListDoub & ",EditSequence"
-                            qValueListDoub = qValueListDoub & ",@EditSequence"
+                            sqlColumns = sqlColumns & ",EditSequence"
+                            sqlValues = sqlValues & ",@EditSequence"
                         End If
                         If employee.Name <> "" Then
                             .Parameters.AddWithValue("@Name", employee.Name)
-                            qFieldListDoub = qFieldListDoub & ",Name"
-                            qValueListDoub = qValueListDoub & ",@Name"
+                            sqlColumns = sqlColumns & ",Name"
+                            sqlValues = sqlValues & ",@Name"
                         End If
                         If employee.IsActive <> "" Then
                             .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(employee.IsActive))
-                            qFieldListDoub = qFieldListDoub & ",IsActive"
-                            qValueListDoub = qValueListDoub & ",@IsActive"
+                            sqlColumns = sqlColumns & ",IsActive"
+                            sqlValues = sqlValues & ",@IsActive"
                         End If
                         ' Unlike the UPDATE branch, empty text fields are omitted here rather than
                         ' sent as NULL.
                         If employee.Salutation <> "" Then
                             .Parameters.AddWithValue("@Salutation", employee.Salutation)
-                            qFieldListDoub = qFieldListDoub & ",Salutation"
-                            qValueListDoub = qValueListDoub & ",@Salutation"
+                            sqlColumns = sqlColumns & ",Salutation"
+                            sqlValues = sqlValues & ",@Salutation"
                         End If
                         If employee.FirstName <> "" Then
                             .Parameters.AddWithValue("@FirstName", employee.FirstName)
-                            qFieldListDoub = qFieldListDoub & ",FirstName"
-                            qValueListDoub = qValueListDoub & ",@FirstName"
+                            sqlColumns = sqlColumns & ",FirstName"
+                            sqlValues = sqlValues & ",@FirstName"
                         End If
                         If employee.MiddleName <> "" Then
                             .Parameters.AddWithValue("@MiddleName", employee.MiddleName)
-                            qFieldListDoub = qFieldListDoub & ",MiddleName"
-                            qValueListDoub = qValueListDoub & ",@MiddleName"
+                            sqlColumns = sqlColumns & ",MiddleName"
+                            sqlValues = sqlValues & ",@MiddleName"
                         End If
                         If employee.LastName <> "" Then
                             .Parameters.AddWithValue("@LastName", employee.LastName)
-                            qFieldListDoub = qFieldListDoub & ",LastName"
-                            qValueListDoub = qValueListDoub & ",@LastName"
+                            sqlColumns = sqlColumns & ",LastName"
+                            sqlValues = sqlValues & ",@LastName"
                         End If
                         If employee.Suffix <> "" Then
                             .Parameters.AddWithValue("@Suffix", employee.Suffix)
-                            qFieldListDoub = qFieldListDoub & ",Suffix"
-                            qValueListDoub = qValueListDoub & ",@Suffix"
+                            sqlColumns = sqlColumns & ",Suffix"
+                            sqlValues = sqlValues & ",@Suffix"
                         End If
                         If employee.JobTitle <> "" Then
                             .Parameters.AddWithValue("@JobTitle", employee.JobTitle)
-                            qFieldListDoub = qFieldListDoub & ",JobTitle"
-                            qValueListDoub = qValueListDoub & ",@JobTitle"
+                            sqlColumns = sqlColumns & ",JobTitle"
+                            sqlValues = sqlValues & ",@JobTitle"
                         End If
                         If employee.SupervisorRef_ListID <> "" Then
                             .Parameters.AddWithValue("@SupervisorRef_ListID", employee.SupervisorRef_ListID)
-                            qFieldListDoub = qFieldListDoub & ",SupervisorRef_ListID"
-                            qValueListDoub = qValueListDoub & ",@SupervisorRef_ListID"
+                            sqlColumns = sqlColumns & ",SupervisorRef_ListID"
+                            sqlValues = sqlValues & ",@SupervisorRef_ListID"
                         End If
                         If employee.SupervisorRef_FullName <> "" Then
                             .Parameters.AddWithValue("@SupervisorRef_FullName", employee.SupervisorRef_FullName)
-                            qFieldListDoub = qFieldListDoub & ",SupervisorRef_FullName"
-                            qValueListDoub = qValueListDoub & ",@SupervisorRef_FullName"
+                            sqlColumns = sqlColumns & ",SupervisorRef_FullName"
+                            sqlValues = sqlValues & ",@SupervisorRef_FullName"
                         End If
                         If employee.Department <> "" Then
                             .Parameters.AddWithValue("@Department", employee.Department)
-                            qFieldListDoub = qFieldListDoub & ",Department"
-                            qValueListDoub = qValueListDoub & ",@Department"
+                            sqlColumns = sqlColumns & ",Department"
+                            sqlValues = sqlValues & ",@Department"
                         End If
                         If employee.Description <> "" Then
                             .Parameters.AddWithValue("@Description", employee.Description)
-                            qFieldListDoub = qFieldListDoub & ",Description"
-                            qValueListDoub = qValueListDoub & ",@Description"
+                            sqlColumns = sqlColumns & ",Description"
+                            sqlValues = sqlValues & ",@Description"
                         End If
                         If employee.TargetBonus <> "" Then
                             .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(employee.TargetBonus))
-                            qFieldListDoub = qFieldListDoub & ",TargetBonus"
-                            qValueListDoub = qValueListDoub & ",@TargetBonus"
+                            sqlColumns = sqlColumns & ",TargetBonus"
+                            sqlValues = sqlValues & ",@TargetBonus"
                         End If
                         If employee.EmployeeAddress_Addr1 <> "" Then
                             .Parameters.AddWithValue("@EmployeeAddress_Addr1", employee.EmployeeAddress_Addr1)
-                            qFieldListDoub = qFieldListDoub & ",EmployeeAddress_Addr1"
-                            qValueListDoub = qValueListDoub & ",@EmployeeAddress_Addr1"
+                            sqlColumns = sqlColumns & ",EmployeeAddress_Addr1"
+                            sqlValues = sqlValues & ",@EmployeeAddress_Addr1"
                         End If
                         If employee.EmployeeAddress_Addr2 <> "" Then
                             .Parameters.AddWithValue("@EmployeeAddress_Addr2", employee.EmployeeAddress_Addr2)
-                            qFieldListDoub = qFieldListDoub & ",EmployeeAddress_Addr2"
-                            qValueListDoub = qValueListDoub & ",@EmployeeAddress_Addr2"
+                            sqlColumns = sqlColumns & ",EmployeeAddress_Addr2"
+                            sqlValues = sqlValues & ",@EmployeeAddress_Addr2"
                         End If
                         If employee.EmployeeAddress_City <> "" Then
                             .Parameters.AddWithValue("@EmployeeAddress_City", employee.EmployeeAddress_City)
-                            qFieldListDoub = qFieldListDoub & ",EmployeeAddress_City"
-                            qValueListDoub = qValueListDoub & ",@EmployeeAddress_City"
+                            sqlColumns = sqlColumns & ",EmployeeAddress_City"
+                            sqlValues = sqlValues & ",@EmployeeAddress_City"
                         End If
                         If employee.EmployeeAddress_State <> "" Then
                             .Parameters.AddWithValue("@EmployeeAddress_State", employee.EmployeeAddress_State)
-                            qFieldListDoub = qFieldListDoub & ",EmployeeAddress_State"
-                            qValueListDoub = qValueListDoub & ",@EmployeeAddress_State"
+                            sqlColumns = sqlColumns & ",EmployeeAddress_State"
+                            sqlValues = sqlValues & ",@EmployeeAddress_State"
                         End If
                         If employee.EmployeeAddress_PostalCode <> "" Then
                             .Parameters.AddWithValue("@EmployeeAddress_PostalCode", employee.EmployeeAddress_PostalCode)
-                            qFieldListDoub = qFieldListDoub & ",EmployeeAddress_PostalCode"
-                            qValueListDoub = qValueListDoub & ",@EmployeeAddress_PostalCode"
+                            sqlColumns = sqlColumns & ",EmployeeAddress_PostalCode"
+                            sqlValues = sqlValues & ",@EmployeeAddress_PostalCode"
                         End If
                         If employee.EmployeeAddress_Country <> "" Then
                             .Parameters.AddWithValue("@EmployeeAddress_Country", employee.EmployeeAddress_Country)
-                            qFieldListDoub = qFieldListDoub & ",EmployeeAddress_Country"
-                            qValueListDoub = qValueListDoub & ",@EmployeeAddress_Country"
+                            sqlColumns = sqlColumns & ",EmployeeAddress_Country"
+                            sqlValues = sqlValues & ",@EmployeeAddress_Country"
                         End If
                         If employee.PrintAs <> "" Then
                             .Parameters.AddWithValue("@PrintAs", employee.PrintAs)
-                            qFieldListDoub = qFieldListDoub & ",PrintAs"
-                            qValueListDoub = qValueListDoub & ",@PrintAs"
+                            sqlColumns = sqlColumns & ",PrintAs"
+                            sqlValues = sqlValues & ",@PrintAs"
                         End If
                         If employee.Phone <> "" Then
                             .Parameters.AddWithValue("@Phone", employee.Phone)
-                            qFieldListDoub = qFieldListDoub & ",Phone"
-                            qValueListDoub = qValueListDoub & ",@Phone"
+                            sqlColumns = sqlColumns & ",Phone"
+                            sqlValues = sqlValues & ",@Phone"
                         End If
                         If employee.Mobile <> "" Then
                             .Parameters.AddWithValue("@Mobile", employee.Mobile)
-                            qFieldListDoub = qFieldListDoub & ",Mobile"
-                            qValueListDoub = qValueListDoub & ",@Mobile"
+                            sqlColumns = sqlColumns & ",Mobile"
+                            sqlValues = sqlValues & ",@Mobile"
                         End If
                         If employee.Pager <> "" Then
                             .Parameters.AddWithValue("@Pager", employee.Pager)
-                            qFieldListDoub = qFieldListDoub & ",Pager"
-                            qValueListDoub = qValueListDoub & ",@Pager"
+                            sqlColumns = sqlColumns & ",Pager"
+                            sqlValues = sqlValues & ",@Pager"
                         End If
                         If employee.PagerPIN <> "" Then
                             .Parameters.AddWithValue("@PagerPIN", employee.PagerPIN)
-                            qFieldListDoub = qFieldListDoub & ",PagerPIN"
-                            qValueListDoub = qValueListDoub & ",@PagerPIN"
+                            sqlColumns = sqlColumns & ",PagerPIN"
+                            sqlValues = sqlValues & ",@PagerPIN"
                         End If
                         If employee.AltPhone <> "" Then
                             .Parameters.AddWithValue("@AltPhone", employee.AltPhone)
-                            qFieldListDoub = qFieldListDoub & ",AltPhone"
-                            qValueListDoub = qValueListDoub & ",@AltPhone"
+                            sqlColumns = sqlColumns & ",AltPhone"
+                            sqlValues = sqlValues & ",@AltPhone"
                         End If
                         If employee.Fax <> "" Then
                             .Parameters.AddWithValue("@Fax", employee.Fax)
-                            qFieldListDoub = qFieldListDoub & ",Fax"
-                            qValueListDoub = qValueListDoub & ",@Fax"
+                            sqlColumns = sqlColumns & ",Fax"
+                            sqlValues = sqlValues & ",@Fax"
                         End If
                         If employee.SSN <> "" Then
                             .Parameters.AddWithValue("@SSN", employee.SSN)
-                            qFieldListDoub = qFieldListDoub & ",SSN"
-                            qValueListDoub = qValueListDoub & ",@SSN"
+                            sqlColumns = sqlColumns & ",SSN"
+                            sqlValues = sqlValues & ",@SSN"
                         End If
                         If employee.Email <> "" Then
                             .Parameters.AddWithValue("@Email", employee.Email)
-                            qFieldListDoub = qFieldListDoub & ",Email"
-                            qValueListDoub = qValueListDoub & ",@Email"
+                            sqlColumns = sqlColumns & ",Email"
+                            sqlValues = sqlValues & ",@Email"
                         End If
                         If employee.EmployeeType <> "" Then
                             .Parameters.AddWithValue("@EmployeeType", employee.EmployeeType)
-                            qFieldListDoub = qFieldListDoub & ",EmployeeType"
-                            qValueListDoub = qValueListDoub & ",@EmployeeType"
+                            sqlColumns = sqlColumns & ",EmployeeType"
+                            sqlValues = sqlValues & ",@EmployeeType"
                         End If
                         If employee.Gender <> "" Then
                             .Parameters.AddWithValue("@Gender", employee.Gender)
-                            qFieldListDoub = qFieldListDoub & ",Gender"
-                            qValueListDoub = qValueListDoub & ",@Gender"
+                            sqlColumns = sqlColumns & ",Gender"
+                            sqlValues = sqlValues & ",@Gender"
                         End If
                         If employee.HiredDate <> "" Then
                             .Parameters.AddWithValue("@HiredDate", Convert.ToDateTime(employee.HiredDate))
-                            qFieldListDoub = qFieldListDoub & ",HiredDate"
-                            qValueListDoub = qValueListDoub & ",@HiredDate"
+                            sqlColumns = sqlColumns & ",HiredDate"
+                            sqlValues = sqlValues & ",@HiredDate"
                         End If
                         If employee.ReleasedDate <> "" Then
                             .Parameters.AddWithValue("@ReleasedDate", Convert.ToDateTime(employee.ReleasedDate))
-                            qFieldListDoub = qFieldListDoub & ",ReleasedDate"
-                            qValueListDoub = qValueListDoub & ",@ReleasedDate"
+                            sqlColumns = sqlColumns & ",ReleasedDate"
+                            sqlValues = sqlValues & ",@ReleasedDate"
                         End If
                         If employee.BirthDate <> "" Then
                             .Parameters.AddWithValue("@BirthDate", Convert.ToDateTime(employee.BirthDate))
-                            qFieldListDoub = qFieldListDoub & ",BirthDate"
-                            qValueListDoub = qValueListDoub & ",@BirthDate"
+                            sqlColumns = sqlColumns & ",BirthDate"
+                            sqlValues = sqlValues & ",@BirthDate"
                         End If
                         If employee.AccountNumber <> "" Then
                             .Parameters.AddWithValue("@AccountNumber", employee.AccountNumber)
-                            qFieldListDoub = qFieldListDoub & ",AccountNumber"
-                            qValueListDoub = qValueListDoub & ",@AccountNumber"
+                            sqlColumns = sqlColumns & ",AccountNumber"
+                            sqlValues = sqlValues & ",@AccountNumber"
                         End If
                         If employee.Notes <> "" Then
                             .Parameters.AddWithValue("@Notes", employee.Notes)
-                            qFieldListDoub = qFieldListDoub & ",Notes"
-                            qValueListDoub = qValueListDoub & ",@Notes"
+                            sqlColumns = sqlColumns & ",Notes"
+                            sqlValues = sqlValues & ",@Notes"
                         End If
                         If employee.BillingRateRef_ListID <> "" Then
                             .Parameters.AddWithValue("@BillingRateRef_ListID", employee.BillingRateRef_ListID)
-                            qFieldListDoub = qFieldListDoub & ",BillingRateRef_ListID"
-                            qValueListDoub = qValueListDoub & ",@BillingRateRef_ListID"
+                            sqlColumns = sqlColumns & ",BillingRateRef_ListID"
+                            sqlValues = sqlValues & ",@BillingRateRef_ListID"
                         End If
                         If employee.BillingRateRef_FullName <> "" Then
                             .Parameters.AddWithValue("@BillingRateRef_FullName", employee.BillingRateRef_FullName)
-                            qFieldListDoub = qFieldListDoub & ",BillingRateRef_FullName"
-                            qValueListDoub = qValueListDoub & ",@BillingRateRef_FullName"
+                            sqlColumns = sqlColumns & ",BillingRateRef_FullName"
+                            sqlValues = sqlValues & ",@BillingRateRef_FullName"
                         End If
                         If employee.EmergContactPrimaryName <> "" Then
                             .Parameters.AddWithValue("@EmergContactPrimaryName", employee.EmergContactPrimaryName)
-                            qFieldListDoub = qFieldListDoub & ",EmergContactPrimaryName"
-                            qValueListDoub = qValueListDoub & ",@EmergContactPrimaryName"
+                            sqlColumns = sqlColumns & ",EmergContactPrimaryName"
+                            sqlValues = sqlValues & ",@EmergContactPrimaryName"
                         End If
                         If employee.EmergContactPrimaryValue <> "" Then
                             .Parameters.AddWithValue("@EmergContactPrimaryValue", employee.EmergContactPrimaryValue)
-                            qFieldListDoub = qFieldListDoub & ",EmergContactPrimaryValue"
-                            qValueListDoub = qValueListDoub & ",@EmergContactPrimaryValue"
+                            sqlColumns = sqlColumns & ",EmergContactPrimaryValue"
+                            sqlValues = sqlValues & ",@EmergContactPrimaryValue"
                         End If
                         If employee.EmergContactPrimaryRelation <> "" Then
                             .Parameters.AddWithValue("@EmergContactPrimaryRelation", employee.EmergContactPrimaryRelation)
-                            qFieldListDoub = qFieldListDoub & ",EmergContactPrimaryRelation"
-                            qValueListDoub = qValueListDoub & ",@EmergContactPrimaryRelation"
+                            sqlColumns = sqlColumns & ",EmergContactPrimaryRelation"
+                            sqlValues = sqlValues & ",@EmergContactPrimaryRelation"
                         End If
                         If employee.EmergContactSecondaryName <> "" Then
                             .Parameters.AddWithValue("@EmergContactSecondaryName", employee.EmergContactSecondaryName)
-                            qFieldListDoub = qFieldListDoub & ",EmergContactSecondaryName"
-                            qValueListDoub = qValueListDoub & ",@EmergContactSecondaryName"
+                            sqlColumns = sqlColumns & ",EmergContactSecondaryName"
+                            sqlValues = sqlValues & ",@EmergContactSecondaryName"
                         End If
                         If employee.EmergContactSecondaryValue <> "" Then
                             .Parameters.AddWithValue("@EmergContactSecondaryValue", employee.EmergContactSecondaryValue)
-                            qFieldListDoub = qFieldListDoub & ",EmergContactSecondaryValue"
-                            qValueListDoub = qValueListDoub & ",@EmergContactSecondaryValue"
+                            sqlColumns = sqlColumns & ",EmergContactSecondaryValue"
+                            sqlValues = sqlValues & ",@EmergContactSecondaryValue"
                         End If
                         If employee.EmergContactSecondaryRelation <> "" Then
                             .Parameters.AddWithValue("@EmergContactSecondaryRelation", employee.EmergContactSecondaryRelation)
-                            qFieldListDoub = qFieldListDoub & ",EmergContactSecondaryRelation"
-                            qValueListDoub = qValueListDoub & ",@EmergContactSecondaryRelation"
+                            sqlColumns = sqlColumns & ",EmergContactSecondaryRelation"
+                            sqlValues = sqlValues & ",@EmergContactSecondaryRelation"
                         End If
                         If employee.PartOrFullTime <> "" Then
                             .Parameters.AddWithValue("@PartOrFullTime", employee.PartOrFullTime)
-                            qFieldListDoub = qFieldListDoub & ",PartOrFullTime"
-                            qValueListDoub = qValueListDoub & ",@PartOrFullTime"
+                            sqlColumns = sqlColumns & ",PartOrFullTime"
+                            sqlValues = sqlValues & ",@PartOrFullTime"
                         End If
                         If employee.Exempt <> "" Then
                             .Parameters.AddWithValue("@Exempt", employee.Exempt)
-                            qFieldListDoub = qFieldListDoub & ",Exempt"
-                            qValueListDoub = qValueListDoub & ",@Exempt"
+                            sqlColumns = sqlColumns & ",Exempt"
+                            sqlValues = sqlValues & ",@Exempt"
                         End If
                         If employee.KeyEmployee <> "" Then
                             .Parameters.AddWithValue("@KeyEmployee", employee.KeyEmployee)
-                            qFieldListDoub = qFieldListDoub & ",KeyEmployee"
-                            qValueListDoub = qValueListDoub & ",@KeyEmployee"
+                            sqlColumns = sqlColumns & ",KeyEmployee"
+                            sqlValues = sqlValues & ",@KeyEmployee"
                         End If
                         If employee.OriginalHireDate <> "" Then
                             .Parameters.AddWithValue("@OriginalHireDate", Convert.ToDateTime(employee.OriginalHireDate))
-                            qFieldListDoub = qFieldListDoub & ",OriginalHireDate"
-                            qValueListDoub = qValueListDoub & ",@OriginalHireDate"
+                            sqlColumns = sqlColumns & ",OriginalHireDate"
+                            sqlValues = sqlValues & ",@OriginalHireDate"
                         End If
                         If employee.AdjustedServiceDate <> "" Then
                             .Parameters.AddWithValue("@AdjustedServiceDate", Convert.ToDateTime(employee.AdjustedServiceDate))
-                            qFieldListDoub = qFieldListDoub & ",AdjustedServiceDate"
-                            qValueListDoub = qValueListDoub & ",@AdjustedServiceDate"
+                            sqlColumns = sqlColumns & ",AdjustedServiceDate"
+                            sqlValues = sqlValues & ",@AdjustedServiceDate"
                         End If
                         If employee.USCitizen <> "" Then
                             .Parameters.AddWithValue("@USCitizen", employee.USCitizen)
-                            qFieldListDoub = qFieldListDoub & ",USCitizen"
-                            qValueListDoub = qValueListDoub & ",@USCitizen"
+                            sqlColumns = sqlColumns & ",USCitizen"
+                            sqlValues = sqlValues & ",@USCitizen"
                         End If
                         If employee.Ethnicity <> "" Then
                             .Parameters.AddWithValue("@Ethnicity", employee.Ethnicity)
-                            qFieldListDoub = qFieldListDoub & ",Ethnicity"
-                            qValueListDoub = qValueListDoub & ",@Ethnicity"
+                            sqlColumns = sqlColumns & ",Ethnicity"
+                            sqlValues = sqlValues & ",@Ethnicity"
                         End If
                         If employee.Disabled <> "" Then
                             .Parameters.AddWithValue("@Disabled", employee.Disabled)
-                            qFieldListDoub = qFieldListDoub & ",Disabled"
-                            qValueListDoub = qValueListDoub & ",@Disabled"
+                            sqlColumns = sqlColumns & ",Disabled"
+                            sqlValues = sqlValues & ",@Disabled"
                         End If
                         If employee.DisabilityDesc <> "" Then
                             .Parameters.AddWithValue("@DisabilityDesc", employee.DisabilityDesc)
-                            qFieldListDoub = qFieldListDoub & ",DisabilityDesc"
-                            qValueListDoub = qValueListDoub & ",@DisabilityDesc"
+                            sqlColumns = sqlColumns & ",DisabilityDesc"
+                            sqlValues = sqlValues & ",@DisabilityDesc"
                         End If
                         If employee.OnFile <> "" Then
                             .Parameters.AddWithValue("@OnFile", employee.OnFile)
-                            qFieldListDoub = qFieldListDoub & ",OnFile"
-                            qValueListDoub = qValueListDoub & ",@OnFile"
+                            sqlColumns = sqlColumns & ",OnFile"
+                            sqlValues = sqlValues & ",@OnFile"
                         End If
                         If employee.WorkAuthExpireDate <> "" Then
                             .Parameters.AddWithValue("@WorkAuthExpireDate", Convert.ToDateTime(employee.WorkAuthExpireDate))
-                            qFieldListDoub = qFieldListDoub & ",WorkAuthExpireDate"
-                            qValueListDoub = qValueListDoub & ",@WorkAuthExpireDate"
+                            sqlColumns = sqlColumns & ",WorkAuthExpireDate"
+                            sqlValues = sqlValues & ",@WorkAuthExpireDate"
                         End If
                         If employee.USVeteran <> "" Then
                             .Parameters.AddWithValue("@USVeteran", employee.USVeteran)
-                            qFieldListDoub = qFieldListDoub & ",USVeteran"
-                            qValueListDoub = qValueListDoub & ",@USVeteran"
+                            sqlColumns = sqlColumns & ",USVeteran"
+                            sqlValues = sqlValues & ",@USVeteran"
                         End If
                         If employee.MilitaryStatus <> "" Then
                             .Parameters.AddWithValue("@MilitaryStatus", employee.MilitaryStatus)
-                            qFieldListDoub = qFieldListDoub & ",MilitaryStatus"
-                            qValueListDoub = qValueListDoub & ",@MilitaryStatus"
+                            sqlColumns = sqlColumns & ",MilitaryStatus"
+                            sqlValues = sqlValues & ",@MilitaryStatus"
                         End If
                         If employee.PayPeriod <> "" Then
                             .Parameters.AddWithValue("@PayPeriod", employee.PayPeriod)
-                            qFieldListDoub = qFieldListDoub & ",PayPeriod"
-                            qValueListDoub = qValueListDoub & ",@PayPeriod"
+                            sqlColumns = sqlColumns & ",PayPeriod"
+                            sqlValues = sqlValues & ",@PayPeriod"
                         End If
                         If employee.ClassRef_ListID <> "" Then
                             .Parameters.AddWithValue("@ClassRef_ListID", employee.ClassRef_ListID)
-                            qFieldListDoub = qFieldListDoub & ",ClassRef_ListID"
-                            qValueListDoub = qValueListDoub & ",@ClassRef_ListID"
+                            sqlColumns = sqlColumns & ",ClassRef_ListID"
+                            sqlValues = sqlValues & ",@ClassRef_ListID"
                         End If
                         If employee.ClassRef_FullName <> "" Then
                             .Parameters.AddWithValue("@ClassRef_FullName", employee.ClassRef_FullName)
-                            qFieldListDoub = qFieldListDoub & ",ClassRef_FullName"
-                            qValueListDoub = qValueListDoub & ",@ClassRef_FullName"
+                            sqlColumns = sqlColumns & ",ClassRef_FullName"
+                            sqlValues = sqlValues & ",@ClassRef_FullName"
                         End If
                         If employee.ClearEarnings <> "" Then
                             .Parameters.AddWithValue("@ClearEarnings", Convert.ToBoolean(employee.ClearEarnings))
-                            qFieldListDoub = qFieldListDoub & ",ClearEarnings"
-                            qValueListDoub = qValueListDoub & ",@ClearEarnings"
+                            sqlColumns = sqlColumns & ",ClearEarnings"
+                            sqlValues = sqlValues & ",@ClearEarnings"
                         End If
                         If employee.IsUsingTimeDataToCreatePaychecks <> "" Then
                             .Parameters.AddWithValue("@IsUsingTimeDataToCreatePaychecks", Convert.ToBoolean(employee.IsUsingTimeDataToCreatePaychecks))
-                            qFieldListDoub = qFieldListDoub & ",IsUsingTimeDataToCreatePaychecks"
-                            qValueListDoub = qValueListDoub & ",@IsUsingTimeDataToCreatePaychecks"
+                            sqlColumns = sqlColumns & ",IsUsingTimeDataToCreatePaychecks"
+                            sqlValues = sqlValues & ",@IsUsingTimeDataToCreatePaychecks"
                         End If
                         If employee.UseTimeDataToCreatePaychecks <> "" Then
                             .Parameters.AddWithValue("@UseTimeDataToCreatePaychecks", employee.UseTimeDataToCreatePaychecks)
-                            qFieldListDoub = qFieldListDoub & ",UseTimeDataToCreatePaychecks"
-                            qValueListDoub = qValueListDoub & ",@UseTimeDataToCreatePaychecks"
+                            sqlColumns = sqlColumns & ",UseTimeDataToCreatePaychecks"
+                            sqlValues = sqlValues & ",@UseTimeDataToCreatePaychecks"
                         End If
                         If employee.SH_HoursAvailable <> "" Then
                             .Parameters.AddWithValue("@SH_HoursAvailable", employee.SH_HoursAvailable)
-                            qFieldListDoub = qFieldListDoub & ",SH_HoursAvailable"
-                            qValueListDoub = qValueListDoub & ",@SH_HoursAvailable"
+                            sqlColumns = sqlColumns & ",SH_HoursAvailable"
+                            sqlValues = sqlValues & ",@SH_HoursAvailable"
                         End If
                         If employee.SH_AccrualPeriod <> "" Then
                             .Parameters.AddWithValue("@SH_AccrualPeriod", employee.SH_AccrualPeriod)
-                            qFieldListDoub = qFieldListDoub & ",SH_AccrualPeriod"
-                            qValueListDoub = qValueListDoub & ",@SH_AccrualPeriod"
+                            sqlColumns = sqlColumns & ",SH_AccrualPeriod"
+                            sqlValues = sqlValues & ",@SH_AccrualPeriod"
                         End If
                         If employee.SH_HoursAccrued <> "" Then
                             .Parameters.AddWithValue("@SH_HoursAccrued", employee.SH_HoursAccrued)
-                            qFieldListDoub = qFieldListDoub & ",SH_HoursAccrued"
-                            qValueListDoub = qValueListDoub & ",@SH_HoursAccrued"
+                            sqlColumns = sqlColumns & ",SH_HoursAccrued"
+                            sqlValues = sqlValues & ",@SH_HoursAccrued"
                         End If
                         If employee.SH_MaximumHours <> "" Then
                             .Parameters.AddWithValue("@SH_MaximumHours", employee.SH_MaximumHours)
-                            qFieldListDoub = qFieldListDoub & ",SH_MaximumHours"
-                            qValueListDoub = qValueListDoub & ",@SH_MaximumHours"
+                            sqlColumns = sqlColumns & ",SH_MaximumHours"
+                            sqlValues = sqlValues & ",@SH_MaximumHours"
                         End If
                         If employee.SH_IsResettingHoursEachNewYear <> "" Then
                             .Parameters.AddWithValue("@SH_IsResettingHoursEachNewYear", Convert.ToBoolean(employee.SH_IsResettingHoursEachNewYear))
-                            qFieldListDoub = qFieldListDoub & ",SH_IsResettingHoursEachNewYear"
-                            qValueListDoub = qValueListDoub & ",@SH_IsResettingHoursEachNewYear"
+                            sqlColumns = sqlColumns & ",SH_IsResettingHoursEachNewYear"
+                            sqlValues = sqlValues & ",@SH_IsResettingHoursEachNewYear"
                         End If
                         If employee.SH_HoursUsed <> "" Then
                             .Parameters.AddWithValue("@SH_HoursUsed", employee.SH_HoursUsed)
-                            qFieldListDoub = qFieldListDoub & ",SH_HoursUsed"
-                            qValueListDoub = qValueListDoub & ",@SH_HoursUsed"
+                            sqlColumns = sqlColumns & ",SH_HoursUsed"
+                            sqlValues = sqlValues & ",@SH_HoursUsed"
                         End If
                         If employee.SH_AccrualStartDate <> "" Then
                             .Parameters.AddWithValue("@SH_AccrualStartDate", Convert.ToDateTime(employee.SH_AccrualStartDate))
-                            qFieldListDoub = qFieldListDoub & ",SH_AccrualStartDate"
-                            qValueListDoub = qValueListDoub & ",@SH_AccrualStartDate"
+                            sqlColumns = sqlColumns & ",SH_AccrualStartDate"
+                            sqlValues = sqlValues & ",@SH_AccrualStartDate"
                         End If
                         If employee.VH_HoursAvailable <> "" Then
                             .Parameters.AddWithValue("@VH_HoursAvailable", employee.VH_HoursAvailable)
-                            qFieldListDoub = qFieldListDoub & ",VH_HoursAvailable"
-                            qValueListDoub = qValueListDoub & ",@VH_HoursAvailable"
+                            sqlColumns = sqlColumns & ",VH_HoursAvailable"
+                            sqlValues = sqlValues & ",@VH_HoursAvailable"
                         End If
                         If employee.VH_AccrualPeriod <> "" Then
                             .Parameters.AddWithValue("@VH_AccrualPeriod", employee.VH_AccrualPeriod)
-                            qFieldListDoub = qFieldListDoub & ",VH_AccrualPeriod"
-                            qValueListDoub = qValueListDoub & ",@VH_AccrualPeriod"
+                            sqlColumns = sqlColumns & ",VH_AccrualPeriod"
+                            sqlValues = sqlValues & ",@VH_AccrualPeriod"
                         End If
                         If employee.VH_HoursAccrued <> "" Then
                             .Parameters.AddWithValue("@VH_HoursAccrued", employee.VH_HoursAccrued)
-                            qFieldListDoub = qFieldListDoub & ",VH_HoursAccrued"
-                            qValueListDoub = qValueListDoub & ",@VH_HoursAccrued"
+                            sqlColumns = sqlColumns & ",VH_HoursAccrued"
+                            sqlValues = sqlValues & ",@VH_HoursAccrued"
                         End If
                         If employee.VH_MaximumHours <> "" Then
                             .Parameters.AddWithValue("@VH_MaximumHours", employee.VH_MaximumHours)
-                            qFieldListDoub = qFieldListDoub & ",VH_MaximumHours"
-                            qValueListDoub = qValueListDoub & ",@VH_MaximumHours"
+                            sqlColumns = sqlColumns & ",VH_MaximumHours"
+                            sqlValues = sqlValues & ",@VH_MaximumHours"
                         End If
                         If employee.VH_IsResettingHoursEachNewYear <> "" Then
                             .Parameters.AddWithValue("@VH_IsResettingHoursEachNewYear", Convert.ToBoolean(employee.VH_IsResettingHoursEachNewYear))
-                            qFieldListDoub = qFieldListDoub & ",VH_IsResettingHoursEachNewYear"
-                            qValueListDoub = qValueListDoub & ",@VH_IsResettingHoursEachNewYear"
+                            sqlColumns = sqlColumns & ",VH_IsResettingHoursEachNewYear"
+                            sqlValues = sqlValues & ",@VH_IsResettingHoursEachNewYear"
                         End If
                         If employee.VH_HoursUsed <> "" Then
                             .Parameters.AddWithValue("@VH_HoursUsed", employee.VH_HoursUsed)
-                            qFieldListDoub = qFieldListDoub & ",VH_HoursUsed"
-                            qValueListDoub = qValueListDoub & ",@VH_HoursUsed"
+                            sqlColumns = sqlColumns & ",VH_HoursUsed"
+                            sqlValues = sqlValues & ",@VH_HoursUsed"
                         End If
                         If employee.VH_AccrualStartDate <> "" Then
                             .Parameters.AddWithValue("@VH_AccrualStartDate", Convert.ToDateTime(employee.VH_AccrualStartDate))
-                            qFieldListDoub = qFieldListDoub & ",VH_AccrualStartDate"
-                            qValueListDoub = qValueListDoub & ",@VH_AccrualStartDate"
+                            sqlColumns = sqlColumns & ",VH_AccrualStartDate"
+                            sqlValues = sqlValues & ",@VH_AccrualStartDate"
                         End If
                         ' Custom fields are always listed, with NULL when empty, so CustomField1
                         ' to CustomField15 appear in every INSERT.
@@ -1087,118 +1087,118 @@ Partial Public Class Employees
                         Else
                             .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField1"
-                        qValueListDoub = qValueListDoub & ",@CustomField1"
+                        sqlColumns = sqlColumns & ",CustomField1"
+                        sqlValues = sqlValues & ",@CustomField1"
                         If employee.CustomField2 <> "" Then
                             .Parameters.AddWithValue("@CustomField2", employee.CustomField2)
                         Else
                             .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField2"
-                        qValueListDoub = qValueListDoub & ",@CustomField2"
+                        sqlColumns = sqlColumns & ",CustomField2"
+                        sqlValues = sqlValues & ",@CustomField2"
                         If employee.CustomField3 <> "" Then
                             .Parameters.AddWithValue("@CustomField3", employee.CustomField3)
                         Else
                             .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField3"
-                        qValueListDoub = qValueListDoub & ",@CustomField3"
+                        sqlColumns = sqlColumns & ",CustomField3"
+                        sqlValues = sqlValues & ",@CustomField3"
                         If employee.CustomField4 <> "" Then
                             .Parameters.AddWithValue("@CustomField4", employee.CustomField4)
                         Else
                             .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField4"
-                        qValueListDoub = qValueListDoub & ",@CustomField4"
+                        sqlColumns = sqlColumns & ",CustomField4"
+                        sqlValues = sqlValues & ",@CustomField4"
                         If employee.CustomField5 <> "" Then
                             .Parameters.AddWithValue("@CustomField5", employee.CustomField5)
                         Else
                             .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField5"
-                        qValueListDoub = qValueListDoub & ",@CustomField5"
+                        sqlColumns = sqlColumns & ",CustomField5"
+                        sqlValues = sqlValues & ",@CustomField5"
                         If employee.CustomField6 <> "" Then
                             .Parameters.AddWithValue("@CustomField6", employee.CustomField6)
                         Else
                             .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField6"
-                        qValueListDoub = qValueListDoub & ",@CustomField6"
+                        sqlColumns = sqlColumns & ",CustomField6"
+                        sqlValues = sqlValues & ",@CustomField6"
                         If employee.CustomField7 <> "" Then
                             .Parameters.AddWithValue("@CustomField7", employee.CustomField7)
                         Else
                             .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField7"
-                        qValueListDoub = qValueListDoub & ",@CustomField7"
+                        sqlColumns = sqlColumns & ",CustomField7"
+                        sqlValues = sqlValues & ",@CustomField7"
                         If employee.CustomField8 <> "" Then
                             .Parameters.AddWithValue("@CustomField8", employee.CustomField8)
                         Else
                             .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField8"
-                        qValueListDoub = qValueListDoub & ",@CustomField8"
+                        sqlColumns = sqlColumns & ",CustomField8"
+                        sqlValues = sqlValues & ",@CustomField8"
                         If employee.CustomField9 <> "" Then
                             .Parameters.AddWithValue("@CustomField9", employee.CustomField9)
                         Else
                             .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField9"
-                        qValueListDoub = qValueListDoub & ",@CustomField9"
+                        sqlColumns = sqlColumns & ",CustomField9"
+                        sqlValues = sqlValues & ",@CustomField9"
                         If employee.CustomField10 <> "" Then
                             .Parameters.AddWithValue("@CustomField10", employee.CustomField10)
                         Else
                             .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField10"
-                        qValueListDoub = qValueListDoub & ",@CustomField10"
+                        sqlColumns = sqlColumns & ",CustomField10"
+                        sqlValues = sqlValues & ",@CustomField10"
                         If employee.CustomField11 <> "" Then
                             .Parameters.AddWithValue("@CustomField11", employee.CustomField11)
                         Else
                             .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField11"
-                        qValueListDoub = qValueListDoub & ",@CustomField11"
+                        sqlColumns = sqlColumns & ",CustomField11"
+                        sqlValues = sqlValues & ",@CustomField11"
                         If employee.CustomField12 <> "" Then
                             .Parameters.AddWithValue("@CustomField12", employee.CustomField12)
                         Else
                             .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField12"
-                        qValueListDoub = qValueListDoub & ",@CustomField12"
+                        sqlColumns = sqlColumns & ",CustomField12"
+                        sqlValues = sqlValues & ",@CustomField12"
                         If employee.CustomField13 <> "" Then
                             .Parameters.AddWithValue("@CustomField13", employee.CustomField13)
                         Else
                             .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField13"
-                        qValueListDoub = qValueListDoub & ",@CustomField13"
+                        sqlColumns = sqlColumns & ",CustomField13"
+                        sqlValues = sqlValues & ",@CustomField13"
                         If employee.CustomField14 <> "" Then
                             .Parameters.AddWithValue("@CustomField14", employee.CustomField14)
                         Else
                             .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField14"
-                        qValueListDoub = qValueListDoub & ",@CustomField14"
+                        sqlColumns = sqlColumns & ",CustomField14"
+                        sqlValues = sqlValues & ",@CustomField14"
                         If employee.CustomField15 <> "" Then
                             .Parameters.AddWithValue("@CustomField15", employee.CustomField15)
                         Else
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
-                        qFieldListDoub = qFieldListDoub & ",CustomField15"
-                        qValueListDoub = qValueListDoub & ",@CustomField15"
+                        sqlColumns = sqlColumns & ",CustomField15"
+                        sqlValues = sqlValues & ",@CustomField15"
 
                         ' UserData is written only by the INSERT. The UPDATE branch never assigns
                         ' it, so a row that already exists keeps its UserData across later runs.
                         If employee.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", employee.UserData)
-                            qFieldListDoub = qFieldListDoub & ",UserData"
-                            qValueListDoub = qValueListDoub & ",@UserData"
+                            sqlColumns = sqlColumns & ",UserData"
+                            sqlValues = sqlValues & ",@UserData"
                         End If
 
                         ' The opening "INSERT INTO employee ( " was set before the lists were
                         ' built. Here the two lists are joined around the VALUES keyword.
-                        vsql = vsql & qFieldListDoub & " ) VALUES ( " & qValueListDoub & " )"
+                        vsql = vsql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1263,8 +1263,8 @@ Partial Public Class Employees
 
                             ' These lists and vsql are shared with the main loop, so they are
                             ' reset for every child row.
-                            qFieldListDoub = ""
-                            qValueListDoub = ""
+                            sqlColumns = ""
+                            sqlValues = ""
                             vsql = "INSERT INTO additionalcontactret ( "
                             commandSQL = New SqlCommand
                             With commandSQL
@@ -1272,34 +1272,34 @@ Partial Public Class Employees
 
                                 If additionalContact.ContactName <> "" Then
                                     .Parameters.AddWithValue("@ContactName", additionalContact.ContactName)
-                                    qFieldListDoub = qFieldListDoub & "ContactName"
-                                    qValueListDoub = qValueListDoub & "@ContactName"
+                                    sqlColumns = sqlColumns & "ContactName"
+                                    sqlValues = sqlValues & "@ContactName"
                                 End If
                                 If additionalContact.ContactValue <> "" Then
                                     .Parameters.AddWithValue("@ContactValue", additionalContact.ContactValue)
-                                    qFieldListDoub = qFieldListDoub & ",ContactValue"
-                                    qValueListDoub = qValueListDoub & ",@ContactValue"
+                                    sqlColumns = sqlColumns & ",ContactValue"
+                                    sqlValues = sqlValues & ",@ContactValue"
                                 End If
                                 ' PARENT_IDKEY is taken from the child object itself.
                                 ' employee.ListID is what DeleteChildRecordFromDB was given above.
                                 If additionalContact.PARENT_IDKEY <> "" Then
                                     .Parameters.AddWithValue("@PARENT_IDKEY", additionalContact.PARENT_IDKEY)
-                                    qFieldListDoub = qFieldListDoub & ",PARENT_IDKEY"
-                                    qValueListDoub = qValueListDoub & ",@PARENT_IDKEY"
+                                    sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                    sqlValues = sqlValues & ",@PARENT_IDKEY"
                                 End If
                                 ' -1 marks a missing sequence number; 0 and every other value is
                                 ' written. The value is sent as text through ToString.
                                 If additionalContact.SeqNum <> -1 Then
                                     .Parameters.AddWithValue("@SeqNum", additionalContact.SeqNum.ToString)
-                                    qFieldListDoub = qFieldListDoub & ",SeqNum"
-                                    qValueListDoub = qValueListDoub & ",@SeqNum"
+                                    sqlColumns = sqlColumns & ",SeqNum"
+                                    sqlValues = sqlValues & ",@SeqNum"
                                 End If
 
                                 ' For a contact with every field set: "INSERT INTO
                                 ' additionalcontactret (
                                 ' ContactName,ContactValue,PARENT_IDKEY,SeqNum ) VALUES (
                                 ' @ContactName,@ContactValue,@PARENT_IDKEY,@SeqNum )".
-                                vsql = vsql & qFieldListDoub & " ) VALUES ( " & qValueListDoub & " )"
+                                vsql = vsql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1347,8 +1347,8 @@ Partial Public Class Employees
                             rowCount += 1
                             RaiseEvent ChildRecordEvent(rowCount, totaladditionalNotesRetRecords)
 
-                            qFieldListDoub = ""
-                            qValueListDoub = ""
+                            sqlColumns = ""
+                            sqlValues = ""
                             vsql = "INSERT INTO additionalnotesret ( "
                             commandSQL = New SqlCommand
                             With commandSQL
@@ -1359,35 +1359,35 @@ Partial Public Class Employees
                                     ' that is outside the Int32 range, for example "3000000000".
                                     ' That ends this employee's notes through the Catch.
                                     .Parameters.AddWithValue("@NoteID", Int32.Parse(AdditionalNotesRet.NoteID))
-                                    qFieldListDoub = qFieldListDoub & "NoteID"
-                                    qValueListDoub = qValueListDoub & "@NoteID"
+                                    sqlColumns = sqlColumns & "NoteID"
+                                    sqlValues = sqlValues & "@NoteID"
                                 End If
                                 If AdditionalNotesRet.DateNote <> "" Then
                                     ' Convert.ToDateTime uses the current culture here too. An
                                     ' unreadable DateNote ends this employee's notes.
                                     .Parameters.AddWithValue("@DateNote", Convert.ToDateTime(AdditionalNotesRet.DateNote))
-                                    qFieldListDoub = qFieldListDoub & ",DateNote"
-                                    qValueListDoub = qValueListDoub & ",@DateNote"
+                                    sqlColumns = sqlColumns & ",DateNote"
+                                    sqlValues = sqlValues & ",@DateNote"
                                 End If
                                 If AdditionalNotesRet.Notes <> "" Then
                                     .Parameters.AddWithValue("@Notes", AdditionalNotesRet.Notes)
-                                    qFieldListDoub = qFieldListDoub & ",Notes"
-                                    qValueListDoub = qValueListDoub & ",@Notes"
+                                    sqlColumns = sqlColumns & ",Notes"
+                                    sqlValues = sqlValues & ",@Notes"
                                 End If
                                 If AdditionalNotesRet.PARENT_IDKEY <> "" Then
                                     .Parameters.AddWithValue("@PARENT_IDKEY", AdditionalNotesRet.PARENT_IDKEY)
-                                    qFieldListDoub = qFieldListDoub & ",PARENT_IDKEY"
-                                    qValueListDoub = qValueListDoub & ",@PARENT_IDKEY"
+                                    sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                    sqlValues = sqlValues & ",@PARENT_IDKEY"
                                 End If
                                 ' As with contacts, -1 means no sequence number, and any other
                                 ' value is sent as text.
                                 If AdditionalNotesRet.SeqNum <> -1 Then
                                     .Parameters.AddWithValue("@SeqNum", AdditionalNotesRet.SeqNum.ToString)
-                                    qFieldListDoub = qFieldListDoub & ",SeqNum"
-                                    qValueListDoub = qValueListDoub & ",@SeqNum"
+                                    sqlColumns = sqlColumns & ",SeqNum"
+                                    sqlValues = sqlValues & ",@SeqNum"
                                 End If
 
-                                vsql = vsql & qFieldListDoub & " ) VALUES ( " & qValueListDoub & " )"
+                                vsql = vsql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1431,8 +1431,8 @@ Partial Public Class Employees
                             rowCount += 1
                             RaiseEvent ChildRecordEvent(rowCount, totalEarningsRecords)
 
-                            qFieldListDoub = ""
-                            qValueListDoub = ""
+                            sqlColumns = ""
+                            sqlValues = ""
                             vsql = "INSERT INTO earningsret ( "
                             commandSQL = New SqlCommand
                             With commandSQL
@@ -1440,13 +1440,13 @@ Partial Public Class Employees
 
                                 If earnings.PayrollItemWageRef_ListID <> "" Then
                                     .Parameters.AddWithValue("@PayrollItemWageRef_ListID", earnings.PayrollItemWageRef_ListID)
-                                    qFieldListDoub = qFieldListDoub & "PayrollItemWageRef_ListID"
-                                    qValueListDoub = qValueListDoub & "@PayrollItemWageRef_ListID"
+                                    sqlColumns = sqlColumns & "PayrollItemWageRef_ListID"
+                                    sqlValues = sqlValues & "@PayrollItemWageRef_ListID"
                                 End If
                                 If earnings.PayrollItemWageRef_FullName <> "" Then
                                     .Parameters.AddWithValue("@PayrollItemWageRef_FullName", earnings.PayrollItemWageRef_FullName)
-                                    qFieldListDoub = qFieldListDoub & ",PayrollItemWageRef_FullName"
-                                    qValueListDoub = qValueListDoub & ",@PayrollItemWageRef_FullName"
+                                    sqlColumns = sqlColumns & ",PayrollItemWageRef_FullName"
+                                    sqlValues = sqlValues & ",@PayrollItemWageRef_FullName"
                                 End If
                                 ' Rate and RatePercent are each added only when non-empty, so a
                                 ' row can carry either, both or neither. Both use
@@ -1454,31 +1454,31 @@ Partial Public Class Employees
                                 ' ends this employee's earnings.
                                 If earnings.Rate <> "" Then
                                     .Parameters.AddWithValue("@Rate", Convert.ToDecimal(earnings.Rate))
-                                    qFieldListDoub = qFieldListDoub & ",Rate"
-                                    qValueListDoub = qValueListDoub & ",@Rate"
+                                    sqlColumns = sqlColumns & ",Rate"
+                                    sqlValues = sqlValues & ",@Rate"
                                 End If
                                 If earnings.RatePercent <> "" Then
                                     .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(earnings.RatePercent))
-                                    qFieldListDoub = qFieldListDoub & ",RatePercent"
-                                    qValueListDoub = qValueListDoub & ",@RatePercent"
+                                    sqlColumns = sqlColumns & ",RatePercent"
+                                    sqlValues = sqlValues & ",@RatePercent"
                                 End If
                                 If earnings.PARENT_IDKEY <> "" Then
                                     .Parameters.AddWithValue("@PARENT_IDKEY", earnings.PARENT_IDKEY)
-                                    qFieldListDoub = qFieldListDoub & ",PARENT_IDKEY"
-                                    qValueListDoub = qValueListDoub & ",@PARENT_IDKEY"
+                                    sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                    sqlValues = sqlValues & ",@PARENT_IDKEY"
                                 End If
                                 ' As with the other child tables, -1 means no sequence number, and
                                 ' any other value is sent as text.
                                 If earnings.SeqNum <> -1 Then
                                     .Parameters.AddWithValue("@SeqNum", earnings.SeqNum.ToString)
-                                    qFieldListDoub = qFieldListDoub & ",SeqNum"
-                                    qValueListDoub = qValueListDoub & ",@SeqNum"
+                                    sqlColumns = sqlColumns & ",SeqNum"
+                                    sqlValues = sqlValues & ",@SeqNum"
                                 End If
 
                                 ' For a row with every field set: "INSERT INTO earningsret (
                                 ' PayrollItemWageRef_ListID,PayrollItemWageRef_FullName,Rate,RatePercent,PARENT_IDKEY,SeqNum
                                 ' ) VALUES ( @PayrollItemWageRef_ListID,... )".
-                                vsql = vsql & qFieldListDoub & " ) VALUES ( " & qValueListDoub & " )"
+                                vsql = vsql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
