@@ -26,7 +26,7 @@ Partial Public Class Employees
             ' This is a local counter despite its prefix. It goes up once per record on both the
             ' success and exception paths, so the third record in the list is sent with request ID
             ' 3.
-            Dim gRequestId = 1
+            Dim requestID = 1
             gResponseXmlList = New List(Of Tuple(Of String, String))()
             gRequestXmlList = New List(Of Tuple(Of String, String))()
 
@@ -150,15 +150,15 @@ Partial Public Class Employees
                     ' Operation is matched as an exact, case-sensitive string. Any other value
                     ' sends nothing but still uses a request ID.
                     If _tempEmployee.Operation = "delete" Then DeleteRecords(_tempEmployee)
-                    If _tempEmployee.Operation = "add" Then AddRecords(_tempEmployee, gRequestId)
-                    If _tempEmployee.Operation = "update" Then ModRecords(_tempEmployee, gRequestId)
+                    If _tempEmployee.Operation = "add" Then AddRecords(_tempEmployee, requestID)
+                    If _tempEmployee.Operation = "update" Then ModRecords(_tempEmployee, requestID)
                     If _tempEmployee.Operation = "refresh" Then RefreshRecords(_tempEmployee)
 
-                    gRequestId += 1
+                    requestID += 1
 
 
                 Catch ex As Exception
-                    gRequestId += 1
+                    requestID += 1
                     glog.LogEntry(gError, "Error Updating QuickBooks Employee table. ListID:" & _tempEmployee.ListID & ". " & ex.Message, gMyName, False)
 
                     NewError(TableNameQB, "UpdateQB", ex.Message, gIDKEYUpdating)

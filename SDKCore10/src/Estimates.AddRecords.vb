@@ -105,14 +105,14 @@ Partial Public Class Estimates
 
                     ' Local counter, so DataExt request IDs restart at 1 for each estimate. It is
                     ' also the custom field position, advanced once per field.
-                    Dim gRequestID As Integer = 0
+                    Dim dataExtRequestID As Integer = 0
 
                     For Each custom As String In gCustomFieldList
 
                         Try
-                            gRequestID = gRequestID + 1
-                            BuildXmlTableHeaderModRq("DataExt", gRequestID)
-                            Dim successExt As Boolean = BuildDataExtAdd(custom, gRequestID, "", "", "", TableNameQB, strTxnID, "")
+                            dataExtRequestID = dataExtRequestID + 1
+                            BuildXmlTableHeaderModRq("DataExt", dataExtRequestID)
+                            Dim successExt As Boolean = BuildDataExtAdd(custom, dataExtRequestID, "", "", "", TableNameQB, strTxnID, "")
                             ' A field that BuildDataExtAdd rejects is skipped without sending or
                             ' logging.
                             If Not successExt Then
