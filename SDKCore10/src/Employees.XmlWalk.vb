@@ -38,20 +38,20 @@ Partial Public Class Employees
             Else
                 docQbXml.LoadXml(gResponse)
             End If
-            Dim temp As XmlNodeList
+            Dim responseNodes As XmlNodeList
             ' If both _AddRs and _ModRs are True, the add response is used and _ModRs is ignored.
             If _AddRs Then
-                temp = docQbXml.GetElementsByTagName("EmployeeAddRs")
+                responseNodes = docQbXml.GetElementsByTagName("EmployeeAddRs")
             ElseIf _ModRs Then
-                temp = docQbXml.GetElementsByTagName("EmployeeModRs")
+                responseNodes = docQbXml.GetElementsByTagName("EmployeeModRs")
             Else
-                temp = docQbXml.GetElementsByTagName("EmployeeQueryRs")
+                responseNodes = docQbXml.GetElementsByTagName("EmployeeQueryRs")
             End If
             ' When the expected response element is absent, gResponseNode keeps its previous value
             ' and nothing is added.
-            If temp.Count > 0 Then
+            If responseNodes.Count > 0 Then
                 ' Only the first matching response element is taken as gResponseNode.
-                gResponseNode = temp.Item(0)
+                gResponseNode = responseNodes.Item(0)
                 ' gStatusCode is not set here, so it must already hold the status for this
                 ' response. A negative value skips all parsing, and a value that cannot be
                 ' converted throws into the handler below.
@@ -87,7 +87,7 @@ Partial Public Class Employees
             If EmployeeRet Is Nothing Then Exit Sub
             Dim myItem As New Employee
             Dim _AdditionalContact As New AdditionalContact
-            Dim UserObj As New AdditionalNotesRet
+            Dim _AdditionalNote As New AdditionalNotesRet
             Dim Earning As New Earnings
             With myItem
                 ' ListID is read first because the additional contact, note and earnings rows
@@ -321,21 +321,21 @@ Partial Public Class Employees
                 ' Each AdditionalNotesRet becomes its own note row under this employee.
                 _AdditionalNotesRets = EmployeeRet.SelectNodes("./AdditionalNotesRet")
                 For f As Integer = 0 To _AdditionalNotesRets.Count - 1
-                    UserObj = New AdditionalNotesRet
+                    _AdditionalNote = New AdditionalNotesRet
                     Dim _AdditionalNotesRet As XmlNode = _AdditionalNotesRets.Item(f)
                     If _AdditionalNotesRet.SelectSingleNode("./NoteID") IsNot Nothing Then
-                        UserObj.NoteID = _AdditionalNotesRet.SelectSingleNode("./NoteID").InnerText
+                        _AdditionalNote.NoteID = _AdditionalNotesRet.SelectSingleNode("./NoteID").InnerText
                     End If
                     If _AdditionalNotesRet.SelectSingleNode("./DateNote") IsNot Nothing Then
-                        UserObj.DateNote = _AdditionalNotesRet.SelectSingleNode("./DateNote").InnerText
+                        _AdditionalNote.DateNote = _AdditionalNotesRet.SelectSingleNode("./DateNote").InnerText
                     End If
                     If _AdditionalNotesRet.SelectSingleNode("./Note") IsNot Nothing Then
                         ' The Note element is stored in the Notes property.
-                        UserObj.Notes = _AdditionalNotesRet.SelectSingleNode("./Note").InnerText
+                        _AdditionalNote.Notes = _AdditionalNotesRet.SelectSingleNode("./Note").InnerText
                     End If
                     ' Links the note row to the employee by ListID.
-                    UserObj.PARENT_IDKEY = .ListID
-                    .AdditionalNotesRetList.Add(UserObj)
+                    _AdditionalNote.PARENT_IDKEY = .ListID
+                    .AdditionalNotesRetList.Add(_AdditionalNote)
                 Next f
                 'AdditionalNotesRet -end
                 'EmployeePayrollInfo - start
