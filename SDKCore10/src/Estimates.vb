@@ -210,9 +210,9 @@ EarlyExit:
             Dim GlobalstartDate As String = gTask.FromDate
             Dim EndDate As String = gTask.ToDate
 
-            ' Macros 0 and 1 keep FromDate and ToDate as given. Any other macro replaces both with
-            ' the range it stands for.
-            If DateMacro <> 0 And DateMacro <> 1 Then
+            ' The Custom and All macros keep FromDate and ToDate as given. Any other macro
+            ' replaces both with the range it stands for.
+            If DateMacro <> Enumerations.qbReportDateMacro.Custom And DateMacro <> Enumerations.qbReportDateMacro.All Then
 
                 '---------------------
 
