@@ -323,10 +323,10 @@ Public Class OtherNames
                 If gDeleteDeletedRecordsFromDatabase Then
                     ' The flag is passed to DeleteListRecordFromDB and also gates the log entry.
                     ' It is not changed inside this loop.
-                    Dim _firstLoop As Boolean = True
+                    Dim wasDeleted As Boolean = True
                     For Each _listDeletedRet In gListDeletedRetList
-                        DeleteListRecordFromDB(TableNameDB, _listDeletedRet.ListID, _firstLoop)
-                        If _firstLoop Then glog.LogEntry(gInfo, _listDeletedRet.PrintData, "ListDeleted", False)
+                        DeleteListRecordFromDB(TableNameDB, _listDeletedRet.ListID, wasDeleted)
+                        If wasDeleted Then glog.LogEntry(gInfo, _listDeletedRet.PrintData, "ListDeleted", False)
                     Next
                 End If
 
@@ -606,14 +606,14 @@ Public Class OtherNames
     Private Sub AddRecords(ByVal _tempOtherName As OtherName, ByVal _requestID As Integer)
 
         Try
-            Dim whatToPopulate As String
+            Dim buildResult As String
             Dim checkBeforeSend As String
 
             RaiseEvent StatusEvent("Adding records to QuickBooks")
             If gCancel Then RaiseEvent CancelEvent() : Return
 
 
-            whatToPopulate = ""
+            buildResult = ""
             checkBeforeSend = ""
 
 
@@ -628,8 +628,8 @@ Public Class OtherNames
 
                 ' BuildXml_AddRq returns "" when the body was built. The footer and the send
                 ' happen only in that case.
-                whatToPopulate = _tempOtherName.BuildXml_AddRq
-                If whatToPopulate = "" Then
+                buildResult = _tempOtherName.BuildXml_AddRq
+                If buildResult = "" Then
 
                     BuildXmlTableFooterAddRq(TableNameQB)
 
@@ -699,7 +699,7 @@ Public Class OtherNames
                     ' The builder has logged and recorded its error. The row is marked like a
                     ' failed add, and the builder's message is stored as the response.
                     gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, gXmlBuilder.GetXmlRequest))
-                    gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, whatToPopulate))
+                    gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, buildResult))
                     gOperationResult = "Error" : SetOperationFieldListID(TableNameDB, _tempOtherName.ListID)
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
@@ -730,7 +730,7 @@ Public Class OtherNames
     Private Sub ModRecords(ByVal _tempOtherName As OtherName, ByVal _requestID As Integer)
 
         Try
-            Dim whatToPopulate As String
+            Dim buildResult As String
             Dim checkBeforeSend As String
             Dim _listID As String
 
@@ -738,7 +738,7 @@ Public Class OtherNames
             If gCancel Then RaiseEvent CancelEvent() : Return
 
 
-            whatToPopulate = ""
+            buildResult = ""
             checkBeforeSend = ""
 
             ' An empty string from CheckBeforeSend_ModRq means the row passed validation. Any
@@ -754,9 +754,9 @@ RetryOtherNameMod:
 
                 ' BuildXml_ModRq returns "" when the body was built. Only then is the footer added
                 ' and the request sent.
-                whatToPopulate = _tempOtherName.BuildXml_ModRq
+                buildResult = _tempOtherName.BuildXml_ModRq
 
-                If whatToPopulate = "" Then
+                If buildResult = "" Then
                     BuildXmlTableFooterModRq(TableNameQB)
 
                     gResponse = gXmlBuilder.NewSendRequest()
@@ -859,7 +859,7 @@ RetryOtherNameMod:
                     ' The builder has logged and recorded its error. The row is marked like a
                     ' failed modify, and the builder's message is stored as the response.
                     gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, gXmlBuilder.GetXmlRequest))
-                    gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, whatToPopulate))
+                    gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, buildResult))
                     gOperationResult = "Error" : SetOperationFieldListID(TableNameDB, _tempOtherName.ListID)
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
