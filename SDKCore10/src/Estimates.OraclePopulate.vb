@@ -12,7 +12,7 @@ Partial Public Class Estimates
     ''' </summary>
     Private Sub OraclePopulate(ByVal _estimateList As List(Of Estimate))
         Dim sSql As String = ""
-        Dim s As String = ""
+        Dim sColumns As String = ""
         Dim sValues As String = ""
         Dim sCount As String = ""
         ' oCount holds the boxed COUNT(*) result. It starts at 0, which selects the insert branch
@@ -582,15 +582,15 @@ Partial Public Class Estimates
                     'Database record does NOT exist so insert
                     '---------------------------------------------
 
-                    s = ""
+                    sColumns = ""
                     sValues = ""
 
                     sSql = "INSERT INTO estimate ( "
 
                     commandOracle = New OracleClient.OracleCommand
-                    ' Parameters bind by position here as well. The column list s, the placeholder
+                    ' Parameters bind by position here as well. The column list sColumns, the placeholder
                     ' list sValues and the parameter collection must grow in step, one entry each
-                    ' per block and in the same order. A block that adds a parameter but skips s
+                    ' per block and in the same order. A block that adds a parameter but skips sColumns
                     ' or sValues misaligns every value after it.
                     With commandOracle
                         .Parameters.Clear()
@@ -602,7 +602,7 @@ Partial Public Class Estimates
                             ' TxnID is the only column added without a leading comma, and every
                             ' later column starts with one. The column and value lists therefore
                             ' assume TxnID is non-empty and comes first.
-                            s &= "TxnID"
+                            sColumns &= "TxnID"
                             sValues &= ":TxnID"
                         End If
 
@@ -610,70 +610,70 @@ Partial Public Class Estimates
                         If oEstimate.TimeCreated = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TimeCreated", Convert.ToDateTime(oEstimate.TimeCreated)))
-                            s &= ",TimeCreated"
+                            sColumns &= ",TimeCreated"
                             sValues &= ",:TimeCreated"
                         End If
 
                         If oEstimate.TimeModified = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TimeModified", Convert.ToDateTime(oEstimate.TimeModified)))
-                            s &= ",TimeModified"
+                            sColumns &= ",TimeModified"
                             sValues &= ",:TimeModified"
                         End If
 
                         If oEstimate.EditSequence = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("EditSequence", oEstimate.EditSequence))
-                            s &= ",EditSequence"
+                            sColumns &= ",EditSequence"
                             sValues &= ",:EditSequence"
                         End If
 
                         If oEstimate.TxnNumber = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TxnNumber", oEstimate.TxnNumber))
-                            s &= ",TxnNumber"
+                            sColumns &= ",TxnNumber"
                             sValues &= ",:TxnNumber"
                         End If
 
                         If oEstimate.CustomerRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CustomerRef_ListID", oEstimate.CustomerRef_ListID))
-                            s &= ",CustomerRef_ListID"
+                            sColumns &= ",CustomerRef_ListID"
                             sValues &= ",:CustomerRef_ListID"
                         End If
 
                         If oEstimate.CustomerRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CustomerRef_FullName", oEstimate.CustomerRef_FullName))
-                            s &= ",CustomerRef_FullName"
+                            sColumns &= ",CustomerRef_FullName"
                             sValues &= ",:CustomerRef_FullName"
                         End If
 
                         If oEstimate.ClassRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ClassRef_ListID", oEstimate.ClassRef_ListID))
-                            s &= ",ClassRef_ListID"
+                            sColumns &= ",ClassRef_ListID"
                             sValues &= ",:ClassRef_ListID"
                         End If
 
                         If oEstimate.ClassRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ClassRef_FullName", oEstimate.ClassRef_FullName))
-                            s &= ",ClassRef_FullName"
+                            sColumns &= ",ClassRef_FullName"
                             sValues &= ",:ClassRef_FullName"
                         End If
 
                         If oEstimate.TemplateRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TemplateRef_ListID", oEstimate.TemplateRef_ListID))
-                            s &= ",TemplateRef_ListID"
+                            sColumns &= ",TemplateRef_ListID"
                             sValues &= ",:TemplateRef_ListID"
                         End If
 
                         If oEstimate.TemplateRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TemplateRef_FullName", oEstimate.TemplateRef_FullName))
-                            s &= ",TemplateRef_FullName"
+                            sColumns &= ",TemplateRef_FullName"
                             sValues &= ",:TemplateRef_FullName"
                         End If
 
@@ -682,322 +682,322 @@ Partial Public Class Estimates
                             ' Same conversion as on update. A failure here throws before the
                             ' INSERT runs, so no partial header row is written.
                             .Parameters.Add(New OracleClient.OracleParameter("TxnDate", Convert.ToDateTime(oEstimate.TxnDate)))
-                            s &= ",TxnDate"
+                            sColumns &= ",TxnDate"
                             sValues &= ",:TxnDate"
                         End If
 
                         If oEstimate.RefNumber = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("RefNumber", oEstimate.RefNumber))
-                            s &= ",RefNumber"
+                            sColumns &= ",RefNumber"
                             sValues &= ",:RefNumber"
                         End If
 
                         If oEstimate.BillAddress_Addr1 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter(",BillAddress_Addr1", oEstimate.BillAddress_Addr1))
-                            s &= ",BillAddress_Addr1"
+                            sColumns &= ",BillAddress_Addr1"
                             sValues &= ",:BillAddress_Addr1"
                         End If
 
                         If oEstimate.BillAddress_Addr2 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_Addr2", oEstimate.BillAddress_Addr2))
-                            s &= ",BillAddress_Addr2"
+                            sColumns &= ",BillAddress_Addr2"
                             sValues &= ",:BillAddress_Addr2"
                         End If
 
                         If oEstimate.BillAddress_Addr3 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_Addr3", oEstimate.BillAddress_Addr3))
-                            s &= ",BillAddress_Addr3"
+                            sColumns &= ",BillAddress_Addr3"
                             sValues &= ",:BillAddress_Addr3"
                         End If
 
                         If oEstimate.BillAddress_Addr4 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_Addr4", oEstimate.BillAddress_Addr4))
-                            s &= ",BillAddress_Addr4"
+                            sColumns &= ",BillAddress_Addr4"
                             sValues &= ",:BillAddress_Addr4"
                         End If
 
                         If oEstimate.BillAddress_Addr5 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_Addr5", oEstimate.BillAddress_Addr5))
-                            s &= ",BillAddress_Addr5"
+                            sColumns &= ",BillAddress_Addr5"
                             sValues &= ",:BillAddress_Addr5"
                         End If
 
                         If oEstimate.BillAddress_City = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_City", oEstimate.BillAddress_City))
-                            s &= ",BillAddress_City"
+                            sColumns &= ",BillAddress_City"
                             sValues &= ",:BillAddress_City"
                         End If
 
                         If oEstimate.BillAddress_State = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_State", oEstimate.BillAddress_State))
-                            s &= ",BillAddress_State"
+                            sColumns &= ",BillAddress_State"
                             sValues &= ",:BillAddress_State"
                         End If
 
                         If oEstimate.BillAddress_PostalCode = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_PostalCode", oEstimate.BillAddress_PostalCode))
-                            s &= ",BillAddress_PostalCode"
+                            sColumns &= ",BillAddress_PostalCode"
                             sValues &= ",:BillAddress_PostalCode"
                         End If
 
                         If oEstimate.BillAddress_Country = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_Country", oEstimate.BillAddress_Country))
-                            s &= ",BillAddress_Country"
+                            sColumns &= ",BillAddress_Country"
                             sValues &= ",:BillAddress_Country"
                         End If
 
                         If oEstimate.BillAddress_Note = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("BillAddress_Note", oEstimate.BillAddress_Note))
-                            s &= ",BillAddress_Note"
+                            sColumns &= ",BillAddress_Note"
                             sValues &= ",:BillAddress_Note"
                         End If
 
                         If oEstimate.ShipAddress_Addr1 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_Addr1", oEstimate.ShipAddress_Addr1))
-                            s &= ",ShipAddress_Addr1"
+                            sColumns &= ",ShipAddress_Addr1"
                             sValues &= ",:ShipAddress_Addr1"
                         End If
 
                         If oEstimate.ShipAddress_Addr2 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_Addr2", oEstimate.ShipAddress_Addr2))
-                            s &= ",ShipAddress_Addr2"
+                            sColumns &= ",ShipAddress_Addr2"
                             sValues &= ",:ShipAddress_Addr2"
                         End If
 
                         If oEstimate.ShipAddress_Addr3 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_Addr3", oEstimate.ShipAddress_Addr3))
-                            s &= ",ShipAddress_Addr3"
+                            sColumns &= ",ShipAddress_Addr3"
                             sValues &= ",:ShipAddress_Addr3"
                         End If
 
                         If oEstimate.ShipAddress_Addr4 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_Addr4", oEstimate.ShipAddress_Addr4))
-                            s &= ",ShipAddress_Addr4"
+                            sColumns &= ",ShipAddress_Addr4"
                             sValues &= ",:ShipAddress_Addr4"
                         End If
 
                         If oEstimate.ShipAddress_Addr5 = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_Addr5", oEstimate.ShipAddress_Addr5))
-                            s &= ",ShipAddress_Addr5"
+                            sColumns &= ",ShipAddress_Addr5"
                             sValues &= ",:ShipAddress_Addr5"
                         End If
 
                         If oEstimate.ShipAddress_City = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_City", oEstimate.ShipAddress_City))
-                            s &= ",ShipAddress_City"
+                            sColumns &= ",ShipAddress_City"
                             sValues &= ",:ShipAddress_City"
                         End If
 
                         If oEstimate.ShipAddress_State = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_State", oEstimate.ShipAddress_State))
-                            s &= ",ShipAddress_State"
+                            sColumns &= ",ShipAddress_State"
                             sValues &= ",:ShipAddress_State"
                         End If
 
                         If oEstimate.ShipAddress_PostalCode = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_PostalCode", oEstimate.ShipAddress_PostalCode))
-                            s &= ",ShipAddress_PostalCode"
+                            sColumns &= ",ShipAddress_PostalCode"
                             sValues &= ",:ShipAddress_PostalCode"
                         End If
 
                         If oEstimate.ShipAddress_Country = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_Country", oEstimate.ShipAddress_Country))
-                            s &= ",ShipAddress_Country"
+                            sColumns &= ",ShipAddress_Country"
                             sValues &= ",:ShipAddress_Country"
                         End If
 
                         If oEstimate.ShipAddress_Note = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ShipAddress_Note", oEstimate.ShipAddress_Note))
-                            s &= ",ShipAddress_Note"
+                            sColumns &= ",ShipAddress_Note"
                             sValues &= ",:ShipAddress_Note"
                         End If
 
                         If oEstimate.IsActive = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("IsActive", oEstimate.IsActive))
-                            s &= ",IsActive"
+                            sColumns &= ",IsActive"
                             sValues &= ",:IsActive"
                         End If
 
                         If oEstimate.PONumber = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("PONumber", oEstimate.PONumber))
-                            s &= ",PONumber"
+                            sColumns &= ",PONumber"
                             sValues &= ",:PONumber"
                         End If
 
                         If oEstimate.TermsRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TermsRef_ListID", oEstimate.TermsRef_ListID))
-                            s &= ",TermsRef_ListID"
+                            sColumns &= ",TermsRef_ListID"
                             sValues &= ",:TermsRef_ListID"
                         End If
 
                         If oEstimate.TermsRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TermsRef_FullName", oEstimate.TermsRef_FullName))
-                            s &= ",TermsRef_FullName"
+                            sColumns &= ",TermsRef_FullName"
                             sValues &= ",:TermsRef_FullName"
                         End If
 
                         If oEstimate.DueDate = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("DueDate", Convert.ToDateTime(oEstimate.DueDate)))
-                            s &= ",DueDate"
+                            sColumns &= ",DueDate"
                             sValues &= ",:DueDate"
                         End If
 
                         If oEstimate.SalesRepRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("SalesRepRef_ListID", oEstimate.SalesRepRef_ListID))
-                            s &= ",SalesRepRef_ListID"
+                            sColumns &= ",SalesRepRef_ListID"
                             sValues &= ",:SalesRepRef_ListID"
                         End If
 
                         If oEstimate.SalesRepRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("SalesRepRef_FullName", oEstimate.SalesRepRef_FullName))
-                            s &= ",SalesRepRef_FullName"
+                            sColumns &= ",SalesRepRef_FullName"
                             sValues &= ",:SalesRepRef_FullName"
                         End If
 
                         If oEstimate.FOB = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("FOB", oEstimate.FOB))
-                            s &= ",FOB"
+                            sColumns &= ",FOB"
                             sValues &= ",:FOB"
                         End If
 
                         If oEstimate.Subtotal = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("Subtotal", Convert.ToDecimal(oEstimate.Subtotal)))
-                            s &= ",Subtotal"
+                            sColumns &= ",Subtotal"
                             sValues &= ",:Subtotal"
                         End If
 
                         If oEstimate.ItemSalesTaxRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ItemSalesTaxRef_ListID", oEstimate.ItemSalesTaxRef_ListID))
-                            s &= ",ItemSalesTaxRef_ListID"
+                            sColumns &= ",ItemSalesTaxRef_ListID"
                             sValues &= ",:ItemSalesTaxRef_ListID"
                         End If
 
                         If oEstimate.ItemSalesTaxRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ItemSalesTaxRef_FullName", oEstimate.ItemSalesTaxRef_FullName))
-                            s &= ",ItemSalesTaxRef_FullName"
+                            sColumns &= ",ItemSalesTaxRef_FullName"
                             sValues &= ",:ItemSalesTaxRef_FullName"
                         End If
 
                         If oEstimate.SalesTaxPercentage = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("SalesTaxPercentage", Convert.ToDecimal(oEstimate.SalesTaxPercentage)))
-                            s &= ",SalesTaxPercentage"
+                            sColumns &= ",SalesTaxPercentage"
                             sValues &= ",:SalesTaxPercentage"
                         End If
 
                         If oEstimate.SalesTaxTotal = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("SalesTaxTotal", Convert.ToDecimal(oEstimate.SalesTaxTotal)))
-                            s &= ",SalesTaxTotal"
+                            sColumns &= ",SalesTaxTotal"
                             sValues &= ",:SalesTaxTotal"
                         End If
 
                         If oEstimate.TotalAmount = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TotalAmount", Convert.ToDecimal(oEstimate.TotalAmount)))
-                            s &= ",TotalAmount"
+                            sColumns &= ",TotalAmount"
                             sValues &= ",:TotalAmount"
                         End If
 
                         If oEstimate.CurrencyRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CurrencyRef_ListID", oEstimate.CurrencyRef_ListID))
-                            s &= ",CurrencyRef_ListID"
+                            sColumns &= ",CurrencyRef_ListID"
                             sValues &= ",:CurrencyRef_ListID"
                         End If
 
                         If oEstimate.CurrencyRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CurrencyRef_FullName", oEstimate.CurrencyRef_FullName))
-                            s &= ",CurrencyRef_FullName"
+                            sColumns &= ",CurrencyRef_FullName"
                             sValues &= ",:CurrencyRef_FullName"
                         End If
 
                         If oEstimate.ExchangeRate = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ExchangeRate", Convert.ToDecimal(oEstimate.ExchangeRate)))
-                            s &= ",ExchangeRate"
+                            sColumns &= ",ExchangeRate"
                             sValues &= ",:ExchangeRate"
                         End If
 
                         If oEstimate.TotalAmountInHomeCurrency = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(oEstimate.TotalAmountInHomeCurrency)))
-                            s &= ",TotalAmountInHomeCurrency"
+                            sColumns &= ",TotalAmountInHomeCurrency"
                             sValues &= ",:TotalAmountInHomeCurrency"
                         End If
 
                         If oEstimate.Memo = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("Memo", oEstimate.Memo))
-                            s &= ",Memo"
+                            sColumns &= ",Memo"
                             sValues &= ",:Memo"
                         End If
 
                         If oEstimate.CustomerMsgRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CustomerMsgRef_ListID", oEstimate.CustomerMsgRef_ListID))
-                            s &= ",CustomerMsgRef_ListID"
+                            sColumns &= ",CustomerMsgRef_ListID"
                             sValues &= ",:CustomerMsgRef_ListID"
                         End If
 
                         If oEstimate.CustomerMsgRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CustomerMsgRef_FullName", oEstimate.CustomerMsgRef_FullName))
-                            s &= ",CustomerMsgRef_FullName"
+                            sColumns &= ",CustomerMsgRef_FullName"
                             sValues &= ",:CustomerMsgRef_FullName"
                         End If
 
                         If oEstimate.IsToBeEmailed = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("IsToBeEmailed", oEstimate.IsToBeEmailed))
-                            s &= ",IsToBeEmailed"
+                            sColumns &= ",IsToBeEmailed"
                             sValues &= ",:IsToBeEmailed"
                         End If
 
                         If oEstimate.IsTaxIncluded = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("IsTaxIncluded", oEstimate.IsTaxIncluded))
-                            s &= ",IsTaxIncluded"
+                            sColumns &= ",IsTaxIncluded"
                             sValues &= ",:IsTaxIncluded"
                         End If
 
                         If oEstimate.ExternalGUID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("ExternalGUID", oEstimate.ExternalGUID))
-                            s &= ",ExternalGUID"
+                            sColumns &= ",ExternalGUID"
                             sValues &= ",:ExternalGUID"
                         End If
 
@@ -1007,21 +1007,21 @@ Partial Public Class Estimates
                         If oEstimate.CustSalesTaxCodeRef_ListID = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CustSalesTaxCodeRef_ListID", oEstimate.CustSalesTaxCodeRef_ListID))
-                            s &= ",CustSalesTaxCodeRef_ListID"
+                            sColumns &= ",CustSalesTaxCodeRef_ListID"
                             sValues &= ",:CustSalesTaxCodeRef_ListID"
                         End If
 
                         If oEstimate.CustSalesTaxCodeRef_FullName = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("CustSalesTaxCodeRef_FullName", oEstimate.CustSalesTaxCodeRef_FullName))
-                            s &= ",CustSalesTaxCodeRef_FullName"
+                            sColumns &= ",CustSalesTaxCodeRef_FullName"
                             sValues &= ",:CustSalesTaxCodeRef_FullName"
                         End If
 
                         If oEstimate.Other = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("Other", oEstimate.Other))
-                            s &= ",Other"
+                            sColumns &= ",Other"
                             sValues &= ",:Other"
                         End If
 
@@ -1035,7 +1035,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField1", oEstimate.CustomField1))
 
                         End If
-                        s &= ",CustomField1"
+                        sColumns &= ",CustomField1"
                         sValues &= ",:CustomField1"
 
                         If oEstimate.CustomField2 = "" Then
@@ -1044,7 +1044,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField2", oEstimate.CustomField2))
 
                         End If
-                        s &= ",CustomField2"
+                        sColumns &= ",CustomField2"
                         sValues &= ",:CustomField2"
 
                         If oEstimate.CustomField3 = "" Then
@@ -1053,7 +1053,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField3", oEstimate.CustomField3))
 
                         End If
-                        s &= ",CustomField3"
+                        sColumns &= ",CustomField3"
                         sValues &= ",:CustomField3"
 
                         If oEstimate.CustomField4 = "" Then
@@ -1062,7 +1062,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField4", oEstimate.CustomField4))
 
                         End If
-                        s &= ",CustomField4"
+                        sColumns &= ",CustomField4"
                         sValues &= ",:CustomField4"
 
                         If oEstimate.CustomField5 = "" Then
@@ -1071,7 +1071,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField5", oEstimate.CustomField5))
 
                         End If
-                        s &= ",CustomField5"
+                        sColumns &= ",CustomField5"
                         sValues &= ",:CustomField5"
 
                         If oEstimate.CustomField6 = "" Then
@@ -1080,7 +1080,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField6", oEstimate.CustomField6))
 
                         End If
-                        s &= ",CustomField6"
+                        sColumns &= ",CustomField6"
                         sValues &= ",:CustomField6"
 
                         If oEstimate.CustomField7 = "" Then
@@ -1089,7 +1089,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField7", oEstimate.CustomField7))
 
                         End If
-                        s &= ",CustomField7"
+                        sColumns &= ",CustomField7"
                         sValues &= ",:CustomField7"
 
                         If oEstimate.CustomField8 = "" Then
@@ -1098,7 +1098,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField8", oEstimate.CustomField8))
 
                         End If
-                        s &= ",CustomField8"
+                        sColumns &= ",CustomField8"
                         sValues &= ",:CustomField8"
 
                         If oEstimate.CustomField9 = "" Then
@@ -1107,7 +1107,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField9", oEstimate.CustomField9))
 
                         End If
-                        s &= ",CustomField9"
+                        sColumns &= ",CustomField9"
                         sValues &= ",:CustomField9"
 
                         If oEstimate.CustomField10 = "" Then
@@ -1116,7 +1116,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField10", oEstimate.CustomField10))
 
                         End If
-                        s &= ",CustomField10"
+                        sColumns &= ",CustomField10"
                         sValues &= ",:CustomField10"
 
                         If oEstimate.CustomField11 = "" Then
@@ -1125,7 +1125,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField11", oEstimate.CustomField11))
 
                         End If
-                        s &= ",CustomField11"
+                        sColumns &= ",CustomField11"
                         sValues &= ",:CustomField11"
 
                         If oEstimate.CustomField12 = "" Then
@@ -1134,7 +1134,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField12", oEstimate.CustomField12))
 
                         End If
-                        s &= ",CustomField12"
+                        sColumns &= ",CustomField12"
                         sValues &= ",:CustomField12"
 
                         If oEstimate.CustomField13 = "" Then
@@ -1143,7 +1143,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField13", oEstimate.CustomField13))
 
                         End If
-                        s &= ",CustomField13"
+                        sColumns &= ",CustomField13"
                         sValues &= ",:CustomField13"
 
                         If oEstimate.CustomField14 = "" Then
@@ -1152,7 +1152,7 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField14", oEstimate.CustomField14))
 
                         End If
-                        s &= ",CustomField14"
+                        sColumns &= ",CustomField14"
                         sValues &= ",:CustomField14"
 
                         If oEstimate.CustomField15 = "" Then
@@ -1161,13 +1161,13 @@ Partial Public Class Estimates
                             .Parameters.Add(New OracleClient.OracleParameter("CustomField15", oEstimate.CustomField15))
 
                         End If
-                        s &= ",CustomField15"
+                        sColumns &= ",CustomField15"
                         sValues &= ",:CustomField15"
 
                         If oEstimate.UserData = "" Then
                         Else
                             .Parameters.Add(New OracleClient.OracleParameter("UserData", oEstimate.UserData))
-                            s &= ",UserData"
+                            sColumns &= ",UserData"
                             sValues &= ",:UserData"
                         End If
 
@@ -1175,7 +1175,7 @@ Partial Public Class Estimates
                         ' estimate ( TxnID,TimeCreated,CustomField1,...,CustomField15 ) VALUES (
                         ' :TxnID,:TimeCreated,:CustomField1,...,:CustomField15 )". The custom
                         ' fields are always present, the others only when non-empty.
-                        sSql &= s & " ) VALUES ( " & sValues & " )"
+                        sSql &= sColumns & " ) VALUES ( " & sValues & " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1271,9 +1271,9 @@ Partial Public Class Estimates
                         ' 1 of 5 and 2 of 5.
                         RaiseEvent ChildRecordEvent(lineCount, linkedTxnCount)
 
-                        s = ""
+                        sColumns = ""
                         sValues = ""
-                        ' s and sValues are reset for every row, so column lists from the previous
+                        ' sColumns and sValues are reset for every row, so column lists from the previous
                         ' row never carry into this statement.
                         sSql = "INSERT INTO linkedtxnret ( "
 
@@ -1287,14 +1287,14 @@ Partial Public Class Estimates
                             If lineItemData.TxnID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("TxnID", lineItemData.TxnID))
-                                s &= "TxnID"
+                                sColumns &= "TxnID"
                                 sValues &= ":TxnID"
                             End If
 
                             If lineItemData.TxnType = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("TxnType", lineItemData.TxnType))
-                                s &= ",TxnType"
+                                sColumns &= ",TxnType"
                                 sValues &= ",:TxnType"
                             End If
 
@@ -1304,21 +1304,21 @@ Partial Public Class Estimates
                                 ' culture. Unreadable text throws, and the remaining linked
                                 ' transactions for this estimate are skipped.
                                 .Parameters.Add(New OracleClient.OracleParameter("TxnDate", Convert.ToDateTime(lineItemData.TxnDate)))
-                                s &= ",TxnDate"
+                                sColumns &= ",TxnDate"
                                 sValues &= ",:TxnDate"
                             End If
 
                             If lineItemData.RefNumber = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("RefNumber", lineItemData.RefNumber))
-                                s &= ",RefNumber"
+                                sColumns &= ",RefNumber"
                                 sValues &= ",:RefNumber"
                             End If
 
                             If lineItemData.LinkType = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("LinkType", lineItemData.LinkType))
-                                s &= ",LinkType"
+                                sColumns &= ",LinkType"
                                 sValues &= ",:LinkType"
                             End If
 
@@ -1327,14 +1327,14 @@ Partial Public Class Estimates
                                 ' Amount is parsed as a decimal. Text that does not parse stops
                                 ' this estimate's linked-transaction inserts at this row.
                                 .Parameters.Add(New OracleClient.OracleParameter("Amount", Convert.ToDecimal(lineItemData.Amount)))
-                                s &= ",Amount"
+                                sColumns &= ",Amount"
                                 sValues &= ",:Amount"
                             End If
 
                             If lineItemData.PARENT_IDKEY = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("PARENT_IDKEY", lineItemData.PARENT_IDKEY))
-                                s &= ",PARENT_IDKEY"
+                                sColumns &= ",PARENT_IDKEY"
                                 sValues &= ",:PARENT_IDKEY"
                             End If
 
@@ -1344,12 +1344,12 @@ Partial Public Class Estimates
                             If lineItemData.SeqNum = -1 Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("SeqNum", lineItemData.SeqNum.ToString))
-                                s &= ",SeqNum"
+                                sColumns &= ",SeqNum"
                                 sValues &= ",:SeqNum"
                             End If
 
 
-                            sSql &= s & " ) VALUES ( " & sValues & " )"
+                            sSql &= sColumns & " ) VALUES ( " & sValues & " )"
 
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
@@ -1413,7 +1413,7 @@ Partial Public Class Estimates
 
                         ' The lists restart for each line so that every INSERT holds only this
                         ' line's columns.
-                        s = ""
+                        sColumns = ""
                         sValues = ""
                         sSql = "INSERT INTO estimatelineret ( "
 
@@ -1427,21 +1427,21 @@ Partial Public Class Estimates
                             If lineItemData.TxnLineID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("TxnLineID", lineItemData.TxnLineID))
-                                s &= "TxnLineID"
+                                sColumns &= "TxnLineID"
                                 sValues &= ":TxnLineID"
                             End If
 
                             If lineItemData.ItemRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("ItemRef_ListID", lineItemData.ItemRef_ListID))
-                                s &= ",ItemRef_ListID"
+                                sColumns &= ",ItemRef_ListID"
                                 sValues &= ",:ItemRef_ListID"
                             End If
 
                             If lineItemData.ItemRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("ItemRef_FullName", lineItemData.ItemRef_FullName))
-                                s &= ",ItemRef_FullName"
+                                sColumns &= ",ItemRef_FullName"
                                 sValues &= ",:ItemRef_FullName"
                             End If
 
@@ -1450,7 +1450,7 @@ Partial Public Class Estimates
                                 ' The source field Desc is stored in the column Description. DESC
                                 ' is a reserved word in Oracle SQL.
                                 .Parameters.Add(New OracleClient.OracleParameter("Description", lineItemData.Desc))
-                                s &= ",Description"
+                                sColumns &= ",Description"
                                 sValues &= ",:Description"
                             End If
 
@@ -1459,35 +1459,35 @@ Partial Public Class Estimates
                                 ' Quantity is parsed as a decimal under the current culture. "2.5"
                                 ' becomes 2.5, and an empty value leaves the column out.
                                 .Parameters.Add(New OracleClient.OracleParameter("Quantity", Convert.ToDecimal(lineItemData.Quantity)))
-                                s &= ",Quantity"
+                                sColumns &= ",Quantity"
                                 sValues &= ",:Quantity"
                             End If
 
                             If lineItemData.UnitOfMeasure = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("UnitOfMeasure", lineItemData.UnitOfMeasure))
-                                s &= ",UnitOfMeasure"
+                                sColumns &= ",UnitOfMeasure"
                                 sValues &= ",:UnitOfMeasure"
                             End If
 
                             If lineItemData.OverrideUOMSetRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("OverrideUOMSetRef_ListID", lineItemData.OverrideUOMSetRef_ListID))
-                                s &= ",OverrideUOMSetRef_ListID"
+                                sColumns &= ",OverrideUOMSetRef_ListID"
                                 sValues &= ",:OverrideUOMSetRef_ListID"
                             End If
 
                             If lineItemData.OverrideUOMSetRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("OverrideUOMSetRef_FullName", lineItemData.OverrideUOMSetRef_FullName))
-                                s &= ",OverrideUOMSetRef_FullName"
+                                sColumns &= ",OverrideUOMSetRef_FullName"
                                 sValues &= ",:OverrideUOMSetRef_FullName"
                             End If
 
                             If lineItemData.Rate = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("Rate", Convert.ToDecimal(lineItemData.Rate)))
-                                s &= ",Rate"
+                                sColumns &= ",Rate"
                                 sValues &= ",:Rate"
                             End If
 
@@ -1496,77 +1496,77 @@ Partial Public Class Estimates
                                 ' RatePercent is stored as the number given. "10" is stored as 10,
                                 ' not 0.10.
                                 .Parameters.Add(New OracleClient.OracleParameter("RatePercent", Convert.ToDecimal(lineItemData.RatePercent)))
-                                s &= ",RatePercent"
+                                sColumns &= ",RatePercent"
                                 sValues &= ",:RatePercent"
                             End If
 
                             If lineItemData.ClassRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("ClassRef_ListID", lineItemData.ClassRef_ListID))
-                                s &= ",ClassRef_ListID"
+                                sColumns &= ",ClassRef_ListID"
                                 sValues &= ",:ClassRef_ListID"
                             End If
 
                             If lineItemData.ClassRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("ClassRef_FullName", lineItemData.ClassRef_FullName))
-                                s &= ",ClassRef_FullName"
+                                sColumns &= ",ClassRef_FullName"
                                 sValues &= ",:ClassRef_FullName"
                             End If
 
                             If lineItemData.Amount = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("Amount", Convert.ToDecimal(lineItemData.Amount)))
-                                s &= ",Amount"
+                                sColumns &= ",Amount"
                                 sValues &= ",:Amount"
                             End If
 
                             If lineItemData.TaxAmount = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("TaxAmount", Convert.ToDecimal(lineItemData.TaxAmount)))
-                                s &= ",TaxAmount"
+                                sColumns &= ",TaxAmount"
                                 sValues &= ",:TaxAmount"
                             End If
 
                             If lineItemData.InvSiteRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("InvSiteRef_ListID", lineItemData.InvSiteRef_ListID))
-                                s &= ",InvSiteRef_ListID"
+                                sColumns &= ",InvSiteRef_ListID"
                                 sValues &= ",:InvSiteRef_ListID"
                             End If
 
                             If lineItemData.InvSiteRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("InvSiteRef_FullName", lineItemData.InvSiteRef_FullName))
-                                s &= ",InvSiteRef_FullName"
+                                sColumns &= ",InvSiteRef_FullName"
                                 sValues &= ",:InvSiteRef_FullName"
                             End If
 
                             If lineItemData.InvSiteLocRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("InvSiteLocRef_ListID", lineItemData.InvSiteLocRef_ListID))
-                                s &= ",InvSiteLocRef_ListID"
+                                sColumns &= ",InvSiteLocRef_ListID"
                                 sValues &= ",:InvSiteLocRef_ListID"
                             End If
 
                             If lineItemData.InvSiteLocRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("InvSiteLocRef_FullName", lineItemData.InvSiteLocRef_FullName))
-                                s &= ",InvSiteLocRef_FullName"
+                                sColumns &= ",InvSiteLocRef_FullName"
                                 sValues &= ",:InvSiteLocRef_FullName"
                             End If
 
                             If lineItemData.SalesTaxCodeRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("SalesTaxCodeRef_ListID", lineItemData.SalesTaxCodeRef_ListID))
-                                s &= ",SalesTaxCodeRef_ListID"
+                                sColumns &= ",SalesTaxCodeRef_ListID"
                                 sValues &= ",:SalesTaxCodeRef_ListID"
                             End If
 
                             If lineItemData.SalesTaxCodeRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("SalesTaxCodeRef_FullName", lineItemData.SalesTaxCodeRef_FullName))
-                                s &= ",SalesTaxCodeRef_FullName"
+                                sColumns &= ",SalesTaxCodeRef_FullName"
                                 sValues &= ",:SalesTaxCodeRef_FullName"
                             End If
 
@@ -1575,28 +1575,28 @@ Partial Public Class Estimates
                                 ' The markup values follow the same decimal parsing. A failure
                                 ' ends this estimate's line inserts at the current row.
                                 .Parameters.Add(New OracleClient.OracleParameter("MarkupRate", Convert.ToDecimal(lineItemData.MarkupRate)))
-                                s &= ",MarkupRate"
+                                sColumns &= ",MarkupRate"
                                 sValues &= ",:MarkupRate"
                             End If
 
                             If lineItemData.MarkupRatePercent = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("MarkupRatePercent", Convert.ToDecimal(lineItemData.MarkupRatePercent)))
-                                s &= ",MarkupRatePercent"
+                                sColumns &= ",MarkupRatePercent"
                                 sValues &= ",:MarkupRatePercent"
                             End If
 
                             If lineItemData.Other1 = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("Other1", lineItemData.Other1))
-                                s &= ",Other1"
+                                sColumns &= ",Other1"
                                 sValues &= ",:Other1"
                             End If
 
                             If lineItemData.Other2 = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("Other2", lineItemData.Other2))
-                                s &= ",Other2"
+                                sColumns &= ",Other2"
                                 sValues &= ",:Other2"
                             End If
 
@@ -1609,7 +1609,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField1", lineItemData.CustomField1))
 
                             End If
-                            s &= ",CustomField1"
+                            sColumns &= ",CustomField1"
                             sValues &= ",:CustomField1"
 
                             If lineItemData.CustomField2 = "" Then
@@ -1618,7 +1618,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField2", lineItemData.CustomField2))
 
                             End If
-                            s &= ",CustomField2"
+                            sColumns &= ",CustomField2"
                             sValues &= ",:CustomField2"
 
                             If lineItemData.CustomField3 = "" Then
@@ -1627,7 +1627,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField3", lineItemData.CustomField3))
 
                             End If
-                            s &= ",CustomField3"
+                            sColumns &= ",CustomField3"
                             sValues &= ",:CustomField3"
 
                             If lineItemData.CustomField4 = "" Then
@@ -1636,7 +1636,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField4", lineItemData.CustomField4))
 
                             End If
-                            s &= ",CustomField4"
+                            sColumns &= ",CustomField4"
                             sValues &= ",:CustomField4"
 
                             If lineItemData.CustomField5 = "" Then
@@ -1645,7 +1645,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField5", lineItemData.CustomField5))
 
                             End If
-                            s &= ",CustomField5"
+                            sColumns &= ",CustomField5"
                             sValues &= ",:CustomField5"
 
                             If lineItemData.CustomField6 = "" Then
@@ -1654,7 +1654,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField6", lineItemData.CustomField6))
 
                             End If
-                            s &= ",CustomField6"
+                            sColumns &= ",CustomField6"
                             sValues &= ",:CustomField6"
 
                             If lineItemData.CustomField7 = "" Then
@@ -1663,7 +1663,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField7", lineItemData.CustomField7))
 
                             End If
-                            s &= ",CustomField7"
+                            sColumns &= ",CustomField7"
                             sValues &= ",:CustomField7"
 
                             If lineItemData.CustomField8 = "" Then
@@ -1672,7 +1672,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField8", lineItemData.CustomField8))
 
                             End If
-                            s &= ",CustomField8"
+                            sColumns &= ",CustomField8"
                             sValues &= ",:CustomField8"
 
                             If lineItemData.CustomField9 = "" Then
@@ -1681,7 +1681,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField9", lineItemData.CustomField9))
 
                             End If
-                            s &= ",CustomField9"
+                            sColumns &= ",CustomField9"
                             sValues &= ",:CustomField9"
 
                             If lineItemData.CustomField10 = "" Then
@@ -1690,7 +1690,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField10", lineItemData.CustomField10))
 
                             End If
-                            s &= ",CustomField10"
+                            sColumns &= ",CustomField10"
                             sValues &= ",:CustomField10"
 
                             If lineItemData.CustomField11 = "" Then
@@ -1699,7 +1699,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField11", lineItemData.CustomField11))
 
                             End If
-                            s &= ",CustomField11"
+                            sColumns &= ",CustomField11"
                             sValues &= ",:CustomField11"
 
                             If lineItemData.CustomField12 = "" Then
@@ -1708,7 +1708,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField12", lineItemData.CustomField12))
 
                             End If
-                            s &= ",CustomField12"
+                            sColumns &= ",CustomField12"
                             sValues &= ",:CustomField12"
 
                             If lineItemData.CustomField13 = "" Then
@@ -1717,7 +1717,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField13", lineItemData.CustomField13))
 
                             End If
-                            s &= ",CustomField13"
+                            sColumns &= ",CustomField13"
                             sValues &= ",:CustomField13"
 
                             If lineItemData.CustomField14 = "" Then
@@ -1726,7 +1726,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField14", lineItemData.CustomField14))
 
                             End If
-                            s &= ",CustomField14"
+                            sColumns &= ",CustomField14"
                             sValues &= ",:CustomField14"
 
                             If lineItemData.CustomField15 = "" Then
@@ -1735,13 +1735,13 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField15", lineItemData.CustomField15))
 
                             End If
-                            s &= ",CustomField15"
+                            sColumns &= ",CustomField15"
                             sValues &= ",:CustomField15"
 
                             If lineItemData.PARENT_IDKEY = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("PARENT_IDKEY", lineItemData.PARENT_IDKEY))
-                                s &= ",PARENT_IDKEY"
+                                sColumns &= ",PARENT_IDKEY"
                                 sValues &= ",:PARENT_IDKEY"
                             End If
 
@@ -1749,7 +1749,7 @@ Partial Public Class Estimates
                             If lineItemData.GroupPARENT_IDKEY = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("GroupPARENT_IDKEY", lineItemData.GroupPARENT_IDKEY))
-                                s &= ",GroupPARENT_IDKEY"
+                                sColumns &= ",GroupPARENT_IDKEY"
                                 sValues &= ",:GroupPARENT_IDKEY"
                             End If
 
@@ -1758,12 +1758,12 @@ Partial Public Class Estimates
                             If lineItemData.SeqNum = -1 Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("SeqNum", lineItemData.SeqNum.ToString))
-                                s &= ",SeqNum"
+                                sColumns &= ",SeqNum"
                                 sValues &= ",:SeqNum"
                             End If
 
 
-                            sSql &= s & " ) VALUES ( " & sValues & " )"
+                            sSql &= sColumns & " ) VALUES ( " & sValues & " )"
 
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
@@ -1825,7 +1825,7 @@ Partial Public Class Estimates
 
                         ' The lists restart for each group row. The nested loop below resets them
                         ' again before each line.
-                        s = ""
+                        sColumns = ""
                         sValues = ""
                         sSql = "INSERT INTO estimatelinegroupret ( "
 
@@ -1839,21 +1839,21 @@ Partial Public Class Estimates
                             If lineItemData.TxnLineID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("TxnLineID", lineItemData.TxnLineID))
-                                s &= "TxnLineID"
+                                sColumns &= "TxnLineID"
                                 sValues &= ":TxnLineID"
                             End If
 
                             If lineItemData.ItemGroupRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("ItemGroupRef_ListID", lineItemData.ItemGroupRef_ListID))
-                                s &= ",ItemGroupRef_ListID"
+                                sColumns &= ",ItemGroupRef_ListID"
                                 sValues &= ",:ItemGroupRef_ListID"
                             End If
 
                             If lineItemData.ItemGroupRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("ItemGroupRef_FullName", lineItemData.ItemGroupRef_FullName))
-                                s &= ",ItemGroupRef_FullName"
+                                sColumns &= ",ItemGroupRef_FullName"
                                 sValues &= ",:ItemGroupRef_FullName"
                             End If
 
@@ -1862,35 +1862,35 @@ Partial Public Class Estimates
                                 ' Group descriptions go into the Description column, matching the
                                 ' line tables.
                                 .Parameters.Add(New OracleClient.OracleParameter("Description", lineItemData.Desc))
-                                s &= ",Description"
+                                sColumns &= ",Description"
                                 sValues &= ",:Description"
                             End If
 
                             If lineItemData.Quantity = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("Quantity", Convert.ToDecimal(lineItemData.Quantity)))
-                                s &= ",Quantity"
+                                sColumns &= ",Quantity"
                                 sValues &= ",:Quantity"
                             End If
 
                             If lineItemData.UnitOfMeasure = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("UnitOfMeasure", lineItemData.UnitOfMeasure))
-                                s &= ",UnitOfMeasure"
+                                sColumns &= ",UnitOfMeasure"
                                 sValues &= ",:UnitOfMeasure"
                             End If
 
                             If lineItemData.OverrideUOMSetRef_ListID = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("OverrideUOMSetRef_ListID", lineItemData.OverrideUOMSetRef_ListID))
-                                s &= ",OverrideUOMSetRef_ListID"
+                                sColumns &= ",OverrideUOMSetRef_ListID"
                                 sValues &= ",:OverrideUOMSetRef_ListID"
                             End If
 
                             If lineItemData.OverrideUOMSetRef_FullName = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("OverrideUOMSetRef_FullName", lineItemData.OverrideUOMSetRef_FullName))
-                                s &= ",OverrideUOMSetRef_FullName"
+                                sColumns &= ",OverrideUOMSetRef_FullName"
                                 sValues &= ",:OverrideUOMSetRef_FullName"
                             End If
 
@@ -1901,14 +1901,14 @@ Partial Public Class Estimates
                                 ' throw FormatException. The Catch then drops this group and the
                                 ' rest of this estimate's groups.
                                 .Parameters.Add(New OracleClient.OracleParameter("IsPrintItemsInGroup", Convert.ToBoolean(lineItemData.IsPrintItemsInGroup)))
-                                s &= ",IsPrintItemsInGroup"
+                                sColumns &= ",IsPrintItemsInGroup"
                                 sValues &= ",:IsPrintItemsInGroup"
                             End If
 
                             If lineItemData.TotalAmount = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("TotalAmount", Convert.ToDecimal(lineItemData.TotalAmount)))
-                                s &= ",TotalAmount"
+                                sColumns &= ",TotalAmount"
                                 sValues &= ",:TotalAmount"
                             End If
 
@@ -1920,7 +1920,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField1", lineItemData.CustomField1))
 
                             End If
-                            s &= ",CustomField1"
+                            sColumns &= ",CustomField1"
                             sValues &= ",:CustomField1"
 
                             If lineItemData.CustomField2 = "" Then
@@ -1929,7 +1929,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField2", lineItemData.CustomField2))
 
                             End If
-                            s &= ",CustomField2"
+                            sColumns &= ",CustomField2"
                             sValues &= ",:CustomField2"
 
                             If lineItemData.CustomField3 = "" Then
@@ -1938,7 +1938,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField3", lineItemData.CustomField3))
 
                             End If
-                            s &= ",CustomField3"
+                            sColumns &= ",CustomField3"
                             sValues &= ",:CustomField3"
 
                             If lineItemData.CustomField4 = "" Then
@@ -1947,7 +1947,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField4", lineItemData.CustomField4))
 
                             End If
-                            s &= ",CustomField4"
+                            sColumns &= ",CustomField4"
                             sValues &= ",:CustomField4"
 
                             If lineItemData.CustomField5 = "" Then
@@ -1956,7 +1956,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField5", lineItemData.CustomField5))
 
                             End If
-                            s &= ",CustomField5"
+                            sColumns &= ",CustomField5"
                             sValues &= ",:CustomField5"
 
                             If lineItemData.CustomField6 = "" Then
@@ -1965,7 +1965,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField6", lineItemData.CustomField6))
 
                             End If
-                            s &= ",CustomField6"
+                            sColumns &= ",CustomField6"
                             sValues &= ",:CustomField6"
 
                             If lineItemData.CustomField7 = "" Then
@@ -1974,7 +1974,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField7", lineItemData.CustomField7))
 
                             End If
-                            s &= ",CustomField7"
+                            sColumns &= ",CustomField7"
                             sValues &= ",:CustomField7"
 
                             If lineItemData.CustomField8 = "" Then
@@ -1983,7 +1983,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField8", lineItemData.CustomField8))
 
                             End If
-                            s &= ",CustomField8"
+                            sColumns &= ",CustomField8"
                             sValues &= ",:CustomField8"
 
                             If lineItemData.CustomField9 = "" Then
@@ -1992,7 +1992,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField9", lineItemData.CustomField9))
 
                             End If
-                            s &= ",CustomField9"
+                            sColumns &= ",CustomField9"
                             sValues &= ",:CustomField9"
 
                             If lineItemData.CustomField10 = "" Then
@@ -2001,7 +2001,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField10", lineItemData.CustomField10))
 
                             End If
-                            s &= ",CustomField10"
+                            sColumns &= ",CustomField10"
                             sValues &= ",:CustomField10"
 
                             If lineItemData.CustomField11 = "" Then
@@ -2010,7 +2010,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField11", lineItemData.CustomField11))
 
                             End If
-                            s &= ",CustomField11"
+                            sColumns &= ",CustomField11"
                             sValues &= ",:CustomField11"
 
                             If lineItemData.CustomField12 = "" Then
@@ -2019,7 +2019,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField12", lineItemData.CustomField12))
 
                             End If
-                            s &= ",CustomField12"
+                            sColumns &= ",CustomField12"
                             sValues &= ",:CustomField12"
 
                             If lineItemData.CustomField13 = "" Then
@@ -2028,7 +2028,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField13", lineItemData.CustomField13))
 
                             End If
-                            s &= ",CustomField13"
+                            sColumns &= ",CustomField13"
                             sValues &= ",:CustomField13"
 
                             If lineItemData.CustomField14 = "" Then
@@ -2037,7 +2037,7 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField14", lineItemData.CustomField14))
 
                             End If
-                            s &= ",CustomField14"
+                            sColumns &= ",CustomField14"
                             sValues &= ",:CustomField14"
 
                             If lineItemData.CustomField15 = "" Then
@@ -2046,20 +2046,20 @@ Partial Public Class Estimates
                                 .Parameters.Add(New OracleClient.OracleParameter("CustomField15", lineItemData.CustomField15))
 
                             End If
-                            s &= ",CustomField15"
+                            sColumns &= ",CustomField15"
                             sValues &= ",:CustomField15"
 
                             If lineItemData.PARENT_IDKEY = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("PARENT_IDKEY", lineItemData.PARENT_IDKEY))
-                                s &= ",PARENT_IDKEY"
+                                sColumns &= ",PARENT_IDKEY"
                                 sValues &= ",:PARENT_IDKEY"
                             End If
 
                             If lineItemData.GroupPARENT_IDKEY = "" Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("GroupPARENT_IDKEY", lineItemData.GroupPARENT_IDKEY))
-                                s &= ",GroupPARENT_IDKEY"
+                                sColumns &= ",GroupPARENT_IDKEY"
                                 sValues &= ",:GroupPARENT_IDKEY"
                             End If
 
@@ -2068,12 +2068,12 @@ Partial Public Class Estimates
                             If lineItemData.SeqNum = -1 Then
                             Else
                                 .Parameters.Add(New OracleClient.OracleParameter("SeqNum", lineItemData.SeqNum.ToString))
-                                s &= ",SeqNum"
+                                sColumns &= ",SeqNum"
                                 sValues &= ",:SeqNum"
                             End If
 
 
-                            sSql &= s & " ) VALUES ( " & sValues & " )"
+                            sSql &= sColumns & " ) VALUES ( " & sValues & " )"
 
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
@@ -2098,7 +2098,7 @@ Partial Public Class Estimates
                         ' lines will differ.
                         For Each lineItemData2 As EstimateLineRet In lineItemData.estimateLineRetList
 
-                            s = ""
+                            sColumns = ""
                             sValues = ""
                             sSql = "INSERT INTO estimatelineret ( "
 
@@ -2111,21 +2111,21 @@ Partial Public Class Estimates
                                 If lineItemData2.TxnLineID = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("TxnLineID", lineItemData2.TxnLineID))
-                                    s &= "TxnLineID"
+                                    sColumns &= "TxnLineID"
                                     sValues &= ":TxnLineID"
                                 End If
 
                                 If lineItemData2.ItemRef_ListID = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("ItemRef_ListID", lineItemData2.ItemRef_ListID))
-                                    s &= ",ItemRef_ListID"
+                                    sColumns &= ",ItemRef_ListID"
                                     sValues &= ",:ItemRef_ListID"
                                 End If
 
                                 If lineItemData2.ItemRef_FullName = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("ItemRef_FullName", lineItemData2.ItemRef_FullName))
-                                    s &= ",ItemRef_FullName"
+                                    sColumns &= ",ItemRef_FullName"
                                     sValues &= ",:ItemRef_FullName"
                                 End If
 
@@ -2134,147 +2134,147 @@ Partial Public Class Estimates
                                     ' The nested line's Desc maps to Description, the same as
                                     ' standalone lines.
                                     .Parameters.Add(New OracleClient.OracleParameter("Description", lineItemData2.Desc))
-                                    s &= ",Description"
+                                    sColumns &= ",Description"
                                     sValues &= ",:Description"
                                 End If
 
                                 If lineItemData2.Quantity = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("Quantity", Convert.ToDecimal(lineItemData2.Quantity)))
-                                    s &= ",Quantity"
+                                    sColumns &= ",Quantity"
                                     sValues &= ",:Quantity"
                                 End If
 
                                 If lineItemData2.UnitOfMeasure = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("UnitOfMeasure", lineItemData2.UnitOfMeasure))
-                                    s &= ",UnitOfMeasure"
+                                    sColumns &= ",UnitOfMeasure"
                                     sValues &= ",:UnitOfMeasure"
                                 End If
 
                                 If lineItemData2.OverrideUOMSetRef_ListID = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("OverrideUOMSetRef_ListID", lineItemData2.OverrideUOMSetRef_ListID))
-                                    s &= ",OverrideUOMSetRef_ListID"
+                                    sColumns &= ",OverrideUOMSetRef_ListID"
                                     sValues &= ",:OverrideUOMSetRef_ListID"
                                 End If
 
                                 If lineItemData2.OverrideUOMSetRef_FullName = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("OverrideUOMSetRef_FullName", lineItemData2.OverrideUOMSetRef_FullName))
-                                    s &= ",OverrideUOMSetRef_FullName"
+                                    sColumns &= ",OverrideUOMSetRef_FullName"
                                     sValues &= ",:OverrideUOMSetRef_FullName"
                                 End If
 
                                 If lineItemData2.Rate = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("Rate", Convert.ToDecimal(lineItemData2.Rate)))
-                                    s &= ",Rate"
+                                    sColumns &= ",Rate"
                                     sValues &= ",:Rate"
                                 End If
 
                                 If lineItemData2.RatePercent = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("RatePercent", Convert.ToDecimal(lineItemData2.RatePercent)))
-                                    s &= ",RatePercent"
+                                    sColumns &= ",RatePercent"
                                     sValues &= ",:RatePercent"
                                 End If
 
                                 If lineItemData2.ClassRef_ListID = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("ClassRef_ListID", lineItemData2.ClassRef_ListID))
-                                    s &= ",ClassRef_ListID"
+                                    sColumns &= ",ClassRef_ListID"
                                     sValues &= ",:ClassRef_ListID"
                                 End If
 
                                 If lineItemData2.ClassRef_FullName = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("ClassRef_FullName", lineItemData2.ClassRef_FullName))
-                                    s &= ",ClassRef_FullName"
+                                    sColumns &= ",ClassRef_FullName"
                                     sValues &= ",:ClassRef_FullName"
                                 End If
 
                                 If lineItemData2.Amount = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("Amount", Convert.ToDecimal(lineItemData2.Amount)))
-                                    s &= ",Amount"
+                                    sColumns &= ",Amount"
                                     sValues &= ",:Amount"
                                 End If
 
                                 If lineItemData2.TaxAmount = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("TaxAmount", Convert.ToDecimal(lineItemData2.TaxAmount)))
-                                    s &= ",TaxAmount"
+                                    sColumns &= ",TaxAmount"
                                     sValues &= ",:TaxAmount"
                                 End If
 
                                 If lineItemData2.InvSiteRef_ListID = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("InvSiteRef_ListID", lineItemData2.InvSiteRef_ListID))
-                                    s &= ",InvSiteRef_ListID"
+                                    sColumns &= ",InvSiteRef_ListID"
                                     sValues &= ",:InvSiteRef_ListID"
                                 End If
 
                                 If lineItemData2.InvSiteRef_FullName = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("InvSiteRef_FullName", lineItemData2.InvSiteRef_FullName))
-                                    s &= ",InvSiteRef_FullName"
+                                    sColumns &= ",InvSiteRef_FullName"
                                     sValues &= ",:InvSiteRef_FullName"
                                 End If
 
                                 If lineItemData2.InvSiteLocRef_ListID = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("InvSiteLocRef_ListID", lineItemData2.InvSiteLocRef_ListID))
-                                    s &= ",InvSiteLocRef_ListID"
+                                    sColumns &= ",InvSiteLocRef_ListID"
                                     sValues &= ",:InvSiteLocRef_ListID"
                                 End If
 
                                 If lineItemData2.InvSiteLocRef_FullName = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("InvSiteLocRef_FullName", lineItemData2.InvSiteLocRef_FullName))
-                                    s &= ",InvSiteLocRef_FullName"
+                                    sColumns &= ",InvSiteLocRef_FullName"
                                     sValues &= ",:InvSiteLocRef_FullName"
                                 End If
 
                                 If lineItemData2.SalesTaxCodeRef_ListID = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("SalesTaxCodeRef_ListID", lineItemData2.SalesTaxCodeRef_ListID))
-                                    s &= ",SalesTaxCodeRef_ListID"
+                                    sColumns &= ",SalesTaxCodeRef_ListID"
                                     sValues &= ",:SalesTaxCodeRef_ListID"
                                 End If
 
                                 If lineItemData2.SalesTaxCodeRef_FullName = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("SalesTaxCodeRef_FullName", lineItemData2.SalesTaxCodeRef_FullName))
-                                    s &= ",SalesTaxCodeRef_FullName"
+                                    sColumns &= ",SalesTaxCodeRef_FullName"
                                     sValues &= ",:SalesTaxCodeRef_FullName"
                                 End If
 
                                 If lineItemData2.MarkupRate = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("MarkupRate", Convert.ToDecimal(lineItemData2.MarkupRate)))
-                                    s &= ",MarkupRate"
+                                    sColumns &= ",MarkupRate"
                                     sValues &= ",:MarkupRate"
                                 End If
 
                                 If lineItemData2.MarkupRatePercent = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("MarkupRatePercent", Convert.ToDecimal(lineItemData2.MarkupRatePercent)))
-                                    s &= ",MarkupRatePercent"
+                                    sColumns &= ",MarkupRatePercent"
                                     sValues &= ",:MarkupRatePercent"
                                 End If
 
                                 If lineItemData2.Other1 = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("Other1", lineItemData2.Other1))
-                                    s &= ",Other1"
+                                    sColumns &= ",Other1"
                                     sValues &= ",:Other1"
                                 End If
 
                                 If lineItemData2.Other2 = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("Other2", lineItemData2.Other2))
-                                    s &= ",Other2"
+                                    sColumns &= ",Other2"
                                     sValues &= ",:Other2"
                                 End If
 
@@ -2286,7 +2286,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField1", lineItemData2.CustomField1))
 
                                 End If
-                                s &= ",CustomField1"
+                                sColumns &= ",CustomField1"
                                 sValues &= ",:CustomField1"
 
                                 If lineItemData2.CustomField2 = "" Then
@@ -2295,7 +2295,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField2", lineItemData2.CustomField2))
 
                                 End If
-                                s &= ",CustomField2"
+                                sColumns &= ",CustomField2"
                                 sValues &= ",:CustomField2"
 
                                 If lineItemData2.CustomField3 = "" Then
@@ -2304,7 +2304,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField3", lineItemData2.CustomField3))
 
                                 End If
-                                s &= ",CustomField3"
+                                sColumns &= ",CustomField3"
                                 sValues &= ",:CustomField3"
 
                                 If lineItemData2.CustomField4 = "" Then
@@ -2313,7 +2313,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField4", lineItemData2.CustomField4))
 
                                 End If
-                                s &= ",CustomField4"
+                                sColumns &= ",CustomField4"
                                 sValues &= ",:CustomField4"
 
                                 If lineItemData2.CustomField5 = "" Then
@@ -2322,7 +2322,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField5", lineItemData2.CustomField5))
 
                                 End If
-                                s &= ",CustomField5"
+                                sColumns &= ",CustomField5"
                                 sValues &= ",:CustomField5"
 
                                 If lineItemData2.CustomField6 = "" Then
@@ -2331,7 +2331,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField6", lineItemData2.CustomField6))
 
                                 End If
-                                s &= ",CustomField6"
+                                sColumns &= ",CustomField6"
                                 sValues &= ",:CustomField6"
 
                                 If lineItemData2.CustomField7 = "" Then
@@ -2340,7 +2340,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField7", lineItemData2.CustomField7))
 
                                 End If
-                                s &= ",CustomField7"
+                                sColumns &= ",CustomField7"
                                 sValues &= ",:CustomField7"
 
                                 If lineItemData2.CustomField8 = "" Then
@@ -2349,7 +2349,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField8", lineItemData2.CustomField8))
 
                                 End If
-                                s &= ",CustomField8"
+                                sColumns &= ",CustomField8"
                                 sValues &= ",:CustomField8"
 
                                 If lineItemData2.CustomField9 = "" Then
@@ -2358,7 +2358,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField9", lineItemData2.CustomField9))
 
                                 End If
-                                s &= ",CustomField9"
+                                sColumns &= ",CustomField9"
                                 sValues &= ",:CustomField9"
 
                                 If lineItemData2.CustomField10 = "" Then
@@ -2367,7 +2367,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField10", lineItemData2.CustomField10))
 
                                 End If
-                                s &= ",CustomField10"
+                                sColumns &= ",CustomField10"
                                 sValues &= ",:CustomField10"
 
                                 If lineItemData2.CustomField11 = "" Then
@@ -2376,7 +2376,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField11", lineItemData2.CustomField11))
 
                                 End If
-                                s &= ",CustomField11"
+                                sColumns &= ",CustomField11"
                                 sValues &= ",:CustomField11"
 
                                 If lineItemData2.CustomField12 = "" Then
@@ -2385,7 +2385,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField12", lineItemData2.CustomField12))
 
                                 End If
-                                s &= ",CustomField12"
+                                sColumns &= ",CustomField12"
                                 sValues &= ",:CustomField12"
 
                                 If lineItemData2.CustomField13 = "" Then
@@ -2394,7 +2394,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField13", lineItemData2.CustomField13))
 
                                 End If
-                                s &= ",CustomField13"
+                                sColumns &= ",CustomField13"
                                 sValues &= ",:CustomField13"
 
                                 If lineItemData2.CustomField14 = "" Then
@@ -2403,7 +2403,7 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField14", lineItemData2.CustomField14))
 
                                 End If
-                                s &= ",CustomField14"
+                                sColumns &= ",CustomField14"
                                 sValues &= ",:CustomField14"
 
                                 If lineItemData2.CustomField15 = "" Then
@@ -2412,20 +2412,20 @@ Partial Public Class Estimates
                                     .Parameters.Add(New OracleClient.OracleParameter("CustomField15", lineItemData2.CustomField15))
 
                                 End If
-                                s &= ",CustomField15"
+                                sColumns &= ",CustomField15"
                                 sValues &= ",:CustomField15"
 
                                 If lineItemData2.PARENT_IDKEY = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("PARENT_IDKEY", lineItemData2.PARENT_IDKEY))
-                                    s &= ",PARENT_IDKEY"
+                                    sColumns &= ",PARENT_IDKEY"
                                     sValues &= ",:PARENT_IDKEY"
                                 End If
 
                                 If lineItemData2.GroupPARENT_IDKEY = "" Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("GroupPARENT_IDKEY", lineItemData2.GroupPARENT_IDKEY))
-                                    s &= ",GroupPARENT_IDKEY"
+                                    sColumns &= ",GroupPARENT_IDKEY"
                                     sValues &= ",:GroupPARENT_IDKEY"
                                 End If
 
@@ -2434,12 +2434,12 @@ Partial Public Class Estimates
                                 If lineItemData2.SeqNum = -1 Then
                                 Else
                                     .Parameters.Add(New OracleClient.OracleParameter("SeqNum", lineItemData2.SeqNum.ToString))
-                                    s &= ",SeqNum"
+                                    sColumns &= ",SeqNum"
                                     sValues &= ",:SeqNum"
                                 End If
 
 
-                                sSql &= s & " ) VALUES ( " & sValues & " )"
+                                sSql &= sColumns & " ) VALUES ( " & sValues & " )"
 
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
