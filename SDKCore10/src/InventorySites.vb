@@ -623,17 +623,16 @@ RestartModRecords:
         Try
             'Send records to database
             Select Case gDatabaseSchema.DbType
-                ' DbType 0 is Access, 1 MySQL, 2 and 4 SQL Server, 3 Oracle. Any other value
-                ' writes nothing and raises no error.
-                Case 0
+                ' Any other database type writes nothing and raises no error.
+                Case DatabaseType.Access
                     AccessPopulate()
-                Case 2
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case 4
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case 1
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case 3
+                Case DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception
