@@ -11,7 +11,7 @@ Partial Public Class ItemReceipts
     ''' processing moves on to the next receipt. gCancel is polled before each receipt in every
     ''' pass, and when it is set the whole method ends, so the later passes do not run.
     ''' </summary>
-    Private Sub AccessPopulate(ByVal _itemReceipList As List(Of ItemReceipt))
+    Private Sub AccessPopulate(ByVal _itemReceiptList As List(Of ItemReceipt))
 
 
         Dim strQuery As String = ""
@@ -31,7 +31,7 @@ Partial Public Class ItemReceipts
 
         ' First pass: one header row per receipt. A receipt that throws is logged and skipped, and
         ' the loop carries on with the next one.
-        For Each receipt In _itemReceipList
+        For Each receipt In _itemReceiptList
             Try
 
                 ' Cancellation is checked before each receipt, never in the middle of building or
@@ -770,7 +770,7 @@ Partial Public Class ItemReceipts
             ' Linked-transaction pass. Each receipt has its linkedtxnret rows cleared through
             ' DeleteChildRecordFromDB with its TxnID, then its linked entries reinserted line by
             ' line.
-            For Each receipt In _itemReceipList
+            For Each receipt In _itemReceiptList
                 If (receipt.linkedTxnList.Count > 0) Then
 
                     Try
@@ -891,7 +891,7 @@ Partial Public Class ItemReceipts
 
             ' Expense-line pass. It follows the same pattern: clear the receipt's expenselineret
             ' rows once, then insert each expense line.
-            For Each receipt In _itemReceipList
+            For Each receipt In _itemReceiptList
                 If (receipt.expenseLineRetList.Count > 0) Then
 
                     Try
@@ -1172,7 +1172,7 @@ Partial Public Class ItemReceipts
 
             ' Item-line pass for lines that sit directly on the receipt. Item lines nested in
             ' groups are written in the group pass that follows.
-            For Each receipt In _itemReceipList
+            For Each receipt In _itemReceiptList
                 If (receipt.itemLineRetList.Count > 0) Then
 
                     Try
@@ -1529,7 +1529,7 @@ Partial Public Class ItemReceipts
 
             ' Item-group pass. It runs after the direct item-line pass, and each group line is
             ' followed by its own nested item lines.
-            For Each receipt In _itemReceipList
+            For Each receipt In _itemReceiptList
                 If (receipt.itemGroupLineRetList.Count > 0) Then
 
                     Try
@@ -2119,7 +2119,7 @@ Partial Public Class ItemReceipts
 
         ' The items-table pass runs whether or not the child tables were reloaded. Every receipt
         ' gets one attempt.
-        For Each receipt In _itemReceipList 'ItemReceiptRets
+        For Each receipt In _itemReceiptList 'ItemReceiptRets
             Try
 
 

@@ -224,19 +224,19 @@ Partial Public Class ItemReceipts
     ''' Writes the receipts with the writer for the configured database type. Both SQL Server types
     ''' share one writer, and any other type writes nothing. Failures are only logged.
     ''' </summary>
-    Private Sub SendResponseToDatabase(ByVal _itemReceipList As List(Of ItemReceipt))
+    Private Sub SendResponseToDatabase(ByVal _itemReceiptList As List(Of ItemReceipt))
         Try
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
-                    Call AccessPopulate(_itemReceipList)
+                    Call AccessPopulate(_itemReceiptList)
                 Case DatabaseType.SQLServer
-                    Call SQLServerPopulate(_itemReceipList)
+                    Call SQLServerPopulate(_itemReceiptList)
                 Case DatabaseType.Azure
-                    Call SQLServerPopulate(_itemReceipList)
+                    Call SQLServerPopulate(_itemReceiptList)
                 Case DatabaseType.MySQL
-                    Call MySQLServerPopulate(_itemReceipList)
+                    Call MySQLServerPopulate(_itemReceiptList)
                 Case DatabaseType.Oracle
-                    Call OraclePopulate(_itemReceipList)
+                    Call OraclePopulate(_itemReceiptList)
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ItemReceipt Response to database. " & ex.Message, gMyName, False)

@@ -15,7 +15,7 @@ Partial Public Class ItemReceipts
     ''' be open, because nothing here opens or closes it. No transaction is started here, so
     ''' statements are not grouped.
     ''' </summary>
-    Private Sub MySQLServerPopulate(ByVal _itemReceipList As List(Of ItemReceipt))
+    Private Sub MySQLServerPopulate(ByVal _itemReceiptList As List(Of ItemReceipt))
 
         Dim selectCmd As String = ""
         Dim updateCmd As String = ""
@@ -35,7 +35,7 @@ Partial Public Class ItemReceipts
         Dim ItemGroupLineRetCount As Long = 0
 
         'insert or update list
-        For Each oItemReceipt In _itemReceipList
+        For Each oItemReceipt In _itemReceiptList
 
             ' Each record has its own Try. A failed conversion or statement is logged, and the
             ' loop continues with the next record.
@@ -671,7 +671,7 @@ Partial Public Class ItemReceipts
             ' failed in the first loop. Child rows can therefore be written for a TxnID that has
             ' no itemreceipt row. The same holds for the expense, item and item group passes
             ' below.
-            For Each oItemReceipt In _itemReceipList
+            For Each oItemReceipt In _itemReceiptList
                 ' A record whose list is empty only has the rows already stored for it in
                 ' linkedtxnret deleted. The expense, item and item group passes follow the same
                 ' rule for their own tables.
@@ -793,7 +793,7 @@ Partial Public Class ItemReceipts
                 End If
             Next
 
-            For Each oItemReceipt In _itemReceipList
+            For Each oItemReceipt In _itemReceiptList
                 If oItemReceipt.expenseLineRetList.Count > 0 Then
                     Try
                         'first delete all current child expenseLines from expenselineret table
@@ -1051,7 +1051,7 @@ Partial Public Class ItemReceipts
                 End If
             Next
 
-            For Each oItemReceipt In _itemReceipList
+            For Each oItemReceipt In _itemReceiptList
                 If oItemReceipt.itemLineRetList.Count > 0 Then
                     Try
                         'first delete all current child itemLines from itemlineret table
@@ -1376,7 +1376,7 @@ Partial Public Class ItemReceipts
 
             ' Item group lines are written after all top-level item lines. Each group line's own
             ' item lines are deleted and written right after that group row is inserted.
-            For Each oItemReceipt In _itemReceipList
+            For Each oItemReceipt In _itemReceiptList
                 If oItemReceipt.itemGroupLineRetList.Count > 0 Then
                     Try
                         'first delete all current child itemGroupLines from itemgrouplineret table
@@ -1907,7 +1907,7 @@ Partial Public Class ItemReceipts
         End If
 
         'Create the List table for the list users use
-        For Each oItemReceipt In _itemReceipList
+        For Each oItemReceipt In _itemReceiptList
             ' The items entries are written for every record. They do not depend on whether its
             ' parent row or its children were written, nor on gSupportSubTablesPopulate.
             Try

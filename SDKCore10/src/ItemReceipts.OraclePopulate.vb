@@ -19,7 +19,7 @@ Partial Public Class ItemReceipts
     ''' A failure on one receipt is logged, and the loop moves on to the next receipt. A cancel
     ''' request ends the whole method at once, including any later passes.
     ''' </summary>
-    Private Sub OraclePopulate(ByVal _itemReceipList As List(Of ItemReceipt))
+    Private Sub OraclePopulate(ByVal _itemReceiptList As List(Of ItemReceipt))
 
         ' sSQLCmd holds only the existence lookup. sSQLCmd1 holds the write statement that the
         ' error log quotes. Keeping them apart means the lookup never overwrites the text that is
@@ -29,7 +29,7 @@ Partial Public Class ItemReceipts
         Dim sFields As String = "", sValues As String = ""
         ' Declared as Object because ExecuteScalar returns Object. The later comparison with zero
         ' is late-bound, so it only compiles with Option Strict Off.
-        Dim itemreceipCount As Object = 0
+        Dim itemReceiptCount As Object = 0
         ' Running totals of child rows across all receipts. The child passes pass them to
         ' ChildRecordEvent as the denominator. For example, three receipts with 2, 0 and 4 linked
         ' transactions give 6 here.
@@ -39,7 +39,7 @@ Partial Public Class ItemReceipts
         Dim itemGroupLineRetCount As Long = 0
 
         ' Each receipt has its own Try, so a failed lookup or write affects only that receipt.
-        For Each itemreceip In _itemReceipList
+        For Each receipt In _itemReceiptList
             Try
 
                 ' The cancel check sits inside the Try. Exit Sub leaves the method directly, so no
@@ -57,7 +57,7 @@ Partial Public Class ItemReceipts
                 RaiseEvent StatusEvent("Sending to database: ItemReceipt")
 
                 ' The existence lookup runs only when at least one of the three flags calls for
-                ' it. When the lookup is skipped, itemreceipCount keeps whatever value it already
+                ' it. When the lookup is skipped, itemReceiptCount keeps whatever value it already
                 ' holds. That value is zero at the start of the method, and zero sends the receipt
                 ' down the insert branch.
                 If gSupportUserDataField = True Or gAppendData = "" Or gTableHasRecords = True Then
@@ -66,14 +66,14 @@ Partial Public Class ItemReceipts
                     ' Fresh command for the lookup. The TxnID is passed as a parameter, so its
                     ' content never enters the SQL text.
                     commandOracle = New OracleCommand(sSQLCmd, oConnOracle)
-                    commandOracle.Parameters.Add(New OracleParameter("TxnID", itemreceip.TxnID))
-                    itemreceipCount = commandOracle.ExecuteScalar
+                    commandOracle.Parameters.Add(New OracleParameter("TxnID", receipt.TxnID))
+                    itemReceiptCount = commandOracle.ExecuteScalar
                     commandOracle.Dispose()
                 End If
 
                 ' A count above zero means at least one stored row already carries this TxnID. The
                 ' receipt is then rewritten in place instead of being inserted again.
-                If itemreceipCount > 0 Then
+                If itemReceiptCount > 0 Then
                     ' Only columns whose source value is non-empty are put into the SET list. A
                     ' field that arrives empty therefore leaves the stored column as it was and
                     ' does not clear it. The insert branch differs: it lists every custom field
@@ -90,173 +90,173 @@ Partial Public Class ItemReceipts
 
                     With commandOracle
                         .Parameters.Clear()
-                        If itemreceip.TimeCreated <> "" Then
+                        If receipt.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture. A timestamp that
                             ' does not parse throws FormatException. The Catch below handles it,
                             ' so the whole receipt is logged and skipped, and no row is changed
                             ' for it.
-                            .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(itemreceip.TimeCreated)))
+                            .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(receipt.TimeCreated)))
                             sSQLCmd1 = sSQLCmd1 & "TimeCreated=:TimeCreated"
                         End If
-                        If itemreceip.TimeModified <> "" Then
-                            .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(itemreceip.TimeModified)))
+                        If receipt.TimeModified <> "" Then
+                            .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(receipt.TimeModified)))
                             sSQLCmd1 = sSQLCmd1 & ",TimeModified=:TimeModified"
                         End If
-                        If itemreceip.EditSequence <> "" Then
-                            .Parameters.Add(New OracleParameter("EditSequence", itemreceip.EditSequence))
+                        If receipt.EditSequence <> "" Then
+                            .Parameters.Add(New OracleParameter("EditSequence", receipt.EditSequence))
                             sSQLCmd1 = sSQLCmd1 & ",EditSequence=:EditSequence"
                         End If
-                        If itemreceip.TxnNumber <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnNumber", itemreceip.TxnNumber))
+                        If receipt.TxnNumber <> "" Then
+                            .Parameters.Add(New OracleParameter("TxnNumber", receipt.TxnNumber))
                             sSQLCmd1 = sSQLCmd1 & ",TxnNumber=:TxnNumber"
                         End If
-                        If itemreceip.VendorRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("VendorRef_ListID", itemreceip.VendorRef_ListID))
+                        If receipt.VendorRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("VendorRef_ListID", receipt.VendorRef_ListID))
                             sSQLCmd1 = sSQLCmd1 & ",VendorRef_ListID=:VendorRef_ListID"
                         End If
-                        If itemreceip.VendorRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("VendorRef_FullName", itemreceip.VendorRef_FullName))
+                        If receipt.VendorRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("VendorRef_FullName", receipt.VendorRef_FullName))
                             sSQLCmd1 = sSQLCmd1 & ",VendorRef_FullName=:VendorRef_FullName"
                         End If
-                        If itemreceip.APAccountRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("APAccountRef_ListID", itemreceip.APAccountRef_ListID))
+                        If receipt.APAccountRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("APAccountRef_ListID", receipt.APAccountRef_ListID))
                             sSQLCmd1 = sSQLCmd1 & ",APAccountRef_ListID=:APAccountRef_ListID"
                         End If
-                        If itemreceip.APAccountRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("APAccountRef_FullName", itemreceip.APAccountRef_FullName))
+                        If receipt.APAccountRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("APAccountRef_FullName", receipt.APAccountRef_FullName))
                             sSQLCmd1 = sSQLCmd1 & ",APAccountRef_FullName=:APAccountRef_FullName"
                         End If
-                        If itemreceip.TxnDate <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(itemreceip.TxnDate)))
+                        If receipt.TxnDate <> "" Then
+                            .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(receipt.TxnDate)))
                             sSQLCmd1 = sSQLCmd1 & ",TxnDate=:TxnDate"
                         End If
-                        If itemreceip.TotalAmount <> "" Then
+                        If receipt.TotalAmount <> "" Then
                             ' Convert.ToDecimal also uses the current culture's separators. Under
                             ' a culture that uses the comma as its decimal mark and the period for
                             ' grouping, "12.50" is read as 1250, not 12.5. The text must match the
                             ' culture the process runs under.
-                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(itemreceip.TotalAmount)))
+                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(receipt.TotalAmount)))
                             sSQLCmd1 = sSQLCmd1 & ",TotalAmount=:TotalAmount"
                         End If
-                        If itemreceip.CurrencyRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("CurrencyRef_ListID", itemreceip.CurrencyRef_ListID))
+                        If receipt.CurrencyRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("CurrencyRef_ListID", receipt.CurrencyRef_ListID))
                             sSQLCmd1 = sSQLCmd1 & ",CurrencyRef_ListID=:CurrencyRef_ListID"
                         End If
-                        If itemreceip.CurrencyRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("CurrencyRef_FullName", itemreceip.CurrencyRef_FullName))
+                        If receipt.CurrencyRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("CurrencyRef_FullName", receipt.CurrencyRef_FullName))
                             sSQLCmd1 = sSQLCmd1 & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
-                        If itemreceip.LiabilityAccountRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_ListID", itemreceip.LiabilityAccountRef_ListID))
+                        If receipt.LiabilityAccountRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_ListID", receipt.LiabilityAccountRef_ListID))
                             sSQLCmd1 = sSQLCmd1 & ",LiabilityAccountRef_ListID=:LiabilityAccountRef_ListID"
                         End If
-                        If itemreceip.LiabilityAccountRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_FullName", itemreceip.LiabilityAccountRef_FullName))
+                        If receipt.LiabilityAccountRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_FullName", receipt.LiabilityAccountRef_FullName))
                             sSQLCmd1 = sSQLCmd1 & ",LiabilityAccountRef_FullName=:LiabilityAccountRef_FullName"
                         End If
-                        If itemreceip.ExchangeRate <> "" Then
+                        If receipt.ExchangeRate <> "" Then
                             ' ExchangeRate goes through the same culture-dependent decimal
                             ' conversion as the amounts. A value that does not parse abandons the
                             ' receipt, and nothing is written for it.
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(itemreceip.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(receipt.ExchangeRate)))
                             sSQLCmd1 = sSQLCmd1 & ",ExchangeRate=:ExchangeRate"
                         End If
-                        If itemreceip.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(itemreceip.TotalAmountInHomeCurrency)))
+                        If receipt.TotalAmountInHomeCurrency <> "" Then
+                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(receipt.TotalAmountInHomeCurrency)))
                             sSQLCmd1 = sSQLCmd1 & ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                         End If
-                        If itemreceip.RefNumber <> "" Then
-                            .Parameters.Add(New OracleParameter("RefNumber", itemreceip.RefNumber))
+                        If receipt.RefNumber <> "" Then
+                            .Parameters.Add(New OracleParameter("RefNumber", receipt.RefNumber))
                             sSQLCmd1 = sSQLCmd1 & ",RefNumber=:RefNumber"
                         End If
-                        If itemreceip.Memo <> "" Then
-                            .Parameters.Add(New OracleParameter("Memo", itemreceip.Memo))
+                        If receipt.Memo <> "" Then
+                            .Parameters.Add(New OracleParameter("Memo", receipt.Memo))
                             sSQLCmd1 = sSQLCmd1 & ",Memo=:Memo"
                         End If
-                        If itemreceip.IsTaxIncluded <> "" Then
+                        If receipt.IsTaxIncluded <> "" Then
                             ' IsTaxIncluded is bound as the raw string without conversion.
                             ' Whatever text the source supplies is what reaches the column.
-                            .Parameters.Add(New OracleParameter("IsTaxIncluded", itemreceip.IsTaxIncluded))
+                            .Parameters.Add(New OracleParameter("IsTaxIncluded", receipt.IsTaxIncluded))
                             sSQLCmd1 = sSQLCmd1 & ",IsTaxIncluded=:IsTaxIncluded"
                         End If
-                        If itemreceip.SalesTaxCodeRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_ListID", itemreceip.SalesTaxCodeRef_ListID))
+                        If receipt.SalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_ListID", receipt.SalesTaxCodeRef_ListID))
                             sSQLCmd1 = sSQLCmd1 & ",SalesTaxCodeRef_ListID=:SalesTaxCodeRef_ListID"
                         End If
-                        If itemreceip.SalesTaxCodeRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_FullName", itemreceip.SalesTaxCodeRef_FullName))
+                        If receipt.SalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_FullName", receipt.SalesTaxCodeRef_FullName))
                             sSQLCmd1 = sSQLCmd1 & ",SalesTaxCodeRef_FullName=:SalesTaxCodeRef_FullName"
                         End If
-                        If itemreceip.ExternalGUID <> "" Then
-                            .Parameters.Add(New OracleParameter("ExternalGUID", itemreceip.ExternalGUID))
+                        If receipt.ExternalGUID <> "" Then
+                            .Parameters.Add(New OracleParameter("ExternalGUID", receipt.ExternalGUID))
                             sSQLCmd1 = sSQLCmd1 & ",ExternalGUID=:ExternalGUID"
                         End If
 
                         ' On update, each custom field is set only when non-empty. A stored custom
                         ' value is never cleared from here.
-                        If itemreceip.CustomField1 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField1", itemreceip.CustomField1))
+                        If receipt.CustomField1 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField1", receipt.CustomField1))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField1=:CustomField1"
                         End If
-                        If itemreceip.CustomField2 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField2", itemreceip.CustomField2))
+                        If receipt.CustomField2 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField2", receipt.CustomField2))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField2=:CustomField2"
                         End If
-                        If itemreceip.CustomField3 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField3", itemreceip.CustomField3))
+                        If receipt.CustomField3 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField3", receipt.CustomField3))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField3=:CustomField3"
                         End If
-                        If itemreceip.CustomField4 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField4", itemreceip.CustomField4))
+                        If receipt.CustomField4 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField4", receipt.CustomField4))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField4=:CustomField4"
                         End If
-                        If itemreceip.CustomField5 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField5", itemreceip.CustomField5))
+                        If receipt.CustomField5 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField5", receipt.CustomField5))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField5=:CustomField5"
                         End If
-                        If itemreceip.CustomField6 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField6", itemreceip.CustomField6))
+                        If receipt.CustomField6 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField6", receipt.CustomField6))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField6=:CustomField6"
                         End If
-                        If itemreceip.CustomField7 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField7", itemreceip.CustomField7))
+                        If receipt.CustomField7 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField7", receipt.CustomField7))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField7=:CustomField7"
                         End If
-                        If itemreceip.CustomField8 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField8", itemreceip.CustomField8))
+                        If receipt.CustomField8 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField8", receipt.CustomField8))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField8=:CustomField8"
                         End If
-                        If itemreceip.CustomField9 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField9", itemreceip.CustomField9))
+                        If receipt.CustomField9 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField9", receipt.CustomField9))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField9=:CustomField9"
                         End If
-                        If itemreceip.CustomField10 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField10", itemreceip.CustomField10))
+                        If receipt.CustomField10 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField10", receipt.CustomField10))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField10=:CustomField10"
                         End If
-                        If itemreceip.CustomField11 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField11", itemreceip.CustomField11))
+                        If receipt.CustomField11 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField11", receipt.CustomField11))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField11=:CustomField11"
                         End If
-                        If itemreceip.CustomField12 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField12", itemreceip.CustomField12))
+                        If receipt.CustomField12 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField12", receipt.CustomField12))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField12=:CustomField12"
                         End If
-                        If itemreceip.CustomField13 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField13", itemreceip.CustomField13))
+                        If receipt.CustomField13 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField13", receipt.CustomField13))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField13=:CustomField13"
                         End If
-                        If itemreceip.CustomField14 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField14", itemreceip.CustomField14))
+                        If receipt.CustomField14 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField14", receipt.CustomField14))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField14=:CustomField14"
                         End If
-                        If itemreceip.CustomField15 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField15", itemreceip.CustomField15))
+                        If receipt.CustomField15 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField15", receipt.CustomField15))
                             sSQLCmd1 = sSQLCmd1 & ",CustomField15=:CustomField15"
                         End If
 
-                        If itemreceip.UserData <> "" Then
-                            .Parameters.Add(New OracleParameter("UserData", itemreceip.UserData))
+                        If receipt.UserData <> "" Then
+                            .Parameters.Add(New OracleParameter("UserData", receipt.UserData))
                             sSQLCmd1 = sSQLCmd1 & ",UserData=:UserData"
                         End If
 
@@ -270,10 +270,10 @@ Partial Public Class ItemReceipts
                             ' Both timestamps are parsed here whether or not the earlier blocks
                             ' found them non-empty. An empty TimeCreated or TimeModified therefore
                             ' fails the update whenever this flag is set.
-                            If DateTime.Parse(itemreceip.TimeCreated) = DateTime.Parse(itemreceip.TimeModified) Then
+                            If DateTime.Parse(receipt.TimeCreated) = DateTime.Parse(receipt.TimeModified) Then
                                 .Parameters.Add(New OracleParameter("LSData", "QBAdded"))
                                 sSQLCmd1 = sSQLCmd1 & ",LSData=:LSData"
-                            ElseIf DateTime.Parse(itemreceip.TimeCreated) < DateTime.Parse(itemreceip.TimeModified) Then
+                            ElseIf DateTime.Parse(receipt.TimeCreated) < DateTime.Parse(receipt.TimeModified) Then
                                 .Parameters.Add(New OracleParameter("LSData", "QBUpdated"))
                                 sSQLCmd1 = sSQLCmd1 & ",LSData=:LSData"
                             End If
@@ -285,8 +285,8 @@ Partial Public Class ItemReceipts
 
                         ' The TxnID parameter is added last, matching its place at the end of the
                         ' statement, as positional binding requires.
-                        If itemreceip.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", itemreceip.TxnID))
+                        If receipt.TxnID <> "" Then
+                            .Parameters.Add(New OracleParameter("TxnID", receipt.TxnID))
                             sSQLCmd1 = sSQLCmd1 & " WHERE TxnID=:TxnID"
                         End If
 
@@ -324,140 +324,140 @@ Partial Public Class ItemReceipts
 
                         ' TxnID is the only insert field appended without a leading comma, so it
                         ' opens both the column list and the value list.
-                        If itemreceip.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", itemreceip.TxnID))
+                        If receipt.TxnID <> "" Then
+                            .Parameters.Add(New OracleParameter("TxnID", receipt.TxnID))
                             sFields = sFields & "TxnID"
                             sValues = sValues & ":TxnID"
                         End If
 
-                        If itemreceip.TimeCreated <> "" Then
-                            .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(itemreceip.TimeCreated)))
+                        If receipt.TimeCreated <> "" Then
+                            .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(receipt.TimeCreated)))
                             sFields = sFields & ",TimeCreated"
                             sValues = sValues & ",:TimeCreated"
                         End If
 
-                        If itemreceip.TimeModified <> "" Then
-                            .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(itemreceip.TimeModified)))
+                        If receipt.TimeModified <> "" Then
+                            .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(receipt.TimeModified)))
                             sFields = sFields & ",TimeModified"
                             sValues = sValues & ",:TimeModified"
                         End If
 
-                        If itemreceip.EditSequence <> "" Then
-                            .Parameters.Add(New OracleParameter("EditSequence", itemreceip.EditSequence))
+                        If receipt.EditSequence <> "" Then
+                            .Parameters.Add(New OracleParameter("EditSequence", receipt.EditSequence))
                             sFields = sFields & ",EditSequence"
                             sValues = sValues & ",:EditSequence"
                         End If
 
-                        If itemreceip.TxnNumber <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnNumber", itemreceip.TxnNumber))
+                        If receipt.TxnNumber <> "" Then
+                            .Parameters.Add(New OracleParameter("TxnNumber", receipt.TxnNumber))
                             sFields = sFields & ",TxnNumber"
                             sValues = sValues & ",:TxnNumber"
                         End If
 
-                        If itemreceip.VendorRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("VendorRef_ListID", itemreceip.VendorRef_ListID))
+                        If receipt.VendorRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("VendorRef_ListID", receipt.VendorRef_ListID))
                             sFields = sFields & ",VendorRef_ListID"
                             sValues = sValues & ",:VendorRef_ListID"
                         End If
 
-                        If itemreceip.VendorRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("VendorRef_FullName", itemreceip.VendorRef_FullName))
+                        If receipt.VendorRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("VendorRef_FullName", receipt.VendorRef_FullName))
                             sFields = sFields & ",VendorRef_FullName"
                             sValues = sValues & ",:VendorRef_FullName"
                         End If
 
-                        If itemreceip.APAccountRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("APAccountRef_ListID", itemreceip.APAccountRef_ListID))
+                        If receipt.APAccountRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("APAccountRef_ListID", receipt.APAccountRef_ListID))
                             sFields = sFields & ",APAccountRef_ListID"
                             sValues = sValues & ",:APAccountRef_ListID"
                         End If
 
-                        If itemreceip.APAccountRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("APAccountRef_FullName", itemreceip.APAccountRef_FullName))
+                        If receipt.APAccountRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("APAccountRef_FullName", receipt.APAccountRef_FullName))
                             sFields = sFields & ",APAccountRef_FullName"
                             sValues = sValues & ",:APAccountRef_FullName"
                         End If
 
-                        If itemreceip.TxnDate <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(itemreceip.TxnDate)))
+                        If receipt.TxnDate <> "" Then
+                            .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(receipt.TxnDate)))
                             sFields = sFields & ",TxnDate"
                             sValues = sValues & ",:TxnDate"
                         End If
 
-                        If itemreceip.TotalAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(itemreceip.TotalAmount)))
+                        If receipt.TotalAmount <> "" Then
+                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(receipt.TotalAmount)))
                             sFields = sFields & ",TotalAmount"
                             sValues = sValues & ",:TotalAmount"
                         End If
 
-                        If itemreceip.CurrencyRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("CurrencyRef_ListID", itemreceip.CurrencyRef_ListID))
+                        If receipt.CurrencyRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("CurrencyRef_ListID", receipt.CurrencyRef_ListID))
                             sFields = sFields & ",CurrencyRef_ListID"
                             sValues = sValues & ",:CurrencyRef_ListID"
                         End If
 
-                        If itemreceip.CurrencyRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("CurrencyRef_FullName", itemreceip.CurrencyRef_FullName))
+                        If receipt.CurrencyRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("CurrencyRef_FullName", receipt.CurrencyRef_FullName))
                             sFields = sFields & ",CurrencyRef_FullName"
                             sValues = sValues & ",:CurrencyRef_FullName"
                         End If
 
-                        If itemreceip.LiabilityAccountRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_ListID", itemreceip.LiabilityAccountRef_ListID))
+                        If receipt.LiabilityAccountRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_ListID", receipt.LiabilityAccountRef_ListID))
                             sFields = sFields & ",LiabilityAccountRef_ListID"
                             sValues = sValues & ",:LiabilityAccountRef_ListID"
                         End If
 
-                        If itemreceip.LiabilityAccountRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_FullName", itemreceip.LiabilityAccountRef_FullName))
+                        If receipt.LiabilityAccountRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("LiabilityAccountRef_FullName", receipt.LiabilityAccountRef_FullName))
                             sFields = sFields & ",LiabilityAccountRef_FullName"
                             sValues = sValues & ",:LiabilityAccountRef_FullName"
                         End If
 
-                        If itemreceip.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(itemreceip.ExchangeRate)))
+                        If receipt.ExchangeRate <> "" Then
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(receipt.ExchangeRate)))
                             sFields = sFields & ",ExchangeRate"
                             sValues = sValues & ",:ExchangeRate"
                         End If
 
-                        If itemreceip.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(itemreceip.TotalAmountInHomeCurrency)))
+                        If receipt.TotalAmountInHomeCurrency <> "" Then
+                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(receipt.TotalAmountInHomeCurrency)))
                             sFields = sFields & ",TotalAmountInHomeCurrency"
                             sValues = sValues & ",:TotalAmountInHomeCurrency"
                         End If
 
-                        If itemreceip.RefNumber <> "" Then
-                            .Parameters.Add(New OracleParameter("RefNumber", itemreceip.RefNumber))
+                        If receipt.RefNumber <> "" Then
+                            .Parameters.Add(New OracleParameter("RefNumber", receipt.RefNumber))
                             sFields = sFields & ",RefNumber"
                             sValues = sValues & ",:RefNumber"
                         End If
 
-                        If itemreceip.Memo <> "" Then
-                            .Parameters.Add(New OracleParameter("Memo", itemreceip.Memo))
+                        If receipt.Memo <> "" Then
+                            .Parameters.Add(New OracleParameter("Memo", receipt.Memo))
                             sFields = sFields & ",Memo"
                             sValues = sValues & ",:Memo"
                         End If
 
-                        If itemreceip.IsTaxIncluded <> "" Then
-                            .Parameters.Add(New OracleParameter("IsTaxIncluded", itemreceip.IsTaxIncluded))
+                        If receipt.IsTaxIncluded <> "" Then
+                            .Parameters.Add(New OracleParameter("IsTaxIncluded", receipt.IsTaxIncluded))
                             sFields = sFields & ",IsTaxIncluded"
                             sValues = sValues & ",:IsTaxIncluded"
                         End If
 
-                        If itemreceip.SalesTaxCodeRef_ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_ListID", itemreceip.SalesTaxCodeRef_ListID))
+                        If receipt.SalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_ListID", receipt.SalesTaxCodeRef_ListID))
                             sFields = sFields & ",SalesTaxCodeRef_ListID"
                             sValues = sValues & ",:SalesTaxCodeRef_ListID"
                         End If
 
-                        If itemreceip.SalesTaxCodeRef_FullName <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_FullName", itemreceip.SalesTaxCodeRef_FullName))
+                        If receipt.SalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.Add(New OracleParameter("SalesTaxCodeRef_FullName", receipt.SalesTaxCodeRef_FullName))
                             sFields = sFields & ",SalesTaxCodeRef_FullName"
                             sValues = sValues & ",:SalesTaxCodeRef_FullName"
                         End If
 
-                        If itemreceip.ExternalGUID <> "" Then
-                            .Parameters.Add(New OracleParameter("ExternalGUID", itemreceip.ExternalGUID))
+                        If receipt.ExternalGUID <> "" Then
+                            .Parameters.Add(New OracleParameter("ExternalGUID", receipt.ExternalGUID))
                             sFields = sFields & ",ExternalGUID"
                             sValues = sValues & ",:ExternalGUID"
                         End If
@@ -466,40 +466,40 @@ Partial Public Class ItemReceipts
                         ' when the source value is empty. The column count therefore does not
                         ' depend on which custom fields the source filled, and each of these
                         ' columns gets an explicit null instead of its default.
-                        If itemreceip.CustomField1 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField1", itemreceip.CustomField1))
+                        If receipt.CustomField1 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField1", receipt.CustomField1))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField1", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField1"
                         sValues = sValues & ",:CustomField1"
 
-                        If itemreceip.CustomField2 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField2", itemreceip.CustomField2))
+                        If receipt.CustomField2 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField2", receipt.CustomField2))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField2", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField2"
                         sValues = sValues & ",:CustomField2"
 
-                        If itemreceip.CustomField3 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField3", itemreceip.CustomField3))
+                        If receipt.CustomField3 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField3", receipt.CustomField3))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField3", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField3"
                         sValues = sValues & ",:CustomField3"
 
-                        If itemreceip.CustomField4 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField4", itemreceip.CustomField4))
+                        If receipt.CustomField4 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField4", receipt.CustomField4))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField4", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField4"
                         sValues = sValues & ",:CustomField4"
 
-                        If itemreceip.CustomField5 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField5", itemreceip.CustomField5))
+                        If receipt.CustomField5 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField5", receipt.CustomField5))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField5", System.Convert.DBNull))
                         End If
@@ -507,32 +507,32 @@ Partial Public Class ItemReceipts
                         sValues = sValues & ",:CustomField5"
 
 
-                        If itemreceip.CustomField6 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField6", itemreceip.CustomField6))
+                        If receipt.CustomField6 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField6", receipt.CustomField6))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField6", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField6"
                         sValues = sValues & ",:CustomField6"
 
-                        If itemreceip.CustomField7 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField7", itemreceip.CustomField7))
+                        If receipt.CustomField7 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField7", receipt.CustomField7))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField7", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField7"
                         sValues = sValues & ",:CustomField7"
 
-                        If itemreceip.CustomField8 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField8", itemreceip.CustomField8))
+                        If receipt.CustomField8 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField8", receipt.CustomField8))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField8", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField8"
                         sValues = sValues & ",:CustomField8"
 
-                        If itemreceip.CustomField9 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField9", itemreceip.CustomField9))
+                        If receipt.CustomField9 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField9", receipt.CustomField9))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField9", System.Convert.DBNull))
                         End If
@@ -540,32 +540,32 @@ Partial Public Class ItemReceipts
                         sValues = sValues & ",:CustomField9"
 
 
-                        If itemreceip.CustomField10 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField10", itemreceip.CustomField10))
+                        If receipt.CustomField10 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField10", receipt.CustomField10))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField10", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField10"
                         sValues = sValues & ",:CustomField10"
 
-                        If itemreceip.CustomField11 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField11", itemreceip.CustomField11))
+                        If receipt.CustomField11 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField11", receipt.CustomField11))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField11", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField11"
                         sValues = sValues & ",:CustomField11"
 
-                        If itemreceip.CustomField12 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField12", itemreceip.CustomField12))
+                        If receipt.CustomField12 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField12", receipt.CustomField12))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField12", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField12"
                         sValues = sValues & ",:CustomField12"
 
-                        If itemreceip.CustomField13 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField13", itemreceip.CustomField13))
+                        If receipt.CustomField13 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField13", receipt.CustomField13))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField13", System.Convert.DBNull))
                         End If
@@ -573,16 +573,16 @@ Partial Public Class ItemReceipts
                         sValues = sValues & ",:CustomField13"
 
 
-                        If itemreceip.CustomField14 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField14", itemreceip.CustomField14))
+                        If receipt.CustomField14 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField14", receipt.CustomField14))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField14", System.Convert.DBNull))
                         End If
                         sFields = sFields & ",CustomField14"
                         sValues = sValues & ",:CustomField14"
 
-                        If itemreceip.CustomField15 <> "" Then
-                            .Parameters.Add(New OracleParameter("CustomField15", itemreceip.CustomField15))
+                        If receipt.CustomField15 <> "" Then
+                            .Parameters.Add(New OracleParameter("CustomField15", receipt.CustomField15))
                         Else
                             .Parameters.Add(New OracleParameter("CustomField15", System.Convert.DBNull))
                         End If
@@ -593,8 +593,8 @@ Partial Public Class ItemReceipts
                         ' UserData is included only when non-empty. An empty value leaves the
                         ' column out of the insert, so the column takes whatever default the table
                         ' defines.
-                        If itemreceip.UserData <> "" Then
-                            .Parameters.Add(New OracleParameter("UserData", itemreceip.UserData))
+                        If receipt.UserData <> "" Then
+                            .Parameters.Add(New OracleParameter("UserData", receipt.UserData))
                             sFields = sFields & ",UserData"
                             sValues = sValues & ",:UserData"
                         End If
@@ -604,11 +604,11 @@ Partial Public Class ItemReceipts
                         ' creation is earlier it is QBUpdated. If creation is later, the column is
                         ' left out entirely.
                         If gSetLSDataQBAddedQBUpdated = True Then
-                            If DateTime.Parse(itemreceip.TimeCreated) = DateTime.Parse(itemreceip.TimeModified) Then
+                            If DateTime.Parse(receipt.TimeCreated) = DateTime.Parse(receipt.TimeModified) Then
                                 .Parameters.Add(New OracleParameter("LSData", "QBAdded"))
                                 sFields = sFields & ",LSData"
                                 sValues = sValues & ",:LSData"
-                            ElseIf DateTime.Parse(itemreceip.TimeCreated) < DateTime.Parse(itemreceip.TimeModified) Then
+                            ElseIf DateTime.Parse(receipt.TimeCreated) < DateTime.Parse(receipt.TimeModified) Then
                                 .Parameters.Add(New OracleParameter("LSData", "QBUpdated"))
                                 sFields = sFields & ",LSData"
                                 sValues = sValues & ",:LSData"
@@ -645,16 +645,16 @@ Partial Public Class ItemReceipts
                 ' These sums are taken inside the Try, after the header write. A receipt whose
                 ' header failed adds nothing to them. Its child rows are still written in the
                 ' later passes, because those passes walk the full list.
-                linkedTxnCount = linkedTxnCount + itemreceip.linkedTxnList.Count
-                expenseLineRetCount = expenseLineRetCount + itemreceip.expenseLineRetList.Count
-                itemLineRetCount = itemLineRetCount + itemreceip.itemLineRetList.Count
-                itemGroupLineRetCount = itemGroupLineRetCount + itemreceip.itemGroupLineRetList.Count
+                linkedTxnCount = linkedTxnCount + receipt.linkedTxnList.Count
+                expenseLineRetCount = expenseLineRetCount + receipt.expenseLineRetList.Count
+                itemLineRetCount = itemLineRetCount + receipt.itemLineRetList.Count
+                itemGroupLineRetCount = itemGroupLineRetCount + receipt.itemGroupLineRetList.Count
 
             Catch ex As Exception
                 If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' The log entry carries the receipt's TxnID and the statement text built so far,
                 ' so the failing receipt can be found again.
-                glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & receipt.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                 ' Recording the error does not stop the loop. The next receipt is processed as
                 ' normal.
                 NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
@@ -666,11 +666,11 @@ Partial Public Class ItemReceipts
         ' lines. When the flag is off, the items pass below still runs.
         If gSupportSubTablesPopulate Then
 
-            For Each itemreceip In _itemReceipList
+            For Each receipt In _itemReceiptList
 
                 ' A receipt with no linked transactions only has the rows stored for it on an
                 ' earlier run deleted.
-                If itemreceip.linkedTxnList.Count > 0 Then
+                If receipt.linkedTxnList.Count > 0 Then
 
                     ' One Try covers all of this receipt's linked transactions. A failed insert
                     ' abandons the rest of them, but the next receipt is still processed.
@@ -689,12 +689,12 @@ Partial Public Class ItemReceipts
                         ' Nothing in this method wraps the delete and the inserts in a single
                         ' transaction. If an insert fails partway, the receipt keeps only the rows
                         ' inserted before the failure.
-                        DeleteChildRecordFromDB("linkedtxnret", itemreceip.TxnID)
+                        DeleteChildRecordFromDB("linkedtxnret", receipt.TxnID)
                         RaiseEvent ChildTableEvent("LinkedTxn")
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
                         Dim linkedTxnRecNo As Long = 0
 
-                        For Each linkedTxn In itemreceip.linkedTxnList
+                        For Each linkedTxn In receipt.linkedTxnList
 
                             linkedTxnRecNo = linkedTxnRecNo + 1
 
@@ -792,20 +792,20 @@ Partial Public Class ItemReceipts
                         If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log entry names the receipt and quotes the last statement built for
                         ' it.
-                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
+                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & receipt.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
                 Else
-                    DeleteChildRecordFromDB("linkedtxnret", itemreceip.TxnID)
+                    DeleteChildRecordFromDB("linkedtxnret", receipt.TxnID)
                 End If
 
             Next
 
-            For Each itemreceip In _itemReceipList
+            For Each receipt In _itemReceiptList
 
                 ' As with linked transactions, an empty expense list only deletes the expense
                 ' lines stored earlier for the receipt.
-                If itemreceip.expenseLineRetList.Count > 0 Then
+                If receipt.expenseLineRetList.Count > 0 Then
                     ' The Try is per receipt. One bad expense line stops the remaining lines of
                     ' the same receipt only.
                     Try
@@ -819,11 +819,11 @@ Partial Public Class ItemReceipts
                         ' Delete-then-insert keeps the expense table in step with the source for
                         ' this receipt. A failure after the delete leaves only the lines written
                         ' before it.
-                        DeleteChildRecordFromDB("expenselineret", itemreceip.TxnID)
+                        DeleteChildRecordFromDB("expenselineret", receipt.TxnID)
                         RaiseEvent ChildTableEvent("ExpenseLineRet")
                         RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
                         Dim expenseLineRetRecNo As Long = 0
-                        For Each expenseLineRet In itemreceip.expenseLineRetList
+                        For Each expenseLineRet In receipt.expenseLineRetList
 
                             expenseLineRetRecNo = expenseLineRetRecNo + 1
 
@@ -1085,20 +1085,20 @@ Partial Public Class ItemReceipts
                         If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log entry names the receipt and quotes the last expense statement
                         ' built.
-                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
+                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & receipt.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
                 Else
-                    DeleteChildRecordFromDB("expenselineret", itemreceip.TxnID)
+                    DeleteChildRecordFromDB("expenselineret", receipt.TxnID)
                 End If
 
             Next
 
-            For Each itemreceip In _itemReceipList
+            For Each receipt In _itemReceiptList
 
                 ' Receipts with no top-level item lines only have their stored item lines
                 ' deleted.
-                If itemreceip.itemLineRetList.Count > 0 Then
+                If receipt.itemLineRetList.Count > 0 Then
                     ' A failure on any item line abandons the remaining item lines of this
                     ' receipt. Later receipts continue.
                     Try
@@ -1112,13 +1112,13 @@ Partial Public Class ItemReceipts
                         ' Item lines for the receipt are cleared by its TxnID before reinsertion.
                         ' Item lines that belong to group lines are handled separately in the
                         ' group pass, which deletes by the group line's id.
-                        DeleteChildRecordFromDB("itemlineret", itemreceip.TxnID)
+                        DeleteChildRecordFromDB("itemlineret", receipt.TxnID)
                         ' The listener label matches the name used in the status text, not the
                         ' table name itemlineret.
                         RaiseEvent ChildTableEvent("ItemLineRet")
                         RaiseEvent StatusEvent("Sending to database: ItemLineRet")
                         Dim itemLineRetRecNo As Long = 0
-                        For Each itemLineRet In itemreceip.itemLineRetList
+                        For Each itemLineRet In receipt.itemLineRetList
 
                             itemLineRetRecNo = itemLineRetRecNo + 1
 
@@ -1459,20 +1459,20 @@ Partial Public Class ItemReceipts
                         If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log entry names the receipt and quotes the last item-line statement
                         ' built.
-                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
+                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & receipt.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
                 Else
-                    DeleteChildRecordFromDB("itemlineret", itemreceip.TxnID)
+                    DeleteChildRecordFromDB("itemlineret", receipt.TxnID)
                 End If
 
             Next
 
-            For Each itemreceip In _itemReceipList
+            For Each receipt In _itemReceiptList
 
                 ' An empty group-line list only deletes the group lines stored earlier for this
                 ' receipt.
-                If itemreceip.itemGroupLineRetList.Count > 0 Then
+                If receipt.itemGroupLineRetList.Count > 0 Then
                     ' One Try spans every group line of the receipt and all of their nested item
                     ' lines. A failure in any of them abandons the rest of this receipt's groups.
                     Try
@@ -1485,7 +1485,7 @@ Partial Public Class ItemReceipts
 
                         ' Group lines are cleared by the receipt's TxnID. Their nested item lines
                         ' are cleared one group at a time further down.
-                        DeleteChildRecordFromDB("itemgrouplineret", itemreceip.TxnID)
+                        DeleteChildRecordFromDB("itemgrouplineret", receipt.TxnID)
                         ' The listener label is ItemGroupLine, while the table written is
                         ' itemgrouplineret.
                         RaiseEvent ChildTableEvent("ItemGroupLine")
@@ -1493,7 +1493,7 @@ Partial Public Class ItemReceipts
                         Dim itemGroupLineRecNo As Long = 0
                         ' Group lines are written in list order. Their SeqNum, when set, is stored
                         ' alongside them.
-                        For Each itemGroupLine In itemreceip.itemGroupLineRetList
+                        For Each itemGroupLine In receipt.itemGroupLineRetList
 
                             itemGroupLineRecNo = itemGroupLineRecNo + 1
 
@@ -2057,11 +2057,11 @@ Partial Public Class ItemReceipts
                         If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The quoted statement may be a group insert or a nested item-line insert,
                         ' whichever was built last.
-                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
+                        glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & receipt.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
                     End Try
                 Else
-                    DeleteChildRecordFromDB("itemgrouplineret", itemreceip.TxnID)
+                    DeleteChildRecordFromDB("itemgrouplineret", receipt.TxnID)
                 End If
 
             Next
@@ -2070,7 +2070,7 @@ Partial Public Class ItemReceipts
 
         ' The items pass runs for every receipt, whether or not its header or child rows were
         ' written. It also runs whether sub-tables are enabled or not.
-        For Each itemreceip In _itemReceipList
+        For Each receipt In _itemReceiptList
             Try
 
                 ' The status is raised before the cancel check here. A cancelled run can therefore
@@ -2084,7 +2084,7 @@ Partial Public Class ItemReceipts
 
                 ' The existing items entry for this TxnID is removed before the new one is
                 ' inserted. Each receipt then has one current entry.
-                DeleteListRecordFromDB("items", itemreceip.TxnID, False)
+                DeleteListRecordFromDB("items", receipt.TxnID, False)
 
                 sFields = ""
                 sValues = ""
@@ -2098,8 +2098,8 @@ Partial Public Class ItemReceipts
                     ' The receipt's TxnID is stored in the ListID column of the shared items
                     ' table. Entries from different transaction types therefore share one id
                     ' column.
-                    If itemreceip.TxnID <> "" Then
-                        .Parameters.Add(New OracleParameter("ListID", itemreceip.TxnID))
+                    If receipt.TxnID <> "" Then
+                        .Parameters.Add(New OracleParameter("ListID", receipt.TxnID))
                         sFields = sFields & "ListID"
                         sValues = sValues & ":ListID"
                     End If
@@ -2111,8 +2111,8 @@ Partial Public Class ItemReceipts
                     sValues = sValues & ",:TableName"
 
                     ' ExternalGUID is copied only when the receipt has one.
-                    If itemreceip.ExternalGUID <> "" Then
-                        .Parameters.Add(New OracleParameter("ExternalGUID", itemreceip.ExternalGUID))
+                    If receipt.ExternalGUID <> "" Then
+                        .Parameters.Add(New OracleParameter("ExternalGUID", receipt.ExternalGUID))
                         sFields = sFields & ",ExternalGUID"
                         sValues = sValues & ",:ExternalGUID"
                     End If
@@ -2131,7 +2131,7 @@ Partial Public Class ItemReceipts
 
             Catch ex As Exception
                 If commandOracle IsNot Nothing Then commandOracle.Dispose()
-                glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemreceip.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & receipt.TxnID & ". " & sSQLCmd1 & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
         Next

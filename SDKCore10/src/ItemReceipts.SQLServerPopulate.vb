@@ -18,7 +18,7 @@ Partial Public Class ItemReceipts
     ''' item lines, group lines, items. Errors are caught per receipt, so one bad record never stops
     ''' the others.
     ''' </summary>
-    Private Sub SQLServerPopulate(_itemReceipList As List(Of ItemReceipt))
+    Private Sub SQLServerPopulate(_itemReceiptList As List(Of ItemReceipt))
 
         ' sql is declared outside the loops so each Catch can log the statement that was being
         ' built when the failure happened.
@@ -37,7 +37,7 @@ Partial Public Class ItemReceipts
         Dim itemGroupLineRetCount As Long = 0
 
         Try
-            For Each itemReceip As ItemReceipt In _itemReceipList
+            For Each itemReceip As ItemReceipt In _itemReceiptList
                 Try
                     ' A cancel here stops every later pass as well. Receipts already written in
                     ' this loop get no child rows and no items entry in this call.
@@ -727,7 +727,7 @@ Partial Public Class ItemReceipts
         ' over the list, and in each pass a Try/Catch wraps each receipt.
         If (gSupportSubTablesPopulate = True) Then
             Try
-                For Each itemReceip As ItemReceipt In _itemReceipList
+                For Each itemReceip As ItemReceipt In _itemReceiptList
                     ' A receipt whose linked-transaction list is empty only has the rows already
                     ' stored for it deleted.
                     If (itemReceip.linkedTxnList.Count > 0) Then
@@ -849,7 +849,7 @@ Partial Public Class ItemReceipts
             End Try
 
             Try
-                For Each itemReceip As ItemReceipt In _itemReceipList
+                For Each itemReceip As ItemReceipt In _itemReceiptList
                     If (itemReceip.expenseLineRetList.Count > 0) Then
                         Try
                             If gCancel = True Then
@@ -1131,7 +1131,7 @@ Partial Public Class ItemReceipts
             End Try
 
             Try
-                For Each itemReceip As ItemReceipt In _itemReceipList
+                For Each itemReceip As ItemReceipt In _itemReceiptList
                     If (itemReceip.itemLineRetList.Count > 0) Then
                         Try
                             If gCancel = True Then
@@ -1488,7 +1488,7 @@ Partial Public Class ItemReceipts
             End Try
 
             Try
-                For Each itemReceip As ItemReceipt In _itemReceipList
+                For Each itemReceip As ItemReceipt In _itemReceiptList
                     If (itemReceip.itemGroupLineRetList.Count > 0) Then
                         Try
                             If gCancel = True Then
@@ -2068,7 +2068,7 @@ Partial Public Class ItemReceipts
         ' This pass is not gated by gSupportSubTablesPopulate. It visits every receipt in the
         ' list, including any whose header insert or update failed above.
         Try
-            For Each itemReceip As ItemReceipt In _itemReceipList
+            For Each itemReceip As ItemReceipt In _itemReceiptList
                 Try
                     ' The status is raised before the cancel check, so a cancelled run still shows
                     ' this step once.
