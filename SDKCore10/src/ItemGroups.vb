@@ -379,12 +379,12 @@ Public Class ItemGroups
             If gStatusCode = "0" Then
                 WalkListDeletedRetQueryRs()
                 If gDeleteDeletedRecordsFromDatabase Then
-                    Dim justlogged As Boolean = True
+                    Dim recordDeleted As Boolean = True
                     For Each ld As ListDeletedRet In gListDeletedRetList
                         DeleteChildRecordFromDB("itemgrouplineret", ld.ListID)
                         DeleteListRecordFromDB("items", ld.ListID, False)
-                        DeleteListRecordFromDB(TableNameDB, ld.ListID, justlogged)
-                        If justlogged Then
+                        DeleteListRecordFromDB(TableNameDB, ld.ListID, recordDeleted)
+                        If recordDeleted Then
                             glog.LogEntry(gInfo, ld.PrintData, "ListDeleted")
                         End If
                     Next

@@ -379,13 +379,13 @@ Public Class ItemOtherCharges
             If gStatusCode = "0" Then
                 WalkListDeletedRetQueryRs()
                 If gDeleteDeletedRecordsFromDatabase Then
-                    Dim justlogged As Boolean = True
+                    Dim recordDeleted As Boolean = True
                     For Each ld As ListDeletedRet In gListDeletedRetList
                         DeleteChildRecordFromDB("salesorpurchaseret", ld.ListID)
                         DeleteChildRecordFromDB("salesandpurchaseret", ld.ListID)
                         DeleteListRecordFromDB("items", ld.ListID, False)
-                        DeleteListRecordFromDB(TableNameDB, ld.ListID, justlogged)
-                        If justlogged Then
+                        DeleteListRecordFromDB(TableNameDB, ld.ListID, recordDeleted)
+                        If recordDeleted Then
                             glog.LogEntry(gInfo, ld.PrintData, "ListDeleted")
                         End If
                     Next

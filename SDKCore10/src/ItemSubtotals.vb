@@ -530,14 +530,14 @@ Public Class ItemSubtotals
             If gStatusCode = "0" Then
                 WalkListDeletedRetQueryRs()
                 If gDeleteDeletedRecordsFromDatabase = True Then
-                    Dim justlogged As Boolean = True 'Just used this variable for not writing the log twice for the same table in the log file
+                    Dim recordDeleted As Boolean = True 'Just used this variable for not writing the log twice for the same table in the log file
                     For Each ld As ListDeletedRet In gListDeletedRetList
                         'Delete the record from the items table as well
                         DeleteListRecordFromDB("items", ld.ListID, False)
                         ' The items row for the same ListID is removed on the line above, so
                         ' neither table keeps the deleted subtotal.
-                        DeleteListRecordFromDB(TableNameDB, ld.ListID, justlogged)
-                        If justlogged = True Then
+                        DeleteListRecordFromDB(TableNameDB, ld.ListID, recordDeleted)
+                        If recordDeleted = True Then
                             glog.LogEntry(gInfo, ld.PrintData, "ListDeleted", False)
                         End If
                     Next
