@@ -264,7 +264,7 @@ Public Class ItemSalesTaxGroups
     Private Function PopulateBlockMultiThreat()
         Dim IteratorID As String = ""
         ' Starts from the total found by Populate and counts down one page per chunk written.
-        Dim gTmpTotalRecords As Integer = gtotalRecord
+        Dim remainingRecords As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -322,14 +322,14 @@ Public Class ItemSalesTaxGroups
                 ' One page is taken off per chunk written, whatever that chunk's size. With 1700
                 ' expected and 500 per query the countdown goes 1200, 700, 200, -300, so four
                 ' chunks are written before the loop exits.
-                gTmpTotalRecords = gTmpTotalRecords - gTask.AmountRecordsPerQuery
+                remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
                 itemSalesTaxGroupList = mItemSalesTaxGroupParsedQueue.Dequeue()
 
                 SendResponseToDatabase(itemSalesTaxGroupList)
 
                 itemSalesTaxGroupList = New List(Of ItemSalesTaxGroup)
                 ' More chunks are expected while the countdown is above zero.
-                If gTmpTotalRecords > 0 Then Continue Do
+                If remainingRecords > 0 Then Continue Do
                 Exit Do
 
             Loop
@@ -406,7 +406,6 @@ Public Class ItemSalesTaxGroups
     ''' to continue it.
     ''' </summary>
     Private Function PopulateBlock() As Boolean
-        Dim gTmpTotalRecords As Integer
         Try
             gRecordSent = 0
             mRecordCount = 0
@@ -600,15 +599,15 @@ Public Class ItemSalesTaxGroups
             If gStatusCode = "0" Then
                 WalkListDeletedRetQueryRs()
                 If gDeleteDeletedRecordsFromDatabase Then
-                    Dim gStatusOK As Boolean = True
+                    Dim recordDeleted As Boolean = True
                     For Each _deletedRecord As ListDeletedRet In gListDeletedRetList
                         ' Children go first, then the shared items row, then the group row itself.
                         DeleteChildRecordFromDB("itemsalestaxrefret", _deletedRecord.ListID)
                         DeleteListRecordFromDB("items", _deletedRecord.ListID, False)
-                        ' gStatusOK is set True once before the loop. The deleted record is logged
+                        ' recordDeleted is set True once before the loop. The deleted record is logged
                         ' only while it is still True after this call.
-                        DeleteListRecordFromDB(TableNameDB, _deletedRecord.ListID, gStatusOK)
-                        If gStatusOK Then glog.LogEntry(gInfo, _deletedRecord.PrintData, "ListDeleted", False)
+                        DeleteListRecordFromDB(TableNameDB, _deletedRecord.ListID, recordDeleted)
+                        If recordDeleted Then glog.LogEntry(gInfo, _deletedRecord.PrintData, "ListDeleted", False)
                     Next
                 End If
                 If gSendDeletedRecordsToDatabase Then
@@ -923,19 +922,19 @@ Public Class ItemSalesTaxGroups
                 Exit Sub
             End If
             '_____________________________________________________________________________________________________________________
-            Dim gErrString As String = ""
+            Dim errorMessage As String = ""
             ' An empty string means the record can be sent; any other text is the reason it
             ' cannot.
-            gErrString = _tempItemSalesTaxGroup.CheckBeforeSend_AddRq()
-            If gErrString = "" Then
+            errorMessage = _tempItemSalesTaxGroup.CheckBeforeSend_AddRq()
+            If errorMessage = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
                 ' A non-empty return from the body builder (which has logged and recorded the
                 ' error) ends the method before anything is sent, and marks the record as a failed
                 ' add.
-                gErrString = _tempItemSalesTaxGroup.BuildXml_AddRq()
-                If gErrString <> "" Then
+                errorMessage = _tempItemSalesTaxGroup.BuildXml_AddRq()
+                If errorMessage <> "" Then
                     gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
-                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gErrString))
+                    gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, errorMessage))
                     gOperationResult = "Error"
                     SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
@@ -1008,13 +1007,13 @@ Public Class ItemSalesTaxGroups
                 ' A record that fails the check still gets request and response entries, with the
                 ' response holding the check message.
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
-                gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gErrString))
-                glog.LogEntry(gError, "ItemSalesTaxGroup table. ListID: " & _tempItemSalesTaxGroup.ListID & ". Error . " & gErrString, gMyName, False)
+                gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, errorMessage))
+                glog.LogEntry(gError, "ItemSalesTaxGroup table. ListID: " & _tempItemSalesTaxGroup.ListID & ". Error . " & errorMessage, gMyName, False)
                 If gSetOperationFieldToResult Then
                     gOperationResult = "Error"
                     SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
                 End If
-                NewError(TableNameQB, "AddRecords", gErrString, gIDKEYUpdating)
+                NewError(TableNameQB, "AddRecords", errorMessage, gIDKEYUpdating)
                 RaiseEvent StatusEvent("Error parsing record from database...")
 
             End If
@@ -1038,9 +1037,9 @@ Public Class ItemSalesTaxGroups
                 RaiseEvent CancelEvent()
                 Exit Sub
             End If
-            Dim gErrString As String = ""
-            gErrString = _tempItemSalesTaxGroup.CheckBeforeSend_ModRq()
-            If gErrString = "" Then
+            Dim errorMessage As String = ""
+            errorMessage = _tempItemSalesTaxGroup.CheckBeforeSend_ModRq()
+            If errorMessage = "" Then
                 ' Status 3200 sends the request again with the EditSequence taken from the ModRs
                 ' reply. Any other status leaves the loop after one pass.
                 Do
@@ -1049,10 +1048,10 @@ Public Class ItemSalesTaxGroups
                     ' A non-empty return from the body builder (which has logged and recorded
                     ' the error) ends the method before anything is sent, and marks the record as
                     ' a failed modify.
-                    gErrString = _tempItemSalesTaxGroup.BuildXml_ModRq()
-                    If gErrString <> "" Then
+                    errorMessage = _tempItemSalesTaxGroup.BuildXml_ModRq()
+                    If errorMessage <> "" Then
                         gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
-                        gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gErrString))
+                        gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, errorMessage))
                         gOperationResult = "Error"
                         SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
                         RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
@@ -1111,13 +1110,13 @@ Public Class ItemSalesTaxGroups
                 End If
             Else
                 gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
-                gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, gErrString))
-                glog.LogEntry(gError, "ItemSalesTaxGroup table. ListID: " & _tempItemSalesTaxGroup.ListID & ". Error . " & gErrString, gMyName, False)
+                gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemSalesTaxGroup.ListID, errorMessage))
+                glog.LogEntry(gError, "ItemSalesTaxGroup table. ListID: " & _tempItemSalesTaxGroup.ListID & ". Error . " & errorMessage, gMyName, False)
                 If gSetOperationFieldToResult Then
                     gOperationResult = "Error"
                     SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
                 End If
-                NewError(TableNameQB, "ModRecords", gErrString, gIDKEYUpdating)
+                NewError(TableNameQB, "ModRecords", errorMessage, gIDKEYUpdating)
                 RaiseEvent StatusEvent("Error parsing record from database...")
             End If
 
