@@ -548,11 +548,11 @@ RestartModRecords:
                         ' again. There is no attempt limit: the jump repeats for as long as
                         ' the answer stays 3200.
                         If gStatusCode = "3200" Then
-                            Dim _ItemLInventorySiteist As New List(Of InventorySite)
-                            WalkInventorySiteQueryRs(_ItemLInventorySiteist, gResponse, False, True)
+                            Dim _modRs As New List(Of InventorySite)
+                            WalkInventorySiteQueryRs(_modRs, gResponse, False, True)
                             ' First throws if the response holds no InventorySiteRet. The
                             ' outer catch then logs it and the record is not retried.
-                            _tempInventorySite.EditSequence = _ItemLInventorySiteist.First.EditSequence
+                            _tempInventorySite.EditSequence = _modRs.First.EditSequence
                             GoTo RestartModRecords
                         End If
                         If gResponseQBError <> "" Then

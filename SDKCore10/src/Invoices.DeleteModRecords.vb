@@ -20,7 +20,7 @@ Partial Public Class Invoices
                 Exit Sub
             End If
 
-            Dim gRespTxnID As String = "" 'TxnID
+            Dim responseTxnID As String = "" 'TxnID
             Dim ErrorMessage As String = ""
             Dim count As Integer = 0
             Dim invoiceLineRetList As New List(Of InvoiceLineRet)
@@ -88,11 +88,11 @@ Partial Public Class Invoices
                         ' and the mod is abandoned.
                         If gStatusCode = "3200" Then
                             If gForceUpdateToQuickBooks = True Then
-                                Dim jitTempMod As New List(Of Invoice)
+                                Dim _modRs As New List(Of Invoice)
                                 ' The fourth argument is True when a ModRs response is parsed
                                 ' and False when a query response is parsed.
-                                WalkInvoiceQueryRs(jitTempMod, gResponse, False, True)
-                                _tempInvoice.EditSequence = jitTempMod.First.EditSequence
+                                WalkInvoiceQueryRs(_modRs, gResponse, False, True)
+                                _tempInvoice.EditSequence = _modRs.First.EditSequence
                             Else
                                 ' gIDKEYUpdating is set here so the conflict error below
                                 ' carries this TxnID.
@@ -138,7 +138,7 @@ Partial Public Class Invoices
                     'Refresh data extension fields
                     invoiceList = New List(Of Invoice)
                     WalkInvoiceQueryRs(invoiceList, gResponse, False, True)
-                    gRespTxnID = invoiceList.First.TxnID
+                    responseTxnID = invoiceList.First.TxnID
 
                     'Add Custom field to the Qwc File
                     CustomFieldsListMaker(_tempInvoice.CustomField1, _tempInvoice.CustomField2, _tempInvoice.CustomField3, _tempInvoice.CustomField4, _tempInvoice.CustomField5, _tempInvoice.CustomField6, _tempInvoice.CustomField7, _tempInvoice.CustomField8, _tempInvoice.CustomField9, _tempInvoice.CustomField10, _tempInvoice.CustomField11, _tempInvoice.CustomField12, _tempInvoice.CustomField13, _tempInvoice.CustomField14, _tempInvoice.CustomField15)
@@ -180,7 +180,7 @@ Partial Public Class Invoices
                                 BuildXmlTableHeaderModRq("DataExt", count1)
                             End If
 
-                            If BuildDataExtMod(dataExtName, count1, "", "", "", TableNameQB, gRespTxnID, "") = False Then
+                            If BuildDataExtMod(dataExtName, count1, "", "", "", TableNameQB, responseTxnID, "") = False Then
                                 'If no dataext added, then it skips it, so we don't leave an empty open aggregate because that will leave a mess and throw error.
                                 Continue For
                             End If
@@ -209,8 +209,8 @@ Partial Public Class Invoices
                             End If
 
                             'Save Request and response to Global Variables
-                            gRequestXmlList.Add(Tuple.Create(gRespTxnID, gXmlBuilder.GetXmlRequest))
-                            gResponseXmlList.Add(Tuple.Create(gRespTxnID, gResponse & gResponseQBError))
+                            gRequestXmlList.Add(Tuple.Create(responseTxnID, gXmlBuilder.GetXmlRequest))
+                            gResponseXmlList.Add(Tuple.Create(responseTxnID, gResponse & gResponseQBError))
 
                         Catch ex As Exception
                             NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & dataExtName, gIDKEYUpdating)
@@ -221,7 +221,7 @@ Partial Public Class Invoices
                     Next
 
                     'Refresh data extension fields
-                    SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.Invoice, gRespTxnID)
+                    SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.Invoice, responseTxnID)
                     GetAttributes(TableNameQB)
 
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
@@ -235,7 +235,7 @@ Partial Public Class Invoices
 
                         'Modifying Custom Fields item lines
                         If invoiceList.Count > 0 Then
-                            Dim countTest As Integer = 0
+                            Dim lineIndex As Integer = 0
 
                             For Each InvoiceLine In invoiceLineRetList
 
@@ -245,14 +245,14 @@ Partial Public Class Invoices
                                     ' the refreshed QuickBooks list. This relies on
                                     ' invoiceLineRetList holding the kept lines in QuickBooks
                                     ' order with the new lines after them. For example, with
-                                    ' two kept lines and one new one, countTest is 2, so the
+                                    ' two kept lines and one new one, lineIndex is 2, so the
                                     ' new line takes the third returned TxnLineID.
-                                    InvoiceLine.TxnLineID = invoiceList.First.invoiceLineRetList.Item(countTest).TxnLineID
+                                    InvoiceLine.TxnLineID = invoiceList.First.invoiceLineRetList.Item(lineIndex).TxnLineID
                                 Else
                                     flagNew = False
                                 End If
 
-                                countTest += 1
+                                lineIndex += 1
 
                                 'Add Custom field to the Qwc File
                                 CustomFieldsListMaker(InvoiceLine.CustomField1, InvoiceLine.CustomField2, InvoiceLine.CustomField3, InvoiceLine.CustomField4, InvoiceLine.CustomField5, InvoiceLine.CustomField6, InvoiceLine.CustomField7, InvoiceLine.CustomField8, InvoiceLine.CustomField9, InvoiceLine.CustomField10, InvoiceLine.CustomField11, InvoiceLine.CustomField12, InvoiceLine.CustomField13, InvoiceLine.CustomField14, InvoiceLine.CustomField15)
@@ -294,7 +294,7 @@ Partial Public Class Invoices
                                             ' below.
                                             BuildXmlTableHeaderDelRq("DataExt", count1)
 
-                                            If BuildDataExtMod("Null", count1, "", "", "", TableNameQB, gRespTxnID, InvoiceLine.TxnLineID) = False Then
+                                            If BuildDataExtMod("Null", count1, "", "", "", TableNameQB, responseTxnID, InvoiceLine.TxnLineID) = False Then
                                                 'If no dataext added, then it skips it, so we don't leave an empty open aggregate because that will leave a mess and throw error.
                                                 Continue For
                                             End If
@@ -312,8 +312,8 @@ Partial Public Class Invoices
                                             End If
 
                                             'Save Request and response to Global Variables
-                                            gRequestXmlList.Add(Tuple.Create(gRespTxnID, gXmlBuilder.GetXmlRequest))
-                                            gResponseXmlList.Add(Tuple.Create(gRespTxnID, gResponse & gResponseQBError))
+                                            gRequestXmlList.Add(Tuple.Create(responseTxnID, gXmlBuilder.GetXmlRequest))
+                                            gResponseXmlList.Add(Tuple.Create(responseTxnID, gResponse & gResponseQBError))
                                             ' When the new value is "Null", the delete just sent
                                             ' is the whole change, so the mod request is
                                             ' skipped.
@@ -328,7 +328,7 @@ Partial Public Class Invoices
                                             BuildXmlTableHeaderModRq("DataExt", count1)
                                         End If
 
-                                        If BuildDataExtMod(dataExtName, count1, "", "", "", TableNameQB, gRespTxnID, InvoiceLine.TxnLineID) = False Then
+                                        If BuildDataExtMod(dataExtName, count1, "", "", "", TableNameQB, responseTxnID, InvoiceLine.TxnLineID) = False Then
                                             'If no dataext added, then it skips it, so we don't leave an empty open aggregate because that will leave a mess and throw error.
                                             Continue For
                                         End If
@@ -357,8 +357,8 @@ Partial Public Class Invoices
                                         End If
 
                                         'Save Request and response to Global Variables
-                                        gRequestXmlList.Add(Tuple.Create(gRespTxnID, gXmlBuilder.GetXmlRequest))
-                                        gResponseXmlList.Add(Tuple.Create(gRespTxnID, gResponse & gResponseQBError))
+                                        gRequestXmlList.Add(Tuple.Create(responseTxnID, gXmlBuilder.GetXmlRequest))
+                                        gResponseXmlList.Add(Tuple.Create(responseTxnID, gResponse & gResponseQBError))
 
 
                                     Catch ex As Exception
@@ -377,7 +377,7 @@ Partial Public Class Invoices
                         If gRefreshDatabase = True Then
                             'After sending to QuickBooks, the record is refreshed and saved to the database
                             'Refresh Mod records
-                            SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.Invoice, gRespTxnID)
+                            SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.Invoice, responseTxnID)
                             GetAttributes(TableNameQB)
 
                             invoiceList = New List(Of Invoice)
@@ -409,7 +409,7 @@ Partial Public Class Invoices
                             ' With a refresh the operation field is keyed by the TxnID from
                             ' the QuickBooks response. Without one it is keyed by the local
                             ' TxnID.
-                            SetOperationFieldTxnID(TableNameDB, gRespTxnID)
+                            SetOperationFieldTxnID(TableNameDB, responseTxnID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
 
                         Else
@@ -421,8 +421,8 @@ Partial Public Class Invoices
 
                         ' This records whatever request the builder last held, along with the
                         ' latest response.
-                        gRequestXmlList.Add(Tuple.Create(gRespTxnID, gXmlBuilder.GetXmlRequest))
-                        gResponseXmlList.Add(Tuple.Create(gRespTxnID, gResponse & gResponseQBError))
+                        gRequestXmlList.Add(Tuple.Create(responseTxnID, gXmlBuilder.GetXmlRequest))
+                        gResponseXmlList.Add(Tuple.Create(responseTxnID, gResponse & gResponseQBError))
                     Else
                         ' This message gets an extra warning, and the error below is still
                         ' logged.
