@@ -250,11 +250,11 @@ Partial Public Class ItemPayments
             Dim NumberOfDayInChunk As Long = gTask.NumberOfDayInChunk
             Dim dateMacro = gTask.DateMacro
             Dim fromDate = gTask.FromDate
-            Dim ToDay = gTask.ToDate
+            Dim endDate = gTask.ToDate
             ' A date macro is turned into an explicit range. A custom range or an unused macro
             ' keeps the task's FromDate and ToDate.
             If dateMacro <> qbReportDateMacro.Custom And dateMacro <> qbReportDateMacro.Custom Then
-                FromDataMacroToDateRange(dateMacro, fromDate, ToDay)
+                FromDataMacroToDateRange(dateMacro, fromDate, endDate)
             End If
             Do
                 itemPaymentList = New List(Of ItemPayment)
@@ -292,10 +292,10 @@ Partial Public Class ItemPayments
                 End If
 
                 ' set the next fromdate
-                If (Date.Parse(toDate) < Date.Parse(ToDay)) Then
+                If (Date.Parse(toDate) < Date.Parse(endDate)) Then
                     ' The next chunk starts the day after toDate, so neighbouring chunks never
                     ' share a boundary day. In the example above, the second chunk starts on
-                    ' day 31. toDate is not capped at ToDay, so the last chunk can reach past
+                    ' day 31. toDate is not capped at endDate, so the last chunk can reach past
                     ' it.
                     fromDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, Date.Parse(toDate)).ToString)
                 Else

@@ -161,7 +161,7 @@ Partial Public Class ItemReceipts
             End If
 
             Dim todate As String = ""
-            Dim numberOfDadyInChunk As Long = gTask.NumberOfDayInChunk
+            Dim numberOfDaysInChunk As Long = gTask.NumberOfDayInChunk
             Dim reportDateMacro As qbReportDateMacro = gTask.DateMacro
             Dim fromDate As String = gTask.FromDate
             Dim tDate As String = gTask.ToDate
@@ -178,7 +178,7 @@ Partial Public Class ItemReceipts
                 ' resend the rows of the one before it.
                 itemReceiptList = New List(Of ItemReceipt)
                 gResponse = ""
-                todate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, numberOfDadyInChunk, Date.Parse(fromDate)).ToString)
+                todate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, numberOfDaysInChunk, Date.Parse(fromDate)).ToString)
 
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
