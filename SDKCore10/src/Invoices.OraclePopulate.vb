@@ -18,7 +18,6 @@ Partial Public Class Invoices
         ' sql, sqlLine and sqlLine1 are shared by every statement the method builds. Each is reset
         ' before a statement is assembled, because the text is built only by appending.
         Dim sql As String = ""
-        Dim sql1 As String = ""
         Dim sqlLine As String = ""
         Dim sqlLine1 As String = ""
 
