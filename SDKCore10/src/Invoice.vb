@@ -1350,7 +1350,7 @@ Public Class Invoice
     ''' </summary>
     Private Sub SortLinkToTxnBySeqNum()
         Try
-            Dim newList As New List(Of LinkedTxn)
+            Dim newList As List(Of LinkedTxn)
             ' OrderBy is a stable sort, so entries with equal SeqNum keep their list order. Left
             ' alone, -1 would sort first. For example, SeqNum 3, -1, 1, -1 becomes 1, 3, -1, -1
             ' after the two passes, and the two -1 entries stay in their original relative order.
@@ -1385,7 +1385,7 @@ Public Class Invoice
     ''' </summary>
     Private Sub SortInvoiceLineRetBySeqNum()
         Try
-            Dim newList As New List(Of InvoiceLineRet)
+            Dim newList As List(Of InvoiceLineRet)
             ' OrderBy is a stable sort, so lines with equal SeqNum keep their list order. A SeqNum
             ' of -1 would sort ahead of 0 and up, which is why the two passes below move those
             ' entries to the end.

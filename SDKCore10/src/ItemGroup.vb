@@ -396,7 +396,7 @@ Public Class ItemGroup
     ''' </summary>
     Private Sub SortItemGroupLineRetBySeqNum()
         Try
-            Dim sortedList As New List(Of ItemGroupLineRet)
+            Dim sortedList As List(Of ItemGroupLineRet)
             sortedList = itemGroupLineRetList.OrderBy(Function(ItemGroupLineRet) ItemGroupLineRet.SeqNum).ToList()
 
             ' This gives the field a new list object, so any other reference to the old list keeps

@@ -1078,7 +1078,7 @@ Public Class ItemInventoryAssembly
     ''' </summary>
     Private Sub SortItemInventoryAssemblyLineRetBySeqNum()
         Try
-            Dim sortedList As New List(Of ItemInventoryAssemblyLineRet)
+            Dim sortedList As List(Of ItemInventoryAssemblyLineRet)
             sortedList = itemInventoryAssemblyLineRetList.OrderBy(Function(ItemInventoryAssemblyLineRet) ItemInventoryAssemblyLineRet.SeqNum).ToList()
 
             ' The field gets a new list here. A reference to the old list taken before the sort

@@ -577,7 +577,7 @@ Public Class ItemReceipt
     ''' </summary>
     Private Sub SortExpenseLineRetBySeqNum()
         Try
-            Dim sortedList As New List(Of ExpenseLineRet)
+            Dim sortedList As List(Of ExpenseLineRet)
             ' OrderBy is stable, so lines with equal SeqNum keep their original relative order.
             ' The -1 lines sort to the front here, which is why the two passes below are needed.
             ' For example, SeqNum 3, -1, 1 become 1, 3, -1.
@@ -613,7 +613,7 @@ Public Class ItemReceipt
     ''' </summary>
     Private Sub SortItemLineRetBySeqNum()
         Try
-            Dim sortedList As New List(Of ItemLineRet)
+            Dim sortedList As List(Of ItemLineRet)
             ' The stable sort keeps the original order for ties. The -1 entries come first at this
             ' point and are moved to the end by the second loop.
             sortedList = itemLineRetList.OrderBy(Function(ItemLineRet) ItemLineRet.SeqNum).ToList()

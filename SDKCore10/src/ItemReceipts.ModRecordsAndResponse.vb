@@ -84,7 +84,6 @@ Partial Public Class ItemReceipts
                     Call CustomFieldsListMaker(_tempItemReceipt.CustomField1, _tempItemReceipt.CustomField2, _tempItemReceipt.CustomField3, _tempItemReceipt.CustomField4, _tempItemReceipt.CustomField5, _tempItemReceipt.CustomField6, _tempItemReceipt.CustomField7, _tempItemReceipt.CustomField8,
                                            _tempItemReceipt.CustomField9, _tempItemReceipt.CustomField10, _tempItemReceipt.CustomField11, _tempItemReceipt.CustomField12, _tempItemReceipt.CustomField13, _tempItemReceipt.CustomField14, _tempItemReceipt.CustomField15)
                     Dim _CustomField As Integer = 0
-                    _customFields = New List(Of String)
                     _customFields = CustomFieldsListCopier(_List.First.CustomField1, _List.First.CustomField2, _List.First.CustomField3, _List.First.CustomField4, _List.First.CustomField5,
                                    _List.First.CustomField6, _List.First.CustomField7, _List.First.CustomField8, _List.First.CustomField9, _List.First.CustomField10, _List.First.CustomField11, _List.First.CustomField12,
                                    _List.First.CustomField13, _List.First.CustomField14, _List.First.CustomField15)

@@ -156,7 +156,7 @@ Public Class ItemSalesTaxGroup
     ''' </summary>
     Private Sub SortItemSalesTaxRefRetBySeqNum()
         Try
-            Dim _sortedItemSalesTaxRefRetList As New List(Of ItemSalesTaxRefRet)
+            Dim _sortedItemSalesTaxRefRetList As List(Of ItemSalesTaxRefRet)
             _sortedItemSalesTaxRefRetList = itemSalesTaxRefRetList.OrderBy(Function(ItemSalesTaxRefRet) ItemSalesTaxRefRet.SeqNum).ToList()
 
             itemSalesTaxRefRetList = New List(Of ItemSalesTaxRefRet)
