@@ -313,8 +313,8 @@ Partial Public Class Invoices
             mResponseQueue.Enqueue(gResponse)
             ' A first batch of 1000 with 1500 remaining gives a total of 2500 and a count of 1000
             ' so far.
-            gtotalRecord = CInt(Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount))
-            mRecordCount = CInt(Integer.Parse(gRetCount))
+            gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
+            mRecordCount = Integer.Parse(gRetCount)
             ' Peek then Dequeue, so the trace saves the same response that is parsed next.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkInvoiceQueryRs(tInvoiceList, mResponseQueue.Dequeue, False, False)

@@ -179,7 +179,7 @@ Partial Public Class ItemPayments
             End If
 
             'No data
-            If CStr(gResponse) = "" Then
+            If gResponse = "" Then
                 glog.LogEntry(gError, "ItemPayment: " & gStatusMessage, gMyName, False)
                 Return False
             End If
@@ -187,11 +187,11 @@ Partial Public Class ItemPayments
             GetAttributes(TableNameQB)
 
             'Abort function if error occurs
-            If CStr(gStatusCode) = "-1" Then
+            If gStatusCode = "-1" Then
                 glog.LogEntry(gError, "ItemPayment: " & gStatusMessage, gMyName, False)
                 Return False
             End If
-            If CStr(gStatusCode) = "0" Then
+            If gStatusCode = "0" Then
 
                 '###############################################################################################
                 ' Write to Trace File
@@ -254,7 +254,7 @@ Partial Public Class ItemPayments
 
             ' Deleted entries are processed only on status "0". Any other status skips both the
             ' delete and the send without logging anything.
-            If CStr(gStatusCode) = "0" Then
+            If gStatusCode = "0" Then
 
                 WalkListDeletedRetQueryRs()
 
@@ -453,7 +453,7 @@ Partial Public Class ItemPayments
 
             ' The response is processed only when the severity is not "Error" and the response is
             ' not empty. Everything else goes to the error branch.
-            If gStatusSeverity <> "Error" And CStr(gResponse) <> "" Then
+            If gStatusSeverity <> "Error" And gResponse <> "" Then
 
                 'Instantiate item entity object
                 itemPaymentList = New List(Of ItemPayment)
