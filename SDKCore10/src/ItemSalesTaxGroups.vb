@@ -292,10 +292,10 @@ Public Class ItemSalesTaxGroups
             '                       No errors                   
             '                       With errors             Send erors and return    
             '_________________________________________________________________________________________________________
-            Dim Thread1 As New Threading.Thread(AddressOf GetRecordsFromQb)
+            Dim QbRecordRetrieval As New Threading.Thread(AddressOf GetRecordsFromQb)
             ' The QuickBooks thread starts before the database connection is opened, so fetching
             ' the first chunk overlaps opening the connection.
-            Thread1.Start()
+            QbRecordRetrieval.Start()
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemSalesTaxGroup Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
@@ -305,17 +305,17 @@ Public Class ItemSalesTaxGroups
                 If gCancel Then
                     ' On cancel the QuickBooks thread is aborted before the cancel event, so it
                     ' stops adding chunks.
-                    Thread1.Abort()
+                    QbRecordRetrieval.Abort()
                     RaiseEvent CancelEvent()
                     Return False
                 End If
                 ' Nothing has been parsed yet; the loop polls again until the other thread queues
                 ' a chunk. Once that thread has ended and its last chunk is taken, the loop ends.
-                If Not Thread1.IsAlive AndAlso mItemSalesTaxGroupParsedQueue.Count = 0 Then Exit Do
+                If Not QbRecordRetrieval.IsAlive AndAlso mItemSalesTaxGroupParsedQueue.Count = 0 Then Exit Do
                 If mItemSalesTaxGroupParsedQueue.Count = 0 Then Continue Do
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
-                    Thread1.Abort()
+                    QbRecordRetrieval.Abort()
                     RaiseEvent CancelEvent()
                     Return False
                 End If

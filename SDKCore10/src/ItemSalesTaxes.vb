@@ -287,9 +287,9 @@ Public Class ItemSalesTaxes
 
             ' The thread starts before the connection opens, so the first QuickBooks request
             ' overlaps the database connection setup.
-            Dim SQLThread As Threading.Thread
-            SQLThread = New Threading.Thread(AddressOf GetRecordsFromQb)
-            SQLThread.Start()
+            Dim QbRecordRetrieval As Threading.Thread
+            QbRecordRetrieval = New Threading.Thread(AddressOf GetRecordsFromQb)
+            QbRecordRetrieval.Start()
 
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False) 'no exit
@@ -305,12 +305,12 @@ Public Class ItemSalesTaxes
                 If gCancel Then
                     ' Abort ends the producer. Its catch recognises the abort message and exits
                     ' without logging an error.
-                    SQLThread.Abort()
+                    QbRecordRetrieval.Abort()
                     RaiseEvent CancelEvent()
                     Return False
                 End If
 
-                If Not SQLThread.IsAlive AndAlso mItemSalesTaxParsedQueue.Count = 0 Then Exit Do
+                If Not QbRecordRetrieval.IsAlive AndAlso mItemSalesTaxParsedQueue.Count = 0 Then Exit Do
                 If mItemSalesTaxParsedQueue.Count = 0 Then
                     Continue Do
                 End If
@@ -318,7 +318,7 @@ Public Class ItemSalesTaxes
                 RaiseEvent StatusEvent("Sending records to database")
 
                 If gCancel Then
-                    SQLThread.Abort()
+                    QbRecordRetrieval.Abort()
                     RaiseEvent CancelEvent()
                     Return False
                 End If
