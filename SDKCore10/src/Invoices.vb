@@ -154,19 +154,19 @@ Partial Public Class Invoices
                 Return False
             End If
             Dim tDateEnd As String = ""
-            Dim tLoopCount As Long = gTask.NumberOfDayInChunk
-            Dim tFromDate As qbReportDateMacro = gTask.DateMacro
+            Dim numberOfDaysInChunk As Long = gTask.NumberOfDayInChunk
+            Dim dateMacro As qbReportDateMacro = gTask.DateMacro
             Dim tTaskDateStart As String = gTask.FromDate
             Dim tTaskDateEnd As String = gTask.ToDate
-            ' Macros 0 and 1 keep the task's own FromDate and ToDate. Any other macro replaces
+            ' Custom and All keep the task's own FromDate and ToDate. Any other macro replaces
             ' both.
-            If tFromDate <> 0 And tFromDate <> 1 Then FromDataMacroToDateRange(tFromDate, tTaskDateStart, tTaskDateEnd)
+            If dateMacro <> qbReportDateMacro.Custom And dateMacro <> qbReportDateMacro.All Then FromDataMacroToDateRange(dateMacro, tTaskDateStart, tTaskDateEnd)
             Do
                 invoiceList = New List(Of Invoice)
                 gResponse = ""
                 ' With a chunk of 7 days starting on day 1, the window ends on day 8 and the next
                 ' one starts on day 9, so windows never share a day.
-                tDateEnd = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, tLoopCount, DateTime.Parse(tTaskDateStart)).ToString)
+                tDateEnd = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, numberOfDaysInChunk, DateTime.Parse(tTaskDateStart)).ToString)
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
