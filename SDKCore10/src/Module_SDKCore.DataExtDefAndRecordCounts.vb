@@ -377,9 +377,9 @@ Partial Module Module_SDKCore
                     Else
                         _reportDateName = "Txn"
                     End If
-                    ' Zero selects the explicit FromDate/ToDate range. Any other macro is sent by
+                    ' Custom selects the explicit FromDate/ToDate range. Any other macro is sent by
                     ' itself with empty dates.
-                    If gTask.DateMacro = 0 Then
+                    If gTask.DateMacro = qbDateMacro.Custom Then
                         gXmlBuilder.AddDateFilter(_reportDateName, gTask.FromDate, gTask.ToDate, qbDateMacro.Custom)
                     Else
                         gXmlBuilder.AddDateFilter(_reportDateName, "", "", gTask.DateMacro)
@@ -397,9 +397,9 @@ Partial Module Module_SDKCore
                     gXmlBuilder.CreateElement("ActiveStatus", "All")
                     ' TimeTracking is counted without modified-date bounds.
                     If gTable.TableNameEnumValue <> qbTableName.TimeTracking Then
-                        ' List tables honour only explicit dates. A date macro other than zero
+                        ' List tables honour only explicit dates. A date macro other than Custom
                         ' adds no filter here.
-                        If gTask.DateMacro = 0 Then
+                        If gTask.DateMacro = qbDateMacro.Custom Then
                             ' An empty date or the DateTime.MinValue text "0001-01-01 00:00:00"
                             ' leaves that bound open, so a range may be bounded on one side only.
                             If gTask.FromDate <> "" And gTask.FromDate <> "0001-01-01 00:00:00" Then

@@ -37,12 +37,12 @@ Partial Module Module_SDKCore
 
             If gTable.IsTxn Then
                 'Use a date filter for Transactions
-                If gTask.DateMacro <> 1 Then    'only 1 option for testing: "AllDatesAsMacro"
+                If gTask.DateMacro <> qbDateMacro.All Then    'only 1 option for testing: "AllDatesAsMacro"
                     ' Only Transaction uses the "Transaction" prefix for its date filter tag;
                     ' every other transaction table uses "Txn".
                     If gTable.TableNameEnumValue = qbTableName.Transaction Then _xmlTag = "Transaction" Else _xmlTag = "Txn"
-                    If gTask.DateMacro = 0 Then 'Using custom Dates
-                        gXmlBuilder.AddDateFilter(_xmlTag, gTask.FromDate, gTask.ToDate, 0)
+                    If gTask.DateMacro = qbDateMacro.Custom Then 'Using custom Dates
+                        gXmlBuilder.AddDateFilter(_xmlTag, gTask.FromDate, gTask.ToDate, qbDateMacro.Custom)
                     Else 'Using a DateMacro
                         gXmlBuilder.AddDateFilter(_xmlTag, "", "", gTask.DateMacro)
                     End If
@@ -83,7 +83,7 @@ Partial Module Module_SDKCore
                     'Timestamp Criteria
                     If Not gTable.TableNameEnumValue = qbTableName.PriceLevel Then
                         'Use custom time filter
-                        If gTask.DateMacro = 0 Then
+                        If gTask.DateMacro = qbDateMacro.Custom Then
                             'Filter Records by Timestamp
                             If gTask.FromDate <> "" And gTask.FromDate <> "0001-01-01 00:00:00" Then 'leave this blank if the record has never been modified
                                 gXmlBuilder.CreateElement("FromModifiedDate", gTask.FromDate)
@@ -157,12 +157,12 @@ Partial Module Module_SDKCore
 
             If gTable.IsTxn Then
                 'Use a date filter for Transactions
-                If gTask.DateMacro <> 1 Then    'only 1 option for testing: "AllDatesAsMacro"
+                If gTask.DateMacro <> qbDateMacro.All Then    'only 1 option for testing: "AllDatesAsMacro"
                     ' This uses the same tag prefix rule as SendRequestToQB.
                     If gTable.TableNameEnumValue = qbTableName.Transaction Then _xmlTag = "Transaction" Else _xmlTag = "Txn"
 
                     'Add date filter with the specified _FromDate and _ToDate 
-                    gXmlBuilder.AddDateFilter(_xmlTag, _FromDate, _ToDate, 0)
+                    gXmlBuilder.AddDateFilter(_xmlTag, _FromDate, _ToDate, qbDateMacro.Custom)
 
                 End If
 
@@ -663,18 +663,18 @@ Partial Module Module_SDKCore
     'This Sub is not called for List records because ListDelRq removes the associate record from the database.
     Public Sub DeleteTxnRecordFromDB(ByVal _tableNameDB As String, ByVal _TxnID As String, Optional ByRef _RecordDeleted As Boolean = False)
         Try
-            ' 0 is Access, 1 is MySQL, 2 and 4 share the Sql routine, and 3 is Oracle. Any other
+            ' SQLServer and Azure share the Sql routine. Any other
             ' DbType deletes nothing and leaves _RecordDeleted as passed in.
             Select Case gDatabaseSchema.DbType
-                Case 0
+                Case DatabaseType.Access
                     DeleteTxnRecordFromDBAccess(_tableNameDB, _TxnID, _RecordDeleted)
-                Case 2
+                Case DatabaseType.SQLServer
                     DeleteTxnRecordFromDBSql(_tableNameDB, _TxnID, _RecordDeleted)
-                Case 4
+                Case DatabaseType.Azure
                     DeleteTxnRecordFromDBSql(_tableNameDB, _TxnID, _RecordDeleted)
-                Case 1
+                Case DatabaseType.MySQL
                     DeleteTxnRecordFromDBMySql(_tableNameDB, _TxnID, _RecordDeleted)
-                Case 3
+                Case DatabaseType.Oracle
                     DeleteTxnRecordFromDBOracle(_tableNameDB, _TxnID, _RecordDeleted)
 
             End Select

@@ -197,7 +197,7 @@ Partial Public Class QBInterface
                         ' These values are written to the shared gTask, not to a copy for this
                         ' table. They therefore stay in effect for every later table in the loop,
                         ' including tables that take the branch above.
-                        gTask.DateMacro = 1
+                        gTask.DateMacro = qbDateMacro.All
                         gTask.FromDate = ""
                         gTask.ToDate = ""
                         gLatestDatetimeFound = True
