@@ -1472,9 +1472,9 @@ NextRow:
                                 row.rowValue = attrList.GetNamedItem("value").Value
                             End If
                         Else
-                            ' A data row without RowData is stored with rowType 0 and an empty
+                            ' A data row without RowData is stored with rowType None and an empty
                             ' value.
-                            row.rowType = 0
+                            row.rowType = qbRowType.None
                             row.rowValue = ""
                         End If
                         Dim NodeListColData As XmlNodeList = ChildNode.SelectNodes("./ColData")
@@ -1502,7 +1502,7 @@ NextRow:
 
                     End If
                     If ChildNode.Name = "TextRow" Then
-                        ' A text row keeps only its text, with rowType 0 and no cells.
+                        ' A text row keeps only its text, with rowType None and no cells.
                         row.rowCategory = qbRowCategory.TextRow
                         Dim TextRowAttrlist As XmlAttributeCollection = ChildNode.Attributes
                         If Not TextRowAttrlist.GetNamedItem("rowNumber") Is Nothing Then
@@ -1511,7 +1511,7 @@ NextRow:
                         If Not TextRowAttrlist.GetNamedItem("value") Is Nothing Then
                             row.rowValue = TextRowAttrlist.GetNamedItem("value").Value
                         End If
-                        row.rowType = 0
+                        row.rowType = qbRowType.None
                         row.coldata = New List(Of ReportColumn)
                     End If
                     If ChildNode.Name = "SubtotalRow" Then
@@ -1531,7 +1531,7 @@ NextRow:
                                 row.rowValue = attrList.GetNamedItem("value").Value
                             End If
                         Else
-                            row.rowType = 0
+                            row.rowType = qbRowType.None
                             row.rowValue = ""
                         End If
                         Dim NodeListColData As XmlNodeList = ChildNode.SelectNodes("./ColData")
@@ -1572,7 +1572,7 @@ NextRow:
                                 row.rowValue = attrList.GetNamedItem("value").Value
                             End If
                         Else
-                            row.rowType = 0
+                            row.rowType = qbRowType.None
                             row.rowValue = ""
                         End If
                         Dim NodeListColData As XmlNodeList = ChildNode.SelectNodes("./ColData")

@@ -1357,7 +1357,7 @@ Public Class Reports
     Private Sub SetAllowFilterbyReportType(ByRef _tempReport As Report)
         Try
             Select Case _tempReport.ReportType
-                Case 1
+                Case qbReportType.AgingReport
                     With _tempReport
                         .AllowsReportAccountFilter = True
                         .AllowsReportEntityFilter = True
@@ -1386,7 +1386,7 @@ Public Class Reports
                     End With
                 ' The only type with the budget options (BudgetCriterion and the budget row and
                 ' column summaries), and the only type whose sole list filter is the class filter.
-                Case 2
+                Case qbReportType.BudgetSummaryReport
                     With _tempReport
                         'Only class filter allows
                         .AllowsReportAccountFilter = False
@@ -1466,7 +1466,7 @@ Public Class Reports
                         .AllowsReturnRows = True
                         .AllowsReturnColumns = True
                     End With
-                Case 5
+                Case qbReportType.GeneralDetailReport
                     With _tempReport
                         .AllowsReportAccountFilter = True
                         .AllowsReportEntityFilter = True
@@ -1494,7 +1494,7 @@ Public Class Reports
                         .AllowsReturnRows = False
                         .AllowsReturnColumns = False
                     End With
-                Case 6
+                Case qbReportType.GeneralSummaryReport
                     With _tempReport
                         .AllowsReportAccountFilter = True
                         .AllowsReportEntityFilter = True
