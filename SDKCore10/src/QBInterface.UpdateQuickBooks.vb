@@ -985,12 +985,12 @@ Partial Public Class QBInterface
                         End If
                         UpdateHistoryTable(_currentTableNameDBHistory, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted, _status, gTableStartTime.ToString, gTableEndTime.ToString)
                         Dim _tableCmplStatus As String = ""
-                        ' The completion status is looked up by fixed TaskOperation codes, chosen
+                        ' The completion status is looked up by fixed TaskOperation members, chosen
                         ' by whether a populate record was found, rather than by gTask.Operation.
                         If gLatestDatetimeFound Then
-                            _tableCmplStatus = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(2)
+                            _tableCmplStatus = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Refresh)
                         Else
-                            _tableCmplStatus = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(1)
+                            _tableCmplStatus = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Populate)
                         End If
                         RaiseEvent TableCompleted(_currentTableNameDBHistory, _tableCmplStatus, gRowsAdded, gRowsUpdated, gRowsDeleted)
                     End If
