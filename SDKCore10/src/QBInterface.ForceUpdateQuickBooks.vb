@@ -120,7 +120,7 @@ Partial Public Class QBInterface
             GetDataExtDefFromQB()
 
             ' This is declared outside the loop but set for every table before it is read.
-            Dim s_Dim_CanUpdateTable As Boolean = False
+            Dim canUpdateTable As Boolean = False
 
             ' These totals are only set inside the non-merge branch. In a merge-only task they
             ' stay 0, so the closing task history row reports zero rows.
@@ -154,7 +154,7 @@ Partial Public Class QBInterface
                                               gTaskStartTime.ToString)
                 ' Tables run in the order they appear in gTask.Tables. The follow-up refreshes
                 ' after the loop wait until all of them are done.
-                For Each s_Dim_TableName As String In gTask.Tables
+                For Each tableName As String In gTask.Tables
                     ' Each table has its own Try, so an exception in one table does not stop the
                     ' task.
                     Try
@@ -177,21 +177,21 @@ Partial Public Class QBInterface
                         gResponseQBError = ""
                         gIDKEYUpdating = ""
 
-                        gCurrentTableNameDB = gTableList.GetTableByName(s_Dim_TableName).TableNameDB
-                        gCurrentTableNameQB = gTableList.GetTableByName(s_Dim_TableName).TableNameQB
+                        gCurrentTableNameDB = gTableList.GetTableByName(tableName).TableNameDB
+                        gCurrentTableNameQB = gTableList.GetTableByName(tableName).TableNameQB
                         ' UpdateQB is skipped only when all four pending counts are zero, so a
                         ' table with only refresh rows still runs UpdateQB. RefreshFromQB in the
                         ' cases below does not depend on this flag.
-                        If gTableList.GetTableByName(s_Dim_TableName).InsertCount = 0 And _
-                            gTableList.GetTableByName(s_Dim_TableName).UpdateCount = 0 And _
-                            gTableList.GetTableByName(s_Dim_TableName).DeleteCount = 0 And _
-                            gTableList.GetTableByName(s_Dim_TableName).RefreshCount = 0 Then
+                        If gTableList.GetTableByName(tableName).InsertCount = 0 And _
+                            gTableList.GetTableByName(tableName).UpdateCount = 0 And _
+                            gTableList.GetTableByName(tableName).DeleteCount = 0 And _
+                            gTableList.GetTableByName(tableName).RefreshCount = 0 Then
 
-                            glog.LogEntry(gInfo, "No update operation found for this table: " & s_Dim_TableName,
+                            glog.LogEntry(gInfo, "No update operation found for this table: " & tableName,
                                 gMyName, False)
-                            s_Dim_CanUpdateTable = False
+                            canUpdateTable = False
                         Else
-                            s_Dim_CanUpdateTable = True
+                            canUpdateTable = True
                         End If
 
                         ' Three tables use a plural name for the modified-date lookup and for
@@ -199,15 +199,15 @@ Partial Public Class QBInterface
                         ' currency becomes currencies. All other names pass through unchanged. The
                         ' same mapping is repeated twice after the Select, so keep all three
                         ' copies in step.
-                        Dim s_SelectedTableNameDB As String = gCurrentTableNameDB ' This allow me to create some logic to 
+                        Dim currentTableNameDBLatestDatetime As String = gCurrentTableNameDB ' This allow me to create some logic to 
                         If gCurrentTableNameDB = "check" Or gCurrentTableNameDB = "transaction" Then ' the order of the tables be created
-                            s_SelectedTableNameDB = s_SelectedTableNameDB & "s" 'Need to add the letter s when gCurrentTableNameDB = check or transaction
+                            currentTableNameDBLatestDatetime = currentTableNameDBLatestDatetime & "s" 'Need to add the letter s when gCurrentTableNameDB = check or transaction
                         ElseIf gCurrentTableNameDB = "currency" Then
-                            s_SelectedTableNameDB = "currencies"
+                            currentTableNameDBLatestDatetime = "currencies"
                         End If
                         ' This uses the plural name mapped above. It runs before the connection
                         ' check and reconnect below.
-                        GetLatestDateModifiedTable(s_SelectedTableNameDB)
+                        GetLatestDateModifiedTable(currentTableNameDBLatestDatetime)
                         '-- test the DB connection and reconnect if the DB connection was broken
 
                         If gConnectionOpen = False Then
@@ -218,7 +218,7 @@ Partial Public Class QBInterface
                             glog.LogEntry(gInfo, "IxlaTraDesktop will try to reconnect to the database: " & gDatabaseSchema.DbName, gMyName, False)
                             Dim DBConectionOkAfterReconect As Boolean = OpenDatabaseConnection() 'Open connection
                             If DBConectionOkAfterReconect = False Then
-                                glog.LogEntry(gError, "IxlaTraDesktop cannot connect to the database. The connection must be valid and open. Table: " & s_SelectedTableNameDB & " didn't run because IxlaTra Desktop cannot connect to the database", gMyName, False)
+                                glog.LogEntry(gError, "IxlaTraDesktop cannot connect to the database. The connection must be valid and open. Table: " & currentTableNameDBLatestDatetime & " didn't run because IxlaTra Desktop cannot connect to the database", gMyName, False)
                                 'Skip this table and continue with the next one.
                                 Continue For
                             End If
@@ -249,9 +249,9 @@ Partial Public Class QBInterface
 
                         ' This is raised before the name is matched. Listeners also get a
                         ' TableEvent for names that then fall into Case Else.
-                        RaiseEvent TableEvent(s_Dim_TableName)
+                        RaiseEvent TableEvent(tableName)
                         gTableStartTime = Date.Now
-                        Select Case s_Dim_TableName
+                        Select Case tableName
                             ' Every case below follows the same pattern. UpdateQB pushes pending
                             ' rows to QuickBooks when the table has any, then RefreshFromQB pulls
                             ' changes back if refresh is on and a modified date was found. The
@@ -260,7 +260,7 @@ Partial Public Class QBInterface
                             ' the history code after the Select reads. A new table needs its own
                             ' case with the same shape, or it falls into Case Else and is skipped.
                             Case "Class" '1
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = _class.UpdateQB()
                                 End If
 
@@ -272,7 +272,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Vendor Type" '17
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = vendorType.UpdateQB()
                                 End If
 
@@ -284,7 +284,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Inventory Site" '18
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = inventorySite.UpdateQB()
                                 End If
 
@@ -296,7 +296,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Billing Rate" '21
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = billingRate.UpdateQB()
                                 End If
 
@@ -308,7 +308,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Unit Of Measure Set" '23
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = unitOfMeasureSet.UpdateQB()
                                 End If
 
@@ -320,7 +320,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Currency" '24
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = currency.UpdateQB()
                                 End If
 
@@ -332,7 +332,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Vehicle" '25
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = vehicle.UpdateQB()
                                 End If
 
@@ -344,7 +344,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Price Level" '26
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = priceLevel.UpdateQB()
                                 End If
 
@@ -356,7 +356,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "To Do" '34
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = toDo.UpdateQB()
                                 End If
 
@@ -368,7 +368,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Ship Method" '35
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = shipMethod.UpdateQB()
                                 End If
 
@@ -380,7 +380,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Sales Rep" '36
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = salesRep.UpdateQB()
                                 End If
 
@@ -392,7 +392,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Sales Tax Code" '37
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = salesTaxCode.UpdateQB()
                                 End If
 
@@ -404,7 +404,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Payment Method" '38
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = paymentMethod.UpdateQB()
                                 End If
 
@@ -416,7 +416,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Payroll Item Wage" '42
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = payrollItemWage.UpdateQB()
                                 End If
 
@@ -428,7 +428,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Other Name" '43
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = otherName.UpdateQB()
                                 End If
 
@@ -440,7 +440,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Customer Type" '44
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = customerType.UpdateQB()
                                 End If
 
@@ -452,7 +452,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Customer Message" '46
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = customerMsg.UpdateQB()
                                 End If
 
@@ -464,7 +464,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Job Type" '48
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = jobType.UpdateQB()
                                 End If
 
@@ -476,7 +476,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Standard Terms" '55
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = terms.UpdateQB()
                                 End If
 
@@ -491,7 +491,7 @@ Partial Public Class QBInterface
                             ' task that lists both runs terms.UpdateQB and terms.RefreshFromQB
                             ' twice.
                             Case "Date Driven Terms" '56
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = terms.UpdateQB()
                                 End If
 
@@ -503,7 +503,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Employee" '65
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = employee.UpdateQB()
                                 End If
 
@@ -515,7 +515,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Account" '13
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = account.UpdateQB()
                                 End If
 
@@ -527,7 +527,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Bill" '88
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = bill.UpdateQB()
                                 End If
 
@@ -539,7 +539,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Customer" '85
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = customer.UpdateQB()
                                 End If
 
@@ -551,7 +551,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Vendor" '89
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = vendor.UpdateQB()
                                 End If
 
@@ -563,7 +563,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Discount" '107
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemDiscount.UpdateQB()
                                 End If
 
@@ -575,7 +575,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Fixed Asset" '108
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemFixedAsset.UpdateQB()
                                 End If
 
@@ -587,7 +587,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Group" '109
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemGroup.UpdateQB()
                                 End If
 
@@ -599,7 +599,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Inventory Assembly" '111
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemInventoryAssembly.UpdateQB()
                                 End If
 
@@ -611,7 +611,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Inventory" '110
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemInventory.UpdateQB()
                                 End If
 
@@ -623,7 +623,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Non Inventory" '112
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemNonInventory.UpdateQB()
                                 End If
 
@@ -635,7 +635,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Other Charge" '113
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemOtherCharge.UpdateQB()
                                 End If
 
@@ -647,7 +647,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Payment" '114
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemPayment.UpdateQB()
                                 End If
 
@@ -659,7 +659,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Sales Tax Group" '116
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemSalesTaxGroup.UpdateQB()
                                 End If
 
@@ -671,7 +671,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Sales Tax" '117
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemSalesTax.UpdateQB()
                                 End If
 
@@ -683,7 +683,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Service" '118
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemService.UpdateQB()
                                 End If
 
@@ -695,7 +695,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Subtotal" '119
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemSubtotal.UpdateQB()
                                 End If
 
@@ -707,7 +707,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Item Receipt" '122
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = itemReceipt.UpdateQB()
                                 End If
 
@@ -719,7 +719,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Invoice" '132
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = invoice.UpdateQB()
                                 End If
 
@@ -731,7 +731,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Credit Memo" '135
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = creditMemo.UpdateQB()
                                 End If
 
@@ -743,7 +743,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Sales Receipt" '136
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = salesReceipt.UpdateQB()
                                 End If
 
@@ -755,7 +755,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Sales Order" '137
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = salesOrder.UpdateQB()
                                 End If
 
@@ -767,7 +767,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Purchase Order" '138
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = purchaseOrder.UpdateQB()
                                 End If
 
@@ -779,7 +779,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Estimate" '149
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = estimate.UpdateQB()
                                 End If
 
@@ -791,7 +791,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Credit Card Credit" '158
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = creditCardCredit.UpdateQB()
                                 End If
 
@@ -803,7 +803,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Credit Card Charge" '159
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = creditCardCharge.UpdateQB()
                                 End If
 
@@ -815,7 +815,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Check" '160
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = check.UpdateQB()
                                 End If
 
@@ -827,7 +827,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Receive Payment" '176
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = receivePayment.UpdateQB()
                                 End If
 
@@ -839,7 +839,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Sales Tax Payment Check" '185
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = salesTaxPaymentCheck.UpdateQB()
                                 End If
 
@@ -851,7 +851,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Journal Entry" '190
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = journalEntry.UpdateQB()
                                 End If
 
@@ -863,7 +863,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Transfer Inventory" '200
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = transferInventory.UpdateQB()
                                 End If
 
@@ -875,7 +875,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Time Tracking" '216
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = timeTracking.UpdateQB()
                                 End If
 
@@ -887,7 +887,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Transfer" '219
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = transfer.UpdateQB()
                                 End If
 
@@ -899,7 +899,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Vehicle Mileage" '246
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = vehicleMileage.UpdateQB()
                                 End If
 
@@ -911,7 +911,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Vendor Credit" '255
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = vendorCredit.UpdateQB()
                                 End If
 
@@ -923,7 +923,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Inventory Adjustment" '1280
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = inventoryAdjustment.UpdateQB()
                                 End If
 
@@ -935,7 +935,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Deposit" '380
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = deposit.UpdateQB()
                                 End If
 
@@ -947,7 +947,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Charge" '1271
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = charge.UpdateQB()
                                 End If
 
@@ -959,7 +959,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Build Assembly" '1300
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = buildAssembly.UpdateQB()
                                 End If
 
@@ -971,7 +971,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Bill Payment Credit Card" '1372
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = billPaymentCreditCard.UpdateQB()
                                 End If
 
@@ -983,7 +983,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "Bill Payment Check" '1373
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = billPaymentCheck.UpdateQB()
                                 End If
 
@@ -995,7 +995,7 @@ Partial Public Class QBInterface
                                     End If
                                 End If
                             Case "AR Refund Credit Card" '1374
-                                If s_Dim_CanUpdateTable Then
+                                If canUpdateTable Then
                                     gTaskOperationResponse = aRRefundCreditCard.UpdateQB()
                                 End If
 
@@ -1011,7 +1011,7 @@ Partial Public Class QBInterface
                                 ' table. The table still passes through the history and report
                                 ' steps after the Select.
                                 If gSDKDBVer > 5 Then ' was not used in qbsdk 8.0
-                                    If s_Dim_CanUpdateTable Then
+                                    If canUpdateTable Then
                                         gTaskOperationResponse = workersCompCode.UpdateQB()
                                     End If
 
@@ -1038,37 +1038,37 @@ Partial Public Class QBInterface
                         ' An exception in a table's work ends that table here; it is logged and
                         ' added to the error list. The table gets no history rows, no totals, no report
                         ' line and no cancel check. The loop then goes on with the next table.
-                        glog.LogEntry(gError, ex.Message & ". Table: " & s_Dim_TableName & ". Method: ForceUpdateQuickBooks", gMyName, False)
-                        NewError(s_Dim_TableName, "Method: ForceUpdateQuickBooks", ex.Message, "")
+                        glog.LogEntry(gError, ex.Message & ". Table: " & tableName & ". Method: ForceUpdateQuickBooks", gMyName, False)
+                        NewError(tableName, "Method: ForceUpdateQuickBooks", ex.Message, "")
                         Continue For
                     End Try
 
                     ' Create update history table if operation=1 and populate or 2 and update to QB
-                    Dim s_history_tskResp As String = "" ' Let the user know the task response result
+                    Dim historyStatus As String = "" ' Let the user know the task response result
                     ' The response text is built from the two result flags. It also uses
                     ' gErrorList entries whose TableName matches gCurrentTableNameQB and whose
                     ' FunctionFail is "UpdateQB" or "Refreshing". The pieces join with a leading
                     ' period, so a table with both flags true gets "Update Success.Refresh
                     ' Success".
                     If gTaskOperationResponse Then
-                        s_history_tskResp = s_history_tskResp & "Update Success"
+                        historyStatus = historyStatus & "Update Success"
                     Else
                         For Each er_UpdateFail As ErrorClass In gErrorList
                             If er_UpdateFail.TableName = gCurrentTableNameQB Then
                                 If er_UpdateFail.FunctionFail = "UpdateQB" Then 'Not cancel the task.
-                                    s_history_tskResp = s_history_tskResp & ".Update Failed"
+                                    historyStatus = historyStatus & ".Update Failed"
                                     Exit For
                                 End If
                             End If
                         Next
                     End If
                     If gTaskOperationRefreshWhileUpdating Then
-                        s_history_tskResp = s_history_tskResp & ".Refresh Success"
+                        historyStatus = historyStatus & ".Refresh Success"
                     Else
                         For Each er_RefreshFail As ErrorClass In gErrorList
                             If er_RefreshFail.TableName = gCurrentTableNameQB Then
                                 If er_RefreshFail.FunctionFail = "Refreshing" Then
-                                    s_history_tskResp = s_history_tskResp & ".Refresh Failed"
+                                    historyStatus = historyStatus & ".Refresh Failed"
                                     Exit For
                                 End If
                             End If
@@ -1082,23 +1082,23 @@ Partial Public Class QBInterface
                     ' method.
                     If gTaskOperationRefreshWhileUpdating Or gTaskOperationPopulateWhileUpdating Then
                         If gRowsAdded <> 0 Or gRowsUpdated <> 0 Or gRowsDeleted <> 0 Then
-                            Dim s_CurrentTableNameDB As String = gCurrentTableNameDB
+                            Dim currentTableNameDBHistory As String = gCurrentTableNameDB
                             If gCurrentTableNameDB = "check" Or gCurrentTableNameDB = "transaction" Then ' the order of the tables be created
-                                s_CurrentTableNameDB = s_CurrentTableNameDB & "s"
+                                currentTableNameDBHistory = currentTableNameDBHistory & "s"
                             ElseIf gCurrentTableNameDB = "currency" Then
-                                s_CurrentTableNameDB = "currencies"
+                                currentTableNameDBHistory = "currencies"
                             End If
-                            UpdateHistoryTable(s_CurrentTableNameDB, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted, s_history_tskResp, gTableStartTime.ToString, gTableEndTime.ToString)
-                            Dim s_qbInterface_tskOperation As String = ""
+                            UpdateHistoryTable(currentTableNameDBHistory, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRowsAdded, gRowsUpdated, gRowsDeleted, historyStatus, gTableStartTime.ToString, gTableEndTime.ToString)
+                            Dim tableCompletedOperation As String = ""
                             ' The operation label sent with TableCompleted follows whether a
                             ' modified date was found, not gTask.Operation. It is Update when a
                             ' date was found and Populate when it was not.
                             If gLatestDatetimeFound Then
-                                s_qbInterface_tskOperation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.UpdateQuickBooks)
+                                tableCompletedOperation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.UpdateQuickBooks)
                             Else
-                                s_qbInterface_tskOperation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Populate)
+                                tableCompletedOperation = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(TaskOperation.Populate)
                             End If
-                            RaiseEvent TableCompleted(s_CurrentTableNameDB, s_qbInterface_tskOperation, gRowsAdded, gRowsUpdated, gRowsDeleted)
+                            RaiseEvent TableCompleted(currentTableNameDBHistory, tableCompletedOperation, gRowsAdded, gRowsUpdated, gRowsDeleted)
                         End If
                     End If
 
@@ -1107,16 +1107,16 @@ Partial Public Class QBInterface
                     ' two history rows.
                     If gTaskOperationResponse Then
                         If gRecordAdded <> 0 Or gRecordUpdated <> 0 Or gRecordDeleted <> 0 Then
-                            Dim s_CurrentTableNameDB As String = gCurrentTableNameDB
+                            Dim currentTableNameDBHistory As String = gCurrentTableNameDB
                             If gCurrentTableNameDB = "check" Or gCurrentTableNameDB = "transaction" Then ' the order of the tables be created
-                                s_CurrentTableNameDB = s_CurrentTableNameDB & "s"
+                                currentTableNameDBHistory = currentTableNameDBHistory & "s"
                             ElseIf gCurrentTableNameDB = "currency" Then
-                                s_CurrentTableNameDB = "currencies"
+                                currentTableNameDBHistory = "currencies"
                             End If
-                            UpdateHistoryTable(s_CurrentTableNameDB, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRecordAdded, gRecordUpdated, gRecordDeleted, s_history_tskResp, gTableStartTime.ToString, gTableEndTime.ToString)
-                            Dim s_qbInterface_tskOperation As String = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation)
+                            UpdateHistoryTable(currentTableNameDBHistory, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), gRecordAdded, gRecordUpdated, gRecordDeleted, historyStatus, gTableStartTime.ToString, gTableEndTime.ToString)
+                            Dim tableCompletedOperation As String = gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation)
 
-                            RaiseEvent TableCompleted(s_CurrentTableNameDB, s_qbInterface_tskOperation, gRecordAdded, gRecordUpdated, gRecordDeleted)
+                            RaiseEvent TableCompleted(currentTableNameDBHistory, tableCompletedOperation, gRecordAdded, gRecordUpdated, gRecordDeleted)
                         End If
                     End If
                     ' Task totals add up only the gRows counts. The gRecord counts appear only in
@@ -1192,16 +1192,16 @@ Partial Public Class QBInterface
                 gTaskOperationResponse = listMerger.MergeToQB()
 
                 gTableEndTime = Date.Now
-                Dim s_history_tskResp As String = "" ' Let the user know the task response result
+                Dim historyStatus As String = "" ' Let the user know the task response result
                 If gTaskOperationResponse Then
-                    s_history_tskResp = s_history_tskResp & "Update Success"
+                    historyStatus = historyStatus & "Update Success"
                 Else
-                    s_history_tskResp = s_history_tskResp & "Update Failed"
+                    historyStatus = historyStatus & "Update Failed"
                 End If
 
                 If gTaskOperationResponse Then
                     UpdateHistoryTable("ListMerge", "Merge", gRecordAdded, 0, 0,
-                                       s_history_tskResp, gTableStartTime.ToString, gTableEndTime.ToString)
+                                       historyStatus, gTableStartTime.ToString, gTableEndTime.ToString)
                 End If
 
             End If
@@ -1209,15 +1209,15 @@ Partial Public Class QBInterface
             '*** UPDATE ALL TABLES ***************************************************************************************
             gIDKEYUpdating = ""
 
-            Dim s_Message As String = ""
+            Dim taskStatus As String = ""
             ' Any entry in gErrorList gives the "with errors" result. Entries from every table
             ' count, not only failed updates.
             If gErrorList.Count > 0 Then
                 StatusUpdate("Completed with errors. Check the error table, please!")
-                s_Message = "Completed with errors. Check the error table"
+                taskStatus = "Completed with errors. Check the error table"
             Else
                 StatusUpdate("Completed")
-                s_Message = "Completed"
+                taskStatus = "Completed"
             End If
 
             '*************************
@@ -1225,7 +1225,7 @@ Partial Public Class QBInterface
             'gTask has the information of the task runned
 
             UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), TotalNewRowsAdded, TotalRowsUpdated, TotalRowsDeleted,
-                                          s_Message, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
+                                          taskStatus, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
             ' The completed path calls SendEmailNotification with True, False and no reason text.
             ' Each failure or cancel path calls it with False, True and a reason text.
             SendEmailNotification(True, False, "", gTaskReportList)
@@ -1236,13 +1236,13 @@ Partial Public Class QBInterface
             CloseQBConnection()
             CloseDatabaseConnection()
 
-            Dim s_MessageCompleteEvent = ""
+            Dim completedEventMessage = ""
             If gErrorList.Count > 0 Then
-                s_MessageCompleteEvent = "Completed with errors at: " & Date.Now.ToString & ". Check the error_table/SDKCore.txt, please!"
+                completedEventMessage = "Completed with errors at: " & Date.Now.ToString & ". Check the error_table/SDKCore.txt, please!"
             Else
-                s_MessageCompleteEvent = "Completed at: " & Date.Now.ToString
+                completedEventMessage = "Completed at: " & Date.Now.ToString
             End If
-            RaiseEvent TaskCompletedEvent(s_MessageCompleteEvent)
+            RaiseEvent TaskCompletedEvent(completedEventMessage)
 
             ' Without this, the completed path would fall through into the Cancelled block.
             Exit Sub
