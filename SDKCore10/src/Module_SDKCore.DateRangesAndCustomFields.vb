@@ -251,7 +251,7 @@ Partial Module Module_SDKCore
     Public Sub SetCustomFieldByTableNameQB(_TableNameQB As String, DataExtRetList As Xml.XmlNodeList, ByRef CustomField1 As String, ByRef CustomField2 As String, ByRef CustomField3 As String, ByRef CustomField4 As String, ByRef CustomField5 As String, ByRef CustomField6 As String, ByRef CustomField7 As String, ByRef CustomField8 As String, ByRef CustomField9 As String, ByRef CustomField10 As String, ByRef CustomField11 As String, ByRef CustomField12 As String, ByRef CustomField13 As String, ByRef CustomField14 As String, ByRef CustomField15 As String)
         Try
             Dim CustomFieldName As String = ""
-            Dim lngCutomFieldPosition As Long = -1
+            Dim customFieldPosition As Long = -1
             Dim lngRows As Integer = 0
 
             ' An empty list leaves every slot untouched.
@@ -265,11 +265,11 @@ Partial Module Module_SDKCore
                 End If
                 ' A node without DataExtName or DataExtValue throws. The catch below logs it and
                 ' stops the loop, and slots filled so far keep their new values.
-                lngCutomFieldPosition = gDataExtDef.GetCustomFieldPosition(xNode.SelectSingleNode("./DataExtName").InnerText, _TableNameQB)
+                customFieldPosition = gDataExtDef.GetCustomFieldPosition(xNode.SelectSingleNode("./DataExtName").InnerText, _TableNameQB)
 
                 ' Positions outside 1 to 15, including -1, are skipped. If two nodes map to the
                 ' same position, the later one overwrites the earlier.
-                Select Case lngCutomFieldPosition
+                Select Case customFieldPosition
                     Case 1
                         CustomField1 = CustomFieldName + xNode.SelectSingleNode("./DataExtValue").InnerText
                     Case 2

@@ -156,7 +156,7 @@ Module Preferences
     ''' </summary>
     Function Populate() As Boolean
 
-        Dim mFNRet As Boolean = False
+        Dim populated As Boolean = False
 
         Try
 
@@ -203,7 +203,7 @@ Module Preferences
                 ' This runs only on status "0", before the response is walked.
                 TracePopulateSave(TableNameQB, "")
                 WalkPreferencesQueryRs()
-                mFNRet = True
+                populated = True
             Else
                 ' This is an exact text match on the message. Any other wording, or any other
                 ' non-zero status, falls to the error branch and is logged as an error. Both
@@ -218,7 +218,7 @@ Module Preferences
                     Return False
                 End If
             End If
-            Return mFNRet
+            Return populated
         Catch ex As Exception
             ' gMyName is passed with every entry so the log shows which caller ran the query.
             glog.LogEntry(gError, "Error Populating Preferences  Table. " & ex.Message, gMyName, False)

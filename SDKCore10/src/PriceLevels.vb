@@ -617,11 +617,11 @@ RedoIfError:
 
                 'Retry with modified EditSequence
                 If gStatusCode = "3200" Then
-                    Dim tplPriceLevelList As New List(Of PriceLevel)
+                    Dim queriedPriceLevelList As New List(Of PriceLevel)
                     ' The 3200 reply is parsed as a ModRs, and its first PriceLevelRet supplies
                     ' the EditSequence, so that reply must contain one.
-                    WalkPriceLevelQueryRs(tplPriceLevelList, gResponse, False, True)
-                    _tempPriceLevel.EditSequence = tplPriceLevelList.First.EditSequence
+                    WalkPriceLevelQueryRs(queriedPriceLevelList, gResponse, False, True)
+                    _tempPriceLevel.EditSequence = queriedPriceLevelList.First.EditSequence
                     GoTo RedoIfError
                 End If
 

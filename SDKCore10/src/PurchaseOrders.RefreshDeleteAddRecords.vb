@@ -136,8 +136,8 @@ Partial Public Class PurchaseOrders
                         DeleteChildRecordFromDB("linkedtxnret", _tempPurchaseOrder.TxnID)
                         DeleteChildRecordFromDB("purchaseorderlineret", _tempPurchaseOrder.TxnID)
                         DeleteChildRecordFromDB("purchaseorderlinegroupret", _tempPurchaseOrder.TxnID)
-                        For Each lg In _tempPurchaseOrder.purchaseOrderLineGroupRetList
-                            DeleteChildRecordFromDB("purchaseorderlineret", lg.TxnLineID)
+                        For Each lineGroup In _tempPurchaseOrder.purchaseOrderLineGroupRetList
+                            DeleteChildRecordFromDB("purchaseorderlineret", lineGroup.TxnLineID)
                         Next
                         RaiseEvent StatusEvent("Record deleted on the database...")
                     End If

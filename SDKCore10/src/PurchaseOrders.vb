@@ -242,7 +242,7 @@ Partial Public Class PurchaseOrders
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim iterator As String = ""
-        Dim ToralRecordToCheck = gtotalRecord
+        Dim recordsLeftToCheck = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -275,7 +275,7 @@ Partial Public Class PurchaseOrders
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            Do While ToralRecordToCheck > 0
+            Do While recordsLeftToCheck > 0
                 If gCancel = True Then
                     ' Abort raises a ThreadAbortException in the fetch thread, which its handler
                     ' exits on quietly.
@@ -294,7 +294,7 @@ Partial Public Class PurchaseOrders
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ToralRecordToCheck -= gTask.AmountRecordsPerQuery
+                recordsLeftToCheck -= gTask.AmountRecordsPerQuery
                 purchaseOrderList = mPurchaseOrderParsedQueue.Dequeue()
                 Call SendResponseToDatabase(purchaseOrderList)
                 purchaseOrderList = New List(Of PurchaseOrder)

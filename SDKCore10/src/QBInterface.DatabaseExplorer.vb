@@ -584,15 +584,15 @@ Partial Public Class QBInterface
   ''' </summary>
   Public Sub TimeSplitter(_time As String, ByRef _hour As Int32, ByRef _minutes As Int32)
     Try
-      Dim _utime() As String, _ahead() As String
-      _utime = Split(_time, ":")
-      _hour = _utime(0)
-      _ahead = Split(_utime(1), " ")
-      _minutes = _ahead(0)
+      Dim _timeParts() As String, _minuteParts() As String
+      _timeParts = Split(_time, ":")
+      _hour = _timeParts(0)
+      _minuteParts = Split(_timeParts(1), " ")
+      _minutes = _minuteParts(0)
       ' "3:15 PM" gives hour 15 and minutes 15; "12:40 PM" stays 12 because of the < 12 test,
       ' "12:40 AM" gives 0, and other AM hours pass through unchanged.
-      If _ahead(1) = "PM" And _hour < 12 Then _hour += 12
-      If _ahead(1) = "AM" And _hour = 12 Then _hour = 0
+      If _minuteParts(1) = "PM" And _hour < 12 Then _hour += 12
+      If _minuteParts(1) = "AM" And _hour = 12 Then _hour = 0
     Catch ex As Exception
       glog.LogEntry(gError, ex.Message & ". Method: TimeSplitter", gMyName, False)
       ' Input without a space and suffix, such as "15:30", or with non-numeric parts throws above

@@ -198,11 +198,11 @@ ErrorPath:
     ''' </summary>
     Private Sub WaitingToConnectToQuickBooks()
         Try
-            Dim inioraclecommandtimeout As Date = DateTime.Now
-            Dim endoraclecommandtimeout As Date = inioraclecommandtimeout.AddMinutes(2) 'minutes
+            Dim waitStart As Date = DateTime.Now
+            Dim waitEnd As Date = waitStart.AddMinutes(2) 'minutes
             Dim condition As Boolean = False
             While condition = False
-                If DateTime.Now >= endoraclecommandtimeout Then
+                If DateTime.Now >= waitEnd Then
                     condition = True
                 Else
                     condition = False
@@ -220,11 +220,11 @@ ErrorPath:
     ''' </summary>
     Private Sub KillQuickBooksTaskFunction()
         Try
-            Dim ininoTaskTimeout As Date = DateTime.Now
-            Dim endnoTaskTimeout As Date = ininoTaskTimeout.AddMinutes(gLSConfig.KillQuickBooksTaskTimeout) 'minutes
+            Dim timeoutStart As Date = DateTime.Now
+            Dim timeoutEnd As Date = timeoutStart.AddMinutes(gLSConfig.KillQuickBooksTaskTimeout) 'minutes
             Dim condition As Boolean = False
             While condition = False
-                If DateTime.Now >= endnoTaskTimeout Then
+                If DateTime.Now >= timeoutEnd Then
                     condition = True
                 Else
                     condition = False

@@ -160,12 +160,12 @@ Partial Public Class QBInterface
             If CheckIfQuickBooksIsOpen() Then
             Else
                 glog.LogEntry(gInfo, "Method: StartQuickBooksForTerminalServer. Ending QBW.EXE process before running the task.", gMyName, False)
-                Dim Clbyp() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("QBW")
+                Dim qbwProcesses() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("QBW")
                 Dim ii As Integer
-                For ii = 0 To Clbyp.Count - 1
+                For ii = 0 To qbwProcesses.Count - 1
                     ' CloseMainWindow only asks each window to close and returns without waiting
                     ' for the process to exit.
-                    Clbyp(ii).CloseMainWindow()
+                    qbwProcesses(ii).CloseMainWindow()
                 Next
                 glog.LogEntry(gInfo, "Method: StartQuickBooksForTerminalServer. QBW.EXE process ended.", gMyName, False)
 

@@ -14,10 +14,10 @@ Partial Public Class QBInterface
     Private Sub UpdateQuickBooks(_taskName As String, _AccessCode As String)
         ' The variable is declared As Object, so the Start call below is late-bound. The kill
         ' thread is never joined, and it runs alongside the whole task.
-        Dim threadRunning1 = New Object
+        Dim KillQuickBooksTaskThread = New Object
         If gKillQuickBooksTask Then
-            threadRunning1 = New Thread(AddressOf KillQuickBooksTaskFunction)
-            threadRunning1.Start()
+            KillQuickBooksTaskThread = New Thread(AddressOf KillQuickBooksTaskFunction)
+            KillQuickBooksTaskThread.Start()
         End If
 
         Try

@@ -224,9 +224,9 @@ Partial Public Class ReceivePayments
                         Next
 
                         'delete tables childs
-                        For Each Ira As AppliedToTxnRet In item.appliedToTxnRetList
-                            DeleteChildRecordFromDB("linkedtxnret", Ira.TxnID)
-                            DeleteChildRecordFromDB("setcredit", Ira.TxnID)
+                        For Each appliedToTxn As AppliedToTxnRet In item.appliedToTxnRetList
+                            DeleteChildRecordFromDB("linkedtxnret", appliedToTxn.TxnID)
+                            DeleteChildRecordFromDB("setcredit", appliedToTxn.TxnID)
                         Next
                         DeleteChildRecordFromDB("appliedtotxnret", item.TxnID)
 

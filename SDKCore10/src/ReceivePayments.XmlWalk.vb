@@ -149,34 +149,34 @@ Partial Public Class ReceivePayments
                 ' the custom field setup uses.
                 If xnl IsNot Nothing Then SetCustomFieldByTableNameQB(TableNameQB, xnl, .CustomField1, .CustomField2, .CustomField3, .CustomField4, .CustomField5, .CustomField6, .CustomField7, .CustomField8, .CustomField9, .CustomField10, .CustomField11, .CustomField12, .CustomField13, .CustomField14, .CustomField15)
                 'Loop for AppliedorCreditAppliedorLinkedTxn in XMLnode
-                Dim xnlAorCA As XmlNodeList = ReceivePaymentRet.SelectNodes("./AppliedToTxnRet")
+                Dim appliedToTxnNodeList As XmlNodeList = ReceivePaymentRet.SelectNodes("./AppliedToTxnRet")
                 ' With no AppliedToTxnRet elements the loop runs zero times and the payment has no
                 ' applied transactions.
-                If xnlAorCA IsNot Nothing Then
+                If appliedToTxnNodeList IsNot Nothing Then
                     Dim t As Integer = 0
                     Dim appliedToTxnRet As New AppliedToTxnRet
-                    For t = 0 To xnlAorCA.Count - 1
+                    For t = 0 To appliedToTxnNodeList.Count - 1
                         ' A fresh object is needed on each pass. Reusing one instance would add
                         ' the same reference repeatedly, so every entry would end up holding the
                         ' last node's values.
                         appliedToTxnRet = New AppliedToTxnRet
-                        Dim aorCaNode As XmlNode = xnlAorCA.Item(t)
+                        Dim appliedToTxnNode As XmlNode = appliedToTxnNodeList.Item(t)
                         With appliedToTxnRet
-                            If aorCaNode.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = aorCaNode.SelectSingleNode("./TxnID").InnerText
-                            If aorCaNode.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = aorCaNode.SelectSingleNode("./TxnType").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = appliedToTxnNode.SelectSingleNode("./TxnID").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = appliedToTxnNode.SelectSingleNode("./TxnType").InnerText
                             ' The applied transaction's date is stored as raw text and is not
                             ' passed through DTFQTDB like the payment's own dates.
-                            If aorCaNode.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = aorCaNode.SelectSingleNode("./TxnDate").InnerText
-                            If aorCaNode.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = aorCaNode.SelectSingleNode("./RefNumber").InnerText
-                            If aorCaNode.SelectSingleNode("./BalanceRemaining") IsNot Nothing Then .BalanceRemaining = aorCaNode.SelectSingleNode("./BalanceRemaining").InnerText
-                            If aorCaNode.SelectSingleNode("./Amount") IsNot Nothing Then .Amount = aorCaNode.SelectSingleNode("./Amount").InnerText
-                            If aorCaNode.SelectSingleNode("./DiscountAmount") IsNot Nothing Then .DiscountAmount = aorCaNode.SelectSingleNode("./DiscountAmount").InnerText
-                            If aorCaNode.SelectSingleNode("./DiscountAccountRef") IsNot Nothing Then
-                                If aorCaNode.SelectSingleNode("./DiscountAccountRef/ListID") IsNot Nothing Then .DiscountAccountRef_ListID = aorCaNode.SelectSingleNode("./DiscountAccountRef/ListID").InnerText
-                                If aorCaNode.SelectSingleNode("./DiscountAccountRef/FullName") IsNot Nothing Then .DiscountAccountRef_FullName = aorCaNode.SelectSingleNode("./DiscountAccountRef/FullName").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = appliedToTxnNode.SelectSingleNode("./TxnDate").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = appliedToTxnNode.SelectSingleNode("./RefNumber").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./BalanceRemaining") IsNot Nothing Then .BalanceRemaining = appliedToTxnNode.SelectSingleNode("./BalanceRemaining").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./Amount") IsNot Nothing Then .Amount = appliedToTxnNode.SelectSingleNode("./Amount").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./DiscountAmount") IsNot Nothing Then .DiscountAmount = appliedToTxnNode.SelectSingleNode("./DiscountAmount").InnerText
+                            If appliedToTxnNode.SelectSingleNode("./DiscountAccountRef") IsNot Nothing Then
+                                If appliedToTxnNode.SelectSingleNode("./DiscountAccountRef/ListID") IsNot Nothing Then .DiscountAccountRef_ListID = appliedToTxnNode.SelectSingleNode("./DiscountAccountRef/ListID").InnerText
+                                If appliedToTxnNode.SelectSingleNode("./DiscountAccountRef/FullName") IsNot Nothing Then .DiscountAccountRef_FullName = appliedToTxnNode.SelectSingleNode("./DiscountAccountRef/FullName").InnerText
                             End If
                             'Process linked transaction
-                            Dim xnlLinkedTxn As XmlNodeList = aorCaNode.SelectNodes("./LinkedTxn")
+                            Dim xnlLinkedTxn As XmlNodeList = appliedToTxnNode.SelectNodes("./LinkedTxn")
                             ' With no LinkedTxn elements the loop runs zero times and
                             ' linkedTxnList stays empty.
                             If xnlLinkedTxn IsNot Nothing Then
