@@ -627,7 +627,7 @@ Partial Module Module_SDKCore
                 Return qbTableName.None
             End If
             Dim d As New XMLBLDR
-            Dim xmlup As String = ""
+            Dim requestXml As String = ""
             With d
                 .NewClear()
                 .OpenAggregateOnly("ItemQueryRq")
@@ -638,10 +638,10 @@ Partial Module Module_SDKCore
                     .CreateElement("FullName", _FullName)
                 End If
                 .EndAggregate("ItemQueryRq")
-                xmlup = .NewSendRequest()
+                requestXml = .NewSendRequest()
             End With
             Dim doc As New XmlDocument
-            doc.LoadXml(xmlup)
+            doc.LoadXml(requestXml)
             Dim lRet As XmlNodeList = doc.GetElementsByTagName("ItemQueryRs")
             If lRet.Count > 0 Then
                 Dim lnode As XmlNode = lRet.Item(0)
@@ -681,10 +681,10 @@ Partial Module Module_SDKCore
             Dim c As Integer
 
             ' These three codes are turned into a plain apostrophe before the character scan.
-            Dim R2 As String = Replace(s, Chr(146), "'")
-            R2 = Replace(R2, Chr(145), "'")
-            R2 = Replace(R2, Chr(180), "'")
-            s = R2
+            Dim normalizedText As String = Replace(s, Chr(146), "'")
+            normalizedText = Replace(normalizedText, Chr(145), "'")
+            normalizedText = Replace(normalizedText, Chr(180), "'")
+            s = normalizedText
             r = ""
             ' Each input character yields exactly one output character, so the result keeps the
             ' length of the text after the replacements. An empty string gives an empty string.

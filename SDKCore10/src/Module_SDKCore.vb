@@ -434,14 +434,14 @@ Partial Module Module_SDKCore
         Try
             'qbw32 for QuickBooks 2012 and before
             'qbw for QuickBooks 2013 and up
-            Dim qbWinPro() As Process
+            Dim qbw32Processes() As Process
             ' Both process names are checked because the executable name differs by version;
             ' either one counts as open.
-            qbWinPro = Process.GetProcessesByName("QBW32")
+            qbw32Processes = Process.GetProcessesByName("QBW32")
 
-            Dim qbWinPro3() As Process
-            qbWinPro3 = Process.GetProcessesByName("QBW")
-            If qbWinPro3.Length > 0 Or qbWinPro.Length > 0 Then
+            Dim qbwProcesses() As Process
+            qbwProcesses = Process.GetProcessesByName("QBW")
+            If qbwProcesses.Length > 0 Or qbw32Processes.Length > 0 Then
                 ' gWasQuickBooksOpen is set on every path, including False after an exception.
                 gWasQuickBooksOpen = True
                 Return True
@@ -483,28 +483,28 @@ Partial Module Module_SDKCore
             End Try
 
             'Try to kill QuickBooks Process if exist
-            Dim qbWinPro(), qbWinPro2() As Process
-            qbWinPro = Process.GetProcessesByName("QBW")
-            qbWinPro2 = Process.GetProcessesByName("QBW32")
-            If qbWinPro.Length > 0 Or qbWinPro2.Length > 0 Then
+            Dim qbwProcesses(), qbw32Processes() As Process
+            qbwProcesses = Process.GetProcessesByName("QBW")
+            qbw32Processes = Process.GetProcessesByName("QBW32")
+            If qbwProcesses.Length > 0 Or qbw32Processes.Length > 0 Then
                 gWasQuickBooksOpen = True
             Else
                 gWasQuickBooksOpen = False
                 Return False
             End If
 
-            If qbWinPro.Length = 0 And qbWinPro2.Length = 0 Then
+            If qbwProcesses.Length = 0 And qbw32Processes.Length = 0 Then
                 Return False
             End If
 
             'Try to Close QuickBooks
-            For i As Integer = 0 To qbWinPro.Length - 1
-                qbWinPro(i).Kill()
+            For i As Integer = 0 To qbwProcesses.Length - 1
+                qbwProcesses(i).Kill()
                 gWasQuickBooksOpen = False
             Next
 
-            For i As Integer = 0 To qbWinPro2.Length - 1
-                qbWinPro2(i).Kill()
+            For i As Integer = 0 To qbw32Processes.Length - 1
+                qbw32Processes(i).Kill()
                 gWasQuickBooksOpen = False
             Next
 

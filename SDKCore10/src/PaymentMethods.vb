@@ -390,9 +390,9 @@ Public Class PaymentMethods
             dataReaderObject = GetRecordToRefreshByTableName(TableNameDB)
             If dataReaderObject IsNot Nothing Then
                 While dataReaderObject.Read()
-                    Dim _tempQue As New PaymentMethod
-                    _tempQue.SetDataFromDB(dataReaderObject)
-                    paymentMethodListToUpd.Add(_tempQue)
+                    Dim _tempPaymentMethod As New PaymentMethod
+                    _tempPaymentMethod.SetDataFromDB(dataReaderObject)
+                    paymentMethodListToUpd.Add(_tempPaymentMethod)
                 End While
                 dataReaderObject.Close()
             End If
@@ -400,9 +400,9 @@ Public Class PaymentMethods
             dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
             If dataReaderObject IsNot Nothing Then
                 While dataReaderObject.Read()
-                    Dim _tempQue As New PaymentMethod
-                    _tempQue.SetDataFromDB(dataReaderObject)
-                    paymentMethodListToUpd.Add(_tempQue)
+                    Dim _tempPaymentMethod As New PaymentMethod
+                    _tempPaymentMethod.SetDataFromDB(dataReaderObject)
+                    paymentMethodListToUpd.Add(_tempPaymentMethod)
                 End While
                 dataReaderObject.Close()
             End If
@@ -410,9 +410,9 @@ Public Class PaymentMethods
             dataReaderObject = GetDataRecordsToDeleteByTableName(TableNameDB)
             If dataReaderObject IsNot Nothing Then
                 While dataReaderObject.Read()
-                    Dim _tempQue As New PaymentMethod
-                    _tempQue.SetDataFromDB(dataReaderObject)
-                    paymentMethodListToUpd.Add(_tempQue)
+                    Dim _tempPaymentMethod As New PaymentMethod
+                    _tempPaymentMethod.SetDataFromDB(dataReaderObject)
+                    paymentMethodListToUpd.Add(_tempPaymentMethod)
                 End While
                 dataReaderObject.Close()
             End If

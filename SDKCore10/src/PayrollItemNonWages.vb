@@ -1236,29 +1236,29 @@ Public Class PayrollItemNonWages
 
 			' Any failure while reading a field drops the whole item, because it is added only
 			' after every field is read. The remaining items are still walked.
-			Dim payrollItemNonWageT As New PayrollItemNonWage()
-			With payrollItemNonWageT
+			Dim newPayrollItemNonWage As New PayrollItemNonWage()
+			With newPayrollItemNonWage
 				' An absent element leaves its property unassigned. The writers test each property
 				' with <> "", and VB treats Nothing as equal to "". A missing element and an empty
 				' one therefore both leave the column out of the statement.
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./ListID") Is Nothing) Then payrollItemNonWageT.ListID = PayrollItemNonWageRet.SelectSingleNode("./ListID").InnerText
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeCreated") Is Nothing) Then payrollItemNonWageT.TimeCreated = DTFQTDB(PayrollItemNonWageRet.SelectSingleNode("./TimeCreated").InnerText)
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeModified") Is Nothing) Then payrollItemNonWageT.TimeModified = DTFQTDB(PayrollItemNonWageRet.SelectSingleNode("./TimeModified").InnerText)
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./EditSequence") Is Nothing) Then payrollItemNonWageT.EditSequence = PayrollItemNonWageRet.SelectSingleNode("./EditSequence").InnerText
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./Name") Is Nothing) Then payrollItemNonWageT.Name = PayrollItemNonWageRet.SelectSingleNode("./Name").InnerText
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./IsActive") Is Nothing) Then payrollItemNonWageT.IsActive = PayrollItemNonWageRet.SelectSingleNode("./IsActive").InnerText
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./NonWageType") Is Nothing) Then payrollItemNonWageT.NonWageType = PayrollItemNonWageRet.SelectSingleNode("./NonWageType").InnerText
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./ListID") Is Nothing) Then newPayrollItemNonWage.ListID = PayrollItemNonWageRet.SelectSingleNode("./ListID").InnerText
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeCreated") Is Nothing) Then newPayrollItemNonWage.TimeCreated = DTFQTDB(PayrollItemNonWageRet.SelectSingleNode("./TimeCreated").InnerText)
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeModified") Is Nothing) Then newPayrollItemNonWage.TimeModified = DTFQTDB(PayrollItemNonWageRet.SelectSingleNode("./TimeModified").InnerText)
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./EditSequence") Is Nothing) Then newPayrollItemNonWage.EditSequence = PayrollItemNonWageRet.SelectSingleNode("./EditSequence").InnerText
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./Name") Is Nothing) Then newPayrollItemNonWage.Name = PayrollItemNonWageRet.SelectSingleNode("./Name").InnerText
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./IsActive") Is Nothing) Then newPayrollItemNonWage.IsActive = PayrollItemNonWageRet.SelectSingleNode("./IsActive").InnerText
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./NonWageType") Is Nothing) Then newPayrollItemNonWage.NonWageType = PayrollItemNonWageRet.SelectSingleNode("./NonWageType").InnerText
 				If Not (PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef") Is Nothing) Then
-					If Not (PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/ListID") Is Nothing) Then payrollItemNonWageT.ExpenseAccountRef_ListID = PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/ListID").InnerText
-					If Not (PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/FullName") Is Nothing) Then payrollItemNonWageT.ExpenseAccountRef_FullName = PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/FullName").InnerText
+					If Not (PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/ListID") Is Nothing) Then newPayrollItemNonWage.ExpenseAccountRef_ListID = PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/ListID").InnerText
+					If Not (PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/FullName") Is Nothing) Then newPayrollItemNonWage.ExpenseAccountRef_FullName = PayrollItemNonWageRet.SelectSingleNode("./ExpenseAccountRef/FullName").InnerText
 				End If
 				If Not (PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef") Is Nothing) Then
-					If Not (PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/ListID") Is Nothing) Then payrollItemNonWageT.LiabilityAccountRef_ListID = PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/ListID").InnerText
-					If Not (PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/FullName") Is Nothing) Then payrollItemNonWageT.LiabilityAccountRef_FullName = PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/FullName").InnerText
+					If Not (PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/ListID") Is Nothing) Then newPayrollItemNonWage.LiabilityAccountRef_ListID = PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/ListID").InnerText
+					If Not (PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/FullName") Is Nothing) Then newPayrollItemNonWage.LiabilityAccountRef_FullName = PayrollItemNonWageRet.SelectSingleNode("./LiabilityAccountRef/FullName").InnerText
 				End If
 			End With
 
-			payrollItemNonWageList.Add(payrollItemNonWageT)
+			payrollItemNonWageList.Add(newPayrollItemNonWage)
 		Catch ex As Exception
 			glog.LogEntry(gError, ex.Message, gMyName, False)
 			NewError(TableNameQB, "WalkPayrollItemNonWageRet", ex.Message, "")

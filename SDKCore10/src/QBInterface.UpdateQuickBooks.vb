@@ -110,10 +110,10 @@ Partial Public Class QBInterface
             ' The task start time is taken after connecting and loading settings, so connection
             ' time is not counted. On the ListMerge-only path this assignment is skipped.
             gTaskStartTime = Date.Now
-            ' x, y and z accumulate gRowsAdded, gRowsUpdated and gRowsDeleted over all tables and
+            ' These accumulate gRowsAdded, gRowsUpdated and gRowsDeleted over all tables and
             ' become the totals in the final task history row. For example, two tables that each
-            ' added 3 and 2 rows give x = 5. Tables skipped by Continue For add nothing.
-            Dim x = 0, y = 0, z = 0
+            ' added 3 and 2 rows give totalRowsAdded = 5. Tables skipped by Continue For add nothing.
+            Dim totalRowsAdded = 0, totalRowsUpdated = 0, totalRowsDeleted = 0
             If gRefreshDatabase Then
                 glog.LogEntry(gInfo, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
             End If
@@ -1014,9 +1014,9 @@ Partial Public Class QBInterface
 
                 ' Only the gRows counters feed the task totals. The gRecord counters from the push
                 ' go only into each table's own history row and its TableCompleted event.
-                x = x + gRowsAdded
-                y = y + gRowsUpdated
-                z = z + gRowsDeleted
+                totalRowsAdded = totalRowsAdded + gRowsAdded
+                totalRowsUpdated = totalRowsUpdated + gRowsUpdated
+                totalRowsDeleted = totalRowsDeleted + gRowsDeleted
 
                 ' Each table that completes adds one report line, named with its QuickBooks table
                 ' name. The email on every exit path carries these lines.
@@ -1110,7 +1110,7 @@ skip1:
                 taskRes = "Completed"
             End If
             ''Task History
-            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), x, y, z, taskRes, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
+            UpdateHistoryTable_ByTaskName(gTask.Name, gEnum.GetQBEnumByEnumType(EnumType.TaskOperation).GetEnumDescriptionByCode(gTask.Operation), totalRowsAdded, totalRowsUpdated, totalRowsDeleted, taskRes, gTaskStartTime.ToString, gTaskEndTime.ToString, gTaskEndTime.ToString)
             ' The summary email carries the per-table report lines gathered in the loop. It is
             ' sent before the error list is saved and before the connections are closed.
             SendEmailNotification(True, False, "", gTaskReportList)

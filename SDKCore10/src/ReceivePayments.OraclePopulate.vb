@@ -937,7 +937,7 @@ Partial Public Class ReceivePayments
                             ' Counts this payment's child rows from 1. It is reported against
                             ' the first-pass total in the progress event.
                             Dim counter As Long = 0
-                            For Each gg As AppliedToTxnRet In dr.appliedToTxnRetList
+                            For Each appliedToTxn As AppliedToTxnRet In dr.appliedToTxnRetList
                                 counter = counter + 1
                                 RaiseEvent ChildRecordEvent(counter, AppliedToTxnRetCount)
                                 sSQLcmdCol = ""
@@ -954,14 +954,14 @@ Partial Public Class ReceivePayments
                                     ' TxnID here belongs to the applied-to transaction. It is
                                     ' the only child column appended without a leading comma
                                     ' and must stay first.
-                                    If gg.TxnID <> "" Then
-                                        .Parameters.Add(New OracleParameter("TxnID", gg.TxnID))
+                                    If appliedToTxn.TxnID <> "" Then
+                                        .Parameters.Add(New OracleParameter("TxnID", appliedToTxn.TxnID))
                                         sSQLcmdCol = sSQLcmdCol + "TxnID"
                                         sSQLcmdValues = sSQLcmdValues + ":TxnID"
                                     End If
 
-                                    If gg.TxnType <> "" Then
-                                        .Parameters.Add(New OracleParameter("TxnType", gg.TxnType))
+                                    If appliedToTxn.TxnType <> "" Then
+                                        .Parameters.Add(New OracleParameter("TxnType", appliedToTxn.TxnType))
                                         sSQLcmdCol = sSQLcmdCol + ",TxnType"
                                         sSQLcmdValues = sSQLcmdValues + ",:TxnType"
                                     End If
@@ -970,90 +970,90 @@ Partial Public Class ReceivePayments
                                     ' row is sent. The Catch then ends this payment's
                                     ' remaining child rows, and the loop moves to the next
                                     ' payment.
-                                    If gg.TxnDate <> "" Then
-                                        .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(gg.TxnDate)))
+                                    If appliedToTxn.TxnDate <> "" Then
+                                        .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(appliedToTxn.TxnDate)))
                                         sSQLcmdCol = sSQLcmdCol + ",TxnDate"
                                         sSQLcmdValues = sSQLcmdValues + ",:TxnDate"
                                     End If
 
-                                    If gg.RefNumber <> "" Then
-                                        .Parameters.Add(New OracleParameter("RefNumber", gg.RefNumber))
+                                    If appliedToTxn.RefNumber <> "" Then
+                                        .Parameters.Add(New OracleParameter("RefNumber", appliedToTxn.RefNumber))
                                         sSQLcmdCol = sSQLcmdCol + ",RefNumber"
                                         sSQLcmdValues = sSQLcmdValues + ",:RefNumber"
                                     End If
 
-                                    If gg.BalanceRemaining <> "" Then
-                                        .Parameters.Add(New OracleParameter("BalanceRemaining", Convert.ToDecimal(gg.BalanceRemaining)))
+                                    If appliedToTxn.BalanceRemaining <> "" Then
+                                        .Parameters.Add(New OracleParameter("BalanceRemaining", Convert.ToDecimal(appliedToTxn.BalanceRemaining)))
                                         sSQLcmdCol = sSQLcmdCol + ",BalanceRemaining"
                                         sSQLcmdValues = sSQLcmdValues + ",:BalanceRemaining"
                                     End If
 
-                                    If gg.CreditRemaining <> "" Then
-                                        .Parameters.Add(New OracleParameter("CreditRemaining", Convert.ToDecimal(gg.CreditRemaining)))
+                                    If appliedToTxn.CreditRemaining <> "" Then
+                                        .Parameters.Add(New OracleParameter("CreditRemaining", Convert.ToDecimal(appliedToTxn.CreditRemaining)))
                                         sSQLcmdCol = sSQLcmdCol + ",CreditRemaining"
                                         sSQLcmdValues = sSQLcmdValues + ",:CreditRemaining"
                                     End If
 
-                                    If gg.CreditRemainingInHomeCurrency <> "" Then
-                                        .Parameters.Add(New OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(gg.CreditRemainingInHomeCurrency)))
+                                    If appliedToTxn.CreditRemainingInHomeCurrency <> "" Then
+                                        .Parameters.Add(New OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxn.CreditRemainingInHomeCurrency)))
                                         sSQLcmdCol = sSQLcmdCol + ",CreditRemainingInHomeCurrency"
                                         sSQLcmdValues = sSQLcmdValues + ",:CreditRemainingInHomeCurrency"
                                     End If
 
-                                    If gg.RefundAmountInHomeCurrency <> "" Then
-                                        .Parameters.Add(New OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(gg.RefundAmountInHomeCurrency)))
+                                    If appliedToTxn.RefundAmountInHomeCurrency <> "" Then
+                                        .Parameters.Add(New OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxn.RefundAmountInHomeCurrency)))
                                         sSQLcmdCol = sSQLcmdCol + ",RefundAmountInHomeCurrency"
                                         sSQLcmdValues = sSQLcmdValues + ",:RefundAmountInHomeCurrency"
                                     End If
 
-                                    If gg.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(gg.Amount)))
+                                    If appliedToTxn.Amount <> "" Then
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(appliedToTxn.Amount)))
                                         sSQLcmdCol = sSQLcmdCol + ",Amount"
                                         sSQLcmdValues = sSQLcmdValues + ",:Amount"
                                     End If
 
-                                    If gg.DiscountAmount <> "" Then
-                                        .Parameters.Add(New OracleParameter("DiscountAmount", Convert.ToDecimal(gg.DiscountAmount)))
+                                    If appliedToTxn.DiscountAmount <> "" Then
+                                        .Parameters.Add(New OracleParameter("DiscountAmount", Convert.ToDecimal(appliedToTxn.DiscountAmount)))
                                         sSQLcmdCol = sSQLcmdCol + ",DiscountAmount"
                                         sSQLcmdValues = sSQLcmdValues + ",:DiscountAmount"
                                     End If
 
-                                    If gg.DiscountAccountRef_ListID <> "" Then
-                                        .Parameters.Add(New OracleParameter("DiscountAccountRef_ListID", gg.DiscountAccountRef_ListID))
+                                    If appliedToTxn.DiscountAccountRef_ListID <> "" Then
+                                        .Parameters.Add(New OracleParameter("DiscountAccountRef_ListID", appliedToTxn.DiscountAccountRef_ListID))
                                         sSQLcmdCol = sSQLcmdCol + ",DiscountAccountRef_ListID"
                                         sSQLcmdValues = sSQLcmdValues + ",:DiscountAccountRef_ListID"
                                     End If
 
-                                    If gg.DiscountAccountRef_FullName <> "" Then
-                                        .Parameters.Add(New OracleParameter("DiscountAccountRef_FullName", gg.DiscountAccountRef_FullName))
+                                    If appliedToTxn.DiscountAccountRef_FullName <> "" Then
+                                        .Parameters.Add(New OracleParameter("DiscountAccountRef_FullName", appliedToTxn.DiscountAccountRef_FullName))
                                         sSQLcmdCol = sSQLcmdCol + ",DiscountAccountRef_FullName"
                                         sSQLcmdValues = sSQLcmdValues + ",:DiscountAccountRef_FullName"
                                     End If
 
-                                    If gg.DiscountClassRef_ListID <> "" Then
-                                        .Parameters.Add(New OracleParameter("DiscountClassRef_ListID", gg.DiscountClassRef_ListID))
+                                    If appliedToTxn.DiscountClassRef_ListID <> "" Then
+                                        .Parameters.Add(New OracleParameter("DiscountClassRef_ListID", appliedToTxn.DiscountClassRef_ListID))
                                         sSQLcmdCol = sSQLcmdCol + ",DiscountClassRef_ListID"
                                         sSQLcmdValues = sSQLcmdValues + ",:DiscountClassRef_ListID"
                                     End If
 
-                                    If gg.DiscountClassRef_FullName <> "" Then
-                                        .Parameters.Add(New OracleParameter("DiscountClassRef_FullName", gg.DiscountClassRef_FullName))
+                                    If appliedToTxn.DiscountClassRef_FullName <> "" Then
+                                        .Parameters.Add(New OracleParameter("DiscountClassRef_FullName", appliedToTxn.DiscountClassRef_FullName))
                                         sSQLcmdCol = sSQLcmdCol + ",DiscountClassRef_FullName"
                                         sSQLcmdValues = sSQLcmdValues + ",:DiscountClassRef_FullName"
                                     End If
 
                                     ' The parent key comes from the child object itself, not
                                     ' from dr.TxnID, which is the value the delete above used.
-                                    If gg.PARENT_IDKEY <> "" Then
-                                        .Parameters.Add(New OracleParameter("PARENT_IDKEY", gg.PARENT_IDKEY))
+                                    If appliedToTxn.PARENT_IDKEY <> "" Then
+                                        .Parameters.Add(New OracleParameter("PARENT_IDKEY", appliedToTxn.PARENT_IDKEY))
                                         sSQLcmdCol = sSQLcmdCol + ",PARENT_IDKEY"
                                         sSQLcmdValues = sSQLcmdValues + ",:PARENT_IDKEY"
                                     End If
 
                                     ' SeqNum is numeric, so -1 rather than "" marks it absent.
                                     ' With -1 the column is left out of the insert.
-                                    If gg.SeqNum <> -1 Then
-                                        .Parameters.Add(New OracleParameter("SeqNum", gg.SeqNum))
+                                    If appliedToTxn.SeqNum <> -1 Then
+                                        .Parameters.Add(New OracleParameter("SeqNum", appliedToTxn.SeqNum))
                                         sSQLcmdCol = sSQLcmdCol + ",SeqNum"
                                         sSQLcmdValues = sSQLcmdValues + ",:SeqNum"
                                     End If

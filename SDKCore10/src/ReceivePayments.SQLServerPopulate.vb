@@ -16,7 +16,7 @@ Partial Public Class ReceivePayments
         Dim sql As String = ""
         Dim sql1 As String = ""
         Dim sql2 As String = ""
-        Dim hasit As String = ""
+        Dim countSql As String = ""
         ' This is declared outside the loop, so its value carries from one payment to the next.
         ' Only the COUNT query assigns it.
         Dim recordId As Object = 0
@@ -48,7 +48,7 @@ Partial Public Class ReceivePayments
                 ' none holds, recordId is not reassigned for this payment. It keeps the value it
                 ' already had, which is 0 before any lookup has run. A null TxnID is counted as ""
                 ' so the query always gets a value.
-                If gSupportUserDataField Or gAppendData = "" Or gTableHasRecords Then hasit = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = @TxnID" : commandSQL = New SqlClient.SqlCommand(hasit, oConnSQL) : commandSQL.Parameters.AddWithValue("@TxnID", If(rp.TxnID, "")) : recordId = commandSQL.ExecuteScalar() : commandSQL.Dispose()
+                If gSupportUserDataField Or gAppendData = "" Or gTableHasRecords Then countSql = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = @TxnID" : commandSQL = New SqlClient.SqlCommand(countSql, oConnSQL) : commandSQL.Parameters.AddWithValue("@TxnID", If(rp.TxnID, "")) : recordId = commandSQL.ExecuteScalar() : commandSQL.Dispose()
 
                 ' recordId holds the COUNT result as an Object, and Option Strict Off allows this
                 ' late-bound comparison. Any count above zero takes the UPDATE path, including a

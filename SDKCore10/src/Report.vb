@@ -635,10 +635,10 @@ Partial Public Class Report
                 ' Excluded categories are compared by their descriptions after the statement is
                 ' built but before it runs. The row has already been counted in gRecordSent, so
                 ' progress events include skipped rows.
-                For Each RCQ As qbRowCategory In ReportFilters.RowCategoryNotToQueryList
-                    Dim a = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(RCQ)
-                    Dim b = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
-                    If a = b Then GoTo NextRow
+                For Each skippedCategory As qbRowCategory In ReportFilters.RowCategoryNotToQueryList
+                    Dim skippedCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(skippedCategory)
+                    Dim rowCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
+                    If skippedCategoryName = rowCategoryName Then GoTo NextRow
                 Next
                 With commandSQL
                     ' ExecuteNonQuery needs oConnSQL to be open already.
@@ -784,10 +784,10 @@ NextRow:
                     End With
                 End If
                 SQLInsert = SQLInsert & FieldNameList & " ) VALUES ( " & sParaList & " )"
-                For Each RCQ As qbRowCategory In ReportFilters.RowCategoryNotToQueryList
-                    Dim a = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(RCQ)
-                    Dim b = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
-                    If a = b Then GoTo NextRow
+                For Each skippedCategory As qbRowCategory In ReportFilters.RowCategoryNotToQueryList
+                    Dim skippedCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(skippedCategory)
+                    Dim rowCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
+                    If skippedCategoryName = rowCategoryName Then GoTo NextRow
                 Next
                 With commandAccess
                     .Connection = oConnAccess
@@ -927,10 +927,10 @@ NextRow:
                 End If
                 SQLInsert = SQLInsert & FieldNameList & " ) VALUES ( " & sParaList & " )"
                 With ReportFilters
-                    For Each RCQ As qbRowCategory In .RowCategoryNotToQueryList
-                        Dim a = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(RCQ)
-                        Dim b = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
-                        If a = b Then GoTo NextRow
+                    For Each skippedCategory As qbRowCategory In .RowCategoryNotToQueryList
+                        Dim skippedCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(skippedCategory)
+                        Dim rowCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
+                        If skippedCategoryName = rowCategoryName Then GoTo NextRow
                     Next
                 End With
                 With commandMySQL
@@ -1040,10 +1040,10 @@ NextRow:
                 End If
                 SQLInsert = SQLInsert & FieldNameList & " ) VALUES ( " & sParaList & " )"
 
-                For Each RCQ As qbRowCategory In ReportFilters.RowCategoryNotToQueryList
-                    Dim a = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(RCQ)
-                    Dim b = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
-                    If a = b Then GoTo NextRow
+                For Each skippedCategory As qbRowCategory In ReportFilters.RowCategoryNotToQueryList
+                    Dim skippedCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(skippedCategory)
+                    Dim rowCategoryName = gEnum.GetQBEnumByEnumType(EnumType.qbRowCategory).GetEnumDescriptionByCode(Row.rowCategory)
+                    If skippedCategoryName = rowCategoryName Then GoTo NextRow
                 Next
                 With commandOracle
                     .Connection = oConnOracle
@@ -1145,8 +1145,8 @@ NextRow:
                     Else
                         If ReportFilters.AccountFullNameList.Count > 0 Then
                             .OpenAggregateOnly("ReportAccountFilter", "", "", "")
-                            For Each AF As String In ReportFilters.AccountFullNameList
-                                .CreateElement("FullName", AF)
+                            For Each accountFullName As String In ReportFilters.AccountFullNameList
+                                .CreateElement("FullName", accountFullName)
                             Next
                             .EndAggregate("ReportAccountFilter")
                         End If
@@ -1160,8 +1160,8 @@ NextRow:
                     Else
                         If ReportFilters.EntityFullNameList.Count > 0 Then
                             .OpenAggregateOnly("ReportEntityFilter", "", "", "")
-                            For Each EF As String In ReportFilters.EntityFullNameList
-                                .CreateElement("FullName", EF)
+                            For Each entityFullName As String In ReportFilters.EntityFullNameList
+                                .CreateElement("FullName", entityFullName)
                             Next
                             .EndAggregate("ReportEntityFilter")
                         End If
@@ -1175,8 +1175,8 @@ NextRow:
                     Else
                         If ReportFilters.ItemFullNameList.Count > 0 Then
                             .OpenAggregateOnly("ReportItemFilter", "", "", "")
-                            For Each IF1 As String In ReportFilters.ItemFullNameList
-                                .CreateElement("FullName", IF1)
+                            For Each itemFullName As String In ReportFilters.ItemFullNameList
+                                .CreateElement("FullName", itemFullName)
                             Next
                             .EndAggregate("ReportItemFilter")
                         End If
@@ -1210,8 +1210,8 @@ NextRow:
                 If AllowsReportTxnTypeFilter Then
                     If ReportFilters.TxnTypeFilterList.Count > 0 Then
                         .OpenAggregateOnly("ReportTxnTypeFilter", "", "", "")
-                        For Each TF As qbTxnTypeFilter In ReportFilters.TxnTypeFilterList
-                            .CreateElement("TxnTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTxnTypeFilter).GetEnumXMLtagByCode(TF))
+                        For Each filterTxnType As qbTxnTypeFilter In ReportFilters.TxnTypeFilterList
+                            .CreateElement("TxnTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTxnTypeFilter).GetEnumXMLtagByCode(filterTxnType))
                         Next
                         .EndAggregate("ReportTxnTypeFilter")
                     End If

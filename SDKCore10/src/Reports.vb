@@ -1055,11 +1055,11 @@ Public Class Reports
                         Dim listTypeArr As String() = Split(tmp, ";", , CompareMethod.Binary)
 
                         Dim lstTemp As New List(Of qbTxnTypeFilter)
-                        For Each Ty In listTypeArr
+                        For Each txnTypeToken In listTypeArr
                             ' Each token is converted to qbTxnTypeFilter as it is added. A token
                             ' that does not convert throws, and the Catch then ends the whole
                             ' load, keeping only the reports added before this one.
-                            If Ty <> "" Then lstTemp.Add(Ty)
+                            If txnTypeToken <> "" Then lstTemp.Add(txnTypeToken)
                         Next
 
                         reportFilt.TxnTypeFilterList = lstTemp
@@ -1164,10 +1164,10 @@ Public Class Reports
                         Dim rowcategoryArr As String() = Split(tmp, ";", , CompareMethod.Binary)
 
                         Dim lstTemp As New List(Of qbRowCategory)
-                        For Each ty In rowcategoryArr
+                        For Each rowCategoryToken In rowcategoryArr
                             ' Same conversion, here to qbRowCategory. A token that does not
                             ' convert ends the whole load.
-                            If ty <> "" Then lstTemp.Add(ty)
+                            If rowCategoryToken <> "" Then lstTemp.Add(rowCategoryToken)
                         Next
 
                         reportFilt.RowCategoryNotToQueryList = lstTemp
