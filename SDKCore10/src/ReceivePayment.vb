@@ -413,7 +413,7 @@ Public Class ReceivePayment
 	''' </summary>
 	Private Sub SortAppliedToTxnRetBySeqNum()
 		Try
-			Dim tempList As New List(Of AppliedToTxnRet)
+			Dim tempList As List(Of AppliedToTxnRet)
 			tempList = appliedToTxnRetList.OrderBy(Function(AppliedToTxnRet) AppliedToTxnRet.SeqNum).ToList()
 			' A new list instance is assigned here. Any code still holding the old list reference
 			' keeps the unsorted order.

@@ -302,7 +302,7 @@ Public Class Reports
                     subNodeAllowsReturnColumns.InnerText = report.AllowsReturnColumns
 
                     'REPORT FILTER'
-                    Dim filt As New ReportFilter
+                    Dim filt As ReportFilter
                     ' filt refers to the report's own filter object, so everything below reads the
                     ' report's current filter values.
                     filt = report.ReportFilters
