@@ -33,9 +33,9 @@ Public Class XMLBLDR
 	Function GetXmlRequest() As String
 		Return strXML
 	End Function
-	Public Sub AddDateFilter(Filter As String, Optional FromDate As String = "", Optional ToDate As String = "", Optional DateMacro As qbDateMacro = 0)
+	Public Sub AddDateFilter(Filter As String, Optional FromDate As String = "", Optional ToDate As String = "", Optional DateMacro As qbDateMacro = qbDateMacro.Custom)
 		OpenAggregateOnly(Filter & "DateRangeFilter")
-		If DateMacro = 0 Then
+		If DateMacro = qbDateMacro.Custom Then
 			' "0001-01-01 00:00:00" is read as no date, the same as empty, so that bound is left
 			' out of the filter.
 			If FromDate <> "" And FromDate <> "0001-01-01 00:00:00" Then
