@@ -31,13 +31,13 @@ Partial Public Class SalesTaxPaymentChecks
                         DeleteTxnRecordFromDB(TableNameDB, _tempSalesTaxPaymentCheck.TxnID, False)
                         ' Child line rows are removed one at a time by TxnLineID, while the parent
                         ' row is removed by TxnID.
-                        For Each SalesTaxPaymentCheckLineRet As SalesTaxPaymentCheckLineRet In _tempSalesTaxPaymentCheck.salesTaxPaymentCheckLineRetList
-                            DeleteChildRecordFromDB("salestaxpaymentchecklineret", SalesTaxPaymentCheckLineRet.TxnLineID)
+                        For Each salesTaxPaymentCheckLineRet As SalesTaxPaymentCheckLineRet In _tempSalesTaxPaymentCheck.salesTaxPaymentCheckLineRetList
+                            DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheckLineRet.TxnLineID)
                         Next
                         glog.LogEntry(gInfo, "Record deleted on the database: " & _tempSalesTaxPaymentCheck.TxnID, gMyName, False)
                         RaiseEvent StatusEvent("Record deleted on the database...")
                     else
-                        glog.LogEntry(gwarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
+                        glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
                     end if
                 Else
                     NewError(TableNameQB, "DeleteRecords", gStatusMessage, gIDKEYUpdating)
@@ -98,7 +98,7 @@ Partial Public Class SalesTaxPaymentChecks
                                 ' that QuickBooks returned.
                                 DeleteTxnRecordFromDB(TableNameDB, _tempSalesTaxPaymentCheck.TxnID, False)
                                 For Each salesTaxPaymentCheckLineRet As SalesTaxPaymentCheckLineRet In _tempSalesTaxPaymentCheck.salesTaxPaymentCheckLineRetList
-                                    DeleteChildRecordFromDB("salestaxpaymentchecklineret", SalesTaxPaymentCheckLineRet.TxnLineID)
+                                    DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheckLineRet.TxnLineID)
                                 Next
                                 RaiseEvent StatusEvent("Record deleted on the database...")
                                 salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)
@@ -171,7 +171,7 @@ Partial Public Class SalesTaxPaymentChecks
                     ' repeats as long as 3200 comes back, and any other status leaves the loop.
                     Do
                         BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                        sResponse = _tempSalesTaxPaymentCheck.Buildxml_ModRq()
+                        sResponse = _tempSalesTaxPaymentCheck.BuildXml_ModRq()
                         If sResponse = "" Then
                             BuildXmlTableFooterModRq(TableNameQB)
                             gResponse = gXmlBuilder.NewSendRequest()

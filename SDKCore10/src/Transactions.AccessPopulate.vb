@@ -286,8 +286,8 @@ Partial Public Class Transactions
                     gRowsAdded += 1
                 End If
                 ' gRowsAdded and gRowsUpdated are not reset in this class, so the reported count
-                ' runs across every batch of the run against gTotalRecord.
-                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gTotalRecord)
+                ' runs across every batch of the run against gtotalRecord.
+                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gtotalRecord)
             Catch ex As Exception
                 ' The log entry includes the SQL text and the TxnID but not the parameter values.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & lTransaction.TxnID & ". " & sqlstmt & " " & ex.Message, gMyName)
@@ -554,7 +554,7 @@ Partial Public Class Transactions
                 End If
                 ' Progress counts rows sent to the database across the run, the same as the other
                 ' writers.
-                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gTotalRecord)
+                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gtotalRecord)
             Catch ex As Exception
                 ' The record is logged and skipped, and the loop goes on with the next one.
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & lTransaction.TxnID & ". " & sqlstmt & " " & ex.Message, gMyName)
@@ -818,7 +818,7 @@ Partial Public Class Transactions
                 End If
                 ' The count here includes rows written by earlier batches, because the global
                 ' counters are not reset in this method.
-                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gTotalRecord)
+                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gtotalRecord)
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & lTransaction.TxnID & ". " & sqlstmt & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message)
@@ -1101,7 +1101,7 @@ Partial Public Class Transactions
                 End If
 
                 ' Progress is raised after each record, whether it was an insert or an update.
-                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gTotalRecord)
+                RaiseEvent RecordEvent(gRowsAdded + gRowsUpdated, gtotalRecord)
             Catch ex As Exception
                 ' A failing record is logged with its TxnID and SQL text and skipped, and the loop
                 ' carries on.

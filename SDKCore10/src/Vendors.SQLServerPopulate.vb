@@ -102,25 +102,25 @@ Partial Public Class Vendors
                             SQLquerySuccess = SQLquerySuccess + ",TimeModified=@TimeModified"
                         End If
                         If Vendor.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", Vendor.editSequence)
+                            .Parameters.AddWithValue("@EditSequence", Vendor.EditSequence)
                             SQLquerySuccess = SQLquerySuccess + ",EditSequence=@EditSequence"
                         End If
                         If Vendor.Name <> "" Then
-                            .Parameters.AddWithValue("@Name", Vendor.name)
+                            .Parameters.AddWithValue("@Name", Vendor.Name)
                             SQLquerySuccess = SQLquerySuccess + ",Name=@Name"
                         End If
                         If Vendor.IsActive <> "" Then
                             ' Convert.ToBoolean accepts only "true" or "false", in any letter
                             ' case. Text such as "1" or "yes" throws FormatException, and this
                             ' vendor is skipped.
-                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(Vendor.isActive))
+                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(Vendor.IsActive))
                             SQLquerySuccess = SQLquerySuccess + ",IsActive=@IsActive"
                         End If
                         ' For every always-assigned field, both branches must add the parameter
                         ' under the same name. The SET clause after the If refers to that name
                         ' whichever branch ran.
                         If Vendor.ClassRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_ListID", Vendor.classRef_ListID)
+                            .Parameters.AddWithValue("@ClassRef_ListID", Vendor.ClassRef_ListID)
                         Else
                             ' Convert.DBNull writes an explicit NULL. Passing Nothing here would
                             ' leave the parameter unsent, and the statement would fail for the
@@ -129,17 +129,17 @@ Partial Public Class Vendors
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ClassRef_ListID=@ClassRef_ListID"
                         If Vendor.ClassRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_FullName", Vendor.classRef_fullName)
+                            .Parameters.AddWithValue("@ClassRef_FullName", Vendor.ClassRef_FullName)
                         Else
                             .Parameters.AddWithValue("@ClassRef_FullName", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ClassRef_FullName=@ClassRef_FullName"
                         If Vendor.IsTaxAgency <> "" Then
-                            .Parameters.AddWithValue("@IsTaxAgency", Convert.ToBoolean(Vendor.isTaxAgency))
+                            .Parameters.AddWithValue("@IsTaxAgency", Convert.ToBoolean(Vendor.IsTaxAgency))
                             SQLquerySuccess = SQLquerySuccess + ",IsTaxAgency=@IsTaxAgency"
                         End If
                         If Vendor.CompanyName <> "" Then
-                            .Parameters.AddWithValue("@CompanyName", Vendor.companyName)
+                            .Parameters.AddWithValue("@CompanyName", Vendor.CompanyName)
                         Else
                             .Parameters.AddWithValue("@CompanyName", Convert.DBNull)
                         End If
@@ -157,7 +157,7 @@ Partial Public Class Vendors
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",FirstName=@FirstName"
                         If Vendor.MiddleName <> "" Then
-                            .Parameters.AddWithValue("@MiddleName", Vendor.middleName)
+                            .Parameters.AddWithValue("@MiddleName", Vendor.MiddleName)
                         Else
                             .Parameters.AddWithValue("@MiddleName", Convert.DBNull)
                         End If
@@ -175,19 +175,19 @@ Partial Public Class Vendors
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",JobTitle=@JobTitle"
                         If Vendor.VendorAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr1", Vendor.vendorAddress_Addr1)
+                            .Parameters.AddWithValue("@VendorAddress_Addr1", Vendor.VendorAddress_Addr1)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_Addr1", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_Addr1=@VendorAddress_Addr1"
                         If Vendor.VendorAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr2", Vendor.vendorAddress_Addr2)
+                            .Parameters.AddWithValue("@VendorAddress_Addr2", Vendor.VendorAddress_Addr2)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_Addr2", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_Addr2=@VendorAddress_Addr2"
                         If Vendor.VendorAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr3", Vendor.vendorAddress_Addr3)
+                            .Parameters.AddWithValue("@VendorAddress_Addr3", Vendor.VendorAddress_Addr3)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_Addr3", Convert.DBNull)
                         End If
@@ -196,199 +196,199 @@ Partial Public Class Vendors
                         ' than the empty string, and VB compares Nothing as if it were empty, so
                         ' the test behaves the same as the <> tests around it.
                         If Vendor.VendorAddress_Addr4 > "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr4", Vendor.vendorAddress_Addr4)
+                            .Parameters.AddWithValue("@VendorAddress_Addr4", Vendor.VendorAddress_Addr4)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_Addr4", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_Addr4=@VendorAddress_Addr4"
                         If Vendor.VendorAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr5", Vendor.vendorAddress_Addr5)
+                            .Parameters.AddWithValue("@VendorAddress_Addr5", Vendor.VendorAddress_Addr5)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_Addr5", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_Addr5=@VendorAddress_Addr5"
                         If Vendor.VendorAddress_City <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_City", Vendor.vendorAddress_city)
+                            .Parameters.AddWithValue("@VendorAddress_City", Vendor.VendorAddress_City)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_City", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_City=@VendorAddress_City"
                         If Vendor.VendorAddress_State <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_State", Vendor.vendorAddress_state)
+                            .Parameters.AddWithValue("@VendorAddress_State", Vendor.VendorAddress_State)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_State", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_State=@VendorAddress_State"
                         If Vendor.VendorAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_PostalCode", Vendor.vendorAddress_postalCode)
+                            .Parameters.AddWithValue("@VendorAddress_PostalCode", Vendor.VendorAddress_PostalCode)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_PostalCode", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_PostalCode=@VendorAddress_PostalCode"
                         If Vendor.VendorAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Country", Vendor.vendorAddress_country)
+                            .Parameters.AddWithValue("@VendorAddress_Country", Vendor.VendorAddress_Country)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_Country", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_Country=@VendorAddress_Country"
                         If Vendor.VendorAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Note", Vendor.vendorAddress_note)
+                            .Parameters.AddWithValue("@VendorAddress_Note", Vendor.VendorAddress_Note)
                         Else
                             .Parameters.AddWithValue("@VendorAddress_Note", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorAddress_Note=@VendorAddress_Note"
                         If Vendor.ShipAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr1", Vendor.shipAddress_Addr1)
+                            .Parameters.AddWithValue("@ShipAddress_Addr1", Vendor.ShipAddress_Addr1)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr1", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_Addr1=@ShipAddress_Addr1"
                         If Vendor.ShipAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr2", Vendor.shipAddress_Addr2)
+                            .Parameters.AddWithValue("@ShipAddress_Addr2", Vendor.ShipAddress_Addr2)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr2", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_Addr2=@ShipAddress_Addr2"
                         If Vendor.ShipAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr3", Vendor.shipAddress_Addr3)
+                            .Parameters.AddWithValue("@ShipAddress_Addr3", Vendor.ShipAddress_Addr3)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr3", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_Addr3=@ShipAddress_Addr3"
                         If Vendor.ShipAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr4", Vendor.shipAddress_Addr4)
+                            .Parameters.AddWithValue("@ShipAddress_Addr4", Vendor.ShipAddress_Addr4)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr4", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_Addr4=@ShipAddress_Addr4"
                         If Vendor.ShipAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr5", Vendor.shipAddress_Addr5)
+                            .Parameters.AddWithValue("@ShipAddress_Addr5", Vendor.ShipAddress_Addr5)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr5", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_Addr5=@ShipAddress_Addr5"
                         If Vendor.ShipAddress_City <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_City", Vendor.shipAddress_city)
+                            .Parameters.AddWithValue("@ShipAddress_City", Vendor.ShipAddress_City)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_City", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_City=@ShipAddress_City"
                         If Vendor.ShipAddress_State <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_State", Vendor.shipAddress_state)
+                            .Parameters.AddWithValue("@ShipAddress_State", Vendor.ShipAddress_State)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_State", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_State=@ShipAddress_State"
                         If Vendor.ShipAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_PostalCode", Vendor.shipAddress_postalCode)
+                            .Parameters.AddWithValue("@ShipAddress_PostalCode", Vendor.ShipAddress_PostalCode)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_PostalCode", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_PostalCode=@ShipAddress_PostalCode"
                         If Vendor.ShipAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Country", Vendor.shipAddress_country)
+                            .Parameters.AddWithValue("@ShipAddress_Country", Vendor.ShipAddress_Country)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Country", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_Country=@ShipAddress_Country"
                         If Vendor.ShipAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Note", Vendor.shipAddress_note)
+                            .Parameters.AddWithValue("@ShipAddress_Note", Vendor.ShipAddress_Note)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Note", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ShipAddress_Note=@ShipAddress_Note"
                         If Vendor.Phone <> "" Then
-                            .Parameters.AddWithValue("@Phone", Vendor.phone)
+                            .Parameters.AddWithValue("@Phone", Vendor.Phone)
                         Else
                             .Parameters.AddWithValue("@Phone", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Phone=@Phone"
                         If Vendor.Mobile <> "" Then
-                            .Parameters.AddWithValue("@Mobile", Vendor.mobile)
+                            .Parameters.AddWithValue("@Mobile", Vendor.Mobile)
                         Else
                             .Parameters.AddWithValue("@Mobile", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Mobile=@Mobile"
                         If Vendor.Pager <> "" Then
-                            .Parameters.AddWithValue("@Pager", Vendor.pager)
+                            .Parameters.AddWithValue("@Pager", Vendor.Pager)
                         Else
                             .Parameters.AddWithValue("@Pager", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Pager=@Pager"
                         If Vendor.AltPhone <> "" Then
-                            .Parameters.AddWithValue("@AltPhone", Vendor.altPhone)
+                            .Parameters.AddWithValue("@AltPhone", Vendor.AltPhone)
                         Else
                             .Parameters.AddWithValue("@AltPhone", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",AltPhone=@AltPhone"
                         If Vendor.Fax <> "" Then
-                            .Parameters.AddWithValue("@Fax", Vendor.fax)
+                            .Parameters.AddWithValue("@Fax", Vendor.Fax)
                         Else
                             .Parameters.AddWithValue("@Fax", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Fax=@Fax"
                         If Vendor.Email <> "" Then
-                            .Parameters.AddWithValue("@Email", Vendor.email)
+                            .Parameters.AddWithValue("@Email", Vendor.Email)
                         Else
                             .Parameters.AddWithValue("@Email", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Email=@Email"
                         If Vendor.Cc <> "" Then
-                            .Parameters.AddWithValue("@Cc", Vendor.cc)
+                            .Parameters.AddWithValue("@Cc", Vendor.Cc)
                         Else
                             .Parameters.AddWithValue("@Cc", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Cc=@Cc"
                         If Vendor.Contact <> "" Then
-                            .Parameters.AddWithValue("@Contact", Vendor.contact)
+                            .Parameters.AddWithValue("@Contact", Vendor.Contact)
                         Else
                             .Parameters.AddWithValue("@Contact", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Contact=@Contact"
                         If Vendor.AltContact <> "" Then
-                            .Parameters.AddWithValue("@AltContact", Vendor.altContact)
+                            .Parameters.AddWithValue("@AltContact", Vendor.AltContact)
                         Else
                             .Parameters.AddWithValue("@AltContact", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",AltContact=@AltContact"
                         If Vendor.NameOnCheck <> "" Then
-                            .Parameters.AddWithValue("@NameOnCheck", Vendor.nameOnCheck)
+                            .Parameters.AddWithValue("@NameOnCheck", Vendor.NameOnCheck)
                         Else
                             .Parameters.AddWithValue("@NameOnCheck", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",NameOnCheck=@NameOnCheck"
                         If Vendor.AccountNumber <> "" Then
-                            .Parameters.AddWithValue("@AccountNumber", Vendor.accountNumber)
+                            .Parameters.AddWithValue("@AccountNumber", Vendor.AccountNumber)
                         Else
                             .Parameters.AddWithValue("@AccountNumber", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",AccountNumber=@AccountNumber"
                         If Vendor.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", Vendor.notes)
+                            .Parameters.AddWithValue("@Notes", Vendor.Notes)
                         Else
                             .Parameters.AddWithValue("@Notes", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",Notes=@Notes"
                         If Vendor.VendorTypeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorTypeRef_ListID", Vendor.vendorTypeRef_ListID)
+                            .Parameters.AddWithValue("@VendorTypeRef_ListID", Vendor.VendorTypeRef_ListID)
                         Else
                             .Parameters.AddWithValue("@VendorTypeRef_ListID", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorTypeRef_ListID=@VendorTypeRef_ListID"
                         If Vendor.VendorTypeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorTypeRef_FullName", Vendor.vendorTypeRef_fullName)
+                            .Parameters.AddWithValue("@VendorTypeRef_FullName", Vendor.VendorTypeRef_FullName)
                         Else
                             .Parameters.AddWithValue("@VendorTypeRef_FullName", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorTypeRef_FullName=@VendorTypeRef_FullName"
                         If Vendor.TermsRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_ListID", Vendor.termsRef_ListID)
+                            .Parameters.AddWithValue("@TermsRef_ListID", Vendor.TermsRef_ListID)
                         Else
                             .Parameters.AddWithValue("@TermsRef_ListID", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",TermsRef_ListID=@TermsRef_ListID"
                         If Vendor.TermsRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_FullName", Vendor.termsRef_fullName)
+                            .Parameters.AddWithValue("@TermsRef_FullName", Vendor.TermsRef_FullName)
                         Else
                             .Parameters.AddWithValue("@TermsRef_FullName", Convert.DBNull)
                         End If
@@ -397,221 +397,221 @@ Partial Public Class Vendors
                         ' separators, so the same string can parse to a different amount, or fail,
                         ' on a machine set to another culture.
                         If Vendor.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(Vendor.creditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(Vendor.CreditLimit))
                             SQLquerySuccess = SQLquerySuccess + ",CreditLimit=@CreditLimit"
                         End If
                         If Vendor.VendorTaxIdent <> "" Then
-                            .Parameters.AddWithValue("@VendorTaxIdent", Vendor.vendorTaxIdent)
+                            .Parameters.AddWithValue("@VendorTaxIdent", Vendor.VendorTaxIdent)
                         Else
                             .Parameters.AddWithValue("@VendorTaxIdent", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",VendorTaxIdent=@VendorTaxIdent"
                         If Vendor.IsVendorEligibleFor1099 <> "" Then
-                            .Parameters.AddWithValue("@IsVendorEligibleFor1099", Convert.ToBoolean(Vendor.isVendorEligibleFor1099))
+                            .Parameters.AddWithValue("@IsVendorEligibleFor1099", Convert.ToBoolean(Vendor.IsVendorEligibleFor1099))
                             SQLquerySuccess = SQLquerySuccess + ",IsVendorEligibleFor1099=@IsVendorEligibleFor1099"
                         End If
                         If Vendor.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(Vendor.balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(Vendor.Balance))
                             SQLquerySuccess = SQLquerySuccess + ",Balance=@Balance"
                         End If
                         If Vendor.BillingRateRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@BillingRateRef_ListID", Vendor.billingRateRef_ListID)
+                            .Parameters.AddWithValue("@BillingRateRef_ListID", Vendor.BillingRateRef_ListID)
                         Else
                             .Parameters.AddWithValue("@BillingRateRef_ListID", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",BillingRateRef_ListID=@BillingRateRef_ListID"
                         If Vendor.BillingRateRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@BillingRateRef_FullName", Vendor.billingRateRef_fullName)
+                            .Parameters.AddWithValue("@BillingRateRef_FullName", Vendor.BillingRateRef_FullName)
                         Else
                             .Parameters.AddWithValue("@BillingRateRef_FullName", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",BillingRateRef_FullName=@BillingRateRef_FullName"
                         If Vendor.ExternalGUID <> "" Then
-                            .Parameters.AddWithValue("@ExternalGUID", Vendor.externalGUID)
+                            .Parameters.AddWithValue("@ExternalGUID", Vendor.ExternalGUID)
                             SQLquerySuccess = SQLquerySuccess + ",ExternalGUID=@ExternalGUID"
                         End If
                         ' Unlike the other Ref pairs, the SalesTaxCodeRef pair is not cleared when
                         ' empty, so a stored value survives an empty source.
                         If Vendor.SalesTaxCodeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", Vendor.salesTaxCodeRef_ListID)
+                            .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", Vendor.SalesTaxCodeRef_ListID)
                             SQLquerySuccess = SQLquerySuccess + ",SalesTaxCodeRef_ListID=@SalesTaxCodeRef_ListID"
                         End If
                         If Vendor.SalesTaxCodeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", Vendor.salesTaxCodeRef_fullName)
+                            .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", Vendor.SalesTaxCodeRef_FullName)
                             SQLquerySuccess = SQLquerySuccess + ",SalesTaxCodeRef_FullName=@SalesTaxCodeRef_FullName"
                         End If
                         If Vendor.OpenBalanceDate <> "" Then
-                            .Parameters.AddWithValue("@OpenBalanceDate", Convert.ToDateTime(Vendor.openBalanceDate))
+                            .Parameters.AddWithValue("@OpenBalanceDate", Convert.ToDateTime(Vendor.OpenBalanceDate))
                             SQLquerySuccess = SQLquerySuccess + ",OpenBalanceDate=@OpenBalanceDate"
                         End If
                         If Vendor.CurrencyRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_ListID", Vendor.currencyRef_listID)
+                            .Parameters.AddWithValue("@CurrencyRef_ListID", Vendor.CurrencyRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CurrencyRef_ListID", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CurrencyRef_ListID=@CurrencyRef_ListID"
                         If Vendor.CurrencyRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_FullName", Vendor.currencyRef_fullName)
+                            .Parameters.AddWithValue("@CurrencyRef_FullName", Vendor.CurrencyRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CurrencyRef_FullName", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         If Vendor.SalesTaxCountry <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxCountry", Vendor.salesTaxCountry)
+                            .Parameters.AddWithValue("@SalesTaxCountry", Vendor.SalesTaxCountry)
                         Else
                             .Parameters.AddWithValue("@SalesTaxCountry", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",SalesTaxCountry=@SalesTaxCountry"
                         If Vendor.IsSalesTaxAgency <> "" Then
-                            .Parameters.AddWithValue("@IsSalesTaxAgency", Convert.ToBoolean(Vendor.isSalesTaxAgency))
+                            .Parameters.AddWithValue("@IsSalesTaxAgency", Convert.ToBoolean(Vendor.IsSalesTaxAgency))
                             SQLquerySuccess = SQLquerySuccess + ",IsSalesTaxAgency=@IsSalesTaxAgency"
                         End If
                         If Vendor.SalesTaxReturnRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxReturnRef_ListID", Vendor.salesTaxReturnRef_ListID)
+                            .Parameters.AddWithValue("@SalesTaxReturnRef_ListID", Vendor.SalesTaxReturnRef_ListID)
                         Else
                             .Parameters.AddWithValue("@SalesTaxReturnRef_ListID", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",SalesTaxReturnRef_ListID=@SalesTaxReturnRef_ListID"
                         If Vendor.SalesTaxReturnRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxReturnRef_FullName", Vendor.salesTaxReturnRef_fullName)
+                            .Parameters.AddWithValue("@SalesTaxReturnRef_FullName", Vendor.SalesTaxReturnRef_FullName)
                         Else
                             .Parameters.AddWithValue("@SalesTaxReturnRef_FullName", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",SalesTaxReturnRef_FullName=@SalesTaxReturnRef_FullName"
                         If Vendor.TaxRegistrationNumber <> "" Then
-                            .Parameters.AddWithValue("@TaxRegistrationNumber", Vendor.taxRegistrationNumber)
+                            .Parameters.AddWithValue("@TaxRegistrationNumber", Vendor.TaxRegistrationNumber)
                         Else
                             .Parameters.AddWithValue("@TaxRegistrationNumber", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",TaxRegistrationNumber=@TaxRegistrationNumber"
                         If Vendor.ReportingPeriod <> "" Then
-                            .Parameters.AddWithValue("@ReportingPeriod", Vendor.reportingPeriod)
+                            .Parameters.AddWithValue("@ReportingPeriod", Vendor.ReportingPeriod)
                         Else
                             .Parameters.AddWithValue("@ReportingPeriod", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",ReportingPeriod=@ReportingPeriod"
                         If Vendor.IsTaxTrackedOnPurchases <> "" Then
-                            .Parameters.AddWithValue("@IsTaxTrackedOnPurchases", Convert.ToBoolean(Vendor.isTaxTrackedOnPurchases))
+                            .Parameters.AddWithValue("@IsTaxTrackedOnPurchases", Convert.ToBoolean(Vendor.IsTaxTrackedOnPurchases))
                             SQLquerySuccess = SQLquerySuccess + ",IsTaxTrackedOnPurchases=@IsTaxTrackedOnPurchases"
                         End If
                         If Vendor.TaxOnPurchasesAccountRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_ListID", Vendor.taxOnPurchasesAccountRef_ListID)
+                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_ListID", Vendor.TaxOnPurchasesAccountRef_ListID)
                         Else
                             .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_ListID", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",TaxOnPurchasesAccountRef_ListID=@TaxOnPurchasesAccountRef_ListID"
                         If Vendor.TaxOnPurchasesAccountRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_FullName", Vendor.taxOnPurchasesAccountRef_fullName)
+                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_FullName", Vendor.TaxOnPurchasesAccountRef_FullName)
                         Else
                             .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_FullName", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",TaxOnPurchasesAccountRef_FullName=@TaxOnPurchasesAccountRef_FullName"
                         If Vendor.IsTaxTrackedOnSales <> "" Then
-                            .Parameters.AddWithValue("@IsTaxTrackedOnSales", Convert.ToBoolean(Vendor.isTaxTrackedOnSales))
+                            .Parameters.AddWithValue("@IsTaxTrackedOnSales", Convert.ToBoolean(Vendor.IsTaxTrackedOnSales))
                             SQLquerySuccess = SQLquerySuccess + ",IsTaxTrackedOnSales=@IsTaxTrackedOnSales"
                         End If
                         If Vendor.TaxOnSalesAccountRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_ListID", Vendor.taxOnSalesAccountRef_ListID)
+                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_ListID", Vendor.TaxOnSalesAccountRef_ListID)
                         Else
                             .Parameters.AddWithValue("@TaxOnSalesAccountRef_ListID", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",TaxOnSalesAccountRef_ListID=@TaxOnSalesAccountRef_ListID"
                         If Vendor.TaxOnSalesAccountRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_FullName", Vendor.taxOnSalesAccountRef_fullName)
+                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_FullName", Vendor.TaxOnSalesAccountRef_FullName)
                         Else
                             .Parameters.AddWithValue("@TaxOnSalesAccountRef_FullName", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",TaxOnSalesAccountRef_FullName=@TaxOnSalesAccountRef_FullName"
                         If Vendor.IsTaxOnTax <> "" Then
-                            .Parameters.AddWithValue("@IsTaxOnTax", Convert.ToBoolean(Vendor.isTaxOnTax))
+                            .Parameters.AddWithValue("@IsTaxOnTax", Convert.ToBoolean(Vendor.IsTaxOnTax))
                             SQLquerySuccess = SQLquerySuccess + ",IsTaxOnTax=@IsTaxOnTax"
                         End If
                         If Vendor.CustomField1 <> "" Then
-                            .Parameters.AddWithValue("@CustomField1", Vendor.customField1)
+                            .Parameters.AddWithValue("@CustomField1", Vendor.CustomField1)
                         Else
                             .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField1=@CustomField1"
                         If Vendor.CustomField2 <> "" Then
-                            .Parameters.AddWithValue("@CustomField2", Vendor.customField2)
+                            .Parameters.AddWithValue("@CustomField2", Vendor.CustomField2)
                         Else
                             .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField2=@CustomField2"
                         If Vendor.CustomField3 <> "" Then
-                            .Parameters.AddWithValue("@CustomField3", Vendor.customField3)
+                            .Parameters.AddWithValue("@CustomField3", Vendor.CustomField3)
                         Else
                             .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField3=@CustomField3"
                         If Vendor.CustomField4 <> "" Then
-                            .Parameters.AddWithValue("@CustomField4", Vendor.customField4)
+                            .Parameters.AddWithValue("@CustomField4", Vendor.CustomField4)
                         Else
                             .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField4=@CustomField4"
                         If Vendor.CustomField5 <> "" Then
-                            .Parameters.AddWithValue("@CustomField5", Vendor.customField5)
+                            .Parameters.AddWithValue("@CustomField5", Vendor.CustomField5)
                         Else
                             .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField5=@CustomField5"
                         If Vendor.CustomField6 <> "" Then
-                            .Parameters.AddWithValue("@CustomField6", Vendor.customField6)
+                            .Parameters.AddWithValue("@CustomField6", Vendor.CustomField6)
                         Else
                             .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField6=@CustomField6"
                         If Vendor.CustomField7 <> "" Then
-                            .Parameters.AddWithValue("@CustomField7", Vendor.customField7)
+                            .Parameters.AddWithValue("@CustomField7", Vendor.CustomField7)
                         Else
                             .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField7=@CustomField7"
                         If Vendor.CustomField8 <> "" Then
-                            .Parameters.AddWithValue("@CustomField8", Vendor.customField8)
+                            .Parameters.AddWithValue("@CustomField8", Vendor.CustomField8)
                         Else
                             .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField8=@CustomField8"
                         If Vendor.CustomField9 <> "" Then
-                            .Parameters.AddWithValue("@CustomField9", Vendor.customField9)
+                            .Parameters.AddWithValue("@CustomField9", Vendor.CustomField9)
                         Else
                             .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField9=@CustomField9"
                         If Vendor.CustomField10 <> "" Then
-                            .Parameters.AddWithValue("@CustomField10", Vendor.customField10)
+                            .Parameters.AddWithValue("@CustomField10", Vendor.CustomField10)
                         Else
                             .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField10=@CustomField10"
                         If Vendor.CustomField11 <> "" Then
-                            .Parameters.AddWithValue("@CustomField11", Vendor.customField11)
+                            .Parameters.AddWithValue("@CustomField11", Vendor.CustomField11)
                         Else
                             .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField11=@CustomField11"
                         If Vendor.CustomField12 <> "" Then
-                            .Parameters.AddWithValue("@CustomField12", Vendor.customField12)
+                            .Parameters.AddWithValue("@CustomField12", Vendor.CustomField12)
                         Else
                             .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField12=@CustomField12"
                         If Vendor.CustomField13 <> "" Then
-                            .Parameters.AddWithValue("@CustomField13", Vendor.customField13)
+                            .Parameters.AddWithValue("@CustomField13", Vendor.CustomField13)
                         Else
                             .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField13=@CustomField13"
                         If Vendor.CustomField14 <> "" Then
-                            .Parameters.AddWithValue("@CustomField14", Vendor.customField14)
+                            .Parameters.AddWithValue("@CustomField14", Vendor.CustomField14)
                         Else
                             .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                         End If
                         SQLquerySuccess = SQLquerySuccess + ",CustomField14=@CustomField14"
                         If Vendor.CustomField15 <> "" Then
-                            .Parameters.AddWithValue("@CustomField15", Vendor.customField15)
+                            .Parameters.AddWithValue("@CustomField15", Vendor.CustomField15)
                         Else
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
@@ -620,7 +620,7 @@ Partial Public Class Vendors
                         ' clears what is stored. This field is the reason gSupportUserDataField
                         ' forces the existence check above.
                         If Vendor.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", Vendor.userData)
+                            .Parameters.AddWithValue("@UserData", Vendor.UserData)
                             SQLquerySuccess = SQLquerySuccess + ",UserData=@UserData"
                         End If
                         SQLquerySuccess = SQLquerySuccess.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
@@ -629,7 +629,7 @@ Partial Public Class Vendors
                         ' the WHERE matches on ListID alone, every row that carries this ListID is
                         ' rewritten.
                         If Vendor.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", Vendor.listID)
+                            .Parameters.AddWithValue("@ListID", Vendor.ListID)
                             SQLquerySuccess = SQLquerySuccess + " WHERE ListID=@ListID"
                         End If
 
@@ -677,39 +677,39 @@ Partial Public Class Vendors
                             sqlValues = sqlValues & ",@TimeModified"
                         End If
                         If Vendor.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", Vendor.editSequence)
+                            .Parameters.AddWithValue("@EditSequence", Vendor.EditSequence)
                             sqlColumns = sqlColumns & ",EditSequence"
                             sqlValues = sqlValues & ",@EditSequence"
                         End If
                         If Vendor.Name <> "" Then
-                            .Parameters.AddWithValue("@Name", Vendor.name)
+                            .Parameters.AddWithValue("@Name", Vendor.Name)
                             sqlColumns = sqlColumns & ",Name"
                             sqlValues = sqlValues & ",@Name"
                         End If
                         If Vendor.IsActive <> "" Then
-                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(Vendor.isActive))
+                            .Parameters.AddWithValue("@IsActive", Convert.ToBoolean(Vendor.IsActive))
                             sqlColumns = sqlColumns & ",IsActive"
                             sqlValues = sqlValues & ",@IsActive"
                         End If
                         ' In the INSERT, an empty Ref field is simply omitted. In the UPDATE, the
                         ' same field is written as NULL.
                         If Vendor.ClassRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_ListID", Vendor.classRef_ListID)
+                            .Parameters.AddWithValue("@ClassRef_ListID", Vendor.ClassRef_ListID)
                             sqlColumns = sqlColumns & ",ClassRef_ListID"
                             sqlValues = sqlValues & ",@ClassRef_ListID"
                         End If
                         If Vendor.ClassRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_FullName", Vendor.classRef_fullName)
+                            .Parameters.AddWithValue("@ClassRef_FullName", Vendor.ClassRef_FullName)
                             sqlColumns = sqlColumns & ",ClassRef_FullName"
                             sqlValues = sqlValues & ",@ClassRef_FullName"
                         End If
                         If Vendor.IsTaxAgency <> "" Then
-                            .Parameters.AddWithValue("@IsTaxAgency", Convert.ToBoolean(Vendor.isTaxAgency))
+                            .Parameters.AddWithValue("@IsTaxAgency", Convert.ToBoolean(Vendor.IsTaxAgency))
                             sqlColumns = sqlColumns & ",IsTaxAgency"
                             sqlValues = sqlValues & ",@IsTaxAgency"
                         End If
                         If Vendor.CompanyName <> "" Then
-                            .Parameters.AddWithValue("@CompanyName", Vendor.companyName)
+                            .Parameters.AddWithValue("@CompanyName", Vendor.CompanyName)
                             sqlColumns = sqlColumns & ",CompanyName"
                             sqlValues = sqlValues & ",@CompanyName"
                         End If
@@ -724,7 +724,7 @@ Partial Public Class Vendors
                             sqlValues = sqlValues & ",@FirstName"
                         End If
                         If Vendor.MiddleName <> "" Then
-                            .Parameters.AddWithValue("@MiddleName", Vendor.middleName)
+                            .Parameters.AddWithValue("@MiddleName", Vendor.MiddleName)
                             sqlColumns = sqlColumns & ",MiddleName"
                             sqlValues = sqlValues & ",@MiddleName"
                         End If
@@ -739,308 +739,308 @@ Partial Public Class Vendors
                             sqlValues = sqlValues & ",@JobTitle"
                         End If
                         If Vendor.VendorAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr1", Vendor.vendorAddress_Addr1)
+                            .Parameters.AddWithValue("@VendorAddress_Addr1", Vendor.VendorAddress_Addr1)
                             sqlColumns = sqlColumns & ",VendorAddress_Addr1"
                             sqlValues = sqlValues & ",@VendorAddress_Addr1"
                         End If
                         If Vendor.VendorAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr2", Vendor.vendorAddress_Addr2)
+                            .Parameters.AddWithValue("@VendorAddress_Addr2", Vendor.VendorAddress_Addr2)
                             sqlColumns = sqlColumns & ",VendorAddress_Addr2"
                             sqlValues = sqlValues & ",@VendorAddress_Addr2"
                         End If
                         If Vendor.VendorAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr3", Vendor.vendorAddress_Addr3)
+                            .Parameters.AddWithValue("@VendorAddress_Addr3", Vendor.VendorAddress_Addr3)
                             sqlColumns = sqlColumns & ",VendorAddress_Addr3"
                             sqlValues = sqlValues & ",@VendorAddress_Addr3"
                         End If
                         If Vendor.VendorAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr4", Vendor.vendorAddress_Addr4)
+                            .Parameters.AddWithValue("@VendorAddress_Addr4", Vendor.VendorAddress_Addr4)
                             sqlColumns = sqlColumns & ",VendorAddress_Addr4"
                             sqlValues = sqlValues & ",@VendorAddress_Addr4"
                         End If
                         If Vendor.VendorAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Addr5", Vendor.vendorAddress_Addr5)
+                            .Parameters.AddWithValue("@VendorAddress_Addr5", Vendor.VendorAddress_Addr5)
                             sqlColumns = sqlColumns & ",VendorAddress_Addr5"
                             sqlValues = sqlValues & ",@VendorAddress_Addr5"
                         End If
                         If Vendor.VendorAddress_City <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_City", Vendor.vendorAddress_city)
+                            .Parameters.AddWithValue("@VendorAddress_City", Vendor.VendorAddress_City)
                             sqlColumns = sqlColumns & ",VendorAddress_City"
                             sqlValues = sqlValues & ",@VendorAddress_City"
                         End If
                         If Vendor.VendorAddress_State <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_State", Vendor.vendorAddress_state)
+                            .Parameters.AddWithValue("@VendorAddress_State", Vendor.VendorAddress_State)
                             sqlColumns = sqlColumns & ",VendorAddress_State"
                             sqlValues = sqlValues & ",@VendorAddress_State"
                         End If
                         If Vendor.VendorAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_PostalCode", Vendor.vendorAddress_postalCode)
+                            .Parameters.AddWithValue("@VendorAddress_PostalCode", Vendor.VendorAddress_PostalCode)
                             sqlColumns = sqlColumns & ",VendorAddress_PostalCode"
                             sqlValues = sqlValues & ",@VendorAddress_PostalCode"
                         End If
                         If Vendor.VendorAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Country", Vendor.vendorAddress_country)
+                            .Parameters.AddWithValue("@VendorAddress_Country", Vendor.VendorAddress_Country)
                             sqlColumns = sqlColumns & ",VendorAddress_Country"
                             sqlValues = sqlValues & ",@VendorAddress_Country"
                         End If
                         If Vendor.VendorAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@VendorAddress_Note", Vendor.vendorAddress_note)
+                            .Parameters.AddWithValue("@VendorAddress_Note", Vendor.VendorAddress_Note)
                             sqlColumns = sqlColumns & ",VendorAddress_Note"
                             sqlValues = sqlValues & ",@VendorAddress_Note"
                         End If
                         'additional contact list added seperatly
                         If Vendor.ShipAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr1", Vendor.shipAddress_Addr1)
+                            .Parameters.AddWithValue("@ShipAddress_Addr1", Vendor.ShipAddress_Addr1)
                             sqlColumns = sqlColumns & ",ShipAddress_Addr1"
                             sqlValues = sqlValues & ",@ShipAddress_Addr1"
                         End If
                         If Vendor.ShipAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr2", Vendor.shipAddress_Addr2)
+                            .Parameters.AddWithValue("@ShipAddress_Addr2", Vendor.ShipAddress_Addr2)
                             sqlColumns = sqlColumns & ",ShipAddress_Addr2"
                             sqlValues = sqlValues & ",@ShipAddress_Addr2"
                         End If
                         If Vendor.ShipAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr3", Vendor.shipAddress_Addr3)
+                            .Parameters.AddWithValue("@ShipAddress_Addr3", Vendor.ShipAddress_Addr3)
                             sqlColumns = sqlColumns & ",ShipAddress_Addr3"
                             sqlValues = sqlValues & ",@ShipAddress_Addr3"
                         End If
                         If Vendor.ShipAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr4", Vendor.shipAddress_Addr4)
+                            .Parameters.AddWithValue("@ShipAddress_Addr4", Vendor.ShipAddress_Addr4)
                             sqlColumns = sqlColumns & ",ShipAddress_Addr4"
                             sqlValues = sqlValues & ",@ShipAddress_Addr4"
                         End If
                         If Vendor.ShipAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr5", Vendor.shipAddress_Addr5)
+                            .Parameters.AddWithValue("@ShipAddress_Addr5", Vendor.ShipAddress_Addr5)
                             sqlColumns = sqlColumns & ",ShipAddress_Addr5"
                             sqlValues = sqlValues & ",@ShipAddress_Addr5"
                         End If
                         If Vendor.ShipAddress_City <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_City", Vendor.shipAddress_city)
+                            .Parameters.AddWithValue("@ShipAddress_City", Vendor.ShipAddress_City)
                             sqlColumns = sqlColumns & ",ShipAddress_City"
                             sqlValues = sqlValues & ",@ShipAddress_City"
                         End If
                         If Vendor.ShipAddress_State <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_State", Vendor.shipAddress_state)
+                            .Parameters.AddWithValue("@ShipAddress_State", Vendor.ShipAddress_State)
                             sqlColumns = sqlColumns & ",ShipAddress_State"
                             sqlValues = sqlValues & ",@ShipAddress_State"
                         End If
                         If Vendor.ShipAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_PostalCode", Vendor.shipAddress_postalCode)
+                            .Parameters.AddWithValue("@ShipAddress_PostalCode", Vendor.ShipAddress_PostalCode)
                             sqlColumns = sqlColumns & ",ShipAddress_PostalCode"
                             sqlValues = sqlValues & ",@ShipAddress_PostalCode"
                         End If
                         If Vendor.ShipAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Country", Vendor.shipAddress_country)
+                            .Parameters.AddWithValue("@ShipAddress_Country", Vendor.ShipAddress_Country)
                             sqlColumns = sqlColumns & ",ShipAddress_Country"
                             sqlValues = sqlValues & ",@ShipAddress_Country"
                         End If
                         If Vendor.ShipAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Note", Vendor.shipAddress_note)
+                            .Parameters.AddWithValue("@ShipAddress_Note", Vendor.ShipAddress_Note)
                             sqlColumns = sqlColumns & ",ShipAddress_Note"
                             sqlValues = sqlValues & ",@ShipAddress_Note"
                         End If
                         If Vendor.Phone <> "" Then
-                            .Parameters.AddWithValue("@Phone", Vendor.phone)
+                            .Parameters.AddWithValue("@Phone", Vendor.Phone)
                             sqlColumns = sqlColumns & ",Phone"
                             sqlValues = sqlValues & ",@Phone"
                         End If
                         If Vendor.Mobile <> "" Then
-                            .Parameters.AddWithValue("@Mobile", Vendor.mobile)
+                            .Parameters.AddWithValue("@Mobile", Vendor.Mobile)
                             sqlColumns = sqlColumns & ",Mobile"
                             sqlValues = sqlValues & ",@Mobile"
                         End If
                         If Vendor.Pager <> "" Then
-                            .Parameters.AddWithValue("@Pager", Vendor.pager)
+                            .Parameters.AddWithValue("@Pager", Vendor.Pager)
                             sqlColumns = sqlColumns & ",Pager"
                             sqlValues = sqlValues & ",@Pager"
                         End If
                         If Vendor.AltPhone <> "" Then
-                            .Parameters.AddWithValue("@AltPhone", Vendor.altPhone)
+                            .Parameters.AddWithValue("@AltPhone", Vendor.AltPhone)
                             sqlColumns = sqlColumns & ",AltPhone"
                             sqlValues = sqlValues & ",@AltPhone"
                         End If
                         If Vendor.Fax <> "" Then
-                            .Parameters.AddWithValue("@Fax", Vendor.fax)
+                            .Parameters.AddWithValue("@Fax", Vendor.Fax)
                             sqlColumns = sqlColumns & ",Fax"
                             sqlValues = sqlValues & ",@Fax"
                         End If
                         If Vendor.Email <> "" Then
-                            .Parameters.AddWithValue("@Email", Vendor.email)
+                            .Parameters.AddWithValue("@Email", Vendor.Email)
                             sqlColumns = sqlColumns & ",Email"
                             sqlValues = sqlValues & ",@Email"
                         End If
                         If Vendor.Cc <> "" Then
-                            .Parameters.AddWithValue("@Cc", Vendor.cc)
+                            .Parameters.AddWithValue("@Cc", Vendor.Cc)
                             sqlColumns = sqlColumns & ",Cc"
                             sqlValues = sqlValues & ",@Cc"
                         End If
                         If Vendor.Contact <> "" Then
-                            .Parameters.AddWithValue("@Contact", Vendor.contact)
+                            .Parameters.AddWithValue("@Contact", Vendor.Contact)
                             sqlColumns = sqlColumns & ",Contact"
                             sqlValues = sqlValues & ",@Contact"
                         End If
                         If Vendor.AltContact <> "" Then
-                            .Parameters.AddWithValue("@AltContact", Vendor.altContact)
+                            .Parameters.AddWithValue("@AltContact", Vendor.AltContact)
                             sqlColumns = sqlColumns & ",AltContact"
                             sqlValues = sqlValues & ",@AltContact"
                         End If
                         If Vendor.NameOnCheck <> "" Then
-                            .Parameters.AddWithValue("@NameOnCheck", Vendor.nameOnCheck)
+                            .Parameters.AddWithValue("@NameOnCheck", Vendor.NameOnCheck)
                             sqlColumns = sqlColumns & ",NameOnCheck"
                             sqlValues = sqlValues & ",@NameOnCheck"
                         End If
                         If Vendor.AccountNumber <> "" Then
-                            .Parameters.AddWithValue("@AccountNumber", Vendor.accountNumber)
+                            .Parameters.AddWithValue("@AccountNumber", Vendor.AccountNumber)
                             sqlColumns = sqlColumns & ",AccountNumber"
                             sqlValues = sqlValues & ",@AccountNumber"
                         End If
                         If Vendor.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", Vendor.notes)
+                            .Parameters.AddWithValue("@Notes", Vendor.Notes)
                             sqlColumns = sqlColumns & ",Notes"
                             sqlValues = sqlValues & ",@Notes"
                         End If
                         If Vendor.VendorTypeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorTypeRef_ListID", Vendor.vendorTypeRef_ListID)
+                            .Parameters.AddWithValue("@VendorTypeRef_ListID", Vendor.VendorTypeRef_ListID)
                             sqlColumns = sqlColumns & ",VendorTypeRef_ListID"
                             sqlValues = sqlValues & ",@VendorTypeRef_ListID"
                         End If
                         If Vendor.VendorTypeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorTypeRef_FullName", Vendor.vendorTypeRef_fullName)
+                            .Parameters.AddWithValue("@VendorTypeRef_FullName", Vendor.VendorTypeRef_FullName)
                             sqlColumns = sqlColumns & ",VendorTypeRef_FullName"
                             sqlValues = sqlValues & ",@VendorTypeRef_FullName"
                         End If
                         If Vendor.TermsRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_ListID", Vendor.termsRef_ListID)
+                            .Parameters.AddWithValue("@TermsRef_ListID", Vendor.TermsRef_ListID)
                             sqlColumns = sqlColumns & ",TermsRef_ListID"
                             sqlValues = sqlValues & ",@TermsRef_ListID"
                         End If
                         If Vendor.TermsRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_FullName", Vendor.termsRef_fullName)
+                            .Parameters.AddWithValue("@TermsRef_FullName", Vendor.TermsRef_FullName)
                             sqlColumns = sqlColumns & ",TermsRef_FullName"
                             sqlValues = sqlValues & ",@TermsRef_FullName"
                         End If
                         If Vendor.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(Vendor.creditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(Vendor.CreditLimit))
                             sqlColumns = sqlColumns & ",CreditLimit"
                             sqlValues = sqlValues & ",@CreditLimit"
                         End If
                         If Vendor.VendorTaxIdent <> "" Then
-                            .Parameters.AddWithValue("@VendorTaxIdent", Vendor.vendorTaxIdent)
+                            .Parameters.AddWithValue("@VendorTaxIdent", Vendor.VendorTaxIdent)
                             sqlColumns = sqlColumns & ",VendorTaxIdent"
                             sqlValues = sqlValues & ",@VendorTaxIdent"
                         End If
                         If Vendor.IsVendorEligibleFor1099 <> "" Then
-                            .Parameters.AddWithValue("@IsVendorEligibleFor1099", Convert.ToBoolean(Vendor.isVendorEligibleFor1099))
+                            .Parameters.AddWithValue("@IsVendorEligibleFor1099", Convert.ToBoolean(Vendor.IsVendorEligibleFor1099))
                             sqlColumns = sqlColumns & ",IsVendorEligibleFor1099"
                             sqlValues = sqlValues & ",@IsVendorEligibleFor1099"
                         End If
                         If Vendor.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(Vendor.balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(Vendor.Balance))
                             sqlColumns = sqlColumns & ",Balance"
                             sqlValues = sqlValues & ",@Balance"
                         End If
                         If Vendor.BillingRateRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@BillingRateRef_ListID", Vendor.billingRateRef_ListID)
+                            .Parameters.AddWithValue("@BillingRateRef_ListID", Vendor.BillingRateRef_ListID)
                             sqlColumns = sqlColumns & ",BillingRateRef_ListID"
                             sqlValues = sqlValues & ",@BillingRateRef_ListID"
                         End If
                         If Vendor.BillingRateRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@BillingRateRef_FullName", Vendor.billingRateRef_fullName)
+                            .Parameters.AddWithValue("@BillingRateRef_FullName", Vendor.BillingRateRef_FullName)
                             sqlColumns = sqlColumns & ",BillingRateRef_FullName"
                             sqlValues = sqlValues & ",@BillingRateRef_FullName"
                         End If
                         If Vendor.ExternalGUID <> "" Then
-                            .Parameters.AddWithValue("@ExternalGUID", Vendor.externalGUID)
+                            .Parameters.AddWithValue("@ExternalGUID", Vendor.ExternalGUID)
                             sqlColumns = sqlColumns & ",ExternalGUID"
                             sqlValues = sqlValues & ",@ExternalGUID"
                         End If
                         If Vendor.SalesTaxCodeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", Vendor.salesTaxCodeRef_ListID)
+                            .Parameters.AddWithValue("@SalesTaxCodeRef_ListID", Vendor.SalesTaxCodeRef_ListID)
                             sqlColumns = sqlColumns & ",SalesTaxCodeRef_ListID"
                             sqlValues = sqlValues & ",@SalesTaxCodeRef_ListID"
                         End If
                         If Vendor.SalesTaxCodeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", Vendor.salesTaxCodeRef_fullName)
+                            .Parameters.AddWithValue("@SalesTaxCodeRef_FullName", Vendor.SalesTaxCodeRef_FullName)
                             sqlColumns = sqlColumns & ",SalesTaxCodeRef_FullName"
                             sqlValues = sqlValues & ",@SalesTaxCodeRef_FullName"
                         End If
                         If Vendor.OpenBalanceDate <> "" Then
-                            .Parameters.AddWithValue("@OpenBalanceDate", Convert.ToDateTime(Vendor.openBalanceDate))
+                            .Parameters.AddWithValue("@OpenBalanceDate", Convert.ToDateTime(Vendor.OpenBalanceDate))
                             sqlColumns = sqlColumns & ",OpenBalanceDate"
                             sqlValues = sqlValues & ",@OpenBalanceDate"
                         End If
                         If Vendor.CurrencyRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_ListID", Vendor.currencyRef_listID)
+                            .Parameters.AddWithValue("@CurrencyRef_ListID", Vendor.CurrencyRef_ListID)
                             sqlColumns = sqlColumns & ",CurrencyRef_ListID"
                             sqlValues = sqlValues & ",@CurrencyRef_ListID"
                         End If
                         If Vendor.CurrencyRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_FullName", Vendor.currencyRef_fullName)
+                            .Parameters.AddWithValue("@CurrencyRef_FullName", Vendor.CurrencyRef_FullName)
                             sqlColumns = sqlColumns & ",CurrencyRef_FullName"
                             sqlValues = sqlValues & ",@CurrencyRef_FullName"
                         End If
                         If Vendor.SalesTaxCountry <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxCountry", Vendor.salesTaxCountry)
+                            .Parameters.AddWithValue("@SalesTaxCountry", Vendor.SalesTaxCountry)
                             sqlColumns = sqlColumns & ",SalesTaxCountry"
                             sqlValues = sqlValues & ",@SalesTaxCountry"
                         End If
                         If Vendor.IsSalesTaxAgency <> "" Then
-                            .Parameters.AddWithValue("@IsSalesTaxAgency", Convert.ToBoolean(Vendor.isSalesTaxAgency))
+                            .Parameters.AddWithValue("@IsSalesTaxAgency", Convert.ToBoolean(Vendor.IsSalesTaxAgency))
                             sqlColumns = sqlColumns & ",IsSalesTaxAgency"
                             sqlValues = sqlValues & ",@IsSalesTaxAgency"
                         End If
                         If Vendor.SalesTaxReturnRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxReturnRef_ListID", Vendor.salesTaxReturnRef_ListID)
+                            .Parameters.AddWithValue("@SalesTaxReturnRef_ListID", Vendor.SalesTaxReturnRef_ListID)
                             sqlColumns = sqlColumns & ",SalesTaxReturnRef_ListID"
                             sqlValues = sqlValues & ",@SalesTaxReturnRef_ListID"
                         End If
                         If Vendor.SalesTaxReturnRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxReturnRef_FullName", Vendor.salesTaxReturnRef_fullName)
+                            .Parameters.AddWithValue("@SalesTaxReturnRef_FullName", Vendor.SalesTaxReturnRef_FullName)
                             sqlColumns = sqlColumns & ",SalesTaxReturnRef_FullName"
                             sqlValues = sqlValues & ",@SalesTaxReturnRef_FullName"
                         End If
                         If Vendor.TaxRegistrationNumber <> "" Then
-                            .Parameters.AddWithValue("@TaxRegistrationNumber", Vendor.taxRegistrationNumber)
+                            .Parameters.AddWithValue("@TaxRegistrationNumber", Vendor.TaxRegistrationNumber)
                             sqlColumns = sqlColumns & ",TaxRegistrationNumber"
                             sqlValues = sqlValues & ",@TaxRegistrationNumber"
                         End If
                         If Vendor.ReportingPeriod <> "" Then
-                            .Parameters.AddWithValue("@ReportingPeriod", Vendor.reportingPeriod)
+                            .Parameters.AddWithValue("@ReportingPeriod", Vendor.ReportingPeriod)
                             sqlColumns = sqlColumns & ",ReportingPeriod"
                             sqlValues = sqlValues & ",@ReportingPeriod"
                         End If
                         If Vendor.IsTaxTrackedOnPurchases <> "" Then
-                            .Parameters.AddWithValue("@IsTaxTrackedOnPurchases", Convert.ToBoolean(Vendor.isTaxTrackedOnPurchases))
+                            .Parameters.AddWithValue("@IsTaxTrackedOnPurchases", Convert.ToBoolean(Vendor.IsTaxTrackedOnPurchases))
                             sqlColumns = sqlColumns & ",IsTaxTrackedOnPurchases"
                             sqlValues = sqlValues & ",@IsTaxTrackedOnPurchases"
                         End If
                         If Vendor.TaxOnPurchasesAccountRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_ListID", Vendor.taxOnPurchasesAccountRef_ListID)
+                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_ListID", Vendor.TaxOnPurchasesAccountRef_ListID)
                             sqlColumns = sqlColumns & ",TaxOnPurchasesAccountRef_ListID"
                             sqlValues = sqlValues & ",@TaxOnPurchasesAccountRef_ListID"
                         End If
                         If Vendor.TaxOnPurchasesAccountRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_FullName", Vendor.taxOnPurchasesAccountRef_fullName)
+                            .Parameters.AddWithValue("@TaxOnPurchasesAccountRef_FullName", Vendor.TaxOnPurchasesAccountRef_FullName)
                             sqlColumns = sqlColumns & ",TaxOnPurchasesAccountRef_FullName"
                             sqlValues = sqlValues & ",@TaxOnPurchasesAccountRef_FullName"
                         End If
                         If Vendor.IsTaxTrackedOnSales <> "" Then
-                            .Parameters.AddWithValue("@IsTaxTrackedOnSales", Convert.ToBoolean(Vendor.isTaxTrackedOnSales))
+                            .Parameters.AddWithValue("@IsTaxTrackedOnSales", Convert.ToBoolean(Vendor.IsTaxTrackedOnSales))
                             sqlColumns = sqlColumns & ",IsTaxTrackedOnSales"
                             sqlValues = sqlValues & ",@IsTaxTrackedOnSales"
                         End If
                         If Vendor.TaxOnSalesAccountRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_ListID", Vendor.taxOnSalesAccountRef_ListID)
+                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_ListID", Vendor.TaxOnSalesAccountRef_ListID)
                             sqlColumns = sqlColumns & ",TaxOnSalesAccountRef_ListID"
                             sqlValues = sqlValues & ",@TaxOnSalesAccountRef_ListID"
                         End If
                         If Vendor.TaxOnSalesAccountRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_FullName", Vendor.taxOnSalesAccountRef_fullName)
+                            .Parameters.AddWithValue("@TaxOnSalesAccountRef_FullName", Vendor.TaxOnSalesAccountRef_FullName)
                             sqlColumns = sqlColumns & ",TaxOnSalesAccountRef_FullName"
                             sqlValues = sqlValues & ",@TaxOnSalesAccountRef_FullName"
                         End If
                         If Vendor.IsTaxOnTax <> "" Then
-                            .Parameters.AddWithValue("@IsTaxOnTax", Convert.ToBoolean(Vendor.isTaxOnTax))
+                            .Parameters.AddWithValue("@IsTaxOnTax", Convert.ToBoolean(Vendor.IsTaxOnTax))
                             sqlColumns = sqlColumns & ",IsTaxOnTax"
                             sqlValues = sqlValues & ",@IsTaxOnTax"
                         End If
@@ -1048,105 +1048,105 @@ Partial Public Class Vendors
                         ' listed, with NULL when empty. This keeps the column list from ever being
                         ' empty.
                         If Vendor.CustomField1 <> "" Then
-                            .Parameters.AddWithValue("@CustomField1", Vendor.customField1)
+                            .Parameters.AddWithValue("@CustomField1", Vendor.CustomField1)
                         Else
                             .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField1"
                         sqlValues = sqlValues & ",@CustomField1"
                         If Vendor.CustomField2 <> "" Then
-                            .Parameters.AddWithValue("@CustomField2", Vendor.customField2)
+                            .Parameters.AddWithValue("@CustomField2", Vendor.CustomField2)
                         Else
                             .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField2"
                         sqlValues = sqlValues & ",@CustomField2"
                         If Vendor.CustomField3 <> "" Then
-                            .Parameters.AddWithValue("@CustomField3", Vendor.customField3)
+                            .Parameters.AddWithValue("@CustomField3", Vendor.CustomField3)
                         Else
                             .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField3"
                         sqlValues = sqlValues & ",@CustomField3"
                         If Vendor.CustomField4 <> "" Then
-                            .Parameters.AddWithValue("@CustomField4", Vendor.customField4)
+                            .Parameters.AddWithValue("@CustomField4", Vendor.CustomField4)
                         Else
                             .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField4"
                         sqlValues = sqlValues & ",@CustomField4"
                         If Vendor.CustomField5 <> "" Then
-                            .Parameters.AddWithValue("@CustomField5", Vendor.customField5)
+                            .Parameters.AddWithValue("@CustomField5", Vendor.CustomField5)
                         Else
                             .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField5"
                         sqlValues = sqlValues & ",@CustomField5"
                         If Vendor.CustomField6 <> "" Then
-                            .Parameters.AddWithValue("@CustomField6", Vendor.customField6)
+                            .Parameters.AddWithValue("@CustomField6", Vendor.CustomField6)
                         Else
                             .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField6"
                         sqlValues = sqlValues & ",@CustomField6"
                         If Vendor.CustomField7 <> "" Then
-                            .Parameters.AddWithValue("@CustomField7", Vendor.customField7)
+                            .Parameters.AddWithValue("@CustomField7", Vendor.CustomField7)
                         Else
                             .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField7"
                         sqlValues = sqlValues & ",@CustomField7"
                         If Vendor.CustomField8 <> "" Then
-                            .Parameters.AddWithValue("@CustomField8", Vendor.customField8)
+                            .Parameters.AddWithValue("@CustomField8", Vendor.CustomField8)
                         Else
                             .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField8"
                         sqlValues = sqlValues & ",@CustomField8"
                         If Vendor.CustomField9 <> "" Then
-                            .Parameters.AddWithValue("@CustomField9", Vendor.customField9)
+                            .Parameters.AddWithValue("@CustomField9", Vendor.CustomField9)
                         Else
                             .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField9"
                         sqlValues = sqlValues & ",@CustomField9"
                         If Vendor.CustomField10 <> "" Then
-                            .Parameters.AddWithValue("@CustomField10", Vendor.customField10)
+                            .Parameters.AddWithValue("@CustomField10", Vendor.CustomField10)
                         Else
                             .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField10"
                         sqlValues = sqlValues & ",@CustomField10"
                         If Vendor.CustomField11 <> "" Then
-                            .Parameters.AddWithValue("@CustomField11", Vendor.customField11)
+                            .Parameters.AddWithValue("@CustomField11", Vendor.CustomField11)
                         Else
                             .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField11"
                         sqlValues = sqlValues & ",@CustomField11"
                         If Vendor.CustomField12 <> "" Then
-                            .Parameters.AddWithValue("@CustomField12", Vendor.customField12)
+                            .Parameters.AddWithValue("@CustomField12", Vendor.CustomField12)
                         Else
                             .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField12"
                         sqlValues = sqlValues & ",@CustomField12"
                         If Vendor.CustomField13 <> "" Then
-                            .Parameters.AddWithValue("@CustomField13", Vendor.customField13)
+                            .Parameters.AddWithValue("@CustomField13", Vendor.CustomField13)
                         Else
                             .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField13"
                         sqlValues = sqlValues & ",@CustomField13"
                         If Vendor.CustomField14 <> "" Then
-                            .Parameters.AddWithValue("@CustomField14", Vendor.customField14)
+                            .Parameters.AddWithValue("@CustomField14", Vendor.CustomField14)
                         Else
                             .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                         End If
                         sqlColumns = sqlColumns & ",CustomField14"
                         sqlValues = sqlValues & ",@CustomField14"
                         If Vendor.CustomField15 <> "" Then
-                            .Parameters.AddWithValue("@CustomField15", Vendor.customField15)
+                            .Parameters.AddWithValue("@CustomField15", Vendor.CustomField15)
                         Else
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
@@ -1155,7 +1155,7 @@ Partial Public Class Vendors
                         ' UserData is listed only when non-empty, which matches how the UPDATE
                         ' treats it.
                         If Vendor.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", Vendor.userData)
+                            .Parameters.AddWithValue("@UserData", Vendor.UserData)
                             sqlColumns = sqlColumns & ",UserData"
                             sqlValues = sqlValues & ",@UserData"
                         End If
@@ -1244,12 +1244,12 @@ Partial Public Class Vendors
                                 .Parameters.Clear()
                                 ' ContactName opens the column list without a comma. Every later
                                 ' column adds its own, so ContactName has to stay first.
-                                If additionalContactRef.contactName <> "" Then
+                                If additionalContactRef.ContactName <> "" Then
                                     .Parameters.AddWithValue("@ContactName", additionalContactRef.ContactName)
                                     sqlColumns = sqlColumns & "ContactName"
                                     sqlValues = sqlValues & "@ContactName"
                                 End If
-                                If additionalContactRef.contactValue <> "" Then
+                                If additionalContactRef.ContactValue <> "" Then
                                     .Parameters.AddWithValue("@ContactValue", additionalContactRef.ContactValue)
                                     sqlColumns = sqlColumns & ",ContactValue"
                                     sqlValues = sqlValues & ",@ContactValue"
@@ -1318,48 +1318,48 @@ Partial Public Class Vendors
                                 ' listID and ListID name the same member, because VB identifiers
                                 ' ignore letter case. This is the contact's own ListID, and it
                                 ' must stay first in the column list.
-                                If contactsRet.listID <> "" Then
-                                    .Parameters.AddWithValue("@ListID", contactsRet.listID)
+                                If contactsRet.ListID <> "" Then
+                                    .Parameters.AddWithValue("@ListID", contactsRet.ListID)
                                     sqlColumns = sqlColumns & "ListID"
                                     sqlValues = sqlValues & "@ListID"
                                 End If
-                                If contactsRet.timeCreated <> "" Then
-                                    .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(contactsRet.timeCreated))
+                                If contactsRet.TimeCreated <> "" Then
+                                    .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(contactsRet.TimeCreated))
                                     sqlColumns = sqlColumns & ",TimeCreated"
                                     sqlValues = sqlValues & ",@TimeCreated"
                                 End If
-                                If contactsRet.timeModified <> "" Then
-                                    .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(contactsRet.timeModified))
+                                If contactsRet.TimeModified <> "" Then
+                                    .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(contactsRet.TimeModified))
                                     sqlColumns = sqlColumns & ",TimeModified"
                                     sqlValues = sqlValues & ",@TimeModified"
                                 End If
-                                If contactsRet.editSequence <> "" Then
-                                    .Parameters.AddWithValue("@EditSequence", contactsRet.editSequence)
+                                If contactsRet.EditSequence <> "" Then
+                                    .Parameters.AddWithValue("@EditSequence", contactsRet.EditSequence)
                                     sqlColumns = sqlColumns & ",EditSequence"
                                     sqlValues = sqlValues & ",@EditSequence"
                                 End If
-                                If contactsRet.contact <> "" Then
-                                    .Parameters.AddWithValue("@Contact", contactsRet.contact)
+                                If contactsRet.Contact <> "" Then
+                                    .Parameters.AddWithValue("@Contact", contactsRet.Contact)
                                     sqlColumns = sqlColumns & ",Contact"
                                     sqlValues = sqlValues & ",@Contact"
                                 End If
-                                If contactsRet.salutation <> "" Then
-                                    .Parameters.AddWithValue("@Salutation", contactsRet.salutation)
+                                If contactsRet.Salutation <> "" Then
+                                    .Parameters.AddWithValue("@Salutation", contactsRet.Salutation)
                                     sqlColumns = sqlColumns & ",Salutation"
                                     sqlValues = sqlValues & ",@Salutation"
                                 End If
-                                If contactsRet.firstName <> "" Then
-                                    .Parameters.AddWithValue("@FirstName", contactsRet.firstName)
+                                If contactsRet.FirstName <> "" Then
+                                    .Parameters.AddWithValue("@FirstName", contactsRet.FirstName)
                                     sqlColumns = sqlColumns & ",FirstName"
                                     sqlValues = sqlValues & ",@FirstName"
                                 End If
-                                If contactsRet.middleName <> "" Then
-                                    .Parameters.AddWithValue("@MiddleName", contactsRet.middleName)
+                                If contactsRet.MiddleName <> "" Then
+                                    .Parameters.AddWithValue("@MiddleName", contactsRet.MiddleName)
                                     sqlColumns = sqlColumns & ",MiddleName"
                                     sqlValues = sqlValues & ",@MiddleName"
                                 End If
-                                If contactsRet.lastName <> "" Then
-                                    .Parameters.AddWithValue("@LastName", contactsRet.lastName)
+                                If contactsRet.LastName <> "" Then
+                                    .Parameters.AddWithValue("@LastName", contactsRet.LastName)
                                     sqlColumns = sqlColumns & ",LastName"
                                     sqlValues = sqlValues & ",@LastName"
                                 End If
@@ -1404,12 +1404,12 @@ Partial Public Class Vendors
                                 commandSQL = New SqlClient.SqlCommand 'build new sql command
                                 With commandSQL
                                     .Parameters.Clear()
-                                    If additionalContactRef.contactName <> "" Then
+                                    If additionalContactRef.ContactName <> "" Then
                                         .Parameters.AddWithValue("@ContactName", additionalContactRef.ContactName)
                                         sqlColumns = sqlColumns & "ContactName"
                                         sqlValues = sqlValues & "@ContactName"
                                     End If
-                                    If additionalContactRef.contactValue <> "" Then
+                                    If additionalContactRef.ContactValue <> "" Then
                                         .Parameters.AddWithValue("@ContactValue", additionalContactRef.ContactValue)
                                         sqlColumns = sqlColumns & ",ContactValue"
                                         sqlValues = sqlValues & ",@ContactValue"
@@ -1473,21 +1473,21 @@ Partial Public Class Vendors
                                 ' FormatException, and anything above 2,147,483,647 throws
                                 ' OverflowException. Either one ends this vendor's notes: rows
                                 ' already inserted stay, and the remaining notes are skipped.
-                                If AdditionalNotesRet.noteID <> "" Then
-                                    .Parameters.AddWithValue("@NoteID", Integer.Parse(AdditionalNotesRet.noteID))
+                                If AdditionalNotesRet.NoteID <> "" Then
+                                    .Parameters.AddWithValue("@NoteID", Integer.Parse(AdditionalNotesRet.NoteID))
                                     sqlColumns = sqlColumns & "NoteID"
                                     sqlValues = sqlValues & "@NoteID"
                                 End If
                                 ' DateNote is read with Convert.ToDateTime under the current
                                 ' culture. Unparsable text throws FormatException and ends this
                                 ' vendor's notes.
-                                If AdditionalNotesRet.dateNote <> "" Then
-                                    .Parameters.AddWithValue("@DateNote", Convert.ToDateTime(AdditionalNotesRet.dateNote))
+                                If AdditionalNotesRet.DateNote <> "" Then
+                                    .Parameters.AddWithValue("@DateNote", Convert.ToDateTime(AdditionalNotesRet.DateNote))
                                     sqlColumns = sqlColumns & ",DateNote"
                                     sqlValues = sqlValues & ",@DateNote"
                                 End If
-                                If AdditionalNotesRet.notes <> "" Then
-                                    .Parameters.AddWithValue("@Notes", AdditionalNotesRet.notes)
+                                If AdditionalNotesRet.Notes <> "" Then
+                                    .Parameters.AddWithValue("@Notes", AdditionalNotesRet.Notes)
                                     sqlColumns = sqlColumns & ",Notes"
                                     sqlValues = sqlValues & ",@Notes"
                                 End If
@@ -1545,13 +1545,13 @@ Partial Public Class Vendors
                                 .Parameters.Clear()
                                 ' This is the account's ListID, not the vendor's. The vendor link
                                 ' travels in PARENT_IDKEY.
-                                If PrefillAccountRet.listID <> "" Then
-                                    .Parameters.AddWithValue("@ListID", PrefillAccountRet.listID)
+                                If PrefillAccountRet.ListID <> "" Then
+                                    .Parameters.AddWithValue("@ListID", PrefillAccountRet.ListID)
                                     sqlColumns = sqlColumns & "ListID"
                                     sqlValues = sqlValues & "@ListID"
                                 End If
-                                If PrefillAccountRet.fullName <> "" Then
-                                    .Parameters.AddWithValue("@FullName", PrefillAccountRet.fullName)
+                                If PrefillAccountRet.FullName <> "" Then
+                                    .Parameters.AddWithValue("@FullName", PrefillAccountRet.FullName)
                                     sqlColumns = sqlColumns & ",FullName"
                                     sqlValues = sqlValues & ",@FullName"
                                 End If
