@@ -29,7 +29,7 @@ Partial Public Class SalesOrders
         Dim childRowsLineAdded As Long = 0
         Dim childRowsLineGroupAdded As Long = 0
 
-        For Each CD In _salesOrderList
+        For Each oSalesOrder In _salesOrderList
             Try
                 ' Cancel is checked once per order, before it is written. Rows already written for
                 ' earlier orders stay in the database, and the child passes are skipped entirely.
@@ -47,7 +47,7 @@ Partial Public Class SalesOrders
                     ' A new command is created for each order on the shared open connection
                     ' oConnMySQL, which must already be open.
                     commandMySQL = New MySqlCommand(Sqlcmd, oConnMySQL)
-                    commandMySQL.Parameters.AddWithValue("@TxnID", CD.TxnID)
+                    commandMySQL.Parameters.AddWithValue("@TxnID", oSalesOrder.TxnID)
                     RecordCount = commandMySQL.ExecuteScalar
                     commandMySQL.Dispose()
                 End If
@@ -63,64 +63,64 @@ Partial Public Class SalesOrders
                     commandMySQL = New MySqlCommand
                     With commandMySQL
                         .Parameters.Clear()
-                        If CD.TimeCreated <> "" Then
+                        If oSalesOrder.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses the text using the current culture. Text
                             ' it cannot read throws, and the catch below skips the whole order.
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(CD.TimeCreated))
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(oSalesOrder.TimeCreated))
                             SqlString &= "TimeCreated=@TimeCreated"
                         End If
-                        If CD.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(CD.TimeModified))
+                        If oSalesOrder.TimeModified <> "" Then
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(oSalesOrder.TimeModified))
                             SqlString &= ",TimeModified=@TimeModified"
                         End If
                         ' EditSequence is stored as text exactly as received. It is only written
                         ' when it is non-empty.
-                        If CD.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CD.EditSequence)
+                        If oSalesOrder.EditSequence <> "" Then
+                            .Parameters.AddWithValue("@EditSequence", oSalesOrder.EditSequence)
                             SqlString &= ",EditSequence=@EditSequence"
                         End If
-                        If CD.TxnNumber <> "" Then
+                        If oSalesOrder.TxnNumber <> "" Then
                             ' Int32.Parse throws on text that is not a whole number or that falls
                             ' outside the Int32 range. The order is then skipped by the catch
                             ' below.
-                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(CD.TxnNumber))
+                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(oSalesOrder.TxnNumber))
                             SqlString &= ",TxnNumber=@TxnNumber"
                         End If
                         ' Fields written in this form are always part of the UPDATE. An empty
                         ' source value sets the stored column to NULL rather than leaving it as it
                         ' was.
-                        If CD.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CD.CustomerRef_ListID)
+                        If oSalesOrder.CustomerRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_ListID", oSalesOrder.CustomerRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_ListID", Convert.DBNull)
                         End If
                         SqlString &= ",CustomerRef_ListID=@CustomerRef_ListID"
-                        If CD.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CD.CustomerRef_FullName)
+                        If oSalesOrder.CustomerRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_FullName", oSalesOrder.CustomerRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_FullName", Convert.DBNull)
                         End If
                         SqlString &= ",CustomerRef_FullName=@CustomerRef_FullName"
-                        If CD.ClassRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_ListID", CD.ClassRef_ListID)
+                        If oSalesOrder.ClassRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_ListID", oSalesOrder.ClassRef_ListID)
                         Else
                             .Parameters.AddWithValue("@ClassRef_ListID", Convert.DBNull)
                         End If
                         SqlString &= ",ClassRef_ListID=@ClassRef_ListID"
-                        If CD.ClassRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_FullName", CD.ClassRef_FullName)
+                        If oSalesOrder.ClassRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_FullName", oSalesOrder.ClassRef_FullName)
                         Else
                             .Parameters.AddWithValue("@ClassRef_FullName", Convert.DBNull)
                         End If
                         SqlString &= ",ClassRef_FullName=@ClassRef_FullName"
-                        If CD.TemplateRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_ListID", CD.TemplateRef_ListID)
+                        If oSalesOrder.TemplateRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_ListID", oSalesOrder.TemplateRef_ListID)
                         Else
                             .Parameters.AddWithValue("@TemplateRef_ListID", Convert.DBNull)
                         End If
                         SqlString &= ",TemplateRef_ListID=@TemplateRef_ListID"
-                        If CD.TemplateRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_FullName", CD.TemplateRef_FullName)
+                        If oSalesOrder.TemplateRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_FullName", oSalesOrder.TemplateRef_FullName)
                         Else
                             .Parameters.AddWithValue("@TemplateRef_FullName", Convert.DBNull)
                         End If
@@ -128,391 +128,391 @@ Partial Public Class SalesOrders
                         ' Fields written in this form are only part of the UPDATE when the source
                         ' value is non-empty. An empty value leaves whatever is already stored in
                         ' that column.
-                        If CD.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(CD.TxnDate))
+                        If oSalesOrder.TxnDate <> "" Then
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oSalesOrder.TxnDate))
                             SqlString &= ",TxnDate=@TxnDate"
                         End If
-                        If CD.RefNumber <> "" Then
-                            .Parameters.AddWithValue("@RefNumber", CD.RefNumber)
+                        If oSalesOrder.RefNumber <> "" Then
+                            .Parameters.AddWithValue("@RefNumber", oSalesOrder.RefNumber)
                         Else
                             .Parameters.AddWithValue("@RefNumber", Convert.DBNull)
                         End If
                         SqlString &= ",RefNumber=@RefNumber"
-                        If CD.BillAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr1", CD.BillAddress_Addr1)
+                        If oSalesOrder.BillAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr1", oSalesOrder.BillAddress_Addr1)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr1", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_Addr1=@BillAddress_Addr1"
-                        If CD.BillAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr2", CD.BillAddress_Addr2)
+                        If oSalesOrder.BillAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr2", oSalesOrder.BillAddress_Addr2)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr2", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_Addr2=@BillAddress_Addr2"
-                        If CD.BillAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr3", CD.BillAddress_Addr3)
+                        If oSalesOrder.BillAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr3", oSalesOrder.BillAddress_Addr3)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr3", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_Addr3=@BillAddress_Addr3"
-                        If CD.BillAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr4", CD.BillAddress_Addr4)
+                        If oSalesOrder.BillAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr4", oSalesOrder.BillAddress_Addr4)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr4", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_Addr4=@BillAddress_Addr4"
-                        If CD.BillAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr5", CD.BillAddress_Addr5)
+                        If oSalesOrder.BillAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr5", oSalesOrder.BillAddress_Addr5)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Addr5", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_Addr5=@BillAddress_Addr5"
-                        If CD.BillAddress_City <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_City", CD.BillAddress_City)
+                        If oSalesOrder.BillAddress_City <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_City", oSalesOrder.BillAddress_City)
                         Else
                             .Parameters.AddWithValue("@BillAddress_City", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_City=@BillAddress_City"
-                        If CD.BillAddress_State <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_State", CD.BillAddress_State)
+                        If oSalesOrder.BillAddress_State <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_State", oSalesOrder.BillAddress_State)
                         Else
                             .Parameters.AddWithValue("@BillAddress_State", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_State=@BillAddress_State"
-                        If CD.BillAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_PostalCode", CD.BillAddress_PostalCode)
+                        If oSalesOrder.BillAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_PostalCode", oSalesOrder.BillAddress_PostalCode)
                         Else
                             .Parameters.AddWithValue("@BillAddress_PostalCode", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_PostalCode=@BillAddress_PostalCode"
-                        If CD.BillAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Country", CD.BillAddress_Country)
+                        If oSalesOrder.BillAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Country", oSalesOrder.BillAddress_Country)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Country", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_Country=@BillAddress_Country"
-                        If CD.BillAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Note", CD.BillAddress_Note)
+                        If oSalesOrder.BillAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Note", oSalesOrder.BillAddress_Note)
                         Else
                             .Parameters.AddWithValue("@BillAddress_Note", Convert.DBNull)
                         End If
                         SqlString &= ",BillAddress_Note=@BillAddress_Note"
-                        If CD.ShipAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr1", CD.ShipAddress_Addr1)
+                        If oSalesOrder.ShipAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr1", oSalesOrder.ShipAddress_Addr1)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr1", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_Addr1=@ShipAddress_Addr1"
-                        If CD.ShipAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr2", CD.ShipAddress_Addr2)
+                        If oSalesOrder.ShipAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr2", oSalesOrder.ShipAddress_Addr2)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr2", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_Addr2=@ShipAddress_Addr2"
-                        If CD.ShipAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr3", CD.ShipAddress_Addr3)
+                        If oSalesOrder.ShipAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr3", oSalesOrder.ShipAddress_Addr3)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr3", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_Addr3=@ShipAddress_Addr3"
-                        If CD.ShipAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr4", CD.ShipAddress_Addr4)
+                        If oSalesOrder.ShipAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr4", oSalesOrder.ShipAddress_Addr4)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr4", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_Addr4=@ShipAddress_Addr4"
-                        If CD.ShipAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr5", CD.ShipAddress_Addr5)
+                        If oSalesOrder.ShipAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr5", oSalesOrder.ShipAddress_Addr5)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Addr5", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_Addr5=@ShipAddress_Addr5"
-                        If CD.ShipAddress_City <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_City", CD.ShipAddress_City)
+                        If oSalesOrder.ShipAddress_City <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_City", oSalesOrder.ShipAddress_City)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_City", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_City=@ShipAddress_City"
-                        If CD.ShipAddress_State <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_State", CD.ShipAddress_State)
+                        If oSalesOrder.ShipAddress_State <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_State", oSalesOrder.ShipAddress_State)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_State", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_State=@ShipAddress_State"
-                        If CD.ShipAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_PostalCode", CD.ShipAddress_PostalCode)
+                        If oSalesOrder.ShipAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_PostalCode", oSalesOrder.ShipAddress_PostalCode)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_PostalCode", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_PostalCode=@ShipAddress_PostalCode"
-                        If CD.ShipAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Country", CD.ShipAddress_Country)
+                        If oSalesOrder.ShipAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Country", oSalesOrder.ShipAddress_Country)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Country", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_Country=@ShipAddress_Country"
-                        If CD.ShipAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Note", CD.ShipAddress_Note)
+                        If oSalesOrder.ShipAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Note", oSalesOrder.ShipAddress_Note)
                         Else
                             .Parameters.AddWithValue("@ShipAddress_Note", Convert.DBNull)
                         End If
                         SqlString &= ",ShipAddress_Note=@ShipAddress_Note"
-                        If CD.PONumber <> "" Then
-                            .Parameters.AddWithValue("@PONumber", CD.PONumber)
+                        If oSalesOrder.PONumber <> "" Then
+                            .Parameters.AddWithValue("@PONumber", oSalesOrder.PONumber)
                         Else
                             .Parameters.AddWithValue("@PONumber", Convert.DBNull)
                         End If
                         SqlString &= ",PONumber=@PONumber"
-                        If CD.TermsRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_ListID", CD.TermsRef_ListID)
+                        If oSalesOrder.TermsRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_ListID", oSalesOrder.TermsRef_ListID)
                         Else
                             .Parameters.AddWithValue("@TermsRef_ListID", Convert.DBNull)
                         End If
                         SqlString &= ",TermsRef_ListID=@TermsRef_ListID"
-                        If CD.TermsRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_FullName", CD.TermsRef_FullName)
+                        If oSalesOrder.TermsRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_FullName", oSalesOrder.TermsRef_FullName)
                         Else
                             .Parameters.AddWithValue("@TermsRef_FullName", Convert.DBNull)
                         End If
                         SqlString &= ",TermsRef_FullName=@TermsRef_FullName"
-                        If CD.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(CD.DueDate))
+                        If oSalesOrder.DueDate <> "" Then
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(oSalesOrder.DueDate))
                             SqlString &= ",DueDate=@DueDate"
                         End If
-                        If CD.SalesRepRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_ListID", CD.SalesRepRef_ListID)
+                        If oSalesOrder.SalesRepRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_ListID", oSalesOrder.SalesRepRef_ListID)
                             SqlString &= ",SalesRepRef_ListID=@SalesRepRef_ListID"
                         End If
-                        If CD.SalesRepRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_FullName", CD.SalesRepRef_FullName)
+                        If oSalesOrder.SalesRepRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_FullName", oSalesOrder.SalesRepRef_FullName)
                             SqlString &= ",SalesRepRef_FullName=@SalesRepRef_FullName"
                         End If
-                        If CD.FOB <> "" Then
-                            .Parameters.AddWithValue("@FOB", CD.FOB)
+                        If oSalesOrder.FOB <> "" Then
+                            .Parameters.AddWithValue("@FOB", oSalesOrder.FOB)
                         Else
                             .Parameters.AddWithValue("@FOB", Convert.DBNull)
                         End If
                         SqlString &= ",FOB=@FOB"
-                        If CD.ShipDate <> "" Then
-                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(CD.ShipDate))
+                        If oSalesOrder.ShipDate <> "" Then
+                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(oSalesOrder.ShipDate))
                             SqlString &= ",ShipDate=@ShipDate"
                         End If
-                        If CD.ShipMethodRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ShipMethodRef_ListID", CD.ShipMethodRef_ListID)
+                        If oSalesOrder.ShipMethodRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ShipMethodRef_ListID", oSalesOrder.ShipMethodRef_ListID)
                         Else
                             .Parameters.AddWithValue("@ShipMethodRef_ListID", Convert.DBNull)
                         End If
                         SqlString &= ",ShipMethodRef_ListID=@ShipMethodRef_ListID"
-                        If CD.ShipMethodRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ShipMethodRef_FullName", CD.ShipMethodRef_FullName)
+                        If oSalesOrder.ShipMethodRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ShipMethodRef_FullName", oSalesOrder.ShipMethodRef_FullName)
                         Else
                             .Parameters.AddWithValue("@ShipMethodRef_FullName", Convert.DBNull)
                         End If
                         SqlString &= ",ShipMethodRef_FullName=@ShipMethodRef_FullName"
-                        If CD.Subtotal <> "" Then
+                        If oSalesOrder.Subtotal <> "" Then
                             ' Convert.ToDecimal parses using the current culture's number format.
                             ' A value it cannot read throws, and the order is skipped.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(CD.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oSalesOrder.Subtotal))
                             SqlString &= ",Subtotal=@Subtotal"
                         End If
-                        If CD.ItemSalesTaxRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", CD.ItemSalesTaxRef_ListID)
+                        If oSalesOrder.ItemSalesTaxRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", oSalesOrder.ItemSalesTaxRef_ListID)
                         Else
                             .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", Convert.DBNull)
                         End If
                         SqlString &= ",ItemSalesTaxRef_ListID=@ItemSalesTaxRef_ListID"
-                        If CD.ItemSalesTaxRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", CD.ItemSalesTaxRef_FullName)
+                        If oSalesOrder.ItemSalesTaxRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", oSalesOrder.ItemSalesTaxRef_FullName)
                         Else
                             .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", Convert.DBNull)
                         End If
                         SqlString &= ",ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
-                        If CD.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(CD.SalesTaxPercentage))
+                        If oSalesOrder.SalesTaxPercentage <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oSalesOrder.SalesTaxPercentage))
                             SqlString &= ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
-                        If CD.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(CD.SalesTaxTotal))
+                        If oSalesOrder.SalesTaxTotal <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oSalesOrder.SalesTaxTotal))
                             SqlString &= ",SalesTaxTotal=@SalesTaxTotal"
                         End If
-                        If CD.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(CD.TotalAmount))
+                        If oSalesOrder.TotalAmount <> "" Then
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesOrder.TotalAmount))
                             SqlString &= ",TotalAmount=@TotalAmount"
                         End If
-                        If CD.CurrencyRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_ListID", CD.CurrencyRef_ListID)
+                        If oSalesOrder.CurrencyRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_ListID", oSalesOrder.CurrencyRef_ListID)
                             SqlString &= ",CurrencyRef_ListID=@CurrencyRef_ListID"
                         End If
-                        If CD.CurrencyRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_FullName", CD.CurrencyRef_FullName)
+                        If oSalesOrder.CurrencyRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_FullName", oSalesOrder.CurrencyRef_FullName)
                             SqlString &= ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
-                        If CD.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(CD.ExchangeRate))
+                        If oSalesOrder.ExchangeRate <> "" Then
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oSalesOrder.ExchangeRate))
                             SqlString &= ",ExchangeRate=@ExchangeRate"
                         End If
-                        If CD.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(CD.TotalAmountInHomeCurrency))
+                        If oSalesOrder.TotalAmountInHomeCurrency <> "" Then
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oSalesOrder.TotalAmountInHomeCurrency))
                             SqlString &= ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
-                        If CD.IsManuallyClosed <> "" Then
+                        If oSalesOrder.IsManuallyClosed <> "" Then
                             ' Convert.ToBoolean of a string accepts only "True" or "False", in any
                             ' case. Any other text, such as "1", throws and the order is skipped.
-                            .Parameters.AddWithValue("@IsManuallyClosed", Convert.ToBoolean(CD.IsManuallyClosed))
+                            .Parameters.AddWithValue("@IsManuallyClosed", Convert.ToBoolean(oSalesOrder.IsManuallyClosed))
                             SqlString &= ",IsManuallyClosed=@IsManuallyClosed"
                         End If
-                        If CD.IsFullyInvoiced <> "" Then
-                            .Parameters.AddWithValue("@IsFullyInvoiced", Convert.ToBoolean(CD.IsFullyInvoiced))
+                        If oSalesOrder.IsFullyInvoiced <> "" Then
+                            .Parameters.AddWithValue("@IsFullyInvoiced", Convert.ToBoolean(oSalesOrder.IsFullyInvoiced))
                             SqlString &= ",IsFullyInvoiced=@IsFullyInvoiced"
                         End If
-                        If CD.Memo <> "" Then
-                            .Parameters.AddWithValue("@Memo", CD.Memo)
+                        If oSalesOrder.Memo <> "" Then
+                            .Parameters.AddWithValue("@Memo", oSalesOrder.Memo)
                         Else
                             .Parameters.AddWithValue("@Memo", Convert.DBNull)
                         End If
                         SqlString &= ",Memo=@Memo"
-                        If CD.CustomerMsgRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", CD.CustomerMsgRef_ListID)
+                        If oSalesOrder.CustomerMsgRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", oSalesOrder.CustomerMsgRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CustomerMsgRef_ListID", Convert.DBNull)
                         End If
                         SqlString &= ",CustomerMsgRef_ListID=@CustomerMsgRef_ListID"
-                        If CD.CustomerMsgRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", CD.CustomerMsgRef_FullName)
+                        If oSalesOrder.CustomerMsgRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", oSalesOrder.CustomerMsgRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CustomerMsgRef_FullName", Convert.DBNull)
                         End If
                         SqlString &= ",CustomerMsgRef_FullName=@CustomerMsgRef_FullName"
-                        If CD.IsToBePrinted <> "" Then
-                            .Parameters.AddWithValue("@IsToBePrinted", Convert.ToBoolean(CD.IsToBePrinted))
+                        If oSalesOrder.IsToBePrinted <> "" Then
+                            .Parameters.AddWithValue("@IsToBePrinted", Convert.ToBoolean(oSalesOrder.IsToBePrinted))
                             SqlString &= ",IsToBePrinted=@IsToBePrinted"
                         End If
-                        If CD.IsToBeEmailed <> "" Then
-                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(CD.IsToBeEmailed))
+                        If oSalesOrder.IsToBeEmailed <> "" Then
+                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(oSalesOrder.IsToBeEmailed))
                             SqlString &= ",IsToBeEmailed=@IsToBeEmailed"
                         End If
-                        If CD.IsTaxIncluded <> "" Then
-                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(CD.IsTaxIncluded))
+                        If oSalesOrder.IsTaxIncluded <> "" Then
+                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(oSalesOrder.IsTaxIncluded))
                             SqlString &= ",IsTaxIncluded=@IsTaxIncluded"
                         End If
-                        If CD.CustSalesTaxCodeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", CD.CustSalesTaxCodeRef_ListID)
+                        If oSalesOrder.CustSalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", oSalesOrder.CustSalesTaxCodeRef_ListID)
                             SqlString &= ",CustSalesTaxCodeRef_ListID=@CustSalesTaxCodeRef_ListID"
                         End If
-                        If CD.CustSalesTaxCodeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", CD.CustSalesTaxCodeRef_FullName)
+                        If oSalesOrder.CustSalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", oSalesOrder.CustSalesTaxCodeRef_FullName)
                             SqlString &= ",CustSalesTaxCodeRef_FullName=@CustSalesTaxCodeRef_FullName"
                         End If
-                        If CD.Other <> "" Then
-                            .Parameters.AddWithValue("@Other", CD.Other)
+                        If oSalesOrder.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", oSalesOrder.Other)
                         Else
                             .Parameters.AddWithValue("@Other", Convert.DBNull)
                         End If
                         SqlString &= ",Other=@Other"
-                        If CD.ExternalGUID <> "" Then
-                            .Parameters.AddWithValue("@ExternalGUID", CD.ExternalGUID)
+                        If oSalesOrder.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", oSalesOrder.ExternalGUID)
                             SqlString &= ",ExternalGUID=@ExternalGUID"
                         End If
-                        If CD.CustomField1 <> "" Then
-                            .Parameters.AddWithValue("@CustomField1", CD.CustomField1)
+                        If oSalesOrder.CustomField1 <> "" Then
+                            .Parameters.AddWithValue("@CustomField1", oSalesOrder.CustomField1)
                         Else
                             .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField1=@CustomField1"
-                        If CD.CustomField2 <> "" Then
-                            .Parameters.AddWithValue("@CustomField2", CD.CustomField2)
+                        If oSalesOrder.CustomField2 <> "" Then
+                            .Parameters.AddWithValue("@CustomField2", oSalesOrder.CustomField2)
                         Else
                             .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField2=@CustomField2"
-                        If CD.CustomField3 <> "" Then
-                            .Parameters.AddWithValue("@CustomField3", CD.CustomField3)
+                        If oSalesOrder.CustomField3 <> "" Then
+                            .Parameters.AddWithValue("@CustomField3", oSalesOrder.CustomField3)
                         Else
                             .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField3=@CustomField3"
-                        If CD.CustomField4 <> "" Then
-                            .Parameters.AddWithValue("@CustomField4", CD.CustomField4)
+                        If oSalesOrder.CustomField4 <> "" Then
+                            .Parameters.AddWithValue("@CustomField4", oSalesOrder.CustomField4)
                         Else
                             .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField4=@CustomField4"
-                        If CD.CustomField5 <> "" Then
-                            .Parameters.AddWithValue("@CustomField5", CD.CustomField5)
+                        If oSalesOrder.CustomField5 <> "" Then
+                            .Parameters.AddWithValue("@CustomField5", oSalesOrder.CustomField5)
                         Else
                             .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField5=@CustomField5"
-                        If CD.CustomField6 <> "" Then
-                            .Parameters.AddWithValue("@CustomField6", CD.CustomField6)
+                        If oSalesOrder.CustomField6 <> "" Then
+                            .Parameters.AddWithValue("@CustomField6", oSalesOrder.CustomField6)
                         Else
                             .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField6=@CustomField6"
-                        If CD.CustomField7 <> "" Then
-                            .Parameters.AddWithValue("@CustomField7", CD.CustomField7)
+                        If oSalesOrder.CustomField7 <> "" Then
+                            .Parameters.AddWithValue("@CustomField7", oSalesOrder.CustomField7)
                         Else
                             .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField7=@CustomField7"
-                        If CD.CustomField8 <> "" Then
-                            .Parameters.AddWithValue("@CustomField8", CD.CustomField8)
+                        If oSalesOrder.CustomField8 <> "" Then
+                            .Parameters.AddWithValue("@CustomField8", oSalesOrder.CustomField8)
                         Else
                             .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField8=@CustomField8"
-                        If CD.CustomField9 <> "" Then
-                            .Parameters.AddWithValue("@CustomField9", CD.CustomField9)
+                        If oSalesOrder.CustomField9 <> "" Then
+                            .Parameters.AddWithValue("@CustomField9", oSalesOrder.CustomField9)
                         Else
                             .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField9=@CustomField9"
-                        If CD.CustomField10 <> "" Then
-                            .Parameters.AddWithValue("@CustomField10", CD.CustomField10)
+                        If oSalesOrder.CustomField10 <> "" Then
+                            .Parameters.AddWithValue("@CustomField10", oSalesOrder.CustomField10)
                         Else
                             .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField10=@CustomField10"
-                        If CD.CustomField11 <> "" Then
-                            .Parameters.AddWithValue("@CustomField11", CD.CustomField11)
+                        If oSalesOrder.CustomField11 <> "" Then
+                            .Parameters.AddWithValue("@CustomField11", oSalesOrder.CustomField11)
                         Else
                             .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField11=@CustomField11"
-                        If CD.CustomField12 <> "" Then
-                            .Parameters.AddWithValue("@CustomField12", CD.CustomField12)
+                        If oSalesOrder.CustomField12 <> "" Then
+                            .Parameters.AddWithValue("@CustomField12", oSalesOrder.CustomField12)
                         Else
                             .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField12=@CustomField12"
-                        If CD.CustomField13 <> "" Then
-                            .Parameters.AddWithValue("@CustomField13", CD.CustomField13)
+                        If oSalesOrder.CustomField13 <> "" Then
+                            .Parameters.AddWithValue("@CustomField13", oSalesOrder.CustomField13)
                         Else
                             .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField13=@CustomField13"
-                        If CD.CustomField14 <> "" Then
-                            .Parameters.AddWithValue("@CustomField14", CD.CustomField14)
+                        If oSalesOrder.CustomField14 <> "" Then
+                            .Parameters.AddWithValue("@CustomField14", oSalesOrder.CustomField14)
                         Else
                             .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField14=@CustomField14"
-                        If CD.CustomField15 <> "" Then
-                            .Parameters.AddWithValue("@CustomField15", CD.CustomField15)
+                        If oSalesOrder.CustomField15 <> "" Then
+                            .Parameters.AddWithValue("@CustomField15", oSalesOrder.CustomField15)
                         Else
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
                         SqlString &= ",CustomField15=@CustomField15"
                         ' UserData is only written when it is non-empty, so an empty value keeps
                         ' the stored one.
-                        If CD.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CD.UserData)
+                        If oSalesOrder.UserData <> "" Then
+                            .Parameters.AddWithValue("@UserData", oSalesOrder.UserData)
                             SqlString &= ",UserData=@UserData"
                         End If
                         SqlString = SqlString.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
-                        If CD.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", CD.TxnID)
+                        If oSalesOrder.TxnID <> "" Then
+                            .Parameters.AddWithValue("@TxnID", oSalesOrder.TxnID)
                             SqlString &= " WHERE TxnID=@TxnID"
                         End If
                         ' The command is bound to the shared open connection only after the text
@@ -536,437 +536,437 @@ Partial Public Class SalesOrders
                         .Parameters.Clear()
                         ' TxnID is the only column added without a leading comma, so it has to
                         ' stay first. The column list is well formed only when it is present.
-                        If CD.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", CD.TxnID)
+                        If oSalesOrder.TxnID <> "" Then
+                            .Parameters.AddWithValue("@TxnID", oSalesOrder.TxnID)
                             SqlParams &= "TxnID"
                             sParams &= "@TxnID"
                         End If
                         ' On insert an empty field is left out of the column list, so the column
                         ' gets the table default. This differs from the update branch, where many
                         ' of the same text fields are written as NULL.
-                        If CD.TimeCreated <> "" Then
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(CD.TimeCreated))
+                        If oSalesOrder.TimeCreated <> "" Then
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(oSalesOrder.TimeCreated))
                             SqlParams &= ",TimeCreated"
                             sParams &= ",@TimeCreated"
                         End If
-                        If CD.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(CD.TimeModified))
+                        If oSalesOrder.TimeModified <> "" Then
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(oSalesOrder.TimeModified))
                             SqlParams &= ",TimeModified"
                             sParams &= ",@TimeModified"
                         End If
-                        If CD.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CD.EditSequence)
+                        If oSalesOrder.EditSequence <> "" Then
+                            .Parameters.AddWithValue("@EditSequence", oSalesOrder.EditSequence)
                             SqlParams &= ",EditSequence"
                             sParams &= ",@EditSequence"
                         End If
-                        If CD.TxnNumber <> "" Then
-                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(CD.TxnNumber))
+                        If oSalesOrder.TxnNumber <> "" Then
+                            .Parameters.AddWithValue("@TxnNumber", Int32.Parse(oSalesOrder.TxnNumber))
                             SqlParams &= ",TxnNumber"
                             sParams &= ",@TxnNumber"
                         End If
-                        If CD.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CD.CustomerRef_ListID)
+                        If oSalesOrder.CustomerRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_ListID", oSalesOrder.CustomerRef_ListID)
                             SqlParams &= ",CustomerRef_ListID"
                             sParams &= ",@CustomerRef_ListID"
                         End If
-                        If CD.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CD.CustomerRef_FullName)
+                        If oSalesOrder.CustomerRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerRef_FullName", oSalesOrder.CustomerRef_FullName)
                             SqlParams &= ",CustomerRef_FullName"
                             sParams &= ",@CustomerRef_FullName"
                         End If
-                        If CD.ClassRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_ListID", CD.ClassRef_ListID)
+                        If oSalesOrder.ClassRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_ListID", oSalesOrder.ClassRef_ListID)
                             SqlParams &= ",ClassRef_ListID"
                             sParams &= ",@ClassRef_ListID"
                         End If
-                        If CD.ClassRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ClassRef_FullName", CD.ClassRef_FullName)
+                        If oSalesOrder.ClassRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ClassRef_FullName", oSalesOrder.ClassRef_FullName)
                             SqlParams &= ",ClassRef_FullName"
                             sParams &= ",@ClassRef_FullName"
                         End If
-                        If CD.TemplateRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_ListID", CD.TemplateRef_ListID)
+                        If oSalesOrder.TemplateRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_ListID", oSalesOrder.TemplateRef_ListID)
                             SqlParams &= ",TemplateRef_ListID"
                             sParams &= ",@TemplateRef_ListID"
                         End If
-                        If CD.TemplateRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TemplateRef_FullName", CD.TemplateRef_FullName)
+                        If oSalesOrder.TemplateRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TemplateRef_FullName", oSalesOrder.TemplateRef_FullName)
                             SqlParams &= ",TemplateRef_FullName"
                             sParams &= ",@TemplateRef_FullName"
                         End If
-                        If CD.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(CD.TxnDate))
+                        If oSalesOrder.TxnDate <> "" Then
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oSalesOrder.TxnDate))
                             SqlParams &= ",TxnDate"
                             sParams &= ",@TxnDate"
                         End If
-                        If CD.RefNumber <> "" Then
-                            .Parameters.AddWithValue("@RefNumber", CD.RefNumber)
+                        If oSalesOrder.RefNumber <> "" Then
+                            .Parameters.AddWithValue("@RefNumber", oSalesOrder.RefNumber)
                             SqlParams &= ",RefNumber"
                             sParams &= ",@RefNumber"
                         End If
-                        If CD.BillAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr1", CD.BillAddress_Addr1)
+                        If oSalesOrder.BillAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr1", oSalesOrder.BillAddress_Addr1)
                             SqlParams &= ",BillAddress_Addr1"
                             sParams &= ",@BillAddress_Addr1"
                         End If
-                        If CD.BillAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr2", CD.BillAddress_Addr2)
+                        If oSalesOrder.BillAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr2", oSalesOrder.BillAddress_Addr2)
                             SqlParams &= ",BillAddress_Addr2"
                             sParams &= ",@BillAddress_Addr2"
                         End If
-                        If CD.BillAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr3", CD.BillAddress_Addr3)
+                        If oSalesOrder.BillAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr3", oSalesOrder.BillAddress_Addr3)
                             SqlParams &= ",BillAddress_Addr3"
                             sParams &= ",@BillAddress_Addr3"
                         End If
-                        If CD.BillAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr4", CD.BillAddress_Addr4)
+                        If oSalesOrder.BillAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr4", oSalesOrder.BillAddress_Addr4)
                             SqlParams &= ",BillAddress_Addr4"
                             sParams &= ",@BillAddress_Addr4"
                         End If
-                        If CD.BillAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Addr5", CD.BillAddress_Addr5)
+                        If oSalesOrder.BillAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Addr5", oSalesOrder.BillAddress_Addr5)
                             SqlParams &= ",BillAddress_Addr5"
                             sParams &= ",@BillAddress_Addr5"
                         End If
-                        If CD.BillAddress_City <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_City", CD.BillAddress_City)
+                        If oSalesOrder.BillAddress_City <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_City", oSalesOrder.BillAddress_City)
                             SqlParams &= ",BillAddress_City"
                             sParams &= ",@BillAddress_City"
                         End If
-                        If CD.BillAddress_State <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_State", CD.BillAddress_State)
+                        If oSalesOrder.BillAddress_State <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_State", oSalesOrder.BillAddress_State)
                             SqlParams &= ",BillAddress_State"
                             sParams &= ",@BillAddress_State"
                         End If
-                        If CD.BillAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_PostalCode", CD.BillAddress_PostalCode)
+                        If oSalesOrder.BillAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_PostalCode", oSalesOrder.BillAddress_PostalCode)
                             SqlParams &= ",BillAddress_PostalCode"
                             sParams &= ",@BillAddress_PostalCode"
                         End If
-                        If CD.BillAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Country", CD.BillAddress_Country)
+                        If oSalesOrder.BillAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Country", oSalesOrder.BillAddress_Country)
                             SqlParams &= ",BillAddress_Country"
                             sParams &= ",@BillAddress_Country"
                         End If
-                        If CD.BillAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@BillAddress_Note", CD.BillAddress_Note)
+                        If oSalesOrder.BillAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@BillAddress_Note", oSalesOrder.BillAddress_Note)
                             SqlParams &= ",BillAddress_Note"
                             sParams &= ",@BillAddress_Note"
                         End If
-                        If CD.ShipAddress_Addr1 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr1", CD.ShipAddress_Addr1)
+                        If oSalesOrder.ShipAddress_Addr1 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr1", oSalesOrder.ShipAddress_Addr1)
                             SqlParams &= ",ShipAddress_Addr1"
                             sParams &= ",@ShipAddress_Addr1"
                         End If
-                        If CD.ShipAddress_Addr2 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr2", CD.ShipAddress_Addr2)
+                        If oSalesOrder.ShipAddress_Addr2 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr2", oSalesOrder.ShipAddress_Addr2)
                             SqlParams &= ",ShipAddress_Addr2"
                             sParams &= ",@ShipAddress_Addr2"
                         End If
-                        If CD.ShipAddress_Addr3 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr3", CD.ShipAddress_Addr3)
+                        If oSalesOrder.ShipAddress_Addr3 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr3", oSalesOrder.ShipAddress_Addr3)
                             SqlParams &= ",ShipAddress_Addr3"
                             sParams &= ",@ShipAddress_Addr3"
                         End If
-                        If CD.ShipAddress_Addr4 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr4", CD.ShipAddress_Addr4)
+                        If oSalesOrder.ShipAddress_Addr4 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr4", oSalesOrder.ShipAddress_Addr4)
                             SqlParams &= ",ShipAddress_Addr4"
                             sParams &= ",@ShipAddress_Addr4"
                         End If
-                        If CD.ShipAddress_Addr5 <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Addr5", CD.ShipAddress_Addr5)
+                        If oSalesOrder.ShipAddress_Addr5 <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Addr5", oSalesOrder.ShipAddress_Addr5)
                             SqlParams &= ",ShipAddress_Addr5"
                             sParams &= ",@ShipAddress_Addr5"
                         End If
-                        If CD.ShipAddress_City <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_City", CD.ShipAddress_City)
+                        If oSalesOrder.ShipAddress_City <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_City", oSalesOrder.ShipAddress_City)
                             SqlParams &= ",ShipAddress_City"
                             sParams &= ",@ShipAddress_City"
                         End If
-                        If CD.ShipAddress_State <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_State", CD.ShipAddress_State)
+                        If oSalesOrder.ShipAddress_State <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_State", oSalesOrder.ShipAddress_State)
                             SqlParams &= ",ShipAddress_State"
                             sParams &= ",@ShipAddress_State"
                         End If
-                        If CD.ShipAddress_PostalCode <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_PostalCode", CD.ShipAddress_PostalCode)
+                        If oSalesOrder.ShipAddress_PostalCode <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_PostalCode", oSalesOrder.ShipAddress_PostalCode)
                             SqlParams &= ",ShipAddress_PostalCode"
                             sParams &= ",@ShipAddress_PostalCode"
                         End If
-                        If CD.ShipAddress_Country <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Country", CD.ShipAddress_Country)
+                        If oSalesOrder.ShipAddress_Country <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Country", oSalesOrder.ShipAddress_Country)
                             SqlParams &= ",ShipAddress_Country"
                             sParams &= ",@ShipAddress_Country"
                         End If
-                        If CD.ShipAddress_Note <> "" Then
-                            .Parameters.AddWithValue("@ShipAddress_Note", CD.ShipAddress_Note)
+                        If oSalesOrder.ShipAddress_Note <> "" Then
+                            .Parameters.AddWithValue("@ShipAddress_Note", oSalesOrder.ShipAddress_Note)
                             SqlParams &= ",ShipAddress_Note"
                             sParams &= ",@ShipAddress_Note"
                         End If
-                        If CD.PONumber <> "" Then
-                            .Parameters.AddWithValue("@PONumber", CD.PONumber)
+                        If oSalesOrder.PONumber <> "" Then
+                            .Parameters.AddWithValue("@PONumber", oSalesOrder.PONumber)
                             SqlParams &= ",PONumber"
                             sParams &= ",@PONumber"
                         End If
-                        If CD.TermsRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_ListID", CD.TermsRef_ListID)
+                        If oSalesOrder.TermsRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_ListID", oSalesOrder.TermsRef_ListID)
                             SqlParams &= ",TermsRef_ListID"
                             sParams &= ",@TermsRef_ListID"
                         End If
-                        If CD.TermsRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@TermsRef_FullName", CD.TermsRef_FullName)
+                        If oSalesOrder.TermsRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@TermsRef_FullName", oSalesOrder.TermsRef_FullName)
                             SqlParams &= ",TermsRef_FullName"
                             sParams &= ",@TermsRef_FullName"
                         End If
-                        If CD.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(CD.DueDate))
+                        If oSalesOrder.DueDate <> "" Then
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(oSalesOrder.DueDate))
                             SqlParams &= ",DueDate"
                             sParams &= ",@DueDate"
                         End If
-                        If CD.SalesRepRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_ListID", CD.SalesRepRef_ListID)
+                        If oSalesOrder.SalesRepRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_ListID", oSalesOrder.SalesRepRef_ListID)
                             SqlParams &= ",SalesRepRef_ListID"
                             sParams &= ",@SalesRepRef_ListID"
                         End If
-                        If CD.SalesRepRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@SalesRepRef_FullName", CD.SalesRepRef_FullName)
+                        If oSalesOrder.SalesRepRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@SalesRepRef_FullName", oSalesOrder.SalesRepRef_FullName)
                             SqlParams &= ",SalesRepRef_FullName"
                             sParams &= ",@SalesRepRef_FullName"
                         End If
-                        If CD.FOB <> "" Then
-                            .Parameters.AddWithValue("@FOB", CD.FOB)
+                        If oSalesOrder.FOB <> "" Then
+                            .Parameters.AddWithValue("@FOB", oSalesOrder.FOB)
                             SqlParams &= ",FOB"
                             sParams &= ",@FOB"
                         End If
-                        If CD.ShipDate <> "" Then
-                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(CD.ShipDate))
+                        If oSalesOrder.ShipDate <> "" Then
+                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(oSalesOrder.ShipDate))
                             SqlParams &= ",ShipDate"
                             sParams &= ",@ShipDate"
                         End If
-                        If CD.ShipMethodRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ShipMethodRef_ListID", CD.ShipMethodRef_ListID)
+                        If oSalesOrder.ShipMethodRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ShipMethodRef_ListID", oSalesOrder.ShipMethodRef_ListID)
                             SqlParams &= ",ShipMethodRef_ListID"
                             sParams &= ",@ShipMethodRef_ListID"
                         End If
-                        If CD.ShipMethodRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ShipMethodRef_FullName", CD.ShipMethodRef_FullName)
+                        If oSalesOrder.ShipMethodRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ShipMethodRef_FullName", oSalesOrder.ShipMethodRef_FullName)
                             SqlParams &= ",ShipMethodRef_FullName"
                             sParams &= ",@ShipMethodRef_FullName"
                         End If
-                        If CD.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(CD.Subtotal))
+                        If oSalesOrder.Subtotal <> "" Then
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oSalesOrder.Subtotal))
                             SqlParams &= ",Subtotal"
                             sParams &= ",@Subtotal"
                         End If
-                        If CD.ItemSalesTaxRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", CD.ItemSalesTaxRef_ListID)
+                        If oSalesOrder.ItemSalesTaxRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_ListID", oSalesOrder.ItemSalesTaxRef_ListID)
                             SqlParams &= ",ItemSalesTaxRef_ListID"
                             sParams &= ",@ItemSalesTaxRef_ListID"
                         End If
-                        If CD.ItemSalesTaxRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", CD.ItemSalesTaxRef_FullName)
+                        If oSalesOrder.ItemSalesTaxRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@ItemSalesTaxRef_FullName", oSalesOrder.ItemSalesTaxRef_FullName)
                             SqlParams &= ",ItemSalesTaxRef_FullName"
                             sParams &= ",@ItemSalesTaxRef_FullName"
                         End If
-                        If CD.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(CD.SalesTaxPercentage))
+                        If oSalesOrder.SalesTaxPercentage <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oSalesOrder.SalesTaxPercentage))
                             SqlParams &= ",SalesTaxPercentage"
                             sParams &= ",@SalesTaxPercentage"
                         End If
-                        If CD.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(CD.SalesTaxTotal))
+                        If oSalesOrder.SalesTaxTotal <> "" Then
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oSalesOrder.SalesTaxTotal))
                             SqlParams &= ",SalesTaxTotal"
                             sParams &= ",@SalesTaxTotal"
                         End If
-                        If CD.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(CD.TotalAmount))
+                        If oSalesOrder.TotalAmount <> "" Then
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesOrder.TotalAmount))
                             SqlParams &= ",TotalAmount"
                             sParams &= ",@TotalAmount"
                         End If
-                        If CD.CurrencyRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_ListID", CD.CurrencyRef_ListID)
+                        If oSalesOrder.CurrencyRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_ListID", oSalesOrder.CurrencyRef_ListID)
                             SqlParams &= ",CurrencyRef_ListID"
                             sParams &= ",@CurrencyRef_ListID"
                         End If
-                        If CD.CurrencyRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CurrencyRef_FullName", CD.CurrencyRef_FullName)
+                        If oSalesOrder.CurrencyRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CurrencyRef_FullName", oSalesOrder.CurrencyRef_FullName)
                             SqlParams &= ",CurrencyRef_FullName"
                             sParams &= ",@CurrencyRef_FullName"
                         End If
-                        If CD.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(CD.ExchangeRate))
+                        If oSalesOrder.ExchangeRate <> "" Then
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oSalesOrder.ExchangeRate))
                             SqlParams &= ",ExchangeRate"
                             sParams &= ",@ExchangeRate"
                         End If
-                        If CD.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(CD.TotalAmountInHomeCurrency))
+                        If oSalesOrder.TotalAmountInHomeCurrency <> "" Then
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oSalesOrder.TotalAmountInHomeCurrency))
                             SqlParams &= ",TotalAmountInHomeCurrency"
                             sParams &= ",@TotalAmountInHomeCurrency"
                         End If
-                        If CD.IsManuallyClosed <> "" Then
-                            .Parameters.AddWithValue("@IsManuallyClosed", Convert.ToBoolean(CD.IsManuallyClosed))
+                        If oSalesOrder.IsManuallyClosed <> "" Then
+                            .Parameters.AddWithValue("@IsManuallyClosed", Convert.ToBoolean(oSalesOrder.IsManuallyClosed))
                             SqlParams &= ",IsManuallyClosed"
                             sParams &= ",@IsManuallyClosed"
                         End If
-                        If CD.IsFullyInvoiced <> "" Then
-                            .Parameters.AddWithValue("@IsFullyInvoiced", Convert.ToBoolean(CD.IsFullyInvoiced))
+                        If oSalesOrder.IsFullyInvoiced <> "" Then
+                            .Parameters.AddWithValue("@IsFullyInvoiced", Convert.ToBoolean(oSalesOrder.IsFullyInvoiced))
                             SqlParams &= ",IsFullyInvoiced"
                             sParams &= ",@IsFullyInvoiced"
                         End If
-                        If CD.Memo <> "" Then
-                            .Parameters.AddWithValue("@Memo", CD.Memo)
+                        If oSalesOrder.Memo <> "" Then
+                            .Parameters.AddWithValue("@Memo", oSalesOrder.Memo)
                             SqlParams &= ",Memo"
                             sParams &= ",@Memo"
                         End If
-                        If CD.CustomerMsgRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", CD.CustomerMsgRef_ListID)
+                        If oSalesOrder.CustomerMsgRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_ListID", oSalesOrder.CustomerMsgRef_ListID)
                             SqlParams &= ",CustomerMsgRef_ListID"
                             sParams &= ",@CustomerMsgRef_ListID"
                         End If
-                        If CD.CustomerMsgRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", CD.CustomerMsgRef_FullName)
+                        If oSalesOrder.CustomerMsgRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustomerMsgRef_FullName", oSalesOrder.CustomerMsgRef_FullName)
                             SqlParams &= ",CustomerMsgRef_FullName"
                             sParams &= ",@CustomerMsgRef_FullName"
                         End If
-                        If CD.IsToBePrinted <> "" Then
-                            .Parameters.AddWithValue("@IsToBePrinted", Convert.ToBoolean(CD.IsToBePrinted))
+                        If oSalesOrder.IsToBePrinted <> "" Then
+                            .Parameters.AddWithValue("@IsToBePrinted", Convert.ToBoolean(oSalesOrder.IsToBePrinted))
                             SqlParams &= ",IsToBePrinted"
                             sParams &= ",@IsToBePrinted"
                         End If
-                        If CD.IsToBeEmailed <> "" Then
-                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(CD.IsToBeEmailed))
+                        If oSalesOrder.IsToBeEmailed <> "" Then
+                            .Parameters.AddWithValue("@IsToBeEmailed", Convert.ToBoolean(oSalesOrder.IsToBeEmailed))
                             SqlParams &= ",IsToBeEmailed"
                             sParams &= ",@IsToBeEmailed"
                         End If
-                        If CD.IsTaxIncluded <> "" Then
-                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(CD.IsTaxIncluded))
+                        If oSalesOrder.IsTaxIncluded <> "" Then
+                            .Parameters.AddWithValue("@IsTaxIncluded", Convert.ToBoolean(oSalesOrder.IsTaxIncluded))
                             SqlParams &= ",IsTaxIncluded"
                             sParams &= ",@IsTaxIncluded"
                         End If
-                        If CD.CustSalesTaxCodeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", CD.CustSalesTaxCodeRef_ListID)
+                        If oSalesOrder.CustSalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", oSalesOrder.CustSalesTaxCodeRef_ListID)
                             SqlParams &= ",CustSalesTaxCodeRef_ListID"
                             sParams &= ",@CustSalesTaxCodeRef_ListID"
                         End If
-                        If CD.CustSalesTaxCodeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", CD.CustSalesTaxCodeRef_FullName)
+                        If oSalesOrder.CustSalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", oSalesOrder.CustSalesTaxCodeRef_FullName)
                             SqlParams &= ",CustSalesTaxCodeRef_FullName"
                             sParams &= ",@CustSalesTaxCodeRef_FullName"
                         End If
-                        If CD.Other <> "" Then
-                            .Parameters.AddWithValue("@Other", CD.Other)
+                        If oSalesOrder.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", oSalesOrder.Other)
                             SqlParams &= ",Other"
                             sParams &= ",@Other"
                         End If
-                        If CD.ExternalGUID <> "" Then
-                            .Parameters.AddWithValue("@ExternalGUID", CD.ExternalGUID)
+                        If oSalesOrder.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", oSalesOrder.ExternalGUID)
                             SqlParams &= ",ExternalGUID"
                             sParams &= ",@ExternalGUID"
                         End If
                         ' CustomField1 to CustomField15 are always listed, unlike the fields
                         ' above. An empty value is inserted as an explicit NULL instead of the
                         ' column default.
-                        If CD.CustomField1 <> "" Then
-                            .Parameters.AddWithValue("@CustomField1", CD.CustomField1)
+                        If oSalesOrder.CustomField1 <> "" Then
+                            .Parameters.AddWithValue("@CustomField1", oSalesOrder.CustomField1)
                         Else
                             .Parameters.AddWithValue("@CustomField1", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField1"
                         sParams &= ",@CustomField1"
-                        If CD.CustomField2 <> "" Then
-                            .Parameters.AddWithValue("@CustomField2", CD.CustomField2)
+                        If oSalesOrder.CustomField2 <> "" Then
+                            .Parameters.AddWithValue("@CustomField2", oSalesOrder.CustomField2)
                         Else
                             .Parameters.AddWithValue("@CustomField2", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField2"
                         sParams &= ",@CustomField2"
-                        If CD.CustomField3 <> "" Then
-                            .Parameters.AddWithValue("@CustomField3", CD.CustomField3)
+                        If oSalesOrder.CustomField3 <> "" Then
+                            .Parameters.AddWithValue("@CustomField3", oSalesOrder.CustomField3)
                         Else
                             .Parameters.AddWithValue("@CustomField3", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField3"
                         sParams &= ",@CustomField3"
-                        If CD.CustomField4 <> "" Then
-                            .Parameters.AddWithValue("@CustomField4", CD.CustomField4)
+                        If oSalesOrder.CustomField4 <> "" Then
+                            .Parameters.AddWithValue("@CustomField4", oSalesOrder.CustomField4)
                         Else
                             .Parameters.AddWithValue("@CustomField4", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField4"
                         sParams &= ",@CustomField4"
-                        If CD.CustomField5 <> "" Then
-                            .Parameters.AddWithValue("@CustomField5", CD.CustomField5)
+                        If oSalesOrder.CustomField5 <> "" Then
+                            .Parameters.AddWithValue("@CustomField5", oSalesOrder.CustomField5)
                         Else
                             .Parameters.AddWithValue("@CustomField5", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField5"
                         sParams &= ",@CustomField5"
-                        If CD.CustomField6 <> "" Then
-                            .Parameters.AddWithValue("@CustomField6", CD.CustomField6)
+                        If oSalesOrder.CustomField6 <> "" Then
+                            .Parameters.AddWithValue("@CustomField6", oSalesOrder.CustomField6)
                         Else
                             .Parameters.AddWithValue("@CustomField6", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField6"
                         sParams &= ",@CustomField6"
-                        If CD.CustomField7 <> "" Then
-                            .Parameters.AddWithValue("@CustomField7", CD.CustomField7)
+                        If oSalesOrder.CustomField7 <> "" Then
+                            .Parameters.AddWithValue("@CustomField7", oSalesOrder.CustomField7)
                         Else
                             .Parameters.AddWithValue("@CustomField7", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField7"
                         sParams &= ",@CustomField7"
-                        If CD.CustomField8 <> "" Then
-                            .Parameters.AddWithValue("@CustomField8", CD.CustomField8)
+                        If oSalesOrder.CustomField8 <> "" Then
+                            .Parameters.AddWithValue("@CustomField8", oSalesOrder.CustomField8)
                         Else
                             .Parameters.AddWithValue("@CustomField8", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField8"
                         sParams &= ",@CustomField8"
-                        If CD.CustomField9 <> "" Then
-                            .Parameters.AddWithValue("@CustomField9", CD.CustomField9)
+                        If oSalesOrder.CustomField9 <> "" Then
+                            .Parameters.AddWithValue("@CustomField9", oSalesOrder.CustomField9)
                         Else
                             .Parameters.AddWithValue("@CustomField9", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField9"
                         sParams &= ",@CustomField9"
-                        If CD.CustomField10 <> "" Then
-                            .Parameters.AddWithValue("@CustomField10", CD.CustomField10)
+                        If oSalesOrder.CustomField10 <> "" Then
+                            .Parameters.AddWithValue("@CustomField10", oSalesOrder.CustomField10)
                         Else
                             .Parameters.AddWithValue("@CustomField10", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField10"
                         sParams &= ",@CustomField10"
-                        If CD.CustomField11 <> "" Then
-                            .Parameters.AddWithValue("@CustomField11", CD.CustomField11)
+                        If oSalesOrder.CustomField11 <> "" Then
+                            .Parameters.AddWithValue("@CustomField11", oSalesOrder.CustomField11)
                         Else
                             .Parameters.AddWithValue("@CustomField11", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField11"
                         sParams &= ",@CustomField11"
-                        If CD.CustomField12 <> "" Then
-                            .Parameters.AddWithValue("@CustomField12", CD.CustomField12)
+                        If oSalesOrder.CustomField12 <> "" Then
+                            .Parameters.AddWithValue("@CustomField12", oSalesOrder.CustomField12)
                         Else
                             .Parameters.AddWithValue("@CustomField12", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField12"
                         sParams &= ",@CustomField12"
-                        If CD.CustomField13 <> "" Then
-                            .Parameters.AddWithValue("@CustomField13", CD.CustomField13)
+                        If oSalesOrder.CustomField13 <> "" Then
+                            .Parameters.AddWithValue("@CustomField13", oSalesOrder.CustomField13)
                         Else
                             .Parameters.AddWithValue("@CustomField13", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField13"
                         sParams &= ",@CustomField13"
-                        If CD.CustomField14 <> "" Then
-                            .Parameters.AddWithValue("@CustomField14", CD.CustomField14)
+                        If oSalesOrder.CustomField14 <> "" Then
+                            .Parameters.AddWithValue("@CustomField14", oSalesOrder.CustomField14)
                         Else
                             .Parameters.AddWithValue("@CustomField14", Convert.DBNull)
                         End If
                         SqlParams &= ",CustomField14"
                         sParams &= ",@CustomField14"
-                        If CD.CustomField15 <> "" Then
-                            .Parameters.AddWithValue("@CustomField15", CD.CustomField15)
+                        If oSalesOrder.CustomField15 <> "" Then
+                            .Parameters.AddWithValue("@CustomField15", oSalesOrder.CustomField15)
                         Else
                             .Parameters.AddWithValue("@CustomField15", Convert.DBNull)
                         End If
@@ -974,8 +974,8 @@ Partial Public Class SalesOrders
                         sParams &= ",@CustomField15"
                         ' UserData is left out when empty, so the column gets its default on
                         ' insert.
-                        If CD.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CD.UserData)
+                        If oSalesOrder.UserData <> "" Then
+                            .Parameters.AddWithValue("@UserData", oSalesOrder.UserData)
                             SqlParams &= ",UserData"
                             sParams &= ",@UserData"
                         End If
@@ -1000,15 +1000,15 @@ Partial Public Class SalesOrders
                 ' These totals count only orders whose header row was written without error. The
                 ' child passes below still run for every order in the list, including ones whose
                 ' header write failed.
-                childRowsAdded += CD.linkedTxnList.Count
-                childRowsLineAdded += CD.salesOrderLineRetList.Count
-                childRowsLineGroupAdded += CD.salesOrderLineGroupRetList.Count
+                childRowsAdded += oSalesOrder.linkedTxnList.Count
+                childRowsLineAdded += oSalesOrder.salesOrderLineRetList.Count
+                childRowsLineGroupAdded += oSalesOrder.salesOrderLineGroupRetList.Count
             Catch ex As Exception
                 If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' SqlString holds placeholders, not values, so the log shows the statement without
                 ' data. A conversion error is thrown while the statement is still being built, so
                 ' the logged text then ends just before the field that failed.
-                glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & CD.TxnID & ". " & SqlString & " " & ex.Message, gMyName, False)
+                glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oSalesOrder.TxnID & ". " & SqlString & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
         Next

@@ -198,16 +198,16 @@ Partial Public Class SalesReceipts
                 ' upper bound is -1, and the loop body does not run.
                 If Not ItemsQBNodeList Is Nothing Then
                     Dim index As Integer = 0
-                    Dim rrcd As New SalesReceiptLineRet
+                    Dim lineRet As New SalesReceiptLineRet
                     For index = 0 To ItemsQBNodeList.Count - 1
                         ' A new line object is made on every pass. Fields are set only when their
                         ' element exists, so a reused object would carry the previous line's
                         ' values into any line that lacks those elements.
-                        rrcd = New SalesReceiptLineRet
+                        lineRet = New SalesReceiptLineRet
 
                         Dim iNode As XmlNode = ItemsQBNodeList.Item(index)
 
-                        With rrcd
+                        With lineRet
                             ''record
                             If Not iNode.SelectSingleNode("./TxnLineID") Is Nothing Then .TxnLineID = iNode.SelectSingleNode("./TxnLineID").InnerText
                             If Not iNode.SelectSingleNode("./ItemRef") Is Nothing Then
@@ -296,14 +296,14 @@ Partial Public Class SalesReceipts
                         ' Each line is tied to its receipt by TxnID, read at the start of this
                         ' method, so that read must stay before the line loops. A receipt with no
                         ' TxnID element gives its lines the starting TxnID value of a new record.
-                        rrcd.PARENT_IDKEY = r.TxnID
+                        lineRet.PARENT_IDKEY = r.TxnID
                         ' SeqNum is 1-based and follows document order, so the third
                         ' SalesReceiptLineRet gets 3. Item lines and groups are counted
                         ' separately, so a line and a group can both have SeqNum 1.
-                        rrcd.SeqNum = index + 1
+                        lineRet.SeqNum = index + 1
                         ' Lines are added in document order, so a line's position in the list
                         ' equals SeqNum - 1.
-                        r.salesReceiptLineRetList.Add(rrcd)
+                        r.salesReceiptLineRetList.Add(lineRet)
                     Next
                 End If
 
@@ -314,16 +314,16 @@ Partial Public Class SalesReceipts
                 ' its own line list and is not merged into salesReceiptLineRetList.
                 If Not groupItemsQBNodeList Is Nothing Then
                     Dim index As Integer = 0
-                    Dim rrcd As New SalesReceiptLineGroupRet
+                    Dim groupRet As New SalesReceiptLineGroupRet
                     For index = 0 To groupItemsQBNodeList.Count - 1
                         ' A new group object on every pass, for the same reason as the item lines:
                         ' a group without some element must not inherit the previous group's value
                         ' for it.
-                        rrcd = New SalesReceiptLineGroupRet
+                        groupRet = New SalesReceiptLineGroupRet
 
                         Dim iNode As XmlNode = groupItemsQBNodeList.Item(index)
 
-                        With rrcd
+                        With groupRet
                             ''record
                             If Not iNode.SelectSingleNode("./TxnLineID") Is Nothing Then .TxnLineID = iNode.SelectSingleNode("./TxnLineID").InnerText
                             If Not iNode.SelectSingleNode("./ItemGroupRef") Is Nothing Then
@@ -357,20 +357,20 @@ Partial Public Class SalesReceipts
                             ' line list.
                             If Not groupLinesQBNodeList Is Nothing Then
                                 Dim index2 As Integer = 0
-                                Dim rcd As New SalesReceiptLineRet
+                                Dim groupLineRet As New SalesReceiptLineRet
                                 For index2 = 0 To groupLinesQBNodeList.Count - 1
 
                                     ' A new group line on every pass, so a line missing an element
                                     ' never keeps the value from the line before it in the same
                                     ' group.
-                                    rcd = New SalesReceiptLineRet
+                                    groupLineRet = New SalesReceiptLineRet
 
                                     Dim iNode2 As XmlNode = groupLinesQBNodeList.Item(index2)
 
-                                    ' This With is nested inside With rrcd. Until its End With,
-                                    ' every leading dot refers to the group line rcd, not to the
+                                    ' This With is nested inside With groupRet. Until its End With,
+                                    ' every leading dot refers to the group line groupLineRet, not to the
                                     ' group.
-                                    With rcd
+                                    With groupLineRet
                                         ''record
                                         If Not iNode2.SelectSingleNode("./TxnLineID") Is Nothing Then .TxnLineID = iNode2.SelectSingleNode("./TxnLineID").InnerText
                                         If Not iNode2.SelectSingleNode("./ItemRef") Is Nothing Then
@@ -453,19 +453,19 @@ Partial Public Class SalesReceipts
 
                                     ' Group lines carry both keys: the receipt's TxnID and their
                                     ' group's TxnLineID.
-                                    rcd.PARENT_IDKEY = r.TxnID
+                                    groupLineRet.PARENT_IDKEY = r.TxnID
                                     ' Each group line points back to its group through the group's
                                     ' TxnLineID, read at the top of this group's block. That read
                                     ' must stay before this loop. If the group has no TxnLineID
                                     ' element, the link gets whatever value a new group object
                                     ' starts with.
-                                    rcd.GroupPARENT_IDKEY = rrcd.TxnLineID
+                                    groupLineRet.GroupPARENT_IDKEY = groupRet.TxnLineID
                                     ' Numbering restarts in every group. The first line of each
                                     ' group gets 1, whatever its place in the whole receipt.
-                                    rcd.SeqNum = index2 + 1
+                                    groupLineRet.SeqNum = index2 + 1
                                     ' The line is added to the group's own list only after both
                                     ' parent keys and SeqNum are set.
-                                    rrcd.salesReceiptLineRetList.Add(rcd)
+                                    groupRet.salesReceiptLineRetList.Add(groupLineRet)
                                 Next
                             End If
 
@@ -474,13 +474,13 @@ Partial Public Class SalesReceipts
                         ' The group is added only after all its lines have been read. An error in
                         ' any group line skips this Add and, through the Catch, drops the whole
                         ' receipt.
-                        rrcd.PARENT_IDKEY = r.TxnID
+                        groupRet.PARENT_IDKEY = r.TxnID
                         ' The count here covers groups only. The second SalesReceiptLineGroupRet
                         ' gets 2, however many item lines come before it.
-                        rrcd.SeqNum = index + 1
+                        groupRet.SeqNum = index + 1
                         ' Groups are likewise added in document order, so a group's position in
                         ' salesReceiptLineGroupRetList equals SeqNum - 1.
-                        r.salesReceiptLineGroupRetList.Add(rrcd)
+                        r.salesReceiptLineGroupRetList.Add(groupRet)
                     Next
                 End If
             End With

@@ -313,13 +313,13 @@ Public Class SalesTaxPaymentCheck
       ' The field now points to a new list. Any outside reference to the old list keeps the old,
       ' unsorted order and does not see later changes.
       salesTaxPaymentCheckLineRetList = New List(Of SalesTaxPaymentCheckLineRet)
-      For Each foo As SalesTaxPaymentCheckLineRet In tmpList
+      For Each lineRet As SalesTaxPaymentCheckLineRet In tmpList
         ' This test and the one below are exact complements, so each line is added exactly once
         ' and none are lost or duplicated.
-        If foo.SeqNum <> -1 And foo.TxnLineID <> "-1" Then salesTaxPaymentCheckLineRetList.Add(foo)
+        If lineRet.SeqNum <> -1 And lineRet.TxnLineID <> "-1" Then salesTaxPaymentCheckLineRetList.Add(lineRet)
       Next
-      For Each foo As SalesTaxPaymentCheckLineRet In tmpList
-        If foo.SeqNum = -1 Or foo.TxnLineID = "-1" Then salesTaxPaymentCheckLineRetList.Add(foo)
+      For Each lineRet As SalesTaxPaymentCheckLineRet In tmpList
+        If lineRet.SeqNum = -1 Or lineRet.TxnLineID = "-1" Then salesTaxPaymentCheckLineRetList.Add(lineRet)
       Next
     Catch ex As Exception
       glog.LogEntry(gError, ex.Message & ". Method: SortSalesTaxPaymentCheckLineRetBySeqNum. SalesTaxPaymentCheck: " & gIDKEYUpdating, gMyName)

@@ -91,14 +91,14 @@ Partial Public Class SalesTaxPaymentChecks
                 Dim nlSalesTaxPaymentCheckLineRet As XmlNodeList = SalesTaxPaymentCheckRet.SelectNodes("./SalesTaxPaymentCheckLineRet")
                 If Not nlSalesTaxPaymentCheckLineRet Is Nothing Then
                     Dim i1 As Integer = 0
-                    Dim z1 As New SalesTaxPaymentCheckLineRet
+                    Dim lineRet As New SalesTaxPaymentCheckLineRet
                     For i1 = 0 To nlSalesTaxPaymentCheckLineRet.Count - 1
                         ' Each line needs its own instance. Reusing one object would put the same
                         ' reference in the list repeatedly, and every entry would show the last
                         ' line's values.
-                        z1 = New SalesTaxPaymentCheckLineRet
+                        lineRet = New SalesTaxPaymentCheckLineRet
                         Dim oSalesTaxPaymentCheckLineRet As XmlNode = nlSalesTaxPaymentCheckLineRet.Item(i1)
-                        With z1
+                        With lineRet
                             If Not oSalesTaxPaymentCheckLineRet.SelectSingleNode("./TxnLineID") Is Nothing Then _
                                 .TxnLineID = oSalesTaxPaymentCheckLineRet.SelectSingleNode("./TxnLineID").InnerText
                             If Not oSalesTaxPaymentCheckLineRet.SelectSingleNode("./ItemSalesTaxRef") Is Nothing Then
@@ -112,13 +112,13 @@ Partial Public Class SalesTaxPaymentChecks
                             If Not oSalesTaxPaymentCheckLineRet.SelectSingleNode("./TaxAmount") Is Nothing Then _
                                 .TaxAmount = oSalesTaxPaymentCheckLineRet.SelectSingleNode("./TaxAmount").InnerText
                         End With
-                        ' After "End With" for z1, ".TxnID" belongs to the check again. This links
+                        ' After "End With" for lineRet, ".TxnID" belongs to the check again. This links
                         ' the line to its parent check, so it must stay after TxnID has been read.
-                        z1.PARENT_IDKEY = .TxnID
+                        lineRet.PARENT_IDKEY = .TxnID
                         ' SeqNum is 1-based and follows document order. The first line gets 1 and
                         ' the third gets 3.
-                        z1.SeqNum = i1 + 1
-                        .salesTaxPaymentCheckLineRetList.Add(z1)
+                        lineRet.SeqNum = i1 + 1
+                        .salesTaxPaymentCheckLineRetList.Add(lineRet)
                     Next
                 End If
             End With

@@ -2899,8 +2899,8 @@ Public Class Termss
                     ' gResponseNode. Every StandardTermsRet anywhere in the response is collected,
                     ' and gResponseNode only has to exist for the walk to start.
                     For i As Integer = 0 To stdtermsnodes.Count - 1
-                        Dim sdtnode As XmlNode = stdtermsnodes.Item(i)
-                        WalkStandardTermsRet(sdtnode, _termsObj)
+                        Dim standardTermsNode As XmlNode = stdtermsnodes.Item(i)
+                        WalkStandardTermsRet(standardTermsNode, _termsObj)
                     Next
 
                     'populate DateDrivenTermsRet objects
@@ -2909,8 +2909,8 @@ Public Class Termss
                     ' Date-driven records are gathered after standard ones, each in document
                     ' order. The database writers process date-driven terms first regardless.
                     For i As Integer = 0 To datedrivenTermsnodes.Count - 1
-                        Dim dateddrtnode As XmlNode = datedrivenTermsnodes.Item(i)
-                        WalkDateDrivenTermsRet(dateddrtnode, _termsObj)
+                        Dim dateDrivenTermsNode As XmlNode = datedrivenTermsnodes.Item(i)
+                        WalkDateDrivenTermsRet(dateDrivenTermsNode, _termsObj)
                     Next
                 End If
             End If

@@ -118,12 +118,12 @@ Public Class UnitOfMeasureSet
 
             ' Each related and default line gets the running message, so all faults come back in
             ' one pass.
-            For Each vrr As RelatedUnitRet In relatedUnitRetList
-                vrr.CheckBeforeSend_AddRq(ErrMessage)
+            For Each relatedUnit As RelatedUnitRet In relatedUnitRetList
+                relatedUnit.CheckBeforeSend_AddRq(ErrMessage)
             Next
 
-            For Each vcc As DefaultUnitRet In defaultUnitRetList
-                vcc.CheckBeforeSend_AddRq(ErrMessage)
+            For Each defaultUnit As DefaultUnitRet In defaultUnitRetList
+                defaultUnit.CheckBeforeSend_AddRq(ErrMessage)
             Next
 
             Return ErrMessage
@@ -156,13 +156,13 @@ Public Class UnitOfMeasureSet
 
             ' Lines are sorted before they are written, so the XML carries them in sequence order.
             If gSortRecordsBySeqNum Then SortRelatedUnitRetBySeqNum()
-            For Each vrr As RelatedUnitRet In relatedUnitRetList
-                vrr.BuildXml_AddRq()
+            For Each relatedUnit As RelatedUnitRet In relatedUnitRetList
+                relatedUnit.BuildXml_AddRq()
             Next
 
             If gSortRecordsBySeqNum Then SortDefaultUnitRetBySeqNum()
-            For Each vcc As DefaultUnitRet In defaultUnitRetList
-                vcc.BuildXml_AddRq()
+            For Each defaultUnit As DefaultUnitRet In defaultUnitRetList
+                defaultUnit.BuildXml_AddRq()
             Next
 
             xmlBuilder = Nothing

@@ -89,10 +89,10 @@ Public Class VehicleMileage
     Public Function CheckBeforeSend_AddRq() As String
         Try
             ' An empty result means the record may be sent. Each failed check appends its message.
-            Dim cBSD As String = ""
+            Dim errMsg As String = ""
 
-            If VehicleRef_ListID = "" And VehicleRef_FullName = "" Then cBSD &= "To add a VehicleMileage, you need to enter a VehicleRef ListID or FullName."
-            Return cBSD
+            If VehicleRef_ListID = "" And VehicleRef_FullName = "" Then errMsg &= "To add a VehicleMileage, you need to enter a VehicleRef ListID or FullName."
+            Return errMsg
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: CheckBeforeSend_AddRq. VehicleMileage: " & gIDKEYUpdating, gMyName, False)
             NewError("VehicleMileage", "CheckBeforeSend_AddRq", ex.Message, gIDKEYUpdating)

@@ -14,8 +14,8 @@ Partial Public Class Vendors
     Private Sub OraclePopulate(_vendorList As List(Of Vendor))
         Dim sSql As String = ""
         Dim vSql As String = ""
-        Dim ssSql As String = ""
-        Dim vvSql As String = ""
+        Dim sqlColumns As String = ""
+        Dim sqlValues As String = ""
         ' cnt is declared once, outside the loop, and is an Object because ExecuteScalar returns
         ' one. When the existence check is skipped for a vendor, the test below sees the count
         ' read for an earlier vendor. If no count has run yet in this call, it sees the initial 0,
@@ -503,8 +503,8 @@ Partial Public Class Vendors
 
                 Else
 
-                    ssSql = ""
-                    vvSql = ""
+                    sqlColumns = ""
+                    sqlValues = ""
                     sSql = "INSERT INTO vendor ( "
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                     ' Binding is positional here too, because BindByName keeps its default of
@@ -517,387 +517,387 @@ Partial Public Class Vendors
                             ' ListID is the only column appended without a leading comma. The
                             ' column list and the value list are well formed only when ListID is
                             ' non-empty.
-                            ssSql = ssSql & "ListID"
-                            vvSql = vvSql & ":ListID"
+                            sqlColumns = sqlColumns & "ListID"
+                            sqlValues = sqlValues & ":ListID"
                         End If
                         If Not pVendor.TimeCreated = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeCreated", Convert.ToDateTime(pVendor.TimeCreated)))
-                            ssSql = ssSql & ",TimeCreated"
-                            vvSql = vvSql & ",:TimeCreated"
+                            sqlColumns = sqlColumns & ",TimeCreated"
+                            sqlValues = sqlValues & ",:TimeCreated"
                         End If
                         If Not pVendor.TimeModified = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeModified", Convert.ToDateTime(pVendor.TimeModified)))
-                            ssSql = ssSql & ",TimeModified"
-                            vvSql = vvSql & ",:TimeModified"
+                            sqlColumns = sqlColumns & ",TimeModified"
+                            sqlValues = sqlValues & ",:TimeModified"
                         End If
 
                         If Not pVendor.EditSequence = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EditSequence", pVendor.EditSequence))
-                            ssSql = ssSql & ",EditSequence"
-                            vvSql = vvSql & ",:EditSequence"
+                            sqlColumns = sqlColumns & ",EditSequence"
+                            sqlValues = sqlValues & ",:EditSequence"
                         End If
                         If Not pVendor.Name = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Name", pVendor.Name))
-                            ssSql = ssSql & ",Name"
-                            vvSql = vvSql & ",:Name"
+                            sqlColumns = sqlColumns & ",Name"
+                            sqlValues = sqlValues & ",:Name"
                         End If
                         If Not pVendor.IsActive = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsActive", pVendor.IsActive))
-                            ssSql = ssSql & ",IsActive"
-                            vvSql = vvSql & ",:IsActive"
+                            sqlColumns = sqlColumns & ",IsActive"
+                            sqlValues = sqlValues & ",:IsActive"
                         End If
                         If Not pVendor.ClassRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ClassRef_ListID", pVendor.ClassRef_ListID))
-                            ssSql = ssSql & ",ClassRef_ListID"
-                            vvSql = vvSql & ",:ClassRef_ListID"
+                            sqlColumns = sqlColumns & ",ClassRef_ListID"
+                            sqlValues = sqlValues & ",:ClassRef_ListID"
                         End If
                         If Not pVendor.ClassRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ClassRef_FullName", pVendor.ClassRef_FullName))
-                            ssSql = ssSql & ",ClassRef_FullName"
-                            vvSql = vvSql & ",:ClassRef_FullName"
+                            sqlColumns = sqlColumns & ",ClassRef_FullName"
+                            sqlValues = sqlValues & ",:ClassRef_FullName"
                         End If
                         If Not pVendor.IsTaxAgency = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsTaxAgency", pVendor.IsTaxAgency))
-                            ssSql = ssSql & ",IsTaxAgency"
-                            vvSql = vvSql & ",:IsTaxAgency"
+                            sqlColumns = sqlColumns & ",IsTaxAgency"
+                            sqlValues = sqlValues & ",:IsTaxAgency"
                         End If
                         If Not pVendor.CompanyName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CompanyName", pVendor.CompanyName))
-                            ssSql = ssSql & ",CompanyName"
-                            vvSql = vvSql & ",:CompanyName"
+                            sqlColumns = sqlColumns & ",CompanyName"
+                            sqlValues = sqlValues & ",:CompanyName"
                         End If
                         If Not pVendor.Salutation = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Salutation", pVendor.Salutation))
-                            ssSql = ssSql & ",Salutation"
-                            vvSql = vvSql & ",:Salutation"
+                            sqlColumns = sqlColumns & ",Salutation"
+                            sqlValues = sqlValues & ",:Salutation"
                         End If
                         If Not pVendor.FirstName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("FirstName", pVendor.FirstName))
-                            ssSql = ssSql & ",FirstName"
-                            vvSql = vvSql & ",:FirstName"
+                            sqlColumns = sqlColumns & ",FirstName"
+                            sqlValues = sqlValues & ",:FirstName"
                         End If
                         If Not pVendor.MiddleName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MiddleName", pVendor.MiddleName))
-                            ssSql = ssSql & ",MiddleName"
-                            vvSql = vvSql & ",:MiddleName"
+                            sqlColumns = sqlColumns & ",MiddleName"
+                            sqlValues = sqlValues & ",:MiddleName"
                         End If
                         If Not pVendor.LastName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LastName", pVendor.LastName))
-                            ssSql = ssSql & ",LastName"
-                            vvSql = vvSql & ",:LastName"
+                            sqlColumns = sqlColumns & ",LastName"
+                            sqlValues = sqlValues & ",:LastName"
                         End If
                         If Not pVendor.JobTitle = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("JobTitle", pVendor.JobTitle))
-                            ssSql = ssSql & ",JobTitle"
-                            vvSql = vvSql & ",:JobTitle"
+                            sqlColumns = sqlColumns & ",JobTitle"
+                            sqlValues = sqlValues & ",:JobTitle"
                         End If
                         If Not pVendor.VendorAddress_Addr1 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_Addr1", pVendor.VendorAddress_Addr1))
-                            ssSql = ssSql & ",VendorAddress_Addr1"
-                            vvSql = vvSql & ",:VendorAddress_Addr1"
+                            sqlColumns = sqlColumns & ",VendorAddress_Addr1"
+                            sqlValues = sqlValues & ",:VendorAddress_Addr1"
                         End If
                         If Not pVendor.VendorAddress_Addr2 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_Addr2", pVendor.VendorAddress_Addr2))
-                            ssSql = ssSql & ",VendorAddress_Addr2"
-                            vvSql = vvSql & ",:VendorAddress_Addr2"
+                            sqlColumns = sqlColumns & ",VendorAddress_Addr2"
+                            sqlValues = sqlValues & ",:VendorAddress_Addr2"
                         End If
                         If Not pVendor.VendorAddress_Addr3 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_Addr3", pVendor.VendorAddress_Addr3))
-                            ssSql = ssSql & ",VendorAddress_Addr3"
-                            vvSql = vvSql & ",:VendorAddress_Addr3"
+                            sqlColumns = sqlColumns & ",VendorAddress_Addr3"
+                            sqlValues = sqlValues & ",:VendorAddress_Addr3"
                         End If
                         If Not pVendor.VendorAddress_Addr4 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_Addr4", pVendor.VendorAddress_Addr4))
-                            ssSql = ssSql & ",VendorAddress_Addr4"
-                            vvSql = vvSql & ",:VendorAddress_Addr4"
+                            sqlColumns = sqlColumns & ",VendorAddress_Addr4"
+                            sqlValues = sqlValues & ",:VendorAddress_Addr4"
                         End If
 
                         If Not pVendor.VendorAddress_Addr5 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_Addr5", pVendor.VendorAddress_Addr5))
-                            ssSql = ssSql & ",VendorAddress_Addr5"
-                            vvSql = vvSql & ",:VendorAddress_Addr5"
+                            sqlColumns = sqlColumns & ",VendorAddress_Addr5"
+                            sqlValues = sqlValues & ",:VendorAddress_Addr5"
                         End If
                         If Not pVendor.VendorAddress_City = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_City", pVendor.VendorAddress_City))
-                            ssSql = ssSql & ",VendorAddress_City"
-                            vvSql = vvSql & ",:VendorAddress_City"
+                            sqlColumns = sqlColumns & ",VendorAddress_City"
+                            sqlValues = sqlValues & ",:VendorAddress_City"
                         End If
                         If Not pVendor.VendorAddress_State = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_State", pVendor.VendorAddress_State))
-                            ssSql = ssSql & ",VendorAddress_State"
-                            vvSql = vvSql & ",:VendorAddress_State"
+                            sqlColumns = sqlColumns & ",VendorAddress_State"
+                            sqlValues = sqlValues & ",:VendorAddress_State"
                         End If
                         If Not pVendor.VendorAddress_PostalCode = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_PostalCode", pVendor.VendorAddress_PostalCode))
-                            ssSql = ssSql & ",VendorAddress_PostalCode"
-                            vvSql = vvSql & ",:VendorAddress_PostalCode"
+                            sqlColumns = sqlColumns & ",VendorAddress_PostalCode"
+                            sqlValues = sqlValues & ",:VendorAddress_PostalCode"
                         End If
                         If Not pVendor.VendorAddress_Country = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_Country", pVendor.VendorAddress_Country))
-                            ssSql = ssSql & ",VendorAddress_Country"
-                            vvSql = vvSql & ",:VendorAddress_Country"
+                            sqlColumns = sqlColumns & ",VendorAddress_Country"
+                            sqlValues = sqlValues & ",:VendorAddress_Country"
                         End If
                         If Not pVendor.VendorAddress_Note = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorAddress_Note", pVendor.VendorAddress_Note))
-                            ssSql = ssSql & ",VendorAddress_Note"
-                            vvSql = vvSql & ",:VendorAddress_Note"
+                            sqlColumns = sqlColumns & ",VendorAddress_Note"
+                            sqlValues = sqlValues & ",:VendorAddress_Note"
                         End If
 
 
                         If Not pVendor.ShipAddress_Addr1 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_Addr1", pVendor.ShipAddress_Addr1))
-                            ssSql = ssSql & ",ShipAddress_Addr1"
-                            vvSql = vvSql & ",:ShipAddress_Addr1"
+                            sqlColumns = sqlColumns & ",ShipAddress_Addr1"
+                            sqlValues = sqlValues & ",:ShipAddress_Addr1"
                         End If
                         If Not pVendor.ShipAddress_Addr2 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_Addr2", pVendor.ShipAddress_Addr2))
-                            ssSql = ssSql & ",ShipAddress_Addr2"
-                            vvSql = vvSql & ",:ShipAddress_Addr2"
+                            sqlColumns = sqlColumns & ",ShipAddress_Addr2"
+                            sqlValues = sqlValues & ",:ShipAddress_Addr2"
                         End If
                         If Not pVendor.ShipAddress_Addr3 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_Addr3", pVendor.ShipAddress_Addr3))
-                            ssSql = ssSql & ",ShipAddress_Addr3"
-                            vvSql = vvSql & ",:ShipAddress_Addr3"
+                            sqlColumns = sqlColumns & ",ShipAddress_Addr3"
+                            sqlValues = sqlValues & ",:ShipAddress_Addr3"
                         End If
                         If Not pVendor.ShipAddress_Addr4 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_Addr4", pVendor.ShipAddress_Addr4))
-                            ssSql = ssSql & ",ShipAddress_Addr4"
-                            vvSql = vvSql & ",:ShipAddress_Addr4"
+                            sqlColumns = sqlColumns & ",ShipAddress_Addr4"
+                            sqlValues = sqlValues & ",:ShipAddress_Addr4"
                         End If
                         If Not pVendor.ShipAddress_Addr5 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_Addr5", pVendor.ShipAddress_Addr5))
-                            ssSql = ssSql & ",ShipAddress_Addr5"
-                            vvSql = vvSql & ",:ShipAddress_Addr5"
+                            sqlColumns = sqlColumns & ",ShipAddress_Addr5"
+                            sqlValues = sqlValues & ",:ShipAddress_Addr5"
                         End If
                         If Not pVendor.ShipAddress_City = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_City", pVendor.ShipAddress_City))
-                            ssSql = ssSql & ",ShipAddress_City"
-                            vvSql = vvSql & ",:ShipAddress_City"
+                            sqlColumns = sqlColumns & ",ShipAddress_City"
+                            sqlValues = sqlValues & ",:ShipAddress_City"
                         End If
                         If Not pVendor.ShipAddress_State = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_State", pVendor.ShipAddress_State))
-                            ssSql = ssSql & ",ShipAddress_State"
-                            vvSql = vvSql & ",:ShipAddress_State"
+                            sqlColumns = sqlColumns & ",ShipAddress_State"
+                            sqlValues = sqlValues & ",:ShipAddress_State"
                         End If
                         If Not pVendor.ShipAddress_PostalCode = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_PostalCode", pVendor.ShipAddress_PostalCode))
-                            ssSql = ssSql & ",ShipAddress_PostalCode"
-                            vvSql = vvSql & ",:ShipAddress_PostalCode"
+                            sqlColumns = sqlColumns & ",ShipAddress_PostalCode"
+                            sqlValues = sqlValues & ",:ShipAddress_PostalCode"
                         End If
                         If Not pVendor.ShipAddress_Country = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_Country", pVendor.ShipAddress_Country))
-                            ssSql = ssSql & ",ShipAddress_Country"
-                            vvSql = vvSql & ",:ShipAddress_Country"
+                            sqlColumns = sqlColumns & ",ShipAddress_Country"
+                            sqlValues = sqlValues & ",:ShipAddress_Country"
                         End If
                         If Not pVendor.ShipAddress_Note = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ShipAddress_Note", pVendor.ShipAddress_Note))
-                            ssSql = ssSql & ",ShipAddress_Note"
-                            vvSql = vvSql & ",:ShipAddress_Note"
+                            sqlColumns = sqlColumns & ",ShipAddress_Note"
+                            sqlValues = sqlValues & ",:ShipAddress_Note"
                         End If
                         If Not pVendor.Phone = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Phone", pVendor.Phone))
-                            ssSql = ssSql & ",Phone"
-                            vvSql = vvSql & ",:Phone"
+                            sqlColumns = sqlColumns & ",Phone"
+                            sqlValues = sqlValues & ",:Phone"
                         End If
                         If Not pVendor.Mobile = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Mobile", pVendor.Mobile))
-                            ssSql = ssSql & ",Mobile"
-                            vvSql = vvSql & ",:Mobile"
+                            sqlColumns = sqlColumns & ",Mobile"
+                            sqlValues = sqlValues & ",:Mobile"
                         End If
                         If Not pVendor.Pager = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Pager", pVendor.Pager))
-                            ssSql = ssSql & ",Pager"
-                            vvSql = vvSql & ",:Pager"
+                            sqlColumns = sqlColumns & ",Pager"
+                            sqlValues = sqlValues & ",:Pager"
                         End If
                         If Not pVendor.AltPhone = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AltPhone", pVendor.AltPhone))
-                            ssSql = ssSql & ",AltPhone"
-                            vvSql = vvSql & ",:AltPhone"
+                            sqlColumns = sqlColumns & ",AltPhone"
+                            sqlValues = sqlValues & ",:AltPhone"
                         End If
                         If Not pVendor.Fax = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Fax", pVendor.Fax))
-                            ssSql = ssSql & ",Fax"
-                            vvSql = vvSql & ",:Fax"
+                            sqlColumns = sqlColumns & ",Fax"
+                            sqlValues = sqlValues & ",:Fax"
                         End If
                         If Not pVendor.Email = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Email", pVendor.Email))
-                            ssSql = ssSql & ",Email"
-                            vvSql = vvSql & ",:Email"
+                            sqlColumns = sqlColumns & ",Email"
+                            sqlValues = sqlValues & ",:Email"
                         End If
                         If Not pVendor.Cc = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Cc", pVendor.Cc))
-                            ssSql = ssSql & ",Cc"
-                            vvSql = vvSql & ",:Cc"
+                            sqlColumns = sqlColumns & ",Cc"
+                            sqlValues = sqlValues & ",:Cc"
                         End If
                         If Not pVendor.Contact = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Contact", pVendor.Contact))
-                            ssSql = ssSql & ",Contact"
-                            vvSql = vvSql & ",:Contact"
+                            sqlColumns = sqlColumns & ",Contact"
+                            sqlValues = sqlValues & ",:Contact"
                         End If
                         If Not pVendor.AltContact = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AltContact", pVendor.AltContact))
-                            ssSql = ssSql & ",AltContact"
-                            vvSql = vvSql & ",:AltContact"
+                            sqlColumns = sqlColumns & ",AltContact"
+                            sqlValues = sqlValues & ",:AltContact"
                         End If
                         If Not pVendor.NameOnCheck = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("NameOnCheck", pVendor.NameOnCheck))
-                            ssSql = ssSql & ",NameOnCheck"
-                            vvSql = vvSql & ",:NameOnCheck"
+                            sqlColumns = sqlColumns & ",NameOnCheck"
+                            sqlValues = sqlValues & ",:NameOnCheck"
                         End If
                         If Not pVendor.AccountNumber = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AccountNumber", pVendor.AccountNumber))
-                            ssSql = ssSql & ",AccountNumber"
-                            vvSql = vvSql & ",:AccountNumber"
+                            sqlColumns = sqlColumns & ",AccountNumber"
+                            sqlValues = sqlValues & ",:AccountNumber"
                         End If
                         If Not pVendor.Notes = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Notes", pVendor.Notes))
-                            ssSql = ssSql & ",Notes"
-                            vvSql = vvSql & ",:Notes"
+                            sqlColumns = sqlColumns & ",Notes"
+                            sqlValues = sqlValues & ",:Notes"
                         End If
                         If Not pVendor.VendorTypeRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorTypeRef_ListID", pVendor.VendorTypeRef_ListID))
-                            ssSql = ssSql & ",VendorTypeRef_ListID"
-                            vvSql = vvSql & ",:VendorTypeRef_ListID"
+                            sqlColumns = sqlColumns & ",VendorTypeRef_ListID"
+                            sqlValues = sqlValues & ",:VendorTypeRef_ListID"
                         End If
                         If Not pVendor.VendorTypeRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorTypeRef_FullName", pVendor.VendorTypeRef_FullName))
-                            ssSql = ssSql & ",VendorTypeRef_FullName"
-                            vvSql = vvSql & ",:VendorTypeRef_FullName"
+                            sqlColumns = sqlColumns & ",VendorTypeRef_FullName"
+                            sqlValues = sqlValues & ",:VendorTypeRef_FullName"
                         End If
                         If Not pVendor.TermsRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TermsRef_ListID", pVendor.TermsRef_ListID))
-                            ssSql = ssSql & ",TermsRef_ListID"
-                            vvSql = vvSql & ",:TermsRef_ListID"
+                            sqlColumns = sqlColumns & ",TermsRef_ListID"
+                            sqlValues = sqlValues & ",:TermsRef_ListID"
                         End If
                         If Not pVendor.TermsRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TermsRef_FullName", pVendor.TermsRef_FullName))
-                            ssSql = ssSql & ",TermsRef_FullName"
-                            vvSql = vvSql & ",:TermsRef_FullName"
+                            sqlColumns = sqlColumns & ",TermsRef_FullName"
+                            sqlValues = sqlValues & ",:TermsRef_FullName"
                         End If
                         If Not pVendor.CreditLimit = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditLimit", Convert.ToDecimal(pVendor.CreditLimit)))
-                            ssSql = ssSql & ",CreditLimit"
-                            vvSql = vvSql & ",:CreditLimit"
+                            sqlColumns = sqlColumns & ",CreditLimit"
+                            sqlValues = sqlValues & ",:CreditLimit"
                         End If
                         If Not pVendor.VendorTaxIdent = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorTaxIdent", pVendor.VendorTaxIdent))
-                            ssSql = ssSql & ",VendorTaxIdent"
-                            vvSql = vvSql & ",:VendorTaxIdent"
+                            sqlColumns = sqlColumns & ",VendorTaxIdent"
+                            sqlValues = sqlValues & ",:VendorTaxIdent"
                         End If
                         If Not pVendor.IsVendorEligibleFor1099 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsVendorEligibleFor1099", pVendor.IsVendorEligibleFor1099))
-                            ssSql = ssSql & ",IsVendorEligibleFor1099"
-                            vvSql = vvSql & ",:IsVendorEligibleFor1099"
+                            sqlColumns = sqlColumns & ",IsVendorEligibleFor1099"
+                            sqlValues = sqlValues & ",:IsVendorEligibleFor1099"
                         End If
                         If Not pVendor.Balance = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Balance", Convert.ToDecimal(pVendor.Balance)))
-                            ssSql = ssSql & ",Balance"
-                            vvSql = vvSql & ",:Balance"
+                            sqlColumns = sqlColumns & ",Balance"
+                            sqlValues = sqlValues & ",:Balance"
                         End If
                         If Not pVendor.BillingRateRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BillingRateRef_ListID", pVendor.BillingRateRef_ListID))
-                            ssSql = ssSql & ",BillingRateRef_ListID"
-                            vvSql = vvSql & ",:BillingRateRef_ListID"
+                            sqlColumns = sqlColumns & ",BillingRateRef_ListID"
+                            sqlValues = sqlValues & ",:BillingRateRef_ListID"
                         End If
                         If Not pVendor.BillingRateRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BillingRateRef_FullName", pVendor.BillingRateRef_FullName))
-                            ssSql = ssSql & ",BillingRateRef_FullName"
-                            vvSql = vvSql & ",:BillingRateRef_FullName"
+                            sqlColumns = sqlColumns & ",BillingRateRef_FullName"
+                            sqlValues = sqlValues & ",:BillingRateRef_FullName"
                         End If
                         If Not pVendor.ExternalGUID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExternalGUID", pVendor.ExternalGUID))
-                            ssSql = ssSql & ",ExternalGUID"
-                            vvSql = vvSql & ",:ExternalGUID"
+                            sqlColumns = sqlColumns & ",ExternalGUID"
+                            sqlValues = sqlValues & ",:ExternalGUID"
                         End If
                         If Not pVendor.SalesTaxCodeRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxCodeRef_ListID", pVendor.SalesTaxCodeRef_ListID))
-                            ssSql = ssSql & ",SalesTaxCodeRef_ListID"
-                            vvSql = vvSql & ",:SalesTaxCodeRef_ListID"
+                            sqlColumns = sqlColumns & ",SalesTaxCodeRef_ListID"
+                            sqlValues = sqlValues & ",:SalesTaxCodeRef_ListID"
                         End If
                         If Not pVendor.SalesTaxCodeRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxCodeRef_FullName", pVendor.SalesTaxCodeRef_FullName))
-                            ssSql = ssSql & ",SalesTaxCodeRef_FullName"
-                            vvSql = vvSql & ",:SalesTaxCodeRef_FullName"
+                            sqlColumns = sqlColumns & ",SalesTaxCodeRef_FullName"
+                            sqlValues = sqlValues & ",:SalesTaxCodeRef_FullName"
                         End If
                         If Not pVendor.OpenBalanceDate = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("OpenBalanceDate", Convert.ToDateTime(pVendor.OpenBalanceDate)))
-                            ssSql = ssSql & ",OpenBalanceDate"
-                            vvSql = vvSql & ",:OpenBalanceDate"
+                            sqlColumns = sqlColumns & ",OpenBalanceDate"
+                            sqlValues = sqlValues & ",:OpenBalanceDate"
                         End If
                         If Not pVendor.CurrencyRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CurrencyRef_ListID", pVendor.CurrencyRef_ListID))
-                            ssSql = ssSql & ",CurrencyRef_ListID"
-                            vvSql = vvSql & ",:CurrencyRef_ListID"
+                            sqlColumns = sqlColumns & ",CurrencyRef_ListID"
+                            sqlValues = sqlValues & ",:CurrencyRef_ListID"
                         End If
                         If Not pVendor.CurrencyRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CurrencyRef_FullName", pVendor.CurrencyRef_FullName))
-                            ssSql = ssSql & ",CurrencyRef_FullName"
-                            vvSql = vvSql & ",:CurrencyRef_FullName"
+                            sqlColumns = sqlColumns & ",CurrencyRef_FullName"
+                            sqlValues = sqlValues & ",:CurrencyRef_FullName"
                         End If
                         If Not pVendor.SalesTaxCountry = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxCountry", pVendor.SalesTaxCountry))
-                            ssSql = ssSql & ",SalesTaxCountry"
-                            vvSql = vvSql & ",:SalesTaxCountry"
+                            sqlColumns = sqlColumns & ",SalesTaxCountry"
+                            sqlValues = sqlValues & ",:SalesTaxCountry"
                         End If
                         If Not pVendor.IsSalesTaxAgency = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsSalesTaxAgency", pVendor.IsSalesTaxAgency))
-                            ssSql = ssSql & ",IsSalesTaxAgency"
-                            vvSql = vvSql & ",:IsSalesTaxAgency"
+                            sqlColumns = sqlColumns & ",IsSalesTaxAgency"
+                            sqlValues = sqlValues & ",:IsSalesTaxAgency"
                         End If
                         If Not pVendor.SalesTaxReturnRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxReturnRef_ListID", pVendor.SalesTaxReturnRef_ListID))
-                            ssSql = ssSql & ",SalesTaxReturnRef_ListID"
-                            vvSql = vvSql & ",:SalesTaxReturnRef_ListID"
+                            sqlColumns = sqlColumns & ",SalesTaxReturnRef_ListID"
+                            sqlValues = sqlValues & ",:SalesTaxReturnRef_ListID"
                         End If
                         If Not pVendor.SalesTaxReturnRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxReturnRef_FullName", pVendor.SalesTaxReturnRef_FullName))
-                            ssSql = ssSql & ",SalesTaxReturnRef_FullName"
-                            vvSql = vvSql & ",:SalesTaxReturnRef_FullName"
+                            sqlColumns = sqlColumns & ",SalesTaxReturnRef_FullName"
+                            sqlValues = sqlValues & ",:SalesTaxReturnRef_FullName"
                         End If
                         If Not pVendor.TaxRegistrationNumber = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxRegistrationNumber", pVendor.TaxRegistrationNumber))
-                            ssSql = ssSql & ",TaxRegistrationNumber"
-                            vvSql = vvSql & ",:TaxRegistrationNumber"
+                            sqlColumns = sqlColumns & ",TaxRegistrationNumber"
+                            sqlValues = sqlValues & ",:TaxRegistrationNumber"
                         End If
                         If Not pVendor.ReportingPeriod = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ReportingPeriod", pVendor.ReportingPeriod))
-                            ssSql = ssSql & ",ReportingPeriod"
-                            vvSql = vvSql & ",:ReportingPeriod"
+                            sqlColumns = sqlColumns & ",ReportingPeriod"
+                            sqlValues = sqlValues & ",:ReportingPeriod"
                         End If
                         If Not pVendor.IsTaxTrackedOnPurchases = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsTaxTrackedOnPurchases", pVendor.IsTaxTrackedOnPurchases))
-                            ssSql = ssSql & ",IsTaxTrackedOnPurchases"
-                            vvSql = vvSql & ",:IsTaxTrackedOnPurchases"
+                            sqlColumns = sqlColumns & ",IsTaxTrackedOnPurchases"
+                            sqlValues = sqlValues & ",:IsTaxTrackedOnPurchases"
                         End If
                         If Not pVendor.TaxOnPurchasesAccountRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxOnPurchasesAccountRef_ListID", pVendor.TaxOnPurchasesAccountRef_ListID))
-                            ssSql = ssSql & ",TaxOnPurchasesAccountRef_ListID"
-                            vvSql = vvSql & ",:TaxOnPurchasesAccountRef_ListID"
+                            sqlColumns = sqlColumns & ",TaxOnPurchasesAccountRef_ListID"
+                            sqlValues = sqlValues & ",:TaxOnPurchasesAccountRef_ListID"
                         End If
                         If Not pVendor.TaxOnPurchasesAccountRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxOnPurchasesAccountRef_FullName", pVendor.TaxOnPurchasesAccountRef_FullName))
-                            ssSql = ssSql & ",TaxOnPurchasesAccountRef_FullName"
-                            vvSql = vvSql & ",:TaxOnPurchasesAccountRef_FullName"
+                            sqlColumns = sqlColumns & ",TaxOnPurchasesAccountRef_FullName"
+                            sqlValues = sqlValues & ",:TaxOnPurchasesAccountRef_FullName"
                         End If
                         If Not pVendor.IsTaxTrackedOnSales = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsTaxTrackedOnSales", pVendor.IsTaxTrackedOnSales))
-                            ssSql = ssSql & ",IsTaxTrackedOnSales"
-                            vvSql = vvSql & ",:IsTaxTrackedOnSales"
+                            sqlColumns = sqlColumns & ",IsTaxTrackedOnSales"
+                            sqlValues = sqlValues & ",:IsTaxTrackedOnSales"
                         End If
                         If Not pVendor.TaxOnSalesAccountRef_ListID = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxOnSalesAccountRef_ListID", pVendor.TaxOnSalesAccountRef_ListID))
-                            ssSql = ssSql & ",TaxOnSalesAccountRef_ListID"
-                            vvSql = vvSql & ",:TaxOnSalesAccountRef_ListID"
+                            sqlColumns = sqlColumns & ",TaxOnSalesAccountRef_ListID"
+                            sqlValues = sqlValues & ",:TaxOnSalesAccountRef_ListID"
                         End If
                         If Not pVendor.TaxOnSalesAccountRef_FullName = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxOnSalesAccountRef_FullName", pVendor.TaxOnSalesAccountRef_FullName))
-                            ssSql = ssSql & ",TaxOnSalesAccountRef_FullName"
-                            vvSql = vvSql & ",:TaxOnSalesAccountRef_FullName"
+                            sqlColumns = sqlColumns & ",TaxOnSalesAccountRef_FullName"
+                            sqlValues = sqlValues & ",:TaxOnSalesAccountRef_FullName"
                         End If
                         If Not pVendor.IsTaxOnTax = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsTaxOnTax", pVendor.IsTaxOnTax))
-                            ssSql = ssSql & ",IsTaxOnTax"
-                            vvSql = vvSql & ",:IsTaxOnTax"
+                            sqlColumns = sqlColumns & ",IsTaxOnTax"
+                            sqlValues = sqlValues & ",:IsTaxOnTax"
                         End If
                         ' The fifteen custom fields are the only columns this INSERT always lists.
                         ' An empty value is bound as DBNull, so the column receives NULL rather
@@ -909,130 +909,130 @@ Partial Public Class Vendors
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField1", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField1"
-                        vvSql = vvSql & ",:CustomField1"
+                        sqlColumns = sqlColumns & ",CustomField1"
+                        sqlValues = sqlValues & ",:CustomField1"
                         If Not pVendor.CustomField2 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField2", pVendor.CustomField2))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField2", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField2"
-                        vvSql = vvSql & ",:CustomField2"
+                        sqlColumns = sqlColumns & ",CustomField2"
+                        sqlValues = sqlValues & ",:CustomField2"
                         If Not pVendor.CustomField3 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField3", pVendor.CustomField3))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField3", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField3"
-                        vvSql = vvSql & ",:CustomField3"
+                        sqlColumns = sqlColumns & ",CustomField3"
+                        sqlValues = sqlValues & ",:CustomField3"
                         If Not pVendor.CustomField4 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField4", pVendor.CustomField4))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField4", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField4"
-                        vvSql = vvSql & ",:CustomField4"
+                        sqlColumns = sqlColumns & ",CustomField4"
+                        sqlValues = sqlValues & ",:CustomField4"
                         If Not pVendor.CustomField5 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField5", pVendor.CustomField5))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField5", Convert.DBNull))
                         End If
 
-                        ssSql = ssSql & ",CustomField5"
-                        vvSql = vvSql & ",:CustomField5"
+                        sqlColumns = sqlColumns & ",CustomField5"
+                        sqlValues = sqlValues & ",:CustomField5"
                         If Not pVendor.CustomField6 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField6", pVendor.CustomField6))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField6", Convert.DBNull))
                         End If
-                        ssSql = ssSql & ",CustomField6"
-                        vvSql = vvSql & ",:CustomField6"
+                        sqlColumns = sqlColumns & ",CustomField6"
+                        sqlValues = sqlValues & ",:CustomField6"
                         If Not pVendor.CustomField7 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField7", pVendor.CustomField7))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField7", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField7"
-                        vvSql = vvSql & ",:CustomField7"
+                        sqlColumns = sqlColumns & ",CustomField7"
+                        sqlValues = sqlValues & ",:CustomField7"
                         If Not pVendor.CustomField8 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField8", pVendor.CustomField8))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField8", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField8"
-                        vvSql = vvSql & ",:CustomField8"
+                        sqlColumns = sqlColumns & ",CustomField8"
+                        sqlValues = sqlValues & ",:CustomField8"
                         If Not pVendor.CustomField9 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField9", pVendor.CustomField9))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField9", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField9"
-                        vvSql = vvSql & ",:CustomField9"
+                        sqlColumns = sqlColumns & ",CustomField9"
+                        sqlValues = sqlValues & ",:CustomField9"
                         If Not pVendor.CustomField10 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField10", pVendor.CustomField10))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField10", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField10"
-                        vvSql = vvSql & ",:CustomField10"
+                        sqlColumns = sqlColumns & ",CustomField10"
+                        sqlValues = sqlValues & ",:CustomField10"
                         If Not pVendor.CustomField11 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField11", pVendor.CustomField11))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField11", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField11"
-                        vvSql = vvSql & ",:CustomField11"
+                        sqlColumns = sqlColumns & ",CustomField11"
+                        sqlValues = sqlValues & ",:CustomField11"
                         If Not pVendor.CustomField12 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField12", pVendor.CustomField12))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField12", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField12"
-                        vvSql = vvSql & ",:CustomField12"
+                        sqlColumns = sqlColumns & ",CustomField12"
+                        sqlValues = sqlValues & ",:CustomField12"
                         If Not pVendor.CustomField13 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField13", pVendor.CustomField13))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField13", Convert.DBNull))
                         End If
-                        ssSql = ssSql & ",CustomField13"
-                        vvSql = vvSql & ",:CustomField13"
+                        sqlColumns = sqlColumns & ",CustomField13"
+                        sqlValues = sqlValues & ",:CustomField13"
                         If Not pVendor.CustomField14 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField14", pVendor.CustomField14))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField14", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField14"
-                        vvSql = vvSql & ",:CustomField14"
+                        sqlColumns = sqlColumns & ",CustomField14"
+                        sqlValues = sqlValues & ",:CustomField14"
                         If Not pVendor.CustomField15 = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField15", pVendor.CustomField15))
                         Else
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomField15", Convert.DBNull))
 
                         End If
-                        ssSql = ssSql & ",CustomField15"
-                        vvSql = vvSql & ",:CustomField15"
+                        sqlColumns = sqlColumns & ",CustomField15"
+                        sqlValues = sqlValues & ",:CustomField15"
                         ' UserData is the last column and is left out when empty, so the table
                         ' supplies its value in that case. No LSData column is named on insert.
                         If Not pVendor.UserData = "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", pVendor.UserData))
-                            ssSql = ssSql & ",UserData"
-                            vvSql = vvSql & ",:UserData"
+                            sqlColumns = sqlColumns & ",UserData"
+                            sqlValues = sqlValues & ",:UserData"
                         End If
                         ' For a vendor with only ListID and Name set, this gives "INSERT INTO
                         ' vendor ( ListID,Name,CustomField1,…,CustomField15 ) VALUES (
                         ' :ListID,:Name,:CustomField1,…,:CustomField15 )". The custom fields
                         ' appear because they are always listed.
-                        sSql = sSql & ssSql & " ) VALUES ( " & vvSql & " )"
+                        sSql = sSql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = sSql
@@ -1099,8 +1099,8 @@ Partial Public Class Vendors
                             ' sId restarts at 1 for each vendor, but the total passed with it is
                             ' the count for this list summed across all vendors in the main loop.
                             RaiseEvent ChildRecordEvent(sId, additionalContactCount)
-                            ssSql = ""
-                            vvSql = ""
+                            sqlColumns = ""
+                            sqlValues = ""
                             sSql = "INSERT INTO additionalcontactret ( "
                             commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                             With commandOracle
@@ -1110,32 +1110,32 @@ Partial Public Class Vendors
                                 ' ContactName is non-empty.
                                 If Not objLine.ContactName = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ContactName", objLine.ContactName))
-                                    ssSql = ssSql & "ContactName"
-                                    vvSql = vvSql & ":ContactName"
+                                    sqlColumns = sqlColumns & "ContactName"
+                                    sqlValues = sqlValues & ":ContactName"
                                 End If
                                 If Not objLine.ContactValue = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ContactValue", objLine.ContactValue))
-                                    ssSql = ssSql & ",ContactValue"
-                                    vvSql = vvSql & ",:ContactValue"
+                                    sqlColumns = sqlColumns & ",ContactValue"
+                                    sqlValues = sqlValues & ",:ContactValue"
                                 End If
 
                                 If Not objLine.PARENT_IDKEY = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("PARENT_IDKEY", objLine.PARENT_IDKEY))
-                                    ssSql = ssSql & ",PARENT_IDKEY"
-                                    vvSql = vvSql & ",:PARENT_IDKEY"
+                                    sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                    sqlValues = sqlValues & ",:PARENT_IDKEY"
                                 End If
                                 ' A SeqNum of -1 marks a missing sequence number, and the column
                                 ' is then left out. Any other value is bound as its text form.
                                 If objLine.SeqNum <> -1 Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SeqNum", objLine.SeqNum.ToString))
-                                    ssSql = ssSql & ",SeqNum"
-                                    vvSql = vvSql & ",:SeqNum"
+                                    sqlColumns = sqlColumns & ",SeqNum"
+                                    sqlValues = sqlValues & ",:SeqNum"
                                 End If
                                 ' For a line with ContactName, ContactValue and SeqNum set but no
                                 ' PARENT_IDKEY, this builds "INSERT INTO additionalcontactret (
                                 ' ContactName,ContactValue,SeqNum ) VALUES (
                                 ' :ContactName,:ContactValue,:SeqNum )".
-                                sSql = sSql & ssSql & " ) VALUES ( " & vvSql & " )"
+                                sSql = sSql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = sSql
@@ -1179,8 +1179,8 @@ Partial Public Class Vendors
                             ' The same progress rule applies here: sId counts within one vendor,
                             ' while the total is the sum for this list across all vendors.
                             RaiseEvent ChildRecordEvent(sId, contactsRetCount)
-                            ssSql = ""
-                            vvSql = ""
+                            sqlColumns = ""
+                            sqlValues = ""
                             sSql = "INSERT INTO contactsret ( "
                             commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                             With commandOracle
@@ -1189,70 +1189,70 @@ Partial Public Class Vendors
                                 ' statement is well formed only when the contact has a ListID.
                                 If Not objLine.ListID = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", objLine.ListID))
-                                    ssSql = ssSql & "ListID"
-                                    vvSql = vvSql & ":ListID"
+                                    sqlColumns = sqlColumns & "ListID"
+                                    sqlValues = sqlValues & ":ListID"
                                 End If
                                 If Not objLine.TimeCreated = "" Then
                                     ' Contact timestamps are parsed with the current culture, like
                                     ' the vendor's. A parse failure ends this vendor's whole
                                     ' contacts block.
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeCreated", Convert.ToDateTime(objLine.TimeCreated)))
-                                    ssSql = ssSql & ",TimeCreated"
-                                    vvSql = vvSql & ",:TimeCreated"
+                                    sqlColumns = sqlColumns & ",TimeCreated"
+                                    sqlValues = sqlValues & ",:TimeCreated"
                                 End If
                                 If Not objLine.TimeModified = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeModified", Convert.ToDateTime(objLine.TimeModified)))
-                                    ssSql = ssSql & ",TimeModified"
-                                    vvSql = vvSql & ",:TimeModified"
+                                    sqlColumns = sqlColumns & ",TimeModified"
+                                    sqlValues = sqlValues & ",:TimeModified"
                                 End If
                                 If Not objLine.EditSequence = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EditSequence", objLine.EditSequence))
-                                    ssSql = ssSql & ",EditSequence"
-                                    vvSql = vvSql & ",:EditSequence"
+                                    sqlColumns = sqlColumns & ",EditSequence"
+                                    sqlValues = sqlValues & ",:EditSequence"
                                 End If
                                 If Not objLine.Contact = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Contact", objLine.Contact))
-                                    ssSql = ssSql & ",Contact"
-                                    vvSql = vvSql & ",:Contact"
+                                    sqlColumns = sqlColumns & ",Contact"
+                                    sqlValues = sqlValues & ",:Contact"
                                 End If
                                 If Not objLine.Salutation = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Salutation", objLine.Salutation))
-                                    ssSql = ssSql & ",Salutation"
-                                    vvSql = vvSql & ",:Salutation"
+                                    sqlColumns = sqlColumns & ",Salutation"
+                                    sqlValues = sqlValues & ",:Salutation"
                                 End If
                                 If Not objLine.FirstName = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("FirstName", objLine.FirstName))
-                                    ssSql = ssSql & ",FirstName"
-                                    vvSql = vvSql & ",:FirstName"
+                                    sqlColumns = sqlColumns & ",FirstName"
+                                    sqlValues = sqlValues & ",:FirstName"
                                 End If
                                 If Not objLine.MiddleName = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MiddleName", objLine.MiddleName))
-                                    ssSql = ssSql & ",MiddleName"
-                                    vvSql = vvSql & ",:MiddleName"
+                                    sqlColumns = sqlColumns & ",MiddleName"
+                                    sqlValues = sqlValues & ",:MiddleName"
                                 End If
                                 If Not objLine.LastName = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LastName", objLine.LastName))
-                                    ssSql = ssSql & ",LastName"
-                                    vvSql = vvSql & ",:LastName"
+                                    sqlColumns = sqlColumns & ",LastName"
+                                    sqlValues = sqlValues & ",:LastName"
                                 End If
                                 If Not objLine.JobTitle = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("JobTitle", objLine.JobTitle))
-                                    ssSql = ssSql & ",JobTitle"
-                                    vvSql = vvSql & ",:JobTitle"
+                                    sqlColumns = sqlColumns & ",JobTitle"
+                                    sqlValues = sqlValues & ",:JobTitle"
                                 End If
                                 If Not objLine.PARENT_IDKEY = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("PARENT_IDKEY", objLine.PARENT_IDKEY))
-                                    ssSql = ssSql & ",PARENT_IDKEY"
-                                    vvSql = vvSql & ",:PARENT_IDKEY"
+                                    sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                    sqlValues = sqlValues & ",:PARENT_IDKEY"
                                 End If
                                 ' The same -1 rule for SeqNum applies here as for additional
                                 ' contacts.
                                 If objLine.SeqNum <> -1 Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SeqNum", objLine.SeqNum.ToString))
-                                    ssSql = ssSql & ",SeqNum"
-                                    vvSql = vvSql & ",:SeqNum"
+                                    sqlColumns = sqlColumns & ",SeqNum"
+                                    sqlValues = sqlValues & ",:SeqNum"
                                 End If
-                                sSql = sSql & ssSql & " ) VALUES ( " & vvSql & " )"
+                                sSql = sSql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = sSql
@@ -1272,8 +1272,8 @@ Partial Public Class Vendors
                             ' as the vendor-level rows written in the first pass. Nested rows
                             ' raise no progress event.
                             For Each objsubLine In objLine.additionalContactList
-                                ssSql = ""
-                                vvSql = ""
+                                sqlColumns = ""
+                                sqlValues = ""
                                 sSql = "INSERT INTO additionalcontactret ( "
                                 commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                                 With commandOracle
@@ -1282,26 +1282,26 @@ Partial Public Class Vendors
                                     ' nested rows also need it to be non-empty.
                                     If Not objsubLine.ContactName = "" Then
                                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ContactName", objsubLine.ContactName))
-                                        ssSql = ssSql & "ContactName"
-                                        vvSql = vvSql & ":ContactName"
+                                        sqlColumns = sqlColumns & "ContactName"
+                                        sqlValues = sqlValues & ":ContactName"
                                     End If
                                     If Not objsubLine.ContactValue = "" Then
                                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ContactValue", objsubLine.ContactValue))
-                                        ssSql = ssSql & ",ContactValue"
-                                        vvSql = vvSql & ",:ContactValue"
+                                        sqlColumns = sqlColumns & ",ContactValue"
+                                        sqlValues = sqlValues & ",:ContactValue"
                                     End If
 
                                     If Not objsubLine.PARENT_IDKEY = "" Then
                                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("PARENT_IDKEY", objsubLine.PARENT_IDKEY))
-                                        ssSql = ssSql & ",PARENT_IDKEY"
-                                        vvSql = vvSql & ",:PARENT_IDKEY"
+                                        sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                        sqlValues = sqlValues & ",:PARENT_IDKEY"
                                     End If
                                     If objsubLine.SeqNum <> -1 Then
                                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SeqNum", objsubLine.SeqNum.ToString))
-                                        ssSql = ssSql & ",SeqNum"
-                                        vvSql = vvSql & ",:SeqNum"
+                                        sqlColumns = sqlColumns & ",SeqNum"
+                                        sqlValues = sqlValues & ",:SeqNum"
                                     End If
-                                    sSql = sSql & ssSql & " ) VALUES ( " & vvSql & " )"
+                                    sSql = sSql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
                                     .Connection = oConnOracle
                                     .CommandType = CommandType.Text
                                     .CommandText = sSql
@@ -1342,8 +1342,8 @@ Partial Public Class Vendors
                         For Each objLine In objVendor.AdditionalNotesRetList
                             sId += 1
                             RaiseEvent ChildRecordEvent(sId, additionalNotesRetCount)
-                            ssSql = ""
-                            vvSql = ""
+                            sqlColumns = ""
+                            sqlValues = ""
                             sSql = "INSERT INTO additionalnotesret ( "
                             commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                             With commandOracle
@@ -1353,36 +1353,36 @@ Partial Public Class Vendors
                                 ' statement is well formed only when NoteID is non-empty.
                                 If Not objLine.NoteID = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("NoteID", objLine.NoteID))
-                                    ssSql = ssSql & "NoteID"
-                                    vvSql = vvSql & ":NoteID"
+                                    sqlColumns = sqlColumns & "NoteID"
+                                    sqlValues = sqlValues & ":NoteID"
                                 End If
                                 If Not objLine.DateNote = "" Then
                                     ' DateNote is parsed with the current culture. Text that does
                                     ' not parse ends this vendor's notes block after its delete
                                     ' has already run.
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DateNote", Convert.ToDateTime(objLine.DateNote)))
-                                    ssSql = ssSql & ",DateNote"
-                                    vvSql = vvSql & ",:DateNote"
+                                    sqlColumns = sqlColumns & ",DateNote"
+                                    sqlValues = sqlValues & ",:DateNote"
                                 End If
                                 If Not objLine.Notes = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Notes", objLine.Notes))
-                                    ssSql = ssSql & ",Notes"
-                                    vvSql = vvSql & ",:Notes"
+                                    sqlColumns = sqlColumns & ",Notes"
+                                    sqlValues = sqlValues & ",:Notes"
                                 End If
 
 
                                 If Not objLine.PARENT_IDKEY = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("PARENT_IDKEY", objLine.PARENT_IDKEY))
-                                    ssSql = ssSql & ",PARENT_IDKEY"
-                                    vvSql = vvSql & ",:PARENT_IDKEY"
+                                    sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                    sqlValues = sqlValues & ",:PARENT_IDKEY"
                                 End If
                                 ' The same -1 rule for SeqNum applies to notes.
                                 If objLine.SeqNum <> -1 Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SeqNum", objLine.SeqNum.ToString))
-                                    ssSql = ssSql & ",SeqNum"
-                                    vvSql = vvSql & ",:SeqNum"
+                                    sqlColumns = sqlColumns & ",SeqNum"
+                                    sqlValues = sqlValues & ",:SeqNum"
                                 End If
-                                sSql = sSql & ssSql & " ) VALUES ( " & vvSql & " )"
+                                sSql = sSql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = sSql
@@ -1422,8 +1422,8 @@ Partial Public Class Vendors
                         For Each objLine In objVendor.prefillAccountRetList
                             sId += 1
                             RaiseEvent ChildRecordEvent(sId, prefillAccountRetCount)
-                            ssSql = ""
-                            vvSql = ""
+                            sqlColumns = ""
+                            sqlValues = ""
                             sSql = "INSERT INTO prefillaccountret ( "
                             commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                             With commandOracle
@@ -1433,28 +1433,28 @@ Partial Public Class Vendors
                                 ' to be well formed.
                                 If Not objLine.ListID = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", objLine.ListID))
-                                    ssSql = ssSql & "ListID"
-                                    vvSql = vvSql & ":ListID"
+                                    sqlColumns = sqlColumns & "ListID"
+                                    sqlValues = sqlValues & ":ListID"
                                 End If
                                 If Not objLine.FullName = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("FullName", objLine.FullName))
-                                    ssSql = ssSql & ",FullName"
-                                    vvSql = vvSql & ",:FullName"
+                                    sqlColumns = sqlColumns & ",FullName"
+                                    sqlValues = sqlValues & ",:FullName"
                                 End If
 
 
                                 If Not objLine.PARENT_IDKEY = "" Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("PARENT_IDKEY", objLine.PARENT_IDKEY))
-                                    ssSql = ssSql & ",PARENT_IDKEY"
-                                    vvSql = vvSql & ",:PARENT_IDKEY"
+                                    sqlColumns = sqlColumns & ",PARENT_IDKEY"
+                                    sqlValues = sqlValues & ",:PARENT_IDKEY"
                                 End If
                                 ' The same -1 rule for SeqNum applies to prefill accounts.
                                 If objLine.SeqNum <> -1 Then
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SeqNum", objLine.SeqNum.ToString))
-                                    ssSql = ssSql & ",SeqNum"
-                                    vvSql = vvSql & ",:SeqNum"
+                                    sqlColumns = sqlColumns & ",SeqNum"
+                                    sqlValues = sqlValues & ",:SeqNum"
                                 End If
-                                sSql = sSql & ssSql & " ) VALUES ( " & vvSql & " )"
+                                sSql = sSql & sqlColumns & " ) VALUES ( " & sqlValues & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = sSql
