@@ -772,7 +772,7 @@ Public Class ToDos
                             sSQLCmd2 &= ",TimeModified=@TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CType(toDoItem.EditSequence, String))
+                            .Parameters.AddWithValue("@EditSequence", toDoItem.EditSequence)
                             sSQLCmd2 &= ",EditSequence=@EditSequence"
                         End If
                         ' Empty Notes, Type, Priority, ReminderTime and reference fields are
@@ -781,19 +781,19 @@ Public Class ToDos
                         ' and UserData are set only when non-empty and otherwise keep their stored
                         ' value.
                         If toDoItem.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", CType(toDoItem.Notes, String))
+                            .Parameters.AddWithValue("@Notes", toDoItem.Notes)
                         Else
                             .Parameters.AddWithValue("@Notes", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",Notes=@Notes"
                         If toDoItem.Type <> "" Then
-                            .Parameters.AddWithValue("@Type", CType(toDoItem.Type, String))
+                            .Parameters.AddWithValue("@Type", toDoItem.Type)
                         Else
                             .Parameters.AddWithValue("@Type", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",Type=@Type"
                         If toDoItem.Priority <> "" Then
-                            .Parameters.AddWithValue("@Priority", CType(toDoItem.Priority, String))
+                            .Parameters.AddWithValue("@Priority", toDoItem.Priority)
                         Else
                             .Parameters.AddWithValue("@Priority", DBNull.Value)
                         End If
@@ -813,55 +813,55 @@ Public Class ToDos
                             sSQLCmd2 &= ",ReminderDate=@ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.AddWithValue("@ReminderTime", CType(toDoItem.ReminderTime, String))
+                            .Parameters.AddWithValue("@ReminderTime", toDoItem.ReminderTime)
                         Else
                             .Parameters.AddWithValue("@ReminderTime", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",ReminderTime=@ReminderTime"
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String))
+                            .Parameters.AddWithValue("@CustomerRef_ListID", toDoItem.CustomerRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",CustomerRef_ListID=@CustomerRef_ListID"
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String))
+                            .Parameters.AddWithValue("@CustomerRef_FullName", toDoItem.CustomerRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",CustomerRef_FullName=@CustomerRef_FullName"
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String))
+                            .Parameters.AddWithValue("@EmployeeRef_ListID", toDoItem.EmployeeRef_ListID)
                         Else
                             .Parameters.AddWithValue("@EmployeeRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",EmployeeRef_ListID=@EmployeeRef_ListID"
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String))
+                            .Parameters.AddWithValue("@EmployeeRef_FullName", toDoItem.EmployeeRef_FullName)
                         Else
                             .Parameters.AddWithValue("@EmployeeRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",EmployeeRef_FullName=@EmployeeRef_FullName"
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String))
+                            .Parameters.AddWithValue("@LeadRef_ListID", toDoItem.LeadRef_ListID)
                         Else
                             .Parameters.AddWithValue("@LeadRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",LeadRef_ListID=@LeadRef_ListID"
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String))
+                            .Parameters.AddWithValue("@LeadRef_FullName", toDoItem.LeadRef_FullName)
                         Else
                             .Parameters.AddWithValue("@LeadRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",LeadRef_FullName=@LeadRef_FullName"
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String))
+                            .Parameters.AddWithValue("@VendorRef_ListID", toDoItem.VendorRef_ListID)
                         Else
                             .Parameters.AddWithValue("@VendorRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",VendorRef_ListID=@VendorRef_ListID"
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String))
+                            .Parameters.AddWithValue("@VendorRef_FullName", toDoItem.VendorRef_FullName)
                         Else
                             .Parameters.AddWithValue("@VendorRef_FullName", DBNull.Value)
                         End If
@@ -870,12 +870,12 @@ Public Class ToDos
                         ' it. Skipping it when empty keeps the stored value through a populate or
                         ' refresh.
                         If toDoItem.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
+                            .Parameters.AddWithValue("@UserData", toDoItem.UserData)
                             sSQLCmd2 &= ",UserData=@UserData"
                         End If
                         sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
+                            .Parameters.AddWithValue("@ListID", toDoItem.ListID)
                             sSQLCmd2 &= " WHERE ListID=@ListID"
                         End If
 
@@ -899,7 +899,7 @@ Public Class ToDos
                     With commandAccess
                         .Parameters.Clear()
                         If toDoItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
+                            .Parameters.AddWithValue("@ListID", toDoItem.ListID)
                             CommandFields &= "ListID"
                             CommandValues &= "@ListID"
                         End If
@@ -914,22 +914,22 @@ Public Class ToDos
                             CommandValues &= ",@TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CType(toDoItem.EditSequence, String))
+                            .Parameters.AddWithValue("@EditSequence", toDoItem.EditSequence)
                             CommandFields &= ",EditSequence"
                             CommandValues &= ",@EditSequence"
                         End If
                         If toDoItem.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", CType(toDoItem.Notes, String))
+                            .Parameters.AddWithValue("@Notes", toDoItem.Notes)
                             CommandFields &= ",Notes"
                             CommandValues &= ",@Notes"
                         End If
                         If toDoItem.Type <> "" Then
-                            .Parameters.AddWithValue("@Type", CType(toDoItem.Type, String))
+                            .Parameters.AddWithValue("@Type", toDoItem.Type)
                             CommandFields &= ",Type"
                             CommandValues &= ",@Type"
                         End If
                         If toDoItem.Priority <> "" Then
-                            .Parameters.AddWithValue("@Priority", CType(toDoItem.Priority, String))
+                            .Parameters.AddWithValue("@Priority", toDoItem.Priority)
                             CommandFields &= ",Priority"
                             CommandValues &= ",@Priority"
                         End If
@@ -949,52 +949,52 @@ Public Class ToDos
                             CommandValues &= ",@ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.AddWithValue("@ReminderTime", CType(toDoItem.ReminderTime, String))
+                            .Parameters.AddWithValue("@ReminderTime", toDoItem.ReminderTime)
                             CommandFields &= ",ReminderTime"
                             CommandValues &= ",@ReminderTime"
                         End If
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String))
+                            .Parameters.AddWithValue("@CustomerRef_ListID", toDoItem.CustomerRef_ListID)
                             CommandFields &= ",CustomerRef_ListID"
                             CommandValues &= ",@CustomerRef_ListID"
                         End If
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String))
+                            .Parameters.AddWithValue("@CustomerRef_FullName", toDoItem.CustomerRef_FullName)
                             CommandFields &= ",CustomerRef_FullName"
                             CommandValues &= ",@CustomerRef_FullName"
                         End If
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String))
+                            .Parameters.AddWithValue("@EmployeeRef_ListID", toDoItem.EmployeeRef_ListID)
                             CommandFields &= ",EmployeeRef_ListID"
                             CommandValues &= ",@EmployeeRef_ListID"
                         End If
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String))
+                            .Parameters.AddWithValue("@EmployeeRef_FullName", toDoItem.EmployeeRef_FullName)
                             CommandFields &= ",EmployeeRef_FullName"
                             CommandValues &= ",@EmployeeRef_FullName"
                         End If
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String))
+                            .Parameters.AddWithValue("@LeadRef_ListID", toDoItem.LeadRef_ListID)
                             CommandFields &= ",LeadRef_ListID"
                             CommandValues &= ",@LeadRef_ListID"
                         End If
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String))
+                            .Parameters.AddWithValue("@LeadRef_FullName", toDoItem.LeadRef_FullName)
                             CommandFields &= ",LeadRef_FullName"
                             CommandValues &= ",@LeadRef_FullName"
                         End If
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String))
+                            .Parameters.AddWithValue("@VendorRef_ListID", toDoItem.VendorRef_ListID)
                             CommandFields &= ",VendorRef_ListID"
                             CommandValues &= ",@VendorRef_ListID"
                         End If
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String))
+                            .Parameters.AddWithValue("@VendorRef_FullName", toDoItem.VendorRef_FullName)
                             CommandFields &= ",VendorRef_FullName"
                             CommandValues &= ",@VendorRef_FullName"
                         End If
                         If toDoItem.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
+                            .Parameters.AddWithValue("@UserData", toDoItem.UserData)
                             CommandFields &= ",UserData"
                             CommandValues &= ",@UserData"
                         End If
@@ -1065,23 +1065,23 @@ Public Class ToDos
                             sSQLCmd2 &= ",TimeModified=@TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CType(toDoItem.EditSequence, String))
+                            .Parameters.AddWithValue("@EditSequence", toDoItem.EditSequence)
                             sSQLCmd2 &= ",EditSequence=@EditSequence"
                         End If
                         If toDoItem.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", CType(toDoItem.Notes, String))
+                            .Parameters.AddWithValue("@Notes", toDoItem.Notes)
                         Else
                             .Parameters.AddWithValue("@Notes", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",Notes=@Notes"
                         If toDoItem.Type <> "" Then
-                            .Parameters.AddWithValue("@Type", CType(toDoItem.Type, String))
+                            .Parameters.AddWithValue("@Type", toDoItem.Type)
                         Else
                             .Parameters.AddWithValue("@Type", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",Type=@Type"
                         If toDoItem.Priority <> "" Then
-                            .Parameters.AddWithValue("@Priority", CType(toDoItem.Priority, String))
+                            .Parameters.AddWithValue("@Priority", toDoItem.Priority)
                         Else
                             .Parameters.AddWithValue("@Priority", DBNull.Value)
                         End If
@@ -1099,66 +1099,66 @@ Public Class ToDos
                             sSQLCmd2 &= ",ReminderDate=@ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.AddWithValue("@ReminderTime", CType(toDoItem.ReminderTime, String))
+                            .Parameters.AddWithValue("@ReminderTime", toDoItem.ReminderTime)
                         Else
                             .Parameters.AddWithValue("@ReminderTime", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",ReminderTime=@ReminderTime"
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String))
+                            .Parameters.AddWithValue("@CustomerRef_ListID", toDoItem.CustomerRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",CustomerRef_ListID=@CustomerRef_ListID"
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String))
+                            .Parameters.AddWithValue("@CustomerRef_FullName", toDoItem.CustomerRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",CustomerRef_FullName=@CustomerRef_FullName"
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String))
+                            .Parameters.AddWithValue("@EmployeeRef_ListID", toDoItem.EmployeeRef_ListID)
                         Else
                             .Parameters.AddWithValue("@EmployeeRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",EmployeeRef_ListID=@EmployeeRef_ListID"
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String))
+                            .Parameters.AddWithValue("@EmployeeRef_FullName", toDoItem.EmployeeRef_FullName)
                         Else
                             .Parameters.AddWithValue("@EmployeeRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",EmployeeRef_FullName=@EmployeeRef_FullName"
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String))
+                            .Parameters.AddWithValue("@LeadRef_ListID", toDoItem.LeadRef_ListID)
                         Else
                             .Parameters.AddWithValue("@LeadRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",LeadRef_ListID=@LeadRef_ListID"
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String))
+                            .Parameters.AddWithValue("@LeadRef_FullName", toDoItem.LeadRef_FullName)
                         Else
                             .Parameters.AddWithValue("@LeadRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",LeadRef_FullName=@LeadRef_FullName"
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String))
+                            .Parameters.AddWithValue("@VendorRef_ListID", toDoItem.VendorRef_ListID)
                         Else
                             .Parameters.AddWithValue("@VendorRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",VendorRef_ListID=@VendorRef_ListID"
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String))
+                            .Parameters.AddWithValue("@VendorRef_FullName", toDoItem.VendorRef_FullName)
                         Else
                             .Parameters.AddWithValue("@VendorRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",VendorRef_FullName=@VendorRef_FullName"
                         If toDoItem.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
+                            .Parameters.AddWithValue("@UserData", toDoItem.UserData)
                             sSQLCmd2 &= ",UserData=@UserData"
                         End If
                         sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
+                            .Parameters.AddWithValue("@ListID", toDoItem.ListID)
                             sSQLCmd2 &= " WHERE ListID=@ListID"
                         End If
 
@@ -1179,7 +1179,7 @@ Public Class ToDos
                     With commandSQL
                         .Parameters.Clear()
                         If toDoItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
+                            .Parameters.AddWithValue("@ListID", toDoItem.ListID)
                             CommandFields &= "ListID"
                             CommandValues &= "@ListID"
                         End If
@@ -1194,22 +1194,22 @@ Public Class ToDos
                             CommandValues &= ",@TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CType(toDoItem.EditSequence, String))
+                            .Parameters.AddWithValue("@EditSequence", toDoItem.EditSequence)
                             CommandFields &= ",EditSequence"
                             CommandValues &= ",@EditSequence"
                         End If
                         If toDoItem.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", CType(toDoItem.Notes, String))
+                            .Parameters.AddWithValue("@Notes", toDoItem.Notes)
                             CommandFields &= ",Notes"
                             CommandValues &= ",@Notes"
                         End If
                         If toDoItem.Type <> "" Then
-                            .Parameters.AddWithValue("@Type", CType(toDoItem.Type, String))
+                            .Parameters.AddWithValue("@Type", toDoItem.Type)
                             CommandFields &= ",Type"
                             CommandValues &= ",@Type"
                         End If
                         If toDoItem.Priority <> "" Then
-                            .Parameters.AddWithValue("@Priority", CType(toDoItem.Priority, String))
+                            .Parameters.AddWithValue("@Priority", toDoItem.Priority)
                             CommandFields &= ",Priority"
                             CommandValues &= ",@Priority"
                         End If
@@ -1229,52 +1229,52 @@ Public Class ToDos
                             CommandValues &= ",@ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.AddWithValue("@ReminderTime", CType(toDoItem.ReminderTime, String))
+                            .Parameters.AddWithValue("@ReminderTime", toDoItem.ReminderTime)
                             CommandFields &= ",ReminderTime"
                             CommandValues &= ",@ReminderTime"
                         End If
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String))
+                            .Parameters.AddWithValue("@CustomerRef_ListID", toDoItem.CustomerRef_ListID)
                             CommandFields &= ",CustomerRef_ListID"
                             CommandValues &= ",@CustomerRef_ListID"
                         End If
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String))
+                            .Parameters.AddWithValue("@CustomerRef_FullName", toDoItem.CustomerRef_FullName)
                             CommandFields &= ",CustomerRef_FullName"
                             CommandValues &= ",@CustomerRef_FullName"
                         End If
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String))
+                            .Parameters.AddWithValue("@EmployeeRef_ListID", toDoItem.EmployeeRef_ListID)
                             CommandFields &= ",EmployeeRef_ListID"
                             CommandValues &= ",@EmployeeRef_ListID"
                         End If
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String))
+                            .Parameters.AddWithValue("@EmployeeRef_FullName", toDoItem.EmployeeRef_FullName)
                             CommandFields &= ",EmployeeRef_FullName"
                             CommandValues &= ",@EmployeeRef_FullName"
                         End If
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String))
+                            .Parameters.AddWithValue("@LeadRef_ListID", toDoItem.LeadRef_ListID)
                             CommandFields &= ",LeadRef_ListID"
                             CommandValues &= ",@LeadRef_ListID"
                         End If
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String))
+                            .Parameters.AddWithValue("@LeadRef_FullName", toDoItem.LeadRef_FullName)
                             CommandFields &= ",LeadRef_FullName"
                             CommandValues &= ",@LeadRef_FullName"
                         End If
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String))
+                            .Parameters.AddWithValue("@VendorRef_ListID", toDoItem.VendorRef_ListID)
                             CommandFields &= ",VendorRef_ListID"
                             CommandValues &= ",@VendorRef_ListID"
                         End If
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String))
+                            .Parameters.AddWithValue("@VendorRef_FullName", toDoItem.VendorRef_FullName)
                             CommandFields &= ",VendorRef_FullName"
                             CommandValues &= ",@VendorRef_FullName"
                         End If
                         If toDoItem.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
+                            .Parameters.AddWithValue("@UserData", toDoItem.UserData)
                             CommandFields &= ",UserData"
                             CommandValues &= ",@UserData"
                         End If
@@ -1344,23 +1344,23 @@ Public Class ToDos
                             sSQLCmd2 &= ",TimeModified=@TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CType(toDoItem.EditSequence, String))
+                            .Parameters.AddWithValue("@EditSequence", toDoItem.EditSequence)
                             sSQLCmd2 &= ",EditSequence=@EditSequence"
                         End If
                         If toDoItem.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", CType(toDoItem.Notes, String))
+                            .Parameters.AddWithValue("@Notes", toDoItem.Notes)
                         Else
                             .Parameters.AddWithValue("@Notes", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",Notes=@Notes"
                         If toDoItem.Type <> "" Then
-                            .Parameters.AddWithValue("@Type", CType(toDoItem.Type, String))
+                            .Parameters.AddWithValue("@Type", toDoItem.Type)
                         Else
                             .Parameters.AddWithValue("@Type", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",Type=@Type"
                         If toDoItem.Priority <> "" Then
-                            .Parameters.AddWithValue("@Priority", CType(toDoItem.Priority, String))
+                            .Parameters.AddWithValue("@Priority", toDoItem.Priority)
                         Else
                             .Parameters.AddWithValue("@Priority", DBNull.Value)
                         End If
@@ -1378,66 +1378,66 @@ Public Class ToDos
                             sSQLCmd2 &= ",ReminderDate=@ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.AddWithValue("@ReminderTime", CType(toDoItem.ReminderTime, String))
+                            .Parameters.AddWithValue("@ReminderTime", toDoItem.ReminderTime)
                         Else
                             .Parameters.AddWithValue("@ReminderTime", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",ReminderTime=@ReminderTime"
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String))
+                            .Parameters.AddWithValue("@CustomerRef_ListID", toDoItem.CustomerRef_ListID)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",CustomerRef_ListID=@CustomerRef_ListID"
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String))
+                            .Parameters.AddWithValue("@CustomerRef_FullName", toDoItem.CustomerRef_FullName)
                         Else
                             .Parameters.AddWithValue("@CustomerRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",CustomerRef_FullName=@CustomerRef_FullName"
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String))
+                            .Parameters.AddWithValue("@EmployeeRef_ListID", toDoItem.EmployeeRef_ListID)
                         Else
                             .Parameters.AddWithValue("@EmployeeRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",EmployeeRef_ListID=@EmployeeRef_ListID"
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String))
+                            .Parameters.AddWithValue("@EmployeeRef_FullName", toDoItem.EmployeeRef_FullName)
                         Else
                             .Parameters.AddWithValue("@EmployeeRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",EmployeeRef_FullName=@EmployeeRef_FullName"
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String))
+                            .Parameters.AddWithValue("@LeadRef_ListID", toDoItem.LeadRef_ListID)
                         Else
                             .Parameters.AddWithValue("@LeadRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",LeadRef_ListID=@LeadRef_ListID"
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String))
+                            .Parameters.AddWithValue("@LeadRef_FullName", toDoItem.LeadRef_FullName)
                         Else
                             .Parameters.AddWithValue("@LeadRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",LeadRef_FullName=@LeadRef_FullName"
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String))
+                            .Parameters.AddWithValue("@VendorRef_ListID", toDoItem.VendorRef_ListID)
                         Else
                             .Parameters.AddWithValue("@VendorRef_ListID", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",VendorRef_ListID=@VendorRef_ListID"
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String))
+                            .Parameters.AddWithValue("@VendorRef_FullName", toDoItem.VendorRef_FullName)
                         Else
                             .Parameters.AddWithValue("@VendorRef_FullName", DBNull.Value)
                         End If
                         sSQLCmd2 &= ",VendorRef_FullName=@VendorRef_FullName"
                         If toDoItem.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
+                            .Parameters.AddWithValue("@UserData", toDoItem.UserData)
                             sSQLCmd2 &= ",UserData=@UserData"
                         End If
                         sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
+                            .Parameters.AddWithValue("@ListID", toDoItem.ListID)
                             sSQLCmd2 &= " WHERE ListID=@ListID"
                         End If
 
@@ -1458,7 +1458,7 @@ Public Class ToDos
                     With commandMySQL
                         .Parameters.Clear()
                         If toDoItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", CType(toDoItem.ListID, String))
+                            .Parameters.AddWithValue("@ListID", toDoItem.ListID)
                             CommandFields &= "ListID"
                             CommandValues &= "@ListID"
                         End If
@@ -1473,22 +1473,22 @@ Public Class ToDos
                             CommandValues &= ",@TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.AddWithValue("@EditSequence", CType(toDoItem.EditSequence, String))
+                            .Parameters.AddWithValue("@EditSequence", toDoItem.EditSequence)
                             CommandFields &= ",EditSequence"
                             CommandValues &= ",@EditSequence"
                         End If
                         If toDoItem.Notes <> "" Then
-                            .Parameters.AddWithValue("@Notes", CType(toDoItem.Notes, String))
+                            .Parameters.AddWithValue("@Notes", toDoItem.Notes)
                             CommandFields &= ",Notes"
                             CommandValues &= ",@Notes"
                         End If
                         If toDoItem.Type <> "" Then
-                            .Parameters.AddWithValue("@Type", CType(toDoItem.Type, String))
+                            .Parameters.AddWithValue("@Type", toDoItem.Type)
                             CommandFields &= ",Type"
                             CommandValues &= ",@Type"
                         End If
                         If toDoItem.Priority <> "" Then
-                            .Parameters.AddWithValue("@Priority", CType(toDoItem.Priority, String))
+                            .Parameters.AddWithValue("@Priority", toDoItem.Priority)
                             CommandFields &= ",Priority"
                             CommandValues &= ",@Priority"
                         End If
@@ -1508,52 +1508,52 @@ Public Class ToDos
                             CommandValues &= ",@ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.AddWithValue("@ReminderTime", CType(toDoItem.ReminderTime, String))
+                            .Parameters.AddWithValue("@ReminderTime", toDoItem.ReminderTime)
                             CommandFields &= ",ReminderTime"
                             CommandValues &= ",@ReminderTime"
                         End If
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String))
+                            .Parameters.AddWithValue("@CustomerRef_ListID", toDoItem.CustomerRef_ListID)
                             CommandFields &= ",CustomerRef_ListID"
                             CommandValues &= ",@CustomerRef_ListID"
                         End If
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String))
+                            .Parameters.AddWithValue("@CustomerRef_FullName", toDoItem.CustomerRef_FullName)
                             CommandFields &= ",CustomerRef_FullName"
                             CommandValues &= ",@CustomerRef_FullName"
                         End If
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String))
+                            .Parameters.AddWithValue("@EmployeeRef_ListID", toDoItem.EmployeeRef_ListID)
                             CommandFields &= ",EmployeeRef_ListID"
                             CommandValues &= ",@EmployeeRef_ListID"
                         End If
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String))
+                            .Parameters.AddWithValue("@EmployeeRef_FullName", toDoItem.EmployeeRef_FullName)
                             CommandFields &= ",EmployeeRef_FullName"
                             CommandValues &= ",@EmployeeRef_FullName"
                         End If
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String))
+                            .Parameters.AddWithValue("@LeadRef_ListID", toDoItem.LeadRef_ListID)
                             CommandFields &= ",LeadRef_ListID"
                             CommandValues &= ",@LeadRef_ListID"
                         End If
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String))
+                            .Parameters.AddWithValue("@LeadRef_FullName", toDoItem.LeadRef_FullName)
                             CommandFields &= ",LeadRef_FullName"
                             CommandValues &= ",@LeadRef_FullName"
                         End If
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String))
+                            .Parameters.AddWithValue("@VendorRef_ListID", toDoItem.VendorRef_ListID)
                             CommandFields &= ",VendorRef_ListID"
                             CommandValues &= ",@VendorRef_ListID"
                         End If
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.AddWithValue("@VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String))
+                            .Parameters.AddWithValue("@VendorRef_FullName", toDoItem.VendorRef_FullName)
                             CommandFields &= ",VendorRef_FullName"
                             CommandValues &= ",@VendorRef_FullName"
                         End If
                         If toDoItem.UserData <> "" Then
-                            .Parameters.AddWithValue("@UserData", CType(toDoItem.UserData, String))
+                            .Parameters.AddWithValue("@UserData", toDoItem.UserData)
                             CommandFields &= ",UserData"
                             CommandValues &= ",@UserData"
                         End If
@@ -1627,32 +1627,32 @@ Public Class ToDos
                             sSQLCmd2 &= ",TimeModified=:TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EditSequence", CType(toDoItem.EditSequence, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EditSequence", toDoItem.EditSequence))
                             sSQLCmd2 &= ",EditSequence=:EditSequence"
                         End If
                         ' The Oracle update has no NULL branch. An empty field leaves the stored
                         ' column unchanged instead of clearing it, unlike the other three
                         ' providers.
                         If toDoItem.Notes <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Notes", CType(toDoItem.Notes, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Notes", toDoItem.Notes))
                             sSQLCmd2 &= ",Notes=:Notes"
                         End If
                         If toDoItem.Type <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Type", CType(toDoItem.Type, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Type", toDoItem.Type))
                             sSQLCmd2 &= ",Type=:Type"
                         End If
                         If toDoItem.Priority <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Priority", CType(toDoItem.Priority, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Priority", toDoItem.Priority))
                             sSQLCmd2 &= ",Priority=:Priority"
                         End If
                         If toDoItem.IsActive <> "" Then
                             ' IsActive and IsDone go to Oracle as the text read from QuickBooks.
                             ' The other providers convert them with Convert.ToBoolean first.
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsActive", CType(toDoItem.IsActive, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsActive", toDoItem.IsActive))
                             sSQLCmd2 &= ",IsActive=:IsActive"
                         End If
                         If toDoItem.IsDone <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsDone", CType(toDoItem.IsDone, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsDone", toDoItem.IsDone))
                             sSQLCmd2 &= ",IsDone=:IsDone"
                         End If
                         If toDoItem.ReminderDate <> "" Then
@@ -1660,49 +1660,49 @@ Public Class ToDos
                             sSQLCmd2 &= ",ReminderDate=:ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ReminderTime", CType(toDoItem.ReminderTime, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ReminderTime", toDoItem.ReminderTime))
                             sSQLCmd2 &= ",ReminderTime=:ReminderTime"
                         End If
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_ListID", toDoItem.CustomerRef_ListID))
                             sSQLCmd2 &= ",CustomerRef_ListID=:CustomerRef_ListID"
                         End If
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_FullName", toDoItem.CustomerRef_FullName))
                             sSQLCmd2 &= ",CustomerRef_FullName=:CustomerRef_FullName"
                         End If
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_ListID", toDoItem.EmployeeRef_ListID))
                             sSQLCmd2 &= ",EmployeeRef_ListID=:EmployeeRef_ListID"
                         End If
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_FullName", toDoItem.EmployeeRef_FullName))
                             sSQLCmd2 &= ",EmployeeRef_FullName=:EmployeeRef_FullName"
                         End If
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_ListID", toDoItem.LeadRef_ListID))
                             sSQLCmd2 &= ",LeadRef_ListID=:LeadRef_ListID"
                         End If
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_FullName", toDoItem.LeadRef_FullName))
                             sSQLCmd2 &= ",LeadRef_FullName=:LeadRef_FullName"
                         End If
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_ListID", toDoItem.VendorRef_ListID))
                             sSQLCmd2 &= ",VendorRef_ListID=:VendorRef_ListID"
                         End If
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_FullName", toDoItem.VendorRef_FullName))
                             sSQLCmd2 &= ",VendorRef_FullName=:VendorRef_FullName"
                         End If
 
                         If toDoItem.UserData <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", CType(toDoItem.UserData, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", toDoItem.UserData))
                             sSQLCmd2 &= ",UserData=:UserData"
                         End If
                         sSQLCmd2 = sSQLCmd2.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoItem.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", CType(toDoItem.ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", toDoItem.ListID))
                             sSQLCmd2 &= " WHERE ListID=:ListID"
                         End If
 
@@ -1725,7 +1725,7 @@ Public Class ToDos
                     With commandOracle
                         .Parameters.Clear()
                         If toDoItem.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", CType(toDoItem.ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", toDoItem.ListID))
                             CommandFields &= "ListID"
                             CommandValues &= ":ListID"
                         End If
@@ -1740,32 +1740,32 @@ Public Class ToDos
                             CommandValues &= ",:TimeModified"
                         End If
                         If toDoItem.EditSequence <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EditSequence", CType(toDoItem.EditSequence, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EditSequence", toDoItem.EditSequence))
                             CommandFields &= ",EditSequence"
                             CommandValues &= ",:EditSequence"
                         End If
                         If toDoItem.Notes <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Notes", CType(toDoItem.Notes, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Notes", toDoItem.Notes))
                             CommandFields &= ",Notes"
                             CommandValues &= ",:Notes"
                         End If
                         If toDoItem.Type <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Type", CType(toDoItem.Type, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Type", toDoItem.Type))
                             CommandFields &= ",Type"
                             CommandValues &= ",:Type"
                         End If
                         If toDoItem.Priority <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Priority", CType(toDoItem.Priority, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Priority", toDoItem.Priority))
                             CommandFields &= ",Priority"
                             CommandValues &= ",:Priority"
                         End If
                         If toDoItem.IsActive <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsActive", CType(toDoItem.IsActive, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsActive", toDoItem.IsActive))
                             CommandFields &= ",IsActive"
                             CommandValues &= ",:IsActive"
                         End If
                         If toDoItem.IsDone <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsDone", CType(toDoItem.IsDone, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsDone", toDoItem.IsDone))
                             CommandFields &= ",IsDone"
                             CommandValues &= ",:IsDone"
                         End If
@@ -1775,52 +1775,52 @@ Public Class ToDos
                             CommandValues &= ",:ReminderDate"
                         End If
                         If toDoItem.ReminderTime <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ReminderTime", CType(toDoItem.ReminderTime, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ReminderTime", toDoItem.ReminderTime))
                             CommandFields &= ",ReminderTime"
                             CommandValues &= ",:ReminderTime"
                         End If
                         If toDoItem.CustomerRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_ListID", CType(toDoItem.CustomerRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_ListID", toDoItem.CustomerRef_ListID))
                             CommandFields &= ",CustomerRef_ListID"
                             CommandValues &= ",:CustomerRef_ListID"
                         End If
                         If toDoItem.CustomerRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_FullName", CType(toDoItem.CustomerRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustomerRef_FullName", toDoItem.CustomerRef_FullName))
                             CommandFields &= ",CustomerRef_FullName"
                             CommandValues &= ",:CustomerRef_FullName"
                         End If
                         If toDoItem.EmployeeRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_ListID", CType(toDoItem.EmployeeRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_ListID", toDoItem.EmployeeRef_ListID))
                             CommandFields &= ",EmployeeRef_ListID"
                             CommandValues &= ",:EmployeeRef_ListID"
                         End If
                         If toDoItem.EmployeeRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_FullName", CType(toDoItem.EmployeeRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("EmployeeRef_FullName", toDoItem.EmployeeRef_FullName))
                             CommandFields &= ",EmployeeRef_FullName"
                             CommandValues &= ",:EmployeeRef_FullName"
                         End If
                         If toDoItem.LeadRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_ListID", CType(toDoItem.LeadRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_ListID", toDoItem.LeadRef_ListID))
                             CommandFields &= ",LeadRef_ListID"
                             CommandValues &= ",:LeadRef_ListID"
                         End If
                         If toDoItem.LeadRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_FullName", CType(toDoItem.LeadRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LeadRef_FullName", toDoItem.LeadRef_FullName))
                             CommandFields &= ",LeadRef_FullName"
                             CommandValues &= ",:LeadRef_FullName"
                         End If
                         If toDoItem.VendorRef_ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_ListID", CType(toDoItem.VendorRef_ListID, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_ListID", toDoItem.VendorRef_ListID))
                             CommandFields &= ",VendorRef_ListID"
                             CommandValues &= ",:VendorRef_ListID"
                         End If
                         If toDoItem.VendorRef_FullName <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_FullName", CType(toDoItem.VendorRef_FullName, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("VendorRef_FullName", toDoItem.VendorRef_FullName))
                             CommandFields &= ",VendorRef_FullName"
                             CommandValues &= ",:VendorRef_FullName"
                         End If
                         If toDoItem.UserData <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", CType(toDoItem.UserData, String)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", toDoItem.UserData))
                             CommandFields &= ",UserData"
                             CommandValues &= ",:UserData"
                         End If

@@ -156,7 +156,7 @@ Public Class VehicleMileages
                     ' This runs only after QuickBooks answered with status 0, so a failed query
                     ' leaves the table as it was.
                     If gAppendData = "del" And gCreateTablesFromScratch And gTableHasRecords = False Then
-                        gDatabaseDLL.CreateTable(CType(gDatabaseSchema.DbType, Enumerations.DatabaseType), True, True, TableNameDB, gConnectionString)
+                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     Else
                         If gAppendData = "del" And gCreateTablesFromScratch = False And gTableHasRecords = False Then
                             DeleteRecordFromDB(TableNameDB, True)

@@ -264,7 +264,7 @@ Partial Public Class Vendors
 
                 ' The chunk end is startDate plus NumberOfDayInChunk days. With 7, a chunk
                 ' starting on day D ends on day D+7, and the next chunk starts on D+8.
-                currentDate = gXmlBuilder.QBFormatDate(CStr(DateAdd(DateInterval.Day, NumberOfChunk, CDate(startDate)).ToString))
+                currentDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, NumberOfChunk, CDate(startDate)).ToString)
 
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel Then
@@ -303,7 +303,7 @@ Partial Public Class Vendors
                 ' extend past endDate.
                 If CDate(currentDate) >= CDate(endDate) Then
                     Return True
-                Else : startDate = gXmlBuilder.QBFormatDate(CStr(DateAdd(DateInterval.Day, 1, CDate(currentDate)).ToString))
+                Else : startDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, CDate(currentDate)).ToString)
 
                 End If
 
