@@ -138,7 +138,7 @@ Partial Public Class SalesOrders
                 If SalesOrderRet.SelectNodes("./LinkedTxn") IsNot Nothing Then
                     ' XmlNodeList keeps document order, and SeqNum below follows that order.
                     Dim oLinkedTxnList As Xml.XmlNodeList = SalesOrderRet.SelectNodes("./LinkedTxn")
-                    Dim oLinkedTxn As New LinkedTxn
+                    Dim oLinkedTxn As LinkedTxn
                     For i = 0 To oLinkedTxnList.Count - 1
                         ' A fresh object on each pass. Reusing one instance would put the same
                         ' object in the list repeatedly, with every entry showing the last
@@ -169,7 +169,7 @@ Partial Public Class SalesOrders
                 ' that group's list.
                 If SalesOrderRet.SelectNodes("./SalesOrderLineRet") IsNot Nothing Then
                     Dim oSalesOrderLineRetList As Xml.XmlNodeList = SalesOrderRet.SelectNodes("./SalesOrderLineRet")
-                    Dim oSalesOrderLineRet As New SalesOrderLineRet
+                    Dim oSalesOrderLineRet As SalesOrderLineRet
                     For i = 0 To oSalesOrderLineRetList.Count - 1
                         ' A fresh line object on each pass, for the same reason as the linked
                         ' transactions.
@@ -232,7 +232,7 @@ Partial Public Class SalesOrders
                 ' in it instead of being added to the order's line list.
                 If SalesOrderRet.SelectNodes("./SalesOrderLineGroupRet") IsNot Nothing Then
                     Dim oSalesOrderLineGroupRetList As Xml.XmlNodeList = SalesOrderRet.SelectNodes("./SalesOrderLineGroupRet")
-                    Dim oSalesOrderLineGroupRet As New SalesOrderLineGroupRet
+                    Dim oSalesOrderLineGroupRet As SalesOrderLineGroupRet
                     For i = 0 To oSalesOrderLineGroupRetList.Count - 1
                         ' A fresh group object on each pass, so groups and their nested line lists
                         ' are never shared.
@@ -253,7 +253,7 @@ Partial Public Class SalesOrders
                             ' set after this loop.
                             If oSalesOrderLineGroupRetList.Item(i).SelectNodes("./SalesOrderLineRet") IsNot Nothing Then
                                 Dim oSalesOrderLineRetList As Xml.XmlNodeList = oSalesOrderLineGroupRetList.Item(i).SelectNodes("./SalesOrderLineRet")
-                                Dim oSalesOrderLineRet As New SalesOrderLineRet
+                                Dim oSalesOrderLineRet As SalesOrderLineRet
                                 For ii = 0 To oSalesOrderLineRetList.Count - 1
                                     ' A fresh line object for each grouped line, so no two groups
                                     ' or lines share one instance.

@@ -198,7 +198,7 @@ Partial Public Class SalesReceipts
                 ' upper bound is -1, and the loop body does not run.
                 If Not ItemsQBNodeList Is Nothing Then
                     Dim index As Integer = 0
-                    Dim lineRet As New SalesReceiptLineRet
+                    Dim lineRet As SalesReceiptLineRet
                     For index = 0 To ItemsQBNodeList.Count - 1
                         ' A new line object is made on every pass. Fields are set only when their
                         ' element exists, so a reused object would carry the previous line's
@@ -314,7 +314,7 @@ Partial Public Class SalesReceipts
                 ' its own line list and is not merged into salesReceiptLineRetList.
                 If Not groupItemsQBNodeList Is Nothing Then
                     Dim index As Integer = 0
-                    Dim groupRet As New SalesReceiptLineGroupRet
+                    Dim groupRet As SalesReceiptLineGroupRet
                     For index = 0 To groupItemsQBNodeList.Count - 1
                         ' A new group object on every pass, for the same reason as the item lines:
                         ' a group without some element must not inherit the previous group's value
@@ -357,7 +357,7 @@ Partial Public Class SalesReceipts
                             ' line list.
                             If Not groupLinesQBNodeList Is Nothing Then
                                 Dim index2 As Integer = 0
-                                Dim groupLineRet As New SalesReceiptLineRet
+                                Dim groupLineRet As SalesReceiptLineRet
                                 For index2 = 0 To groupLinesQBNodeList.Count - 1
 
                                     ' A new group line on every pass, so a line missing an element

@@ -91,7 +91,7 @@ Partial Public Class SalesTaxPaymentChecks
                 Dim nlSalesTaxPaymentCheckLineRet As XmlNodeList = SalesTaxPaymentCheckRet.SelectNodes("./SalesTaxPaymentCheckLineRet")
                 If Not nlSalesTaxPaymentCheckLineRet Is Nothing Then
                     Dim i1 As Integer = 0
-                    Dim lineRet As New SalesTaxPaymentCheckLineRet
+                    Dim lineRet As SalesTaxPaymentCheckLineRet
                     For i1 = 0 To nlSalesTaxPaymentCheckLineRet.Count - 1
                         ' Each line needs its own instance. Reusing one object would put the same
                         ' reference in the list repeatedly, and every entry would show the last

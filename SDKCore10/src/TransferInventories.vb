@@ -2915,7 +2915,7 @@ Public Class TransferInventories
                 Dim ListTransferInventoryLineRet As XmlNodeList = TransferInventoryRet.SelectNodes("./TransferInventoryLineRet")
                 If ListTransferInventoryLineRet IsNot Nothing Then
                     Dim rCtr As Integer = 0
-                    Dim tempTransactionLineRet As New TransferInventoryLineRet
+                    Dim tempTransactionLineRet As TransferInventoryLineRet
                     For rCtr = 0 To ListTransferInventoryLineRet.Count - 1
                         tempTransactionLineRet = New TransferInventoryLineRet
                         Dim TransactionLineRetNode As XmlNode = ListTransferInventoryLineRet.Item(rCtr)

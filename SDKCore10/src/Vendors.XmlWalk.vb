@@ -194,7 +194,7 @@ Partial Public Class Vendors
                 ' times, leaving additionalContactList as it was.
                 If nodeListAdditionalContactRef IsNot Nothing Then
                     Dim myCounter As Integer = 0
-                    Dim _AddNoInd As New AdditionalContact
+                    Dim _AddNoInd As AdditionalContact
                     For myCounter = 0 To nodeListAdditionalContactRef.Count - 1
                         ' A new object is made on each pass. Reusing one instance would make every
                         ' list entry the same object, holding only the last node's values.
@@ -224,7 +224,7 @@ Partial Public Class Vendors
                 ' additional contacts.
                 If nodeListContactsRet IsNot Nothing Then
                     Dim myCounter As Integer = 0
-                    Dim _ContactsRetInd As New ContactsRet
+                    Dim _ContactsRetInd As ContactsRet
                     For myCounter = 0 To nodeListContactsRet.Count - 1
                         _ContactsRetInd = New ContactsRet
                         Dim invLineNode As XmlNode = nodeListContactsRet.Item(myCounter)
@@ -247,7 +247,7 @@ Partial Public Class Vendors
                         Dim nodeListAdditionalContactRef2 As XmlNodeList = invLineNode.SelectNodes("./AdditionalContactRef")
                         If nodeListAdditionalContactRef2 IsNot Nothing Then
                             Dim myCounter2 As Integer = 0
-                            Dim _AddNoInd As New AdditionalContact
+                            Dim _AddNoInd As AdditionalContact
                             For myCounter2 = 0 To nodeListAdditionalContactRef2.Count - 1
                                 _AddNoInd = New AdditionalContact
                                 Dim invLineNode2 As XmlNode = nodeListAdditionalContactRef2.Item(myCounter2)
@@ -281,7 +281,7 @@ Partial Public Class Vendors
                 ' the vendor.
                 If nodeListAdditionalNotesRet IsNot Nothing Then
                     Dim myCounter As Integer = 0
-                    Dim _AddNoInd As New AdditionalNotesRet
+                    Dim _AddNoInd As AdditionalNotesRet
                     For myCounter = 0 To nodeListAdditionalNotesRet.Count - 1
                         _AddNoInd = New AdditionalNotesRet
                         Dim addNoteNode As XmlNode = nodeListAdditionalNotesRet.Item(myCounter)
@@ -307,7 +307,7 @@ Partial Public Class Vendors
                 ' document order.
                 If nodeListPrefillAccountRef IsNot Nothing Then
                     Dim myCounter As Integer = 0
-                    Dim _AddNoInd As New PrefillAccountRet
+                    Dim _AddNoInd As PrefillAccountRet
                     For myCounter = 0 To nodeListPrefillAccountRef.Count - 1
                         _AddNoInd = New PrefillAccountRet
                         Dim invLineNode As XmlNode = nodeListPrefillAccountRef.Item(myCounter)

@@ -729,7 +729,7 @@ Public Class WorkersCompCodes
                 Dim xNodeList = WorkersCompCodeRet.SelectNodes("./RateHistory")
                 If xNodeList IsNot Nothing Then
                     Dim counter As Integer = 0
-                    Dim xRateHistory As New RateHistory
+                    Dim xRateHistory As RateHistory
                     For counter = 0 To xNodeList.Count - 1
                         xRateHistory = New RateHistory
                         Dim xNode As XmlNode = xNodeList.Item(counter)
