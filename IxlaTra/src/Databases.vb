@@ -85,7 +85,7 @@ Public Class Databases
                     'Add 32 to ASCII character from Database Password
                     Dim newDbPassword As String = ""
                     For Each Chara As String In Database.DbPassword
-                        newDbPassword = newDbPassword & Chr(Asc(Chara) + 32)
+                        newDbPassword = newDbPassword & Chr(Asc(Chara) + EncryptionFactor)
                     Next
                     Dim DbPasswordElem As System.Xml.XmlElement = xmlDoc.CreateElement("DbPassword")
                     DbPasswordElem.InnerText = newDbPassword
@@ -107,7 +107,7 @@ Public Class Databases
 
                     Dim newOverwriteConnectionString As String = ""
                     For Each Chara As String In Database.OverwriteConnectionString
-                        newOverwriteConnectionString = newOverwriteConnectionString & Chr(Asc(Chara) + 32)
+                        newOverwriteConnectionString = newOverwriteConnectionString & Chr(Asc(Chara) + EncryptionFactor)
                     Next
                     Dim OverwriteConnectionStringElem As System.Xml.XmlElement = xmlDoc.CreateElement("OverwriteConnectionString")
                     OverwriteConnectionStringElem.InnerText = newOverwriteConnectionString
@@ -197,7 +197,7 @@ Public Class Databases
                                 Dim newDatabasePassword As String = ""
                                 Dim oldDatabasePassword As String = node.SelectSingleNode("DbPassword").InnerText
                                 For Each Chara2 As String In oldDatabasePassword
-                                    newDatabasePassword = newDatabasePassword & Chr(Asc(Chara2) - 32)
+                                    newDatabasePassword = newDatabasePassword & Chr(Asc(Chara2) - EncryptionFactor)
                                 Next
                                 mDatabase.DbPassword = newDatabasePassword
                             End If
@@ -238,7 +238,7 @@ Public Class Databases
                                 Dim newOverwriteConnectionString As String = ""
                                 Dim oldOverwriteConnectionString As String = node.SelectSingleNode("OverwriteConnectionString").InnerText
                                 For Each Chara2 As String In oldOverwriteConnectionString
-                                    newOverwriteConnectionString = newOverwriteConnectionString & Chr(Asc(Chara2) - 32)
+                                    newOverwriteConnectionString = newOverwriteConnectionString & Chr(Asc(Chara2) - EncryptionFactor)
                                 Next
                                 mDatabase.OverwriteConnectionString = newOverwriteConnectionString
                             End If
