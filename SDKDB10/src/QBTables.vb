@@ -444,7 +444,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Credit Memo Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -457,7 +456,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Credit Memo Line Group Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -798,7 +796,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Deposit Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -810,7 +807,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Cash Back Info Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -842,7 +838,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Employee Payroll Info Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -854,7 +849,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Earnings Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -866,7 +860,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Additional Notes Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -878,7 +871,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Additional Contact Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -890,7 +882,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Contact Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -924,7 +915,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Ship To Address Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1022,7 +1012,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Estimate Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1036,7 +1025,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Estimate Line Group Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1071,7 +1059,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Inventory Adjustment Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1102,7 +1089,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Invoice Line Group Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1116,7 +1102,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Invoice Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1228,7 +1213,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Item Inventory Assembly Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1348,7 +1332,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Item Sales Tax Ref Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1494,7 +1477,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Journal Credit Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1506,7 +1488,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Journal Debit Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1588,7 +1569,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Purchase Order Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1602,7 +1582,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Purchase Order Line Group Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1672,7 +1651,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Order Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1686,7 +1664,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Order Line Group Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1723,7 +1700,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Receipt Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1737,7 +1713,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Receipt Line Group Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1805,7 +1780,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Sales Tax Payment Check Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -1962,7 +1936,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "ComponentItemLine"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = True
@@ -1991,7 +1964,7 @@ Public Class QBTables
                    Case "pricelevelperitemret"
                        Dim newItem = itemLoop
                        newItem.Name = "Price Level Per Item"
-                       newItem.TableNameEnumValue = 0
+                       newItem.TableNameEnumValue = qbTableName.qbGroup
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2120,7 +2093,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Default Unit Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2132,7 +2104,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Related Unit Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2163,7 +2134,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Billing Rate Per Item Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2227,7 +2197,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "Transfer Inventory Line Ret"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
@@ -2291,7 +2260,6 @@ Public Class QBTables
                        Dim newItem = itemLoop
                        newItem.Name = "ratehistory"
                        newItem.TableNameEnumValue = qbTableName.qbGroup
-                       newItem.TableNameEnumValue = 0
                        newItem.SelectableVersion = 0
                        newItem.IsAggregate = False
                        newItem.IsTxn = False
