@@ -32,7 +32,7 @@ Public Class QBEnumerations
     Public Sub New()
         enums = New List(Of QBEnum)
 
-        Dim _enum As New QBEnum
+        Dim _enum As QBEnum
         _enum = New QBEnum
         ' The 35 entries cover every code from 0 to 34 once, but they are listed by label, not by
         ' code. For example, Last Calendar Quarter is 20 and Last Fiscal Quarter is 22. Each code

@@ -23,7 +23,7 @@ Public Class Databases
     End Function
     Public Sub MoveDatabasePosition(ByVal _DatabaseName As String, ByVal _ToPosition As Integer)
         Try
-            Dim objDatabaseMoved As New Database
+            Dim objDatabaseMoved As Database
             objDatabaseMoved = ItemExists(_DatabaseName)
             If objDatabaseMoved Is Nothing Then Exit Sub
             databases.Remove(objDatabaseMoved)

@@ -61,7 +61,6 @@ Public Class Mappings
     End Sub
 
     Public Sub UpdateMappingsList(_newList As List(Of Mapping))
-        mMappings = New List(Of Mapping)
         ' The caller's list is kept by reference, so the caller's later changes show up here and
         ' in the next Save.
         mMappings = _newList

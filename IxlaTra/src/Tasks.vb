@@ -66,7 +66,7 @@ Public Class Tasks
     ''' </summary>
     Public Sub MoveTaskPosition(ByVal _TaskName As String, ByVal _ToPosition As Integer)
         Try
-            Dim pTask As New Task
+            Dim pTask As Task
             pTask = ItemExists(_TaskName)
             If pTask Is Nothing Then Exit Sub
             tasks.Remove(pTask)
@@ -105,7 +105,6 @@ Public Class Tasks
     ''' affect the same list.
     ''' </summary>
     Public Sub UpdateTasksList(ByVal _NewList As List(Of Task))
-        tasks = New List(Of Task)
         tasks = _NewList
     End Sub
 
