@@ -141,7 +141,6 @@ Public Class Databases
                     nodelist.AppendChild(pElem)
                 Next
                 xmlDoc.Save(configFilePath)
-                xmlDoc.Clone()
                 ErrorMssg = ""
             End If
         Catch ex As Exception

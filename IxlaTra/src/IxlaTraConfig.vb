@@ -335,8 +335,6 @@ Public Class IxlaTraConfig
                 'Save file
                 sessionXMLDocument.Save(configFilePath)
 
-                Dim workingClone = sessionXMLDocument.Clone
-
                 ' The error message is cleared only after the file has been saved, so Save's check
                 ' for an empty message reflects this run.
                 ErrorMssg = ""

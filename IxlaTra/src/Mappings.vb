@@ -184,7 +184,6 @@ Public Class Mappings
                 Next
 
                 doc.Save(_XmlFileName)
-                doc.Clone()
             End If
 
             Dim _XmlFileNameBU As String = appDataPath & "\IxlaTra\IxlaTraDesktop\Mappings\ImportMappings_BackUp.xml"

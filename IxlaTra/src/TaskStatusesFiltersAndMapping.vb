@@ -145,8 +145,6 @@ Public Class TaskStatuses
                     IO.File.Move(_fileName, _targetFileName)
                 End If
 
-                _xmlDoc.Clone()
-
             End If
         Catch ex As Exception
             ' Failures are logged and swallowed; callers cannot tell whether the file was written.
@@ -338,8 +336,6 @@ Public Class Filters
 
                 Next
                 _xmlDoc.Save(_fileName)
-
-                _xmlDoc.Clone()
 
             End If
 

@@ -281,7 +281,6 @@ Public Class Tasks
                     parentNode.AppendChild(xmlNodeTask)
                 Next
                 xmlDoc.Save(configFilePath)
-                xmlDoc.Clone()
                 ErrorMssg = ""
             End If
         Catch ex As Exception
