@@ -140,59 +140,59 @@ Public Class Tasks
                 parentNode = xmlDoc.DocumentElement.SelectSingleNode("/ConfigFile/Tasks")
                 For Each iter In tasks
                     Dim xmlNodeTask As Xml.XmlElement
-                    Dim xmlNodeName, xmlNode1, xmlNode2, xmlNode3, xmlNode4 As Xml.XmlElement
-                    Dim xmlNode6, xmlNode7, xmlNode8, xmlNode9, xmlNode10, xmlNode11, xmlNode12 As Xml.XmlElement
-                    Dim xmlNode13, xmlNode15, xmlNode16, xmlNode17, xmlNode18, xmlNode19, xmlNode20 As Xml.XmlElement
-                    Dim xmlNode21, xmlNode22, xmlNode23, xmlNode14 As Xml.XmlElement
+                    Dim xmlNodeName, xmlNodeCompanyFile, xmlNodeDatabaseName, xmlNodeOperation, xmlNodeAmountRecordsPerQuery As Xml.XmlElement
+                    Dim xmlNodeDateMacro, xmlNodeFromDate, xmlNodeToDate, xmlNodeAppendData, xmlNodeSupportSubTablesPopulate, xmlNodeBulkImport, xmlNodeNumberOfDayInChunk As Xml.XmlElement
+                    Dim xmlNodeFilterSet, xmlNodeStartDate, xmlNodeStartTime, xmlNodeStopTime, xmlNodeRunTaskEvery, xmlNodeRepeatRecur, xmlNodeBeginTheTaskOn As Xml.XmlElement
+                    Dim xmlNodeWeeklyRun, xmlNodeDaysOfTheWeek, xmlNodeNextRunDateTime, xmlNodeStartRunDateTime As Xml.XmlElement
                     xmlNodeTask = xmlDoc.CreateElement("Task")
                     xmlNodeName = xmlDoc.CreateElement("Name")
                     xmlNodeName.InnerText = iter.Name
-                    xmlNode1 = xmlDoc.CreateElement("CompanyFile")
-                    xmlNode1.InnerText = iter.CompanyFilePath
-                    xmlNode2 = xmlDoc.CreateElement("DatabaseName")
-                    xmlNode2.InnerText = iter.DatabaseName
-                    xmlNode3 = xmlDoc.CreateElement("Operation")
-                    xmlNode3.InnerText = iter.Operation
-                    xmlNode4 = xmlDoc.CreateElement("AmountRecordsPerQuery")
-                    xmlNode4.InnerText = iter.AmountRecordsPerQuery
-                    xmlNode6 = xmlDoc.CreateElement("DateMacro")
-                    xmlNode6.InnerText = iter.DateMacro
-                    xmlNode7 = xmlDoc.CreateElement("FromDate")
-                    xmlNode7.InnerText = iter.FromDate
-                    xmlNode8 = xmlDoc.CreateElement("ToDate")
-                    xmlNode8.InnerText = iter.ToDate
-                    xmlNode9 = xmlDoc.CreateElement("AppendData")
-                    xmlNode9.InnerText = iter.AppendData
-                    xmlNode10 = xmlDoc.CreateElement("SupportSubTablesPopulate")
-                    xmlNode10.InnerText = iter.SupportSubTablesPopulate
-                    xmlNode11 = xmlDoc.CreateElement("BulkImport")
-                    xmlNode11.InnerText = iter.BulkImport
-                    xmlNode12 = xmlDoc.CreateElement("NumberOfDayInChunk")
-                    xmlNode12.InnerText = iter.NumberOfDayInChunk
-                    xmlNode13 = xmlDoc.CreateElement("FilterSet")
-                    xmlNode13.InnerText = iter.FilterSet
+                    xmlNodeCompanyFile = xmlDoc.CreateElement("CompanyFile")
+                    xmlNodeCompanyFile.InnerText = iter.CompanyFilePath
+                    xmlNodeDatabaseName = xmlDoc.CreateElement("DatabaseName")
+                    xmlNodeDatabaseName.InnerText = iter.DatabaseName
+                    xmlNodeOperation = xmlDoc.CreateElement("Operation")
+                    xmlNodeOperation.InnerText = iter.Operation
+                    xmlNodeAmountRecordsPerQuery = xmlDoc.CreateElement("AmountRecordsPerQuery")
+                    xmlNodeAmountRecordsPerQuery.InnerText = iter.AmountRecordsPerQuery
+                    xmlNodeDateMacro = xmlDoc.CreateElement("DateMacro")
+                    xmlNodeDateMacro.InnerText = iter.DateMacro
+                    xmlNodeFromDate = xmlDoc.CreateElement("FromDate")
+                    xmlNodeFromDate.InnerText = iter.FromDate
+                    xmlNodeToDate = xmlDoc.CreateElement("ToDate")
+                    xmlNodeToDate.InnerText = iter.ToDate
+                    xmlNodeAppendData = xmlDoc.CreateElement("AppendData")
+                    xmlNodeAppendData.InnerText = iter.AppendData
+                    xmlNodeSupportSubTablesPopulate = xmlDoc.CreateElement("SupportSubTablesPopulate")
+                    xmlNodeSupportSubTablesPopulate.InnerText = iter.SupportSubTablesPopulate
+                    xmlNodeBulkImport = xmlDoc.CreateElement("BulkImport")
+                    xmlNodeBulkImport.InnerText = iter.BulkImport
+                    xmlNodeNumberOfDayInChunk = xmlDoc.CreateElement("NumberOfDayInChunk")
+                    xmlNodeNumberOfDayInChunk.InnerText = iter.NumberOfDayInChunk
+                    xmlNodeFilterSet = xmlDoc.CreateElement("FilterSet")
+                    xmlNodeFilterSet.InnerText = iter.FilterSet
 
                     ' The schedule elements are written only when RunTaskEvery is nonzero. Load
                     ' then leaves those fields at the values a new Task starts with.
                     If iter.RunTaskEvery Then
-                        xmlNode15 = xmlDoc.CreateElement("StartDate")
-                        xmlNode15.InnerText = iter.StartDate
-                        xmlNode16 = xmlDoc.CreateElement("StartTime")
-                        xmlNode16.InnerText = iter.StartTime
-                        xmlNode17 = xmlDoc.CreateElement("StopTime")
-                        xmlNode17.InnerText = iter.StopTime
-                        xmlNode18 = xmlDoc.CreateElement("RunTaskEvery")
-                        xmlNode18.InnerText = iter.RunTaskEvery
-                        xmlNode19 = xmlDoc.CreateElement("RepeatRecur")
-                        xmlNode19.InnerText = iter.RepeatRecur
-                        xmlNode20 = xmlDoc.CreateElement("BeginTheTaskOn")
-                        xmlNode20.InnerText = iter.BeginTheTaskOn
-                        xmlNode21 = xmlDoc.CreateElement("WeeklyRun")
-                        xmlNode21.InnerText = iter.WeeklyRun
-                        xmlNode23 = xmlDoc.CreateElement("NextRunDateTime")
-                        xmlNode23.InnerText = iter.NextRunDateTime
-                        xmlNode14 = xmlDoc.CreateElement("StartRunDateTime")
-                        xmlNode14.InnerText = iter.StartRunDateTime
+                        xmlNodeStartDate = xmlDoc.CreateElement("StartDate")
+                        xmlNodeStartDate.InnerText = iter.StartDate
+                        xmlNodeStartTime = xmlDoc.CreateElement("StartTime")
+                        xmlNodeStartTime.InnerText = iter.StartTime
+                        xmlNodeStopTime = xmlDoc.CreateElement("StopTime")
+                        xmlNodeStopTime.InnerText = iter.StopTime
+                        xmlNodeRunTaskEvery = xmlDoc.CreateElement("RunTaskEvery")
+                        xmlNodeRunTaskEvery.InnerText = iter.RunTaskEvery
+                        xmlNodeRepeatRecur = xmlDoc.CreateElement("RepeatRecur")
+                        xmlNodeRepeatRecur.InnerText = iter.RepeatRecur
+                        xmlNodeBeginTheTaskOn = xmlDoc.CreateElement("BeginTheTaskOn")
+                        xmlNodeBeginTheTaskOn.InnerText = iter.BeginTheTaskOn
+                        xmlNodeWeeklyRun = xmlDoc.CreateElement("WeeklyRun")
+                        xmlNodeWeeklyRun.InnerText = iter.WeeklyRun
+                        xmlNodeNextRunDateTime = xmlDoc.CreateElement("NextRunDateTime")
+                        xmlNodeNextRunDateTime.InnerText = iter.NextRunDateTime
+                        xmlNodeStartRunDateTime = xmlDoc.CreateElement("StartRunDateTime")
+                        xmlNodeStartRunDateTime.InnerText = iter.StartRunDateTime
 
                         ' Load reads each piece back with CInt, so each day must be written as its
                         ' number, e.g. "1.3.5.".
@@ -201,8 +201,8 @@ Public Class Tasks
                             pDays += pIter & "."
                         Next
 
-                        xmlNode22 = xmlDoc.CreateElement("DaysOfTheWeek")
-                        xmlNode22.InnerText = pDays
+                        xmlNodeDaysOfTheWeek = xmlDoc.CreateElement("DaysOfTheWeek")
+                        xmlNodeDaysOfTheWeek.InnerText = pDays
                     End If
 
                     ' Lists are stored as dot-terminated text, e.g. tables A and B become "A.B.".
@@ -242,39 +242,39 @@ Public Class Tasks
                     ' Load looks children up by element name, so the order they are appended in
                     ' does not affect reading.
                     xmlNodeTask.AppendChild(xmlNodeName)
-                    xmlNodeTask.AppendChild(xmlNode1)
-                    xmlNodeTask.AppendChild(xmlNode2)
-                    xmlNodeTask.AppendChild(xmlNode3)
-                    xmlNodeTask.AppendChild(xmlNode4)
+                    xmlNodeTask.AppendChild(xmlNodeCompanyFile)
+                    xmlNodeTask.AppendChild(xmlNodeDatabaseName)
+                    xmlNodeTask.AppendChild(xmlNodeOperation)
+                    xmlNodeTask.AppendChild(xmlNodeAmountRecordsPerQuery)
                     xmlNodeTask.AppendChild(xmlNodeTables)
                     xmlNodeTask.AppendChild(xmlNodeTablesNotRun)
                     xmlNodeTask.AppendChild(xmlRunCompleted)
                     xmlNodeTask.AppendChild(xmlLastRunStatus)
                     xmlNodeTask.AppendChild(xmlLastRun)
-                    xmlNodeTask.AppendChild(xmlNode6)
-                    xmlNodeTask.AppendChild(xmlNode7)
-                    xmlNodeTask.AppendChild(xmlNode8)
-                    xmlNodeTask.AppendChild(xmlNode9)
-                    xmlNodeTask.AppendChild(xmlNode10)
-                    xmlNodeTask.AppendChild(xmlNode11)
-                    xmlNodeTask.AppendChild(xmlNode12)
-                    xmlNodeTask.AppendChild(xmlNode13)
+                    xmlNodeTask.AppendChild(xmlNodeDateMacro)
+                    xmlNodeTask.AppendChild(xmlNodeFromDate)
+                    xmlNodeTask.AppendChild(xmlNodeToDate)
+                    xmlNodeTask.AppendChild(xmlNodeAppendData)
+                    xmlNodeTask.AppendChild(xmlNodeSupportSubTablesPopulate)
+                    xmlNodeTask.AppendChild(xmlNodeBulkImport)
+                    xmlNodeTask.AppendChild(xmlNodeNumberOfDayInChunk)
+                    xmlNodeTask.AppendChild(xmlNodeFilterSet)
 
                     ' This condition must match the one that created these elements. Otherwise the
                     ' schedule variables are Nothing and AppendChild throws, which ends the whole
                     ' save in the Catch.
                     If iter.RunTaskEvery Then
-                        xmlNodeTask.AppendChild(xmlNode15)
-                        xmlNodeTask.AppendChild(xmlNode14)
-                        xmlNodeTask.AppendChild(xmlNode23)
-                        xmlNodeTask.AppendChild(xmlNode16)
-                        xmlNodeTask.AppendChild(xmlNode18)
-                        xmlNodeTask.AppendChild(xmlNode17)
-                        xmlNodeTask.AppendChild(xmlNode18)
-                        xmlNodeTask.AppendChild(xmlNode19)
-                        xmlNodeTask.AppendChild(xmlNode20)
-                        xmlNodeTask.AppendChild(xmlNode21)
-                        xmlNodeTask.AppendChild(xmlNode22)
+                        xmlNodeTask.AppendChild(xmlNodeStartDate)
+                        xmlNodeTask.AppendChild(xmlNodeStartRunDateTime)
+                        xmlNodeTask.AppendChild(xmlNodeNextRunDateTime)
+                        xmlNodeTask.AppendChild(xmlNodeStartTime)
+                        xmlNodeTask.AppendChild(xmlNodeRunTaskEvery)
+                        xmlNodeTask.AppendChild(xmlNodeStopTime)
+                        xmlNodeTask.AppendChild(xmlNodeRunTaskEvery)
+                        xmlNodeTask.AppendChild(xmlNodeRepeatRecur)
+                        xmlNodeTask.AppendChild(xmlNodeBeginTheTaskOn)
+                        xmlNodeTask.AppendChild(xmlNodeWeeklyRun)
+                        xmlNodeTask.AppendChild(xmlNodeDaysOfTheWeek)
                     End If
 
 
