@@ -85,9 +85,9 @@ Public Class Mappings
             'IxlaTra directory created
             'Create mappings file prior to writing
             Dim _XmlFileName As String = IxlaTra.appDataPath & "\IxlaTra\IxlaTraDesktop\Mappings\ImportMappings.xml"
-            Dim _XmlWriterSettness = New System.Xml.XmlWriterSettings()
+            Dim _XmlWriterSettings = New System.Xml.XmlWriterSettings()
 
-            _XmlWriterSettness.Indent = True
+            _XmlWriterSettings.Indent = True
 
             If IO.File.Exists(_XmlFileName) Then
                 ' If a later step fails, the main file may be missing or hold only the empty
@@ -97,7 +97,7 @@ Public Class Mappings
             End If
 
             'proceed and create file
-            Dim _XmlWriter As XmlWriter = XmlWriter.Create(_XmlFileName, _XmlWriterSettness)
+            Dim _XmlWriter As XmlWriter = XmlWriter.Create(_XmlFileName, _XmlWriterSettings)
             ' Writes an empty ImportMappings/Mappings skeleton so the document can be reloaded and
             ' Mapping elements appended under the Mappings node.
             _XmlWriter.WriteStartDocument()
@@ -118,15 +118,15 @@ Public Class Mappings
                 Dim mNode As XmlNode = doc.DocumentElement.SelectSingleNode("/ImportMappings/Mappings")
                 For Each map As Mapping In mMappings
 
-                    Dim d1 As XmlElement = doc.CreateElement("Mapping")
-                    Dim d1_1 As XmlElement = doc.CreateElement("MappingName")
-                    d1_1.InnerText = map.MappingName
-                    Dim d1_2 As XmlElement = doc.CreateElement("QuickBooksReferenceTable")
-                    d1_2.InnerText = map.QuickBooksReferenceTable
+                    Dim mappingElem As XmlElement = doc.CreateElement("Mapping")
+                    Dim mappingNameElem As XmlElement = doc.CreateElement("MappingName")
+                    mappingNameElem.InnerText = map.MappingName
+                    Dim referenceTableElem As XmlElement = doc.CreateElement("QuickBooksReferenceTable")
+                    referenceTableElem.InnerText = map.QuickBooksReferenceTable
                     ' Element names must match the ones Load reads. Load finds children by name,
                     ' so their order does not matter.
-                    Dim d1_2_a As XmlElement = doc.CreateElement("mMappingType")
-                    d1_2_a.InnerText = map.mMappingType
+                    Dim mappingTypeElem As XmlElement = doc.CreateElement("mMappingType")
+                    mappingTypeElem.InnerText = map.mMappingType
 
 
                     'Write list
@@ -135,32 +135,32 @@ Public Class Mappings
                         RequiredFields = RequiredFields & itm & "."
                     Next
 
-                    Dim d1_3 As XmlElement = doc.CreateElement("ImportMappingFieldRequiredList")
-                    d1_3.InnerText = RequiredFields
+                    Dim requiredListElem As XmlElement = doc.CreateElement("ImportMappingFieldRequiredList")
+                    requiredListElem.InnerText = RequiredFields
 
                     Dim QBTargetFields As String = ""
                     For Each itm As String In map.ImportMappingFieldList
                         QBTargetFields = QBTargetFields & itm & "."
                     Next
 
-                    Dim d1_4 As XmlElement = doc.CreateElement("ImportMappingFieldList")
-                    d1_4.InnerText = QBTargetFields
+                    Dim fieldListElem As XmlElement = doc.CreateElement("ImportMappingFieldList")
+                    fieldListElem.InnerText = QBTargetFields
 
                     Dim ClientSheetFields As String = ""
                     For Each itm As String In map.ImportMappedFieldByClientList
                         ClientSheetFields = ClientSheetFields & itm & "."
                     Next
 
-                    Dim d1_5 As XmlElement = doc.CreateElement("ImportMappedFieldByClientList")
-                    d1_5.InnerText = ClientSheetFields
+                    Dim clientListElem As XmlElement = doc.CreateElement("ImportMappedFieldByClientList")
+                    clientListElem.InnerText = ClientSheetFields
 
                     Dim FixedValue As String = ""
                     For Each itm As String In map.ImportMappedFieldFixedValueByClientList
                         FixedValue = FixedValue & itm & "."
                     Next
 
-                    Dim d1_5_1 As XmlElement = doc.CreateElement("ImportMappedFieldFixedValueByClientList")
-                    d1_5_1.InnerText = FixedValue
+                    Dim fixedValueListElem As XmlElement = doc.CreateElement("ImportMappedFieldFixedValueByClientList")
+                    fixedValueListElem.InnerText = FixedValue
 
 
                     Dim FieldFilter As String = ""
@@ -168,19 +168,19 @@ Public Class Mappings
                         FieldFilter = FieldFilter & itm & "."
                     Next
 
-                    Dim d1_6 As XmlElement = doc.CreateElement("ImportSetFilterCLientList")
-                    d1_6.InnerText = FieldFilter
+                    Dim filterListElem As XmlElement = doc.CreateElement("ImportSetFilterCLientList")
+                    filterListElem.InnerText = FieldFilter
 
 
-                    d1.AppendChild(d1_1)
-                    d1.AppendChild(d1_2)
-                    d1.AppendChild(d1_2_a)
-                    d1.AppendChild(d1_3)
-                    d1.AppendChild(d1_4)
-                    d1.AppendChild(d1_5)
-                    d1.AppendChild(d1_5_1)
-                    d1.AppendChild(d1_6)
-                    mNode.AppendChild(d1)
+                    mappingElem.AppendChild(mappingNameElem)
+                    mappingElem.AppendChild(referenceTableElem)
+                    mappingElem.AppendChild(mappingTypeElem)
+                    mappingElem.AppendChild(requiredListElem)
+                    mappingElem.AppendChild(fieldListElem)
+                    mappingElem.AppendChild(clientListElem)
+                    mappingElem.AppendChild(fixedValueListElem)
+                    mappingElem.AppendChild(filterListElem)
+                    mNode.AppendChild(mappingElem)
                 Next
 
                 doc.Save(_XmlFileName)
