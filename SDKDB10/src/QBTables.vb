@@ -144,23 +144,22 @@ Public Class QBTables
                Directory.CreateDirectory(appDataPath & "\IxlaTra\IxlaTraDesktop")
            End If
 
-           ' The name says folder, but this holds the full path of the definitions file.
-           Dim connectionConfigFolder As String = appDataPath & "\IxlaTra\IxlaTraDesktop\CreateTableStatements.txt"
+           Dim definitionsFilePath As String = appDataPath & "\IxlaTra\IxlaTraDesktop\CreateTableStatements.txt"
            ' The file is rebuilt from My.Resources.CreateTableStatements on every load. The
            ' embedded resource is therefore the only source of table definitions, and any change
            ' made to the copy on disk is overwritten before it is read.
-           If System.IO.File.Exists(connectionConfigFolder) Then
-               System.IO.File.Delete(connectionConfigFolder)
+           If System.IO.File.Exists(definitionsFilePath) Then
+               System.IO.File.Delete(definitionsFilePath)
            End If
 
-           System.IO.File.WriteAllText(connectionConfigFolder, My.Resources.CreateTableStatements)
+           System.IO.File.WriteAllText(definitionsFilePath, My.Resources.CreateTableStatements)
 
            ' Open the file to read from.
-           If System.IO.File.Exists(connectionConfigFolder) Then
+           If System.IO.File.Exists(definitionsFilePath) Then
 
                ' OpenTextFileReader reads UTF-8 by default, which matches what WriteAllText wrote
                ' above.
-               Dim fileObj As System.IO.StreamReader = My.Computer.FileSystem.OpenTextFileReader(connectionConfigFolder)
+               Dim fileObj As System.IO.StreamReader = My.Computer.FileSystem.OpenTextFileReader(definitionsFilePath)
                Dim TxtBuffer As String
                Dim tableField As String
                Dim strTempArray() As String
