@@ -55,11 +55,11 @@ Public Class Databases
 
             'Save Database to config file
             Dim xmlDoc As New System.Xml.XmlDocument()
-            Dim nodelist As System.Xml.XmlNode
+            Dim parentNode As System.Xml.XmlNode
 
             If IO.File.Exists(configFilePath) Then
                 xmlDoc.Load(configFilePath)
-                nodelist = xmlDoc.DocumentElement.SelectSingleNode("/ConfigFile/Databases")
+                parentNode = xmlDoc.DocumentElement.SelectSingleNode("/ConfigFile/Databases")
                 For Each Database As Database In databases
 
 
@@ -138,7 +138,7 @@ Public Class Databases
                     pElem.AppendChild(OverwriteElem)
                     pElem.AppendChild(SDKDBVerElem)
                     pElem.AppendChild(DbTypeElem)
-                    nodelist.AppendChild(pElem)
+                    parentNode.AppendChild(pElem)
                 Next
                 xmlDoc.Save(configFilePath)
                 ErrorMssg = ""

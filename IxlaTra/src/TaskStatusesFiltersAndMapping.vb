@@ -100,8 +100,8 @@ Public Class TaskStatuses
             If IO.File.Exists(_fileName) Then
 
                 _xmlDoc.Load(_fileName)
-                Dim nodeSettings As XmlNode
-                nodeSettings = _xmlDoc.DocumentElement.SelectSingleNode("/LSTaskStatuses/TaskStatuses")
+                Dim nodeTaskStatuses As XmlNode
+                nodeTaskStatuses = _xmlDoc.DocumentElement.SelectSingleNode("/LSTaskStatuses/TaskStatuses")
 
                 For Each _taskStatus As TaskStatus In taskStatus
                     Dim nodeTaskStatus As XmlElement = _xmlDoc.CreateElement("TaskStatus")
@@ -134,7 +134,7 @@ Public Class TaskStatuses
                     nodeTaskStatus.AppendChild(nodeRunCompleted)
                     nodeTaskStatus.AppendChild(nodeTablesNotRun)
 
-                    nodeSettings.AppendChild(nodeTaskStatus)
+                    nodeTaskStatuses.AppendChild(nodeTaskStatus)
 
 
                 Next
@@ -289,8 +289,8 @@ Public Class Filters
             If IO.File.Exists(_fileName) Then
 
                 _xmlDoc.Load(_fileName)
-                Dim nodeSettings As XmlNode
-                nodeSettings = _xmlDoc.DocumentElement.SelectSingleNode("/MappingFilters/Filters")
+                Dim nodeFilters As XmlNode
+                nodeFilters = _xmlDoc.DocumentElement.SelectSingleNode("/MappingFilters/Filters")
 
                 For Each _filter As Filter In mFilterList
                     ' Create new filter node 
@@ -331,7 +331,7 @@ Public Class Filters
                     nodeFilter.AppendChild(nodeColumn1)
                     nodeFilter.AppendChild(nodeColumn2)
 
-                    nodeSettings.AppendChild(nodeFilter)
+                    nodeFilters.AppendChild(nodeFilter)
 
 
                 Next

@@ -393,15 +393,15 @@ Public Class Tasks
                     If node.SelectSingleNode("Tables") IsNot Nothing Then
                         Dim pTables As String = node.SelectSingleNode("Tables").InnerText
                         Dim tables As String() = Split(pTables, ".")
-                        Dim pSubTables As New List(Of String)
+                        Dim pTableList As New List(Of String)
                         For Each iter In tables
                             If iter <> "" Then
-                                If pSubTables.Contains(iter) = False Then
-                                    pSubTables.Add(iter)
+                                If pTableList.Contains(iter) = False Then
+                                    pTableList.Add(iter)
                                 End If
                             End If
                         Next
-                        pTask.Tables = pSubTables
+                        pTask.Tables = pTableList
                     End If
 
                     ' TablesNotRun is never left unset after loading. A missing element gives an
@@ -409,15 +409,15 @@ Public Class Tasks
                     If node.SelectSingleNode("TablesNotRun") IsNot Nothing Then
                         Dim pTables As String = node.SelectSingleNode("TablesNotRun").InnerText
                         Dim tables As String() = Split(pTables, ".")
-                        Dim pSubTables As New List(Of String)
+                        Dim pTableList As New List(Of String)
                         For Each iter In tables
                             If iter <> "" And iter <> "." Then
-                                If pSubTables.Contains(iter) = False Then
-                                    pSubTables.Add(iter)
+                                If pTableList.Contains(iter) = False Then
+                                    pTableList.Add(iter)
                                 End If
                             End If
                         Next
-                        pTask.TablesNotRun = pSubTables
+                        pTask.TablesNotRun = pTableList
                     Else
                         pTask.TablesNotRun = New List(Of String)
                     End If
