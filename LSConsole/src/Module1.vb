@@ -58,20 +58,20 @@ Module Module1
 
             mEmail.Load()
 
-            Dim IsLSConsoleRunnigATask As Boolean = False
+            Dim IsLSConsoleRunningATask As Boolean = False
 
             While True
                 Dim localprocesses As Process() = Process.GetProcessesByName("LSConsole")
 
                 If localprocesses.Length > 1 Then
-                    IsLSConsoleRunnigATask = True
+                    IsLSConsoleRunningATask = True
 
                 Else
-                    IsLSConsoleRunnigATask = False
+                    IsLSConsoleRunningATask = False
 
                 End If
 
-                If IsLSConsoleRunnigATask = False Then
+                If IsLSConsoleRunningATask = False Then
                     Exit While
                 Else
 
@@ -204,20 +204,19 @@ StopHere:
 
     Private Function SetConfigFilePathForLSConsoleRead() As String
         Try
-            Dim CodeBase As String = ""
+            Dim assemblyFolder As String = ""
             Dim assembly As System.Reflection.Assembly
             assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            CodeBase = Path.GetDirectoryName(assembly.Location)
-            Dim pathOnly As String = CodeBase
+            assemblyFolder = Path.GetDirectoryName(assembly.Location)
 
-            Dim filepath = System.IO.Path.Combine(pathOnly, "SetConfigFilePathForLSConsole.txt")
+            Dim filepath = System.IO.Path.Combine(assemblyFolder, "SetConfigFilePathForLSConsole.txt")
             Dim objReaderLSConsole As New StreamReader(filepath)
-            Dim _StringReader As String = ""
+            Dim _ConfigFilePath As String = ""
 
-            _StringReader = (objReaderLSConsole.ReadLine())
+            _ConfigFilePath = (objReaderLSConsole.ReadLine())
             objReaderLSConsole.Close()
 
-            Return _StringReader
+            Return _ConfigFilePath
 
         Catch ex As Exception
             mlog.LogEntry(mError, ex.Message & ". " & mStatusMessage & ". Method: SetConfigFilePathForLSConsoleRead", mMyName, False)
@@ -294,10 +293,10 @@ StopHere:
     Private Sub RecordEvent_RecordEvent(ByVal _CountSent As Integer, ByVal _CountTotal As Integer)
 
         mCounterEvent = mCounterEvent + 1
-        Dim _Tmp = "Sent: " + _CountSent.ToString + " of " + _CountTotal.ToString
-        If mRecordSent <> _Tmp Then
-            mRecordSent = _Tmp
-            System.Console.WriteLine(_Tmp)
+        Dim _SentMessage = "Sent: " + _CountSent.ToString + " of " + _CountTotal.ToString
+        If mRecordSent <> _SentMessage Then
+            mRecordSent = _SentMessage
+            System.Console.WriteLine(_SentMessage)
         End If
 
     End Sub
