@@ -18,8 +18,8 @@ Public Class QBEnumerations
     ''' lists built below.
     ''' </summary>
     Public Function GetQBEnumByEnumType(enumType As EnumType) As QBEnum
-        For Each _o As QBEnum In enums
-            If _o.enumType = enumType Then Return _o
+        For Each enumList As QBEnum In enums
+            If enumList.enumType = enumType Then Return enumList
         Next
         Return Nothing
     End Function

@@ -30,11 +30,11 @@ Partial Public Class QcDatabase
                                          Optional ByVal _password As String = Nothing,
                                          Optional ByRef invalidPasswordRet As Boolean = False) As Boolean
         Try
-            Dim Value1 As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source="
+            Dim accessProvider As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source="
             Dim oConnAccess As OleDb.OleDbConnection
 
             If _password Is Nothing Then
-                oConnAccess = New OleDb.OleDbConnection(Value1 & _databaseName)
+                oConnAccess = New OleDb.OleDbConnection(accessProvider & _databaseName)
                 oConnAccess.Open()
                 If oConnAccess.State = ConnectionState.Open Then
                     oConnAccess.Close()
@@ -42,7 +42,7 @@ Partial Public Class QcDatabase
                     Return True
                 End If
             Else
-                oConnAccess = New OleDb.OleDbConnection(Value1 & _databaseName & ";Persist Security Info=False;Jet OLEDB:Database Password=" & _password & ";")
+                oConnAccess = New OleDb.OleDbConnection(accessProvider & _databaseName & ";Persist Security Info=False;Jet OLEDB:Database Password=" & _password & ";")
                 oConnAccess.Open()
                 If oConnAccess.State = ConnectionState.Open Then
                     oConnAccess.Close()
