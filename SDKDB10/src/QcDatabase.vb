@@ -1,4 +1,4 @@
-Imports MySql.Data.MySQLClient
+Imports MySql.Data.MySqlClient
 Imports MySql.Data
 Imports Enumerations
 Imports System.Data.SqlClient
