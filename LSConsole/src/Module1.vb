@@ -75,10 +75,9 @@ Module Module1
                     Exit While
                 Else
 
-                    Dim mConfigLSConsoleNumberoftry As Integer = mConfig.LSConsoleNumberoftry
                     Dim _LSConsoleTimeout As Integer = mConfig.LSConsoleTimeout
 
-                    If mCounterEvent > mConfigLSConsoleNumberoftry Then
+                    If mCounterEvent > mConfig.LSConsoleNumberoftry Then
                         Exit While
                     Else
 
