@@ -72,8 +72,8 @@ Partial Public Class Transactions
             If gRetCount <> "0" Then
                 ' If the count does not parse as an integer, the table is read in one request as
                 ' if it were small.
-                If Integer.TryParse(gRetCount, gTotalRecord) Then
-                    If gTotalRecord > gTask.AmountRecordsPerQuery Then
+                If Integer.TryParse(gRetCount, gtotalRecord) Then
+                    If gtotalRecord > gTask.AmountRecordsPerQuery Then
                         If gPopulateMultiThreading Then
                             Return CBool(PopulateBlockMultiThreat())
                         End If
@@ -131,7 +131,7 @@ Partial Public Class Transactions
 
                     ' The progress total is reset to the parsed count so that RecordEvent matches
                     ' the rows actually sent.
-                    gTotalRecord = transactionList.Count
+                    gtotalRecord = transactionList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(transactionList)
                     Return True
@@ -205,7 +205,7 @@ Partial Public Class Transactions
                     Return False
                 End If
 
-                gTotalRecord = transactionList.Count
+                gtotalRecord = transactionList.Count
                 gRecordSent = 0
                 SendResponseToDatabase(transactionList)
                 Return True
@@ -239,7 +239,7 @@ Partial Public Class Transactions
         Dim ErrorMessage As String = ""
         ' Copied before the fetching thread starts. The stop condition below therefore uses the
         ' count from GetRecordCount, not the value the thread later writes into gTotalRecord.
-        Dim totalRecord As Integer = gTotalRecord
+        Dim totalRecord As Integer = gtotalRecord
 
         Try
             mResponseQueue = New Queue(Of String)
@@ -323,7 +323,7 @@ Partial Public Class Transactions
             ' and the loop below keeps fetching until mRecordCount reaches 2500, or until a reply
             ' comes back empty. This thread overwrites the same global that the consumer's
             ' progress events read.
-            gTotalRecord = CInt(gRetCount) + CInt(gIteratorRemainingCount)
+            gtotalRecord = CInt(gRetCount) + CInt(gIteratorRemainingCount)
             mRecordCount = CInt(gRetCount)
 
             ' Peek and then Dequeue let the trace and the parser work on the same reply.
@@ -340,7 +340,7 @@ Partial Public Class Transactions
                 Exit Sub
             End If
 
-            While mRecordCount < gTotalRecord
+            While mRecordCount < gtotalRecord
                 If gCancel Then
                     Exit Sub
                 End If
@@ -458,7 +458,7 @@ Partial Public Class Transactions
                     If transactionList.Count > 0 Then
                         ' No overall count is known in advance for date chunks, so the progress
                         ' total becomes the rows written so far.
-                        gTotalRecord = gRowsAdded + gRowsUpdated
+                        gtotalRecord = gRowsAdded + gRowsUpdated
                     End If
                     SendResponseToDatabase(transactionList)
                 End If
@@ -528,12 +528,12 @@ Partial Public Class Transactions
             ' The total is taken from the first reply only after its rows are sent: the records
             ' returned plus the remaining count. With 1000 returned and 1500 remaining, blocks are
             ' fetched until mRecordCount reaches 2500.
-            gTotalRecord = CInt(gRetCount) + CInt(gIteratorRemainingCount)
+            gtotalRecord = CInt(gRetCount) + CInt(gIteratorRemainingCount)
             mRecordCount += CInt(gRetCount)
             ' The running record count is passed to TracePopulateSave after every block.
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
-            While mRecordCount < gTotalRecord
+            While mRecordCount < gtotalRecord
                 transactionList = New List(Of Transaction)
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel Then
