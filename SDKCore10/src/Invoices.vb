@@ -210,11 +210,11 @@ Partial Public Class Invoices
 
     ''' <summary>
     ''' Reads batches from the queue filled by GetRecordsFromQb and sends each one to the database.
-    ''' tLoopCount starts from the count found in Populate.
+    ''' recordsLeft starts from the count found in Populate.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim tDateEnd As String = ""
-        Dim tLoopCount As Integer = gtotalRecord
+        Dim recordsLeft As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -270,9 +270,9 @@ Partial Public Class Invoices
                         RaiseEvent CancelEvent()
                         Return False
                     End If
-                    ' With 2500 records and 1000 per query, tLoopCount goes 1500, 500, -500, so
+                    ' With 2500 records and 1000 per query, recordsLeft goes 1500, 500, -500, so
                     ' the loop exits after three batches.
-                    tLoopCount = tLoopCount - gTask.AmountRecordsPerQuery
+                    recordsLeft = recordsLeft - gTask.AmountRecordsPerQuery
 
                     invoiceList = mInvoiceParsedQueue.Dequeue
                     ' Each line's ItemRef_ListID is added to gTxnLineItemIDKEY once, with no
@@ -288,7 +288,7 @@ Partial Public Class Invoices
                     ' A new list is used so the batch just sent is not touched again.
                     invoiceList = New List(Of Invoice)
                 End If
-                If tLoopCount <= 0 Then Exit Do
+                If recordsLeft <= 0 Then Exit Do
             Loop
             Return True
         Catch ex As Exception
