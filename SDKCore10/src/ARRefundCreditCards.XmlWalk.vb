@@ -100,8 +100,8 @@ Partial Public Class ARRefundCreditCards
                 ' Every field is read only when its element exists, so an optional element that is
                 ' missing leaves the property unchanged instead of throwing.
                 If ARRefundCreditCardRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = ARRefundCreditCardRet.SelectSingleNode("./TxnID").InnerText
-                If ARRefundCreditCardRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ARRefundCreditCardRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ARRefundCreditCardRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ARRefundCreditCardRet.SelectSingleNode("./TimeModified").InnerText)
+                If ARRefundCreditCardRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ARRefundCreditCardRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ARRefundCreditCardRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ARRefundCreditCardRet.SelectSingleNode("./TimeModified").InnerText)
                 If ARRefundCreditCardRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ARRefundCreditCardRet.SelectSingleNode("./EditSequence").InnerText
                 If ARRefundCreditCardRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = ARRefundCreditCardRet.SelectSingleNode("./TxnNumber").InnerText
 
@@ -120,7 +120,7 @@ Partial Public Class ARRefundCreditCards
                     If ARRefundCreditCardRet.SelectSingleNode("./ARAccountRef/FullName") IsNot Nothing Then .ARAccountRef_FullName = ARRefundCreditCardRet.SelectSingleNode("./ARAccountRef/FullName").InnerText
                 End If
 
-                If ARRefundCreditCardRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(ARRefundCreditCardRet.SelectSingleNode("./TxnDate").InnerText)
+                If ARRefundCreditCardRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(ARRefundCreditCardRet.SelectSingleNode("./TxnDate").InnerText)
                 If ARRefundCreditCardRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = ARRefundCreditCardRet.SelectSingleNode("./RefNumber").InnerText
                 If ARRefundCreditCardRet.SelectSingleNode("./TotalAmount") IsNot Nothing Then .TotalAmount = ARRefundCreditCardRet.SelectSingleNode("./TotalAmount").InnerText
                 If ARRefundCreditCardRet.SelectSingleNode("./Address") IsNot Nothing Then
@@ -172,7 +172,7 @@ Partial Public Class ARRefundCreditCards
                         If ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ReconBatchID") IsNot Nothing Then .CCTRI_ReconBatchID = ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ReconBatchID").InnerText
                         If ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentGroupingCode") IsNot Nothing Then .CCTRI_PaymentGroupingCode = ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentGroupingCode").InnerText
                         If ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentStatus") IsNot Nothing Then .CCTRI_PaymentStatus = ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentStatus").InnerText
-                        If ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime") IsNot Nothing Then .CCTRI_TxnAuthorizationTime = DTFQTDB(ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime").InnerText)
+                        If ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime") IsNot Nothing Then .CCTRI_TxnAuthorizationTime = DateTimeFromQBToDB(ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime").InnerText)
                         If ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationStamp") IsNot Nothing Then .CCTRI_TxnAuthorizationStamp = ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationStamp").InnerText
                         If ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ClientTransID") IsNot Nothing Then .CCTRI_ClientTransID = ARRefundCreditCardRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ClientTransID").InnerText
                     End If
@@ -206,7 +206,7 @@ Partial Public Class ARRefundCreditCards
                         With appliedToTxn
                             If appliedToTxnNode.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = appliedToTxnNode.SelectSingleNode("./TxnID").InnerText
                             If appliedToTxnNode.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = appliedToTxnNode.SelectSingleNode("./TxnType").InnerText
-                            ' Unlike the refund's own dates, which go through DTFQTDB, this date
+                            ' Unlike the refund's own dates, which go through DateTimeFromQBToDB, this date
                             ' is stored as the raw element text.
                             If appliedToTxnNode.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = appliedToTxnNode.SelectSingleNode("./TxnDate").InnerText
                             If appliedToTxnNode.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = appliedToTxnNode.SelectSingleNode("./RefNumber").InnerText

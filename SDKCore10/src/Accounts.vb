@@ -2470,11 +2470,11 @@ Public Class Accounts
                 ' A missing element leaves its property unset. In VB a Nothing string compares
                 ' equal to "", so the database writers skip or clear these just like empty values.
                 If (AccountRet.SelectSingleNode("./ListID") IsNot Nothing) Then .ListID = AccountRet.SelectSingleNode("./ListID").InnerText
-                ' TimeCreated and TimeModified are stored as DTFQTDB returns them. The writers
+                ' TimeCreated and TimeModified are stored as DateTimeFromQBToDB returns them. The writers
                 ' later pass them to Convert.ToDateTime, so a result that method cannot parse
                 ' makes that row's write fail.
-                If (AccountRet.SelectSingleNode("./TimeCreated") IsNot Nothing) Then .TimeCreated = DTFQTDB(AccountRet.SelectSingleNode("./TimeCreated").InnerText)
-                If (AccountRet.SelectSingleNode("./TimeModified") IsNot Nothing) Then .TimeModified = DTFQTDB(AccountRet.SelectSingleNode("./TimeModified").InnerText)
+                If (AccountRet.SelectSingleNode("./TimeCreated") IsNot Nothing) Then .TimeCreated = DateTimeFromQBToDB(AccountRet.SelectSingleNode("./TimeCreated").InnerText)
+                If (AccountRet.SelectSingleNode("./TimeModified") IsNot Nothing) Then .TimeModified = DateTimeFromQBToDB(AccountRet.SelectSingleNode("./TimeModified").InnerText)
                 If (AccountRet.SelectSingleNode("./EditSequence") IsNot Nothing) Then .EditSequence = AccountRet.SelectSingleNode("./EditSequence").InnerText
                 If (AccountRet.SelectSingleNode("./Name") IsNot Nothing) Then .Name = AccountRet.SelectSingleNode("./Name").InnerText
                 If (AccountRet.SelectSingleNode("./FullName") IsNot Nothing) Then .FullName = AccountRet.SelectSingleNode("./FullName").InnerText

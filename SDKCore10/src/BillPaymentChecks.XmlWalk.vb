@@ -85,10 +85,10 @@ Partial Public Class BillPaymentChecks
                 ' Each element is optional. The presence check avoids reading InnerText from a
                 ' missing node, and a missing element leaves the property at its default.
                 If BillPaymentCheckRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = BillPaymentCheckRet.SelectSingleNode("./TxnID").InnerText
-                ' TimeCreated, TimeModified and TxnDate go through DTFQTDB. The TxnDate values of
+                ' TimeCreated, TimeModified and TxnDate go through DateTimeFromQBToDB. The TxnDate values of
                 ' applied and linked transactions below are stored as raw text.
-                If BillPaymentCheckRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(BillPaymentCheckRet.SelectSingleNode("./TimeCreated").InnerText)
-                If BillPaymentCheckRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(BillPaymentCheckRet.SelectSingleNode("./TimeModified").InnerText)
+                If BillPaymentCheckRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(BillPaymentCheckRet.SelectSingleNode("./TimeCreated").InnerText)
+                If BillPaymentCheckRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(BillPaymentCheckRet.SelectSingleNode("./TimeModified").InnerText)
                 If BillPaymentCheckRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = BillPaymentCheckRet.SelectSingleNode("./EditSequence").InnerText
                 If BillPaymentCheckRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = BillPaymentCheckRet.SelectSingleNode("./TxnNumber").InnerText
                 If BillPaymentCheckRet.SelectSingleNode("./PayeeEntityRef") IsNot Nothing Then
@@ -99,7 +99,7 @@ Partial Public Class BillPaymentChecks
                     If BillPaymentCheckRet.SelectSingleNode("./APAccountRef/ListID") IsNot Nothing Then .APAccountRef_ListID = BillPaymentCheckRet.SelectSingleNode("./APAccountRef/ListID").InnerText
                     If BillPaymentCheckRet.SelectSingleNode("./APAccountRef/FullName") IsNot Nothing Then .APAccountRef_FullName = BillPaymentCheckRet.SelectSingleNode("./APAccountRef/FullName").InnerText
                 End If
-                If BillPaymentCheckRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(BillPaymentCheckRet.SelectSingleNode("./TxnDate").InnerText)
+                If BillPaymentCheckRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(BillPaymentCheckRet.SelectSingleNode("./TxnDate").InnerText)
                 If BillPaymentCheckRet.SelectSingleNode("./BankAccountRef") IsNot Nothing Then
                     If BillPaymentCheckRet.SelectSingleNode("./BankAccountRef/ListID") IsNot Nothing Then .BankAccountRef_ListID = BillPaymentCheckRet.SelectSingleNode("./BankAccountRef/ListID").InnerText
                     If BillPaymentCheckRet.SelectSingleNode("./BankAccountRef/FullName") IsNot Nothing Then .BankAccountRef_FullName = BillPaymentCheckRet.SelectSingleNode("./BankAccountRef/FullName").InnerText

@@ -26,10 +26,10 @@ Partial Public Class BillPaymentCreditCards
                 ' All paths start with "./" and so match only direct children of the node passed
                 ' in. The node's own name does not matter.
                 If Not BillPaymentCreditCardRet.SelectSingleNode("./TxnID") Is Nothing Then .TxnID = BillPaymentCreditCardRet.SelectSingleNode("./TxnID").InnerText
-                ' Header dates go through DTFQTDB. The TxnDate values on applied and linked
+                ' Header dates go through DateTimeFromQBToDB. The TxnDate values on applied and linked
                 ' transactions below are stored as raw text.
-                If Not BillPaymentCreditCardRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(BillPaymentCreditCardRet.SelectSingleNode("./TimeCreated").InnerText)
-                If Not BillPaymentCreditCardRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(BillPaymentCreditCardRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not BillPaymentCreditCardRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(BillPaymentCreditCardRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not BillPaymentCreditCardRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(BillPaymentCreditCardRet.SelectSingleNode("./TimeModified").InnerText)
                 If Not BillPaymentCreditCardRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = BillPaymentCreditCardRet.SelectSingleNode("./EditSequence").InnerText
                 If Not BillPaymentCreditCardRet.SelectSingleNode("./TxnNumber") Is Nothing Then .TxnNumber = BillPaymentCreditCardRet.SelectSingleNode("./TxnNumber").InnerText
                 ' ListID and FullName are read only when the reference element itself exists.
@@ -51,7 +51,7 @@ Partial Public Class BillPaymentCreditCards
                     If Not BillPaymentCreditCardRet.SelectSingleNode("./CurrencyRef/FullName") Is Nothing Then .CurrencyRef_FullName = BillPaymentCreditCardRet.SelectSingleNode("./CurrencyRef/FullName").InnerText
                 End If
                 If Not BillPaymentCreditCardRet.SelectSingleNode("./Amount") Is Nothing Then .Amount = BillPaymentCreditCardRet.SelectSingleNode("./Amount").InnerText
-                If Not BillPaymentCreditCardRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DTFQTDB(BillPaymentCreditCardRet.SelectSingleNode("./TxnDate").InnerText)
+                If Not BillPaymentCreditCardRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DateTimeFromQBToDB(BillPaymentCreditCardRet.SelectSingleNode("./TxnDate").InnerText)
                 If Not BillPaymentCreditCardRet.SelectSingleNode("./ExchangeRate") Is Nothing Then .ExchangeRate = BillPaymentCreditCardRet.SelectSingleNode("./ExchangeRate").InnerText
                 If Not BillPaymentCreditCardRet.SelectSingleNode("./AmountInHomeCurrency") Is Nothing Then .AmountInHomeCurrency = BillPaymentCreditCardRet.SelectSingleNode("./AmountInHomeCurrency").InnerText
                 If Not BillPaymentCreditCardRet.SelectSingleNode("./RefNumber") Is Nothing Then .RefNumber = BillPaymentCreditCardRet.SelectSingleNode("./RefNumber").InnerText

@@ -1535,9 +1535,9 @@ Public Class BillingRates
 			With tempBillingRate
 				If BillingRateRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = BillingRateRet.SelectSingleNode("./ListID").InnerText
 				' The populate methods later run Convert.ToDateTime on these values, so what
-				' DTFQTDB returns has to parse as a date.
-				If BillingRateRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(BillingRateRet.SelectSingleNode("./TimeCreated").InnerText)
-				If BillingRateRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(BillingRateRet.SelectSingleNode("./TimeModified").InnerText)
+				' DateTimeFromQBToDB returns has to parse as a date.
+				If BillingRateRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(BillingRateRet.SelectSingleNode("./TimeCreated").InnerText)
+				If BillingRateRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(BillingRateRet.SelectSingleNode("./TimeModified").InnerText)
 				If BillingRateRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = BillingRateRet.SelectSingleNode("./EditSequence").InnerText
 				If BillingRateRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = BillingRateRet.SelectSingleNode("./Name").InnerText
 				If BillingRateRet.SelectSingleNode("./BillingRateType") IsNot Nothing Then .BillingRateType = BillingRateRet.SelectSingleNode("./BillingRateType").InnerText

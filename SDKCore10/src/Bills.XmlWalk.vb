@@ -93,9 +93,9 @@ Partial Public Class Bills
                     .TxnID = BillRet.SelectSingleNode("./TxnID").InnerText
                 End If
                 ' The bill's creation, modification, transaction and due dates are all passed
-                ' through DTFQTDB before assignment.
-                If BillRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(BillRet.SelectSingleNode("./TimeCreated").InnerText)
-                If BillRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(BillRet.SelectSingleNode("./TimeModified").InnerText)
+                ' through DateTimeFromQBToDB before assignment.
+                If BillRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(BillRet.SelectSingleNode("./TimeCreated").InnerText)
+                If BillRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(BillRet.SelectSingleNode("./TimeModified").InnerText)
                 If BillRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = BillRet.SelectSingleNode("./EditSequence").InnerText
                 If BillRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = BillRet.SelectSingleNode("./TxnNumber").InnerText
                 ' Reference fields read ListID and FullName separately. Either child may be
@@ -108,8 +108,8 @@ Partial Public Class Bills
                     If BillRet.SelectSingleNode("./APAccountRef/ListID") IsNot Nothing Then .APAccountRef_ListID = BillRet.SelectSingleNode("./APAccountRef/ListID").InnerText
                     If BillRet.SelectSingleNode("./APAccountRef/FullName") IsNot Nothing Then .APAccountRef_FullName = BillRet.SelectSingleNode("./APAccountRef/FullName").InnerText
                 End If
-                If BillRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(BillRet.SelectSingleNode("./TxnDate").InnerText)
-                If BillRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DTFQTDB(BillRet.SelectSingleNode("./DueDate").InnerText)
+                If BillRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(BillRet.SelectSingleNode("./TxnDate").InnerText)
+                If BillRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DateTimeFromQBToDB(BillRet.SelectSingleNode("./DueDate").InnerText)
                 ' Amounts, flags and counts are assigned straight from InnerText. With Option
                 ' Strict not set, a property of a non-string type converts the text implicitly.
                 ' Text that fails to convert throws and drops the whole bill.
@@ -165,7 +165,7 @@ Partial Public Class Bills
                             If LinkedTxn.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = LinkedTxn.SelectSingleNode("./TxnID").InnerText
                             If LinkedTxn.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = LinkedTxn.SelectSingleNode("./TxnType").InnerText
                             ' Unlike the bill's own dates, this TxnDate is copied as raw text
-                            ' without passing through DTFQTDB.
+                            ' without passing through DateTimeFromQBToDB.
                             If LinkedTxn.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = LinkedTxn.SelectSingleNode("./TxnDate").InnerText
                             If LinkedTxn.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = LinkedTxn.SelectSingleNode("./RefNumber").InnerText
                             If LinkedTxn.SelectSingleNode("./LinkType") IsNot Nothing Then .LinkType = LinkedTxn.SelectSingleNode("./LinkType").InnerText

@@ -18,8 +18,8 @@ Partial Public Class BuildAssemblies
             With _buildassembly
                 If BuildAssemblyRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = BuildAssemblyRet.SelectSingleNode("./TxnID").InnerText
                 ' If a date fails to convert, the catch below drops the whole transaction.
-                If BuildAssemblyRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = Module_SDKCore.DTFQTDB(BuildAssemblyRet.SelectSingleNode("./TimeCreated").InnerText)
-                If BuildAssemblyRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = Module_SDKCore.DTFQTDB(BuildAssemblyRet.SelectSingleNode("./TimeModified").InnerText)
+                If BuildAssemblyRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = Module_SDKCore.DateTimeFromQBToDB(BuildAssemblyRet.SelectSingleNode("./TimeCreated").InnerText)
+                If BuildAssemblyRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = Module_SDKCore.DateTimeFromQBToDB(BuildAssemblyRet.SelectSingleNode("./TimeModified").InnerText)
                 If BuildAssemblyRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = BuildAssemblyRet.SelectSingleNode("./EditSequence").InnerText
                 If BuildAssemblyRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = BuildAssemblyRet.SelectSingleNode("./TxnNumber").InnerText
                 ' ListID and FullName are read only when the reference element exists. Either
@@ -38,7 +38,7 @@ Partial Public Class BuildAssemblies
                 End If
                 If BuildAssemblyRet.SelectSingleNode("./SerialNumber") IsNot Nothing Then .SerialNumber = BuildAssemblyRet.SelectSingleNode("./SerialNumber").InnerText
                 If BuildAssemblyRet.SelectSingleNode("./LotNumber") IsNot Nothing Then .LotNumber = BuildAssemblyRet.SelectSingleNode("./LotNumber").InnerText
-                If BuildAssemblyRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = Module_SDKCore.DTFQTDB(BuildAssemblyRet.SelectSingleNode("./TxnDate").InnerText)
+                If BuildAssemblyRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = Module_SDKCore.DateTimeFromQBToDB(BuildAssemblyRet.SelectSingleNode("./TxnDate").InnerText)
                 If BuildAssemblyRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = BuildAssemblyRet.SelectSingleNode("./RefNumber").InnerText
                 If BuildAssemblyRet.SelectSingleNode("./Memo") IsNot Nothing Then .Memo = BuildAssemblyRet.SelectSingleNode("./Memo").InnerText
                 If BuildAssemblyRet.SelectSingleNode("./IsPending") IsNot Nothing Then .IsPending = BuildAssemblyRet.SelectSingleNode("./IsPending").InnerText

@@ -75,8 +75,8 @@ Partial Public Class Charges
             With myCharge
                 ' Every element is optional; a missing element leaves the property at its default.
                 If Not ChargeRet.SelectSingleNode("./TxnID") Is Nothing Then .TxnID = ChargeRet.SelectSingleNode("./TxnID").InnerText
-                If Not ChargeRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(ChargeRet.SelectSingleNode("./TimeCreated").InnerText)
-                If Not ChargeRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(ChargeRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not ChargeRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(ChargeRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not ChargeRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(ChargeRet.SelectSingleNode("./TimeModified").InnerText)
                 If Not ChargeRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = ChargeRet.SelectSingleNode("./EditSequence").InnerText
                 If Not ChargeRet.SelectSingleNode("./TxnNumber") Is Nothing Then .TxnNumber = ChargeRet.SelectSingleNode("./TxnNumber").InnerText
                 ' The ListID and FullName children are read only when the parent Ref element
@@ -85,7 +85,7 @@ Partial Public Class Charges
                     If Not ChargeRet.SelectSingleNode("./CustomerRef/ListID") Is Nothing Then .CustomerRef_ListID = ChargeRet.SelectSingleNode("./CustomerRef/ListID").InnerText
                     If Not ChargeRet.SelectSingleNode("./CustomerRef/FullName") Is Nothing Then .CustomerRef_FullName = ChargeRet.SelectSingleNode("./CustomerRef/FullName").InnerText
                 End If
-                If Not ChargeRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DTFQTDB(ChargeRet.SelectSingleNode("./TxnDate").InnerText)
+                If Not ChargeRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DateTimeFromQBToDB(ChargeRet.SelectSingleNode("./TxnDate").InnerText)
                 If Not ChargeRet.SelectSingleNode("./RefNumber") Is Nothing Then .RefNumber = ChargeRet.SelectSingleNode("./RefNumber").InnerText
                 If Not ChargeRet.SelectSingleNode("./ItemRef") Is Nothing Then
                     If Not ChargeRet.SelectSingleNode("./ItemRef/ListID") Is Nothing Then .ItemRef_ListID = ChargeRet.SelectSingleNode("./ItemRef/ListID").InnerText
@@ -117,8 +117,8 @@ Partial Public Class Charges
                     If Not ChargeRet.SelectSingleNode("./ClassRef/ListID") Is Nothing Then .ClassRef_ListID = ChargeRet.SelectSingleNode("./ClassRef/ListID").InnerText
                     If Not ChargeRet.SelectSingleNode("./ClassRef/FullName") Is Nothing Then .ClassRef_FullName = ChargeRet.SelectSingleNode("./ClassRef/FullName").InnerText
                 End If
-                If Not ChargeRet.SelectSingleNode("./BilledDate") Is Nothing Then .BilledDate = DTFQTDB(ChargeRet.SelectSingleNode("./BilledDate").InnerText)
-                If Not ChargeRet.SelectSingleNode("./DueDate") Is Nothing Then .DueDate = DTFQTDB(ChargeRet.SelectSingleNode("./DueDate").InnerText)
+                If Not ChargeRet.SelectSingleNode("./BilledDate") Is Nothing Then .BilledDate = DateTimeFromQBToDB(ChargeRet.SelectSingleNode("./BilledDate").InnerText)
+                If Not ChargeRet.SelectSingleNode("./DueDate") Is Nothing Then .DueDate = DateTimeFromQBToDB(ChargeRet.SelectSingleNode("./DueDate").InnerText)
                 If Not ChargeRet.SelectSingleNode("./IsPaid") Is Nothing Then .IsPaid = ChargeRet.SelectSingleNode("./IsPaid").InnerText
                 If Not ChargeRet.SelectSingleNode("./ExternalGUID") Is Nothing Then .ExternalGUID = ChargeRet.SelectSingleNode("./ExternalGUID").InnerText
                 Dim myLinkedTxnList As XmlNodeList = ChargeRet.SelectNodes("./LinkedTxn")
@@ -134,7 +134,7 @@ Partial Public Class Charges
                             If Not lineData.SelectSingleNode("./TxnID") Is Nothing Then .TxnID = lineData.SelectSingleNode("./TxnID").InnerText
                             If Not lineData.SelectSingleNode("./TxnType") Is Nothing Then .TxnType = lineData.SelectSingleNode("./TxnType").InnerText
                             ' Linked TxnDate is stored as raw text, while the charge's own dates
-                            ' go through DTFQTDB.
+                            ' go through DateTimeFromQBToDB.
                             If Not lineData.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = lineData.SelectSingleNode("./TxnDate").InnerText
                             If Not lineData.SelectSingleNode("./RefNumber") Is Nothing Then .RefNumber = lineData.SelectSingleNode("./RefNumber").InnerText
                             If Not lineData.SelectSingleNode("./LinkType") Is Nothing Then .LinkType = lineData.SelectSingleNode("./LinkType").InnerText

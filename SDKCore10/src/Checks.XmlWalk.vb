@@ -104,14 +104,14 @@ Partial Public Class Checks
 
                 'TimeCreated
                 If CheckRet.SelectSingleNode("./TimeCreated") Is Nothing = False Then
-                    ' The check's TimeCreated, TimeModified and TxnDate all pass through DTFQTDB
+                    ' The check's TimeCreated, TimeModified and TxnDate all pass through DateTimeFromQBToDB
                     ' before they are stored.
-                    .TimeCreated = DTFQTDB(CheckRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(CheckRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
 
                 'TimeModified
                 If CheckRet.SelectSingleNode("./TimeModified") Is Nothing = False Then
-                    .TimeModified = DTFQTDB(CheckRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(CheckRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
 
                 'EditSequence
@@ -163,7 +163,7 @@ Partial Public Class Checks
 
                 'TxnDate
                 If CheckRet.SelectSingleNode("./TxnDate") Is Nothing = False Then
-                    .TxnDate = DTFQTDB(CheckRet.SelectSingleNode("./TxnDate").InnerText)
+                    .TxnDate = DateTimeFromQBToDB(CheckRet.SelectSingleNode("./TxnDate").InnerText)
                 End If
 
                 'Amount
@@ -300,7 +300,7 @@ Partial Public Class Checks
                             'LinkedTxn TxnDate
                             If LinkedTxnNode.SelectSingleNode("./TxnDate") Is Nothing = False Then
                                 ' Unlike the check's own TxnDate, this TxnDate is stored as the
-                                ' raw element text without passing through DTFQTDB.
+                                ' raw element text without passing through DateTimeFromQBToDB.
                                 .TxnDate = LinkedTxnNode.SelectSingleNode("./TxnDate").InnerText
                             End If
 

@@ -1485,8 +1485,8 @@ Public Class Classes
             Dim _qbclass As New QBClass
             With _qbclass
                 If ClassRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ClassRet.SelectSingleNode("./ListID").InnerText
-                If ClassRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ClassRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ClassRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ClassRet.SelectSingleNode("./TimeModified").InnerText)
+                If ClassRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ClassRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ClassRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ClassRet.SelectSingleNode("./TimeModified").InnerText)
                 If ClassRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ClassRet.SelectSingleNode("./EditSequence").InnerText
                 If ClassRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ClassRet.SelectSingleNode("./Name").InnerText
                 If .Name.Contains("!") Then .Name.Replace("!", "!")

@@ -105,8 +105,8 @@ Partial Public Class CreditCardCharges
                 ' Every line built below copies TxnID as PARENT_IDKEY, so this read must stay
                 ' ahead of the line lists.
                 If CreditCardChargeRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = CreditCardChargeRet.SelectSingleNode("./TxnID").InnerText
-                If CreditCardChargeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(CreditCardChargeRet.SelectSingleNode("./TimeCreated").InnerText)
-                If CreditCardChargeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(CreditCardChargeRet.SelectSingleNode("./TimeModified").InnerText)
+                If CreditCardChargeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(CreditCardChargeRet.SelectSingleNode("./TimeCreated").InnerText)
+                If CreditCardChargeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(CreditCardChargeRet.SelectSingleNode("./TimeModified").InnerText)
                 If CreditCardChargeRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = CreditCardChargeRet.SelectSingleNode("./EditSequence").InnerText
                 If CreditCardChargeRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = CreditCardChargeRet.SelectSingleNode("./TxnNumber").InnerText
                 ' ListID and FullName are read only when the Ref element exists. A missing element
@@ -120,7 +120,7 @@ Partial Public Class CreditCardCharges
                     If CreditCardChargeRet.SelectSingleNode("./PayeeEntityRef/ListID") IsNot Nothing Then .PayeeEntityRef_ListID = CreditCardChargeRet.SelectSingleNode("./PayeeEntityRef/ListID").InnerText
                     If CreditCardChargeRet.SelectSingleNode("./PayeeEntityRef/FullName") IsNot Nothing Then .PayeeEntityRef_FullName = CreditCardChargeRet.SelectSingleNode("./PayeeEntityRef/FullName").InnerText
                 End If
-                If CreditCardChargeRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(CreditCardChargeRet.SelectSingleNode("./TxnDate").InnerText)
+                If CreditCardChargeRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(CreditCardChargeRet.SelectSingleNode("./TxnDate").InnerText)
                 ' With Option Strict Off, any conversion from this text to the property's type
                 ' happens at run time. Text that cannot convert throws, and the Catch below drops
                 ' the charge.

@@ -101,12 +101,12 @@ Partial Public Class CreditCardCredits
                 ' are read. Missing elements leave the property at its default instead of clearing
                 ' it.
                 If CreditCardCreditRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = CreditCardCreditRet.SelectSingleNode("./TxnID").InnerText
-                ' Date and time text goes through DTFQTDB rather than being stored as received.
+                ' Date and time text goes through DateTimeFromQBToDB rather than being stored as received.
                 ' TimeModified and TxnDate below are handled the same way.
-                If CreditCardCreditRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(CreditCardCreditRet.SelectSingleNode("./TimeCreated").InnerText)
+                If CreditCardCreditRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(CreditCardCreditRet.SelectSingleNode("./TimeCreated").InnerText)
 
 
-                If CreditCardCreditRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(CreditCardCreditRet.SelectSingleNode("./TimeModified").InnerText)
+                If CreditCardCreditRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(CreditCardCreditRet.SelectSingleNode("./TimeModified").InnerText)
                 If CreditCardCreditRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = CreditCardCreditRet.SelectSingleNode("./EditSequence").InnerText
                 If CreditCardCreditRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = CreditCardCreditRet.SelectSingleNode("./TxnNumber").InnerText
 
@@ -123,7 +123,7 @@ Partial Public Class CreditCardCredits
                     If CreditCardCreditRet.SelectSingleNode("./PayeeEntityRef/ListID") IsNot Nothing Then .PayeeEntityRef_ListID = CreditCardCreditRet.SelectSingleNode("./PayeeEntityRef/ListID").InnerText
                     If CreditCardCreditRet.SelectSingleNode("./PayeeEntityRef/FullName") IsNot Nothing Then .PayeeEntityRef_FullName = CreditCardCreditRet.SelectSingleNode("./PayeeEntityRef/FullName").InnerText
                 End If
-                If CreditCardCreditRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(CreditCardCreditRet.SelectSingleNode("./TxnDate").InnerText)
+                If CreditCardCreditRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(CreditCardCreditRet.SelectSingleNode("./TxnDate").InnerText)
 
                 ' InnerText is assigned as text. If the property is not a String, VB converts on
                 ' assignment, and a value that will not convert throws into the Catch and drops

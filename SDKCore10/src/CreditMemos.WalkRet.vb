@@ -35,14 +35,14 @@ Partial Public Class CreditMemos
                 End If
 
 
-                ' TimeCreated, TimeModified, TxnDate, DueDate and ShipDate all go through DTFQTDB;
+                ' TimeCreated, TimeModified, TxnDate, DueDate and ShipDate all go through DateTimeFromQBToDB;
                 ' the raw XML text is not kept.
                 If CreditMemoRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    .TimeCreated = DTFQTDB(CreditMemoRet.SelectSingleNode("./TimeCreated").InnerText())
+                    .TimeCreated = DateTimeFromQBToDB(CreditMemoRet.SelectSingleNode("./TimeCreated").InnerText())
                 End If
 
                 If CreditMemoRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(CreditMemoRet.SelectSingleNode("./TimeModified").InnerText())
+                    .TimeModified = DateTimeFromQBToDB(CreditMemoRet.SelectSingleNode("./TimeModified").InnerText())
                 End If
 
                 If CreditMemoRet.SelectSingleNode("./EditSequence") IsNot Nothing Then
@@ -99,7 +99,7 @@ Partial Public Class CreditMemos
 
 
                 If CreditMemoRet.SelectSingleNode("./TxnDate") IsNot Nothing Then
-                    .TxnDate = DTFQTDB(CreditMemoRet.SelectSingleNode("./TxnDate").InnerText())
+                    .TxnDate = DateTimeFromQBToDB(CreditMemoRet.SelectSingleNode("./TxnDate").InnerText())
                 End If
 
 
@@ -201,7 +201,7 @@ Partial Public Class CreditMemos
 
 
                 If CreditMemoRet.SelectSingleNode("./DueDate") IsNot Nothing Then
-                    .DueDate = DTFQTDB(CreditMemoRet.SelectSingleNode("./DueDate").InnerText())
+                    .DueDate = DateTimeFromQBToDB(CreditMemoRet.SelectSingleNode("./DueDate").InnerText())
                 End If
 
 
@@ -221,7 +221,7 @@ Partial Public Class CreditMemos
 
 
                 If CreditMemoRet.SelectSingleNode("./ShipDate") IsNot Nothing Then
-                    .ShipDate = DTFQTDB(CreditMemoRet.SelectSingleNode("./ShipDate").InnerText())
+                    .ShipDate = DateTimeFromQBToDB(CreditMemoRet.SelectSingleNode("./ShipDate").InnerText())
                 End If
 
 
@@ -386,7 +386,7 @@ Partial Public Class CreditMemos
 
                             If linkedTxnNode.SelectSingleNode("./TxnDate") IsNot Nothing Then
                                 ' Unlike the header TxnDate, this date is stored as the raw
-                                ' element text without DTFQTDB.
+                                ' element text without DateTimeFromQBToDB.
                                 .TxnDate = linkedTxnNode.SelectSingleNode("./TxnDate").InnerText
                             End If
 
@@ -534,7 +534,7 @@ Partial Public Class CreditMemos
 
 
                             If CLRNode.SelectSingleNode("./ServiceDate") IsNot Nothing Then
-                                ' ServiceDate is stored as raw text, not passed through DTFQTDB
+                                ' ServiceDate is stored as raw text, not passed through DateTimeFromQBToDB
                                 ' like the header dates.
                                 .ServiceDate = CLRNode.SelectSingleNode("./ServiceDate").InnerText
                             End If

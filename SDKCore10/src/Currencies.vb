@@ -1798,14 +1798,14 @@ Public Class Currencies
 
                 Else
                     ' The populate code later passes this text to Convert.ToDateTime, so what
-                    ' DTFQTDB returns must parse there.
-                    .TimeCreated = DTFQTDB(currencyRet.SelectSingleNode("./TimeCreated").InnerText)
+                    ' DateTimeFromQBToDB returns must parse there.
+                    .TimeCreated = DateTimeFromQBToDB(currencyRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 ' TimeModified =====================================================================================================
                 If currencyRet.SelectSingleNode("./TimeModified") Is Nothing Then
 
                 Else
-                    .TimeModified = DTFQTDB(currencyRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(currencyRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 ' EditSequence =====================================================================================================
                 If currencyRet.SelectSingleNode("./EditSequence") Is Nothing Then
@@ -1875,7 +1875,7 @@ Public Class Currencies
                 If currencyRet.SelectSingleNode("./AsOfDate") Is Nothing Then
 
                 Else
-                    .AsOfDate = DTFQTDB(currencyRet.SelectSingleNode("./AsOfDate").InnerText)
+                    .AsOfDate = DateTimeFromQBToDB(currencyRet.SelectSingleNode("./AsOfDate").InnerText)
                 End If
             End With
             ' The record is added only after every field has been read, so an exception part-way

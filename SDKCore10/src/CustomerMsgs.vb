@@ -1309,9 +1309,9 @@ Public Class CustomerMsgs
             Dim newRecord As New CustomerMsg
             With newRecord
                 If CustomerMsgRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = CustomerMsgRet.SelectSingleNode("./ListID").InnerText
-                ' Timestamps pass through DTFQTDB before they are stored on the record.
-                If CustomerMsgRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(CustomerMsgRet.SelectSingleNode("./TimeCreated").InnerText)
-                If CustomerMsgRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(CustomerMsgRet.SelectSingleNode("./TimeModified").InnerText)
+                ' Timestamps pass through DateTimeFromQBToDB before they are stored on the record.
+                If CustomerMsgRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(CustomerMsgRet.SelectSingleNode("./TimeCreated").InnerText)
+                If CustomerMsgRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(CustomerMsgRet.SelectSingleNode("./TimeModified").InnerText)
                 If CustomerMsgRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = CustomerMsgRet.SelectSingleNode("./EditSequence").InnerText
                 If CustomerMsgRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = CustomerMsgRet.SelectSingleNode("./Name").InnerText
                 If CustomerMsgRet.SelectSingleNode("./IsActive") IsNot Nothing Then .IsActive = CustomerMsgRet.SelectSingleNode("./IsActive").InnerText

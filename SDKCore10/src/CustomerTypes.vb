@@ -587,7 +587,7 @@ Public Class CustomerTypes
                         ' not overwrite what is already stored.
                         If _item.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture, so the text that
-                            ' DTFQTDB produced must be readable in that culture. A value it cannot
+                            ' DateTimeFromQBToDB produced must be readable in that culture. A value it cannot
                             ' parse throws, and the catch below skips the whole row.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_item.TimeCreated))
                             _insertQuery = _insertQuery & "TimeCreated=@TimeCreated"
@@ -1291,8 +1291,8 @@ Public Class CustomerTypes
             Dim _customerType As New CustomerType
             With _customerType
                 If CustomerTypeRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = CustomerTypeRet.SelectSingleNode("./ListID").InnerText
-                If CustomerTypeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(CustomerTypeRet.SelectSingleNode("./TimeCreated").InnerText)
-                If CustomerTypeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(CustomerTypeRet.SelectSingleNode("./TimeModified").InnerText)
+                If CustomerTypeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(CustomerTypeRet.SelectSingleNode("./TimeCreated").InnerText)
+                If CustomerTypeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(CustomerTypeRet.SelectSingleNode("./TimeModified").InnerText)
                 If CustomerTypeRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = CustomerTypeRet.SelectSingleNode("./EditSequence").InnerText
                 If CustomerTypeRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = CustomerTypeRet.SelectSingleNode("./Name").InnerText
                 If CustomerTypeRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = CustomerTypeRet.SelectSingleNode("./FullName").InnerText

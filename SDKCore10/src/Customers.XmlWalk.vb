@@ -149,13 +149,13 @@ Partial Public Class Customers
                 End If
                 'TimeCreated
                 If CustomerRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    ' Customer times and job dates pass through DTFQTDB. Contact times and note
+                    ' Customer times and job dates pass through DateTimeFromQBToDB. Contact times and note
                     ' dates further down are kept as the raw response text.
-                    .TimeCreated = DTFQTDB(CustomerRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(CustomerRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 'TimeModified
                 If CustomerRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(CustomerRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(CustomerRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 'EditSequence
                 If CustomerRet.SelectSingleNode("./EditSequence") IsNot Nothing Then
@@ -467,15 +467,15 @@ Partial Public Class Customers
                 End If
                 'JobStartDate
                 If CustomerRet.SelectSingleNode("./JobStartDate") IsNot Nothing Then
-                    .JobStartDate = DTFQTDB(CustomerRet.SelectSingleNode("./JobStartDate").InnerText)
+                    .JobStartDate = DateTimeFromQBToDB(CustomerRet.SelectSingleNode("./JobStartDate").InnerText)
                 End If
                 'JobProjectedEndDate
                 If CustomerRet.SelectSingleNode("./JobProjectedEndDate") IsNot Nothing Then
-                    .JobProjectedEndDate = DTFQTDB(CustomerRet.SelectSingleNode("./JobProjectedEndDate").InnerText)
+                    .JobProjectedEndDate = DateTimeFromQBToDB(CustomerRet.SelectSingleNode("./JobProjectedEndDate").InnerText)
                 End If
                 'JobEndDate
                 If CustomerRet.SelectSingleNode("./JobEndDate") IsNot Nothing Then
-                    .JobEndDate = DTFQTDB(CustomerRet.SelectSingleNode("./JobEndDate").InnerText)
+                    .JobEndDate = DateTimeFromQBToDB(CustomerRet.SelectSingleNode("./JobEndDate").InnerText)
                 End If
                 'JobDesc
                 If CustomerRet.SelectSingleNode("./JobDesc") IsNot Nothing Then
@@ -679,7 +679,7 @@ Partial Public Class Customers
                             End If
                             'TimeCreated
                             If tContactsRetNode.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                                ' Stored as raw text, without the DTFQTDB conversion used for the
+                                ' Stored as raw text, without the DateTimeFromQBToDB conversion used for the
                                 ' customer's own times.
                                 .TimeCreated = tContactsRetNode.SelectSingleNode("./TimeCreated").InnerText
                             End If

@@ -985,11 +985,11 @@ Public Class Deposits
             Dim _record As New Deposit
             With _record
                 If DepositRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = DepositRet.SelectSingleNode("./TxnID").InnerText
-                If DepositRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(DepositRet.SelectSingleNode("./TimeCreated").InnerText)
-                If DepositRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(DepositRet.SelectSingleNode("./TimeModified").InnerText)
+                If DepositRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(DepositRet.SelectSingleNode("./TimeCreated").InnerText)
+                If DepositRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(DepositRet.SelectSingleNode("./TimeModified").InnerText)
                 If DepositRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = DepositRet.SelectSingleNode("./EditSequence").InnerText
                 If DepositRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = DepositRet.SelectSingleNode("./TxnNumber").InnerText
-                If DepositRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(DepositRet.SelectSingleNode("./TxnDate").InnerText)
+                If DepositRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(DepositRet.SelectSingleNode("./TxnDate").InnerText)
                 If DepositRet.SelectSingleNode("./DepositToAccountRef/ListID") IsNot Nothing Then .DepositToAccountRef_ListID = DepositRet.SelectSingleNode("./DepositToAccountRef/ListID").InnerText
                 If DepositRet.SelectSingleNode("./DepositToAccountRef/FullName") IsNot Nothing Then .DepositToAccountRef_FullName = DepositRet.SelectSingleNode("./DepositToAccountRef/FullName").InnerText
                 If DepositRet.SelectSingleNode("./Memo") IsNot Nothing Then .Memo = DepositRet.SelectSingleNode("./Memo").InnerText

@@ -97,10 +97,10 @@ Partial Public Class Employees
                     .ListID = EmployeeRet.SelectSingleNode("./ListID").InnerText
                 End If
                 If EmployeeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    .TimeCreated = DTFQTDB(EmployeeRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If EmployeeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(EmployeeRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If EmployeeRet.SelectSingleNode("./EditSequence") IsNot Nothing Then
                     .EditSequence = EmployeeRet.SelectSingleNode("./EditSequence").InnerText
@@ -261,19 +261,19 @@ Partial Public Class Employees
                     .Gender = EmployeeRet.SelectSingleNode("./Gender").InnerText
                 End If
                 If EmployeeRet.SelectSingleNode("./HiredDate") IsNot Nothing Then
-                    .HiredDate = DTFQTDB(EmployeeRet.SelectSingleNode("./HiredDate").InnerText)
+                    .HiredDate = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./HiredDate").InnerText)
                 End If
                 If EmployeeRet.SelectSingleNode("./OriginalHireDate") IsNot Nothing Then
-                    .OriginalHireDate = DTFQTDB(EmployeeRet.SelectSingleNode("./OriginalHireDate").InnerText)
+                    .OriginalHireDate = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./OriginalHireDate").InnerText)
                 End If
                 If EmployeeRet.SelectSingleNode("./AdjustedServiceDate") IsNot Nothing Then
-                    .AdjustedServiceDate = DTFQTDB(EmployeeRet.SelectSingleNode("./AdjustedServiceDate").InnerText)
+                    .AdjustedServiceDate = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./AdjustedServiceDate").InnerText)
                 End If
                 If EmployeeRet.SelectSingleNode("./ReleasedDate") IsNot Nothing Then
-                    .ReleasedDate = DTFQTDB(EmployeeRet.SelectSingleNode("./ReleasedDate").InnerText)
+                    .ReleasedDate = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./ReleasedDate").InnerText)
                 End If
                 If EmployeeRet.SelectSingleNode("./BirthDate") IsNot Nothing Then
-                    .BirthDate = DTFQTDB(EmployeeRet.SelectSingleNode("./BirthDate").InnerText)
+                    .BirthDate = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./BirthDate").InnerText)
                 End If
                 If EmployeeRet.SelectSingleNode("./AccountNumber") IsNot Nothing Then
                     .AccountNumber = EmployeeRet.SelectSingleNode("./AccountNumber").InnerText
@@ -409,9 +409,9 @@ Partial Public Class Employees
                     .SH_HoursUsed = EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/SickHours/HoursUsed").InnerText
                 End If
                 If EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/SickHours/AccrualStartDate") IsNot Nothing Then
-                    ' Only the accrual start date goes through DTFQTDB; the other hour fields are
+                    ' Only the accrual start date goes through DateTimeFromQBToDB; the other hour fields are
                     ' stored as given.
-                    .SH_AccrualStartDate = DTFQTDB(EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/SickHours/AccrualStartDate").InnerText)
+                    .SH_AccrualStartDate = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/SickHours/AccrualStartDate").InnerText)
                 End If
                 'EmployeePayrollInfo:Sick - end
                 'EmployeePayrollInfo:Vacation - start
@@ -434,7 +434,7 @@ Partial Public Class Employees
                     .VH_HoursUsed = EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/VacationHours/HoursUsed").InnerText
                 End If
                 If EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/VacationHours/AccrualStartDate") IsNot Nothing Then
-                    .VH_AccrualStartDate = DTFQTDB(EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/VacationHours/AccrualStartDate").InnerText)
+                    .VH_AccrualStartDate = DateTimeFromQBToDB(EmployeeRet.SelectSingleNode("./EmployeePayrollInfo/VacationHours/AccrualStartDate").InnerText)
                 End If
                 'EmployeePayrollInfo:Vacation - end
                 Dim _CustomFieldList As XmlNodeList

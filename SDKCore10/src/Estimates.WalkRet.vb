@@ -30,10 +30,10 @@ Partial Public Class Estimates
                 ' This keeps header fields from picking up same-named elements inside LinkedTxn,
                 ' EstimateLineRet or EstimateLineGroupRet, such as TxnID, TxnDate or Amount.
                 If EstimateRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = EstimateRet.SelectSingleNode("./TxnID").InnerText
-                ' Date and time elements go through DTFQTDB. All other values are stored as the
+                ' Date and time elements go through DateTimeFromQBToDB. All other values are stored as the
                 ' raw element text.
-                If EstimateRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(EstimateRet.SelectSingleNode("./TimeCreated").InnerText)
-                If EstimateRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(EstimateRet.SelectSingleNode("./TimeModified").InnerText)
+                If EstimateRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(EstimateRet.SelectSingleNode("./TimeCreated").InnerText)
+                If EstimateRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(EstimateRet.SelectSingleNode("./TimeModified").InnerText)
                 If EstimateRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = EstimateRet.SelectSingleNode("./EditSequence").InnerText
                 If EstimateRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = EstimateRet.SelectSingleNode("./TxnNumber").InnerText
                 ' The ListID and FullName of a reference are read only when the reference element
@@ -50,7 +50,7 @@ Partial Public Class Estimates
                     If EstimateRet.SelectSingleNode("./TemplateRef/ListID") IsNot Nothing Then .TemplateRef_ListID = EstimateRet.SelectSingleNode("./TemplateRef/ListID").InnerText
                     If EstimateRet.SelectSingleNode("./TemplateRef/FullName") IsNot Nothing Then .TemplateRef_FullName = EstimateRet.SelectSingleNode("./TemplateRef/FullName").InnerText
                 End If
-                If EstimateRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(EstimateRet.SelectSingleNode("./TxnDate").InnerText)
+                If EstimateRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(EstimateRet.SelectSingleNode("./TxnDate").InnerText)
                 If EstimateRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = EstimateRet.SelectSingleNode("./RefNumber").InnerText
                 ' Each address part is optional on its own. A BillAddress with only City set fills
                 ' only BillAddress_City.
@@ -84,7 +84,7 @@ Partial Public Class Estimates
                     If EstimateRet.SelectSingleNode("./TermsRef/ListID") IsNot Nothing Then .TermsRef_ListID = EstimateRet.SelectSingleNode("./TermsRef/ListID").InnerText
                     If EstimateRet.SelectSingleNode("./TermsRef/FullName") IsNot Nothing Then .TermsRef_FullName = EstimateRet.SelectSingleNode("./TermsRef/FullName").InnerText
                 End If
-                If EstimateRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DTFQTDB(EstimateRet.SelectSingleNode("./DueDate").InnerText)
+                If EstimateRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DateTimeFromQBToDB(EstimateRet.SelectSingleNode("./DueDate").InnerText)
                 If EstimateRet.SelectSingleNode("./SalesRepRef") IsNot Nothing Then
                     If EstimateRet.SelectSingleNode("./SalesRepRef/ListID") IsNot Nothing Then .SalesRepRef_ListID = EstimateRet.SelectSingleNode("./SalesRepRef/ListID").InnerText
                     If EstimateRet.SelectSingleNode("./SalesRepRef/FullName") IsNot Nothing Then .SalesRepRef_FullName = EstimateRet.SelectSingleNode("./SalesRepRef/FullName").InnerText

@@ -951,15 +951,15 @@ Public Class InventoryAdjustments
             Dim _record As New InventoryAdjustment
             With _record
                 If InventoryAdjustmentRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = InventoryAdjustmentRet.SelectSingleNode("./TxnID").InnerText
-                If InventoryAdjustmentRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(InventoryAdjustmentRet.SelectSingleNode("./TimeCreated").InnerText)
-                If InventoryAdjustmentRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(InventoryAdjustmentRet.SelectSingleNode("./TimeModified").InnerText)
+                If InventoryAdjustmentRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(InventoryAdjustmentRet.SelectSingleNode("./TimeCreated").InnerText)
+                If InventoryAdjustmentRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(InventoryAdjustmentRet.SelectSingleNode("./TimeModified").InnerText)
                 If InventoryAdjustmentRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = InventoryAdjustmentRet.SelectSingleNode("./EditSequence").InnerText
                 If InventoryAdjustmentRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = InventoryAdjustmentRet.SelectSingleNode("./TxnNumber").InnerText
                 If InventoryAdjustmentRet.SelectSingleNode("./AccountRef/ListID") IsNot Nothing Then .AccountRef_ListID = InventoryAdjustmentRet.SelectSingleNode("./AccountRef/ListID").InnerText
                 If InventoryAdjustmentRet.SelectSingleNode("./AccountRef/FullName") IsNot Nothing Then .AccountRef_FullName = InventoryAdjustmentRet.SelectSingleNode("./AccountRef/FullName").InnerText
                 If InventoryAdjustmentRet.SelectSingleNode("./InventorySiteRef/ListID") IsNot Nothing Then .InvSiteRef_ListID = InventoryAdjustmentRet.SelectSingleNode("./InventorySiteRef/ListID").InnerText
                 If InventoryAdjustmentRet.SelectSingleNode("./InventorySiteRef/FullName") IsNot Nothing Then .InvSiteRef_FullName = InventoryAdjustmentRet.SelectSingleNode("./InventorySiteRef/FullName").InnerText
-                If InventoryAdjustmentRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(InventoryAdjustmentRet.SelectSingleNode("./TxnDate").InnerText)
+                If InventoryAdjustmentRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(InventoryAdjustmentRet.SelectSingleNode("./TxnDate").InnerText)
                 If InventoryAdjustmentRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = InventoryAdjustmentRet.SelectSingleNode("./RefNumber").InnerText
                 If InventoryAdjustmentRet.SelectSingleNode("./CustomerRef/ListID") IsNot Nothing Then .CustomerRef_ListID = InventoryAdjustmentRet.SelectSingleNode("./CustomerRef/ListID").InnerText
                 If InventoryAdjustmentRet.SelectSingleNode("./CustomerRef/FullName") IsNot Nothing Then .CustomerRef_FullName = InventoryAdjustmentRet.SelectSingleNode("./CustomerRef/FullName").InnerText

@@ -2209,13 +2209,13 @@ RestartModRecords:
                 End If
 
                 If InventorySiteRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    ' Timestamps pass through DTFQTDB before they are stored. The populate
+                    ' Timestamps pass through DateTimeFromQBToDB before they are stored. The populate
                     ' routines later read them back with Convert.ToDateTime.
-                    .TimeCreated = DTFQTDB(InventorySiteRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(InventorySiteRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
 
                 If InventorySiteRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(InventorySiteRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(InventorySiteRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
 
                 If InventorySiteRet.SelectSingleNode("./EditSequence") IsNot Nothing Then

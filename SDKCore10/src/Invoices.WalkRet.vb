@@ -28,9 +28,9 @@ Partial Public Class Invoices
                 ' matches only direct children of this invoice node, and if several match, the
                 ' first in document order wins.
                 If InvoiceRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = InvoiceRet.SelectSingleNode("./TxnID").InnerText
-                ' Header date and time values all pass through DTFQTDB before they are stored.
-                If InvoiceRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(InvoiceRet.SelectSingleNode("./TimeCreated").InnerText)
-                If InvoiceRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(InvoiceRet.SelectSingleNode("./TimeModified").InnerText)
+                ' Header date and time values all pass through DateTimeFromQBToDB before they are stored.
+                If InvoiceRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(InvoiceRet.SelectSingleNode("./TimeCreated").InnerText)
+                If InvoiceRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(InvoiceRet.SelectSingleNode("./TimeModified").InnerText)
                 If InvoiceRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = InvoiceRet.SelectSingleNode("./EditSequence").InnerText
                 If InvoiceRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = InvoiceRet.SelectSingleNode("./TxnNumber").InnerText
                 ' ListID and FullName are read only when the reference element exists. If the
@@ -52,7 +52,7 @@ Partial Public Class Invoices
                     If InvoiceRet.SelectSingleNode("./TemplateRef/ListID") IsNot Nothing Then .TemplateRef_ListID = InvoiceRet.SelectSingleNode("./TemplateRef/ListID").InnerText
                     If InvoiceRet.SelectSingleNode("./TemplateRef/FullName") IsNot Nothing Then .TemplateRef_FullName = InvoiceRet.SelectSingleNode("./TemplateRef/FullName").InnerText
                 End If
-                If InvoiceRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(InvoiceRet.SelectSingleNode("./TxnDate").InnerText)
+                If InvoiceRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(InvoiceRet.SelectSingleNode("./TxnDate").InnerText)
                 If InvoiceRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = InvoiceRet.SelectSingleNode("./RefNumber").InnerText
                 If InvoiceRet.SelectSingleNode("./BillAddress") IsNot Nothing Then
                     If InvoiceRet.SelectSingleNode("./BillAddress/Addr1") IsNot Nothing Then .BillAddress_Addr1 = InvoiceRet.SelectSingleNode("./BillAddress/Addr1").InnerText
@@ -85,13 +85,13 @@ Partial Public Class Invoices
                     If InvoiceRet.SelectSingleNode("./TermsRef/ListID") IsNot Nothing Then .TermsRef_ListID = InvoiceRet.SelectSingleNode("./TermsRef/ListID").InnerText
                     If InvoiceRet.SelectSingleNode("./TermsRef/FullName") IsNot Nothing Then .TermsRef_FullName = InvoiceRet.SelectSingleNode("./TermsRef/FullName").InnerText
                 End If
-                If InvoiceRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DTFQTDB(InvoiceRet.SelectSingleNode("./DueDate").InnerText)
+                If InvoiceRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DateTimeFromQBToDB(InvoiceRet.SelectSingleNode("./DueDate").InnerText)
                 If InvoiceRet.SelectSingleNode("./SalesRepRef") IsNot Nothing Then
                     If InvoiceRet.SelectSingleNode("./SalesRepRef/ListID") IsNot Nothing Then .SalesRepRef_ListID = InvoiceRet.SelectSingleNode("./SalesRepRef/ListID").InnerText
                     If InvoiceRet.SelectSingleNode("./SalesRepRef/FullName") IsNot Nothing Then .SalesRepRef_FullName = InvoiceRet.SelectSingleNode("./SalesRepRef/FullName").InnerText
                 End If
                 If InvoiceRet.SelectSingleNode("./FOB") IsNot Nothing Then .FOB = InvoiceRet.SelectSingleNode("./FOB").InnerText
-                If InvoiceRet.SelectSingleNode("./ShipDate") IsNot Nothing Then .ShipDate = DTFQTDB(InvoiceRet.SelectSingleNode("./ShipDate").InnerText)
+                If InvoiceRet.SelectSingleNode("./ShipDate") IsNot Nothing Then .ShipDate = DateTimeFromQBToDB(InvoiceRet.SelectSingleNode("./ShipDate").InnerText)
                 If InvoiceRet.SelectSingleNode("./ShipMethodRef") IsNot Nothing Then
                     If InvoiceRet.SelectSingleNode("./ShipMethodRef/ListID") IsNot Nothing Then .ShipMethodRef_ListID = InvoiceRet.SelectSingleNode("./ShipMethodRef/ListID").InnerText
                     If InvoiceRet.SelectSingleNode("./ShipMethodRef/FullName") IsNot Nothing Then .ShipMethodRef_FullName = InvoiceRet.SelectSingleNode("./ShipMethodRef/FullName").InnerText
@@ -127,7 +127,7 @@ Partial Public Class Invoices
                     If InvoiceRet.SelectSingleNode("./CustomerSalesTaxCodeRef/FullName") IsNot Nothing Then .CustSalesTaxCodeRef_FullName = InvoiceRet.SelectSingleNode("./CustomerSalesTaxCodeRef/FullName").InnerText
                 End If
                 If InvoiceRet.SelectSingleNode("./SuggestedDiscountAmount") IsNot Nothing Then .SuggestedDiscountAmount = InvoiceRet.SelectSingleNode("./SuggestedDiscountAmount").InnerText
-                If InvoiceRet.SelectSingleNode("./SuggestedDiscountDate") IsNot Nothing Then .SuggestedDiscountDate = DTFQTDB(InvoiceRet.SelectSingleNode("./SuggestedDiscountDate").InnerText)
+                If InvoiceRet.SelectSingleNode("./SuggestedDiscountDate") IsNot Nothing Then .SuggestedDiscountDate = DateTimeFromQBToDB(InvoiceRet.SelectSingleNode("./SuggestedDiscountDate").InnerText)
                 If InvoiceRet.SelectSingleNode("./Other") IsNot Nothing Then .Other = InvoiceRet.SelectSingleNode("./Other").InnerText
                 If InvoiceRet.SelectSingleNode("./ExternalGUID") IsNot Nothing Then .ExternalGUID = InvoiceRet.SelectSingleNode("./ExternalGUID").InnerText
 
@@ -164,7 +164,7 @@ Partial Public Class Invoices
                                 If node4.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = node4.SelectSingleNode("./TxnID").InnerText
                                 If node4.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = node4.SelectSingleNode("./TxnType").InnerText
                                 ' The linked transaction date is stored as raw InnerText, while
-                                ' the header dates go through DTFQTDB.
+                                ' the header dates go through DateTimeFromQBToDB.
                                 If node4.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = node4.SelectSingleNode("./TxnDate").InnerText
                                 If node4.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = node4.SelectSingleNode("./RefNumber").InnerText
                                 If node4.SelectSingleNode("./LinkType") IsNot Nothing Then .LinkType = node4.SelectSingleNode("./LinkType").InnerText
@@ -240,7 +240,7 @@ Partial Public Class Invoices
                                 If node7.SelectSingleNode("./SerialNumber") IsNot Nothing Then .SerialNumber = node7.SelectSingleNode("./SerialNumber").InnerText
                                 If node7.SelectSingleNode("./LotNumber") IsNot Nothing Then .LotNumber = node7.SelectSingleNode("./LotNumber").InnerText
                                 ' ServiceDate is stored as raw InnerText and is not passed through
-                                ' DTFQTDB.
+                                ' DateTimeFromQBToDB.
                                 If node7.SelectSingleNode("./ServiceDate") IsNot Nothing Then .ServiceDate = node7.SelectSingleNode("./ServiceDate").InnerText
                                 If node7.SelectSingleNode("./SalesTaxCodeRef") IsNot Nothing Then
                                     If node7.SelectSingleNode("./SalesTaxCodeRef/ListID") IsNot Nothing Then .SalesTaxCodeRef_ListID = node7.SelectSingleNode("./SalesTaxCodeRef/ListID").InnerText

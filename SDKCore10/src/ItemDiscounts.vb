@@ -848,8 +848,8 @@ Public Class ItemDiscounts
             Dim _record As New ItemDiscount
             With _record
                 If ItemDiscountRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemDiscountRet.SelectSingleNode("./ListID").InnerText
-                If ItemDiscountRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemDiscountRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemDiscountRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemDiscountRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemDiscountRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemDiscountRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemDiscountRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemDiscountRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemDiscountRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemDiscountRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemDiscountRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemDiscountRet.SelectSingleNode("./Name").InnerText
                 If ItemDiscountRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = ItemDiscountRet.SelectSingleNode("./FullName").InnerText

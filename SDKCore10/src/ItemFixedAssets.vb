@@ -857,8 +857,8 @@ Public Class ItemFixedAssets
             Dim _record As New ItemFixedAsset
             With _record
                 If ItemFixedAssetRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemFixedAssetRet.SelectSingleNode("./ListID").InnerText
-                If ItemFixedAssetRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemFixedAssetRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemFixedAssetRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemFixedAssetRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemFixedAssetRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemFixedAssetRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemFixedAssetRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemFixedAssetRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemFixedAssetRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemFixedAssetRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemFixedAssetRet.SelectSingleNode("./Name").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./BarCodeValue") IsNot Nothing Then .BarCodeValue = ItemFixedAssetRet.SelectSingleNode("./BarCodeValue").InnerText
@@ -867,20 +867,20 @@ Public Class ItemFixedAssets
                 If ItemFixedAssetRet.SelectSingleNode("./PurchaseDesc") IsNot Nothing Then .PurchaseDesc = ItemFixedAssetRet.SelectSingleNode("./PurchaseDesc").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./ClassRef/ListID") IsNot Nothing Then .ClassRef_ListID = ItemFixedAssetRet.SelectSingleNode("./ClassRef/ListID").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./ClassRef/FullName") IsNot Nothing Then .ClassRef_FullName = ItemFixedAssetRet.SelectSingleNode("./ClassRef/FullName").InnerText
-                If ItemFixedAssetRet.SelectSingleNode("./PurchaseDate") IsNot Nothing Then .PurchaseDate = DTFQTDB(ItemFixedAssetRet.SelectSingleNode("./PurchaseDate").InnerText)
+                If ItemFixedAssetRet.SelectSingleNode("./PurchaseDate") IsNot Nothing Then .PurchaseDate = DateTimeFromQBToDB(ItemFixedAssetRet.SelectSingleNode("./PurchaseDate").InnerText)
                 If ItemFixedAssetRet.SelectSingleNode("./PurchaseCost") IsNot Nothing Then .PurchaseCost = ItemFixedAssetRet.SelectSingleNode("./PurchaseCost").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./VendorOrPayeeName") IsNot Nothing Then .VendorOrPayeeName = ItemFixedAssetRet.SelectSingleNode("./VendorOrPayeeName").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./AssetAccountRef/ListID") IsNot Nothing Then .AssetAccountRef_ListID = ItemFixedAssetRet.SelectSingleNode("./AssetAccountRef/ListID").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./AssetAccountRef/FullName") IsNot Nothing Then .AssetAccountRef_FullName = ItemFixedAssetRet.SelectSingleNode("./AssetAccountRef/FullName").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesDesc") IsNot Nothing Then .FixedAssetSalesInfo_SalesDesc = ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesDesc").InnerText
-                If ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesDate") IsNot Nothing Then .FixedAssetSalesInfo_SalesDate = DTFQTDB(ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesDate").InnerText)
+                If ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesDate") IsNot Nothing Then .FixedAssetSalesInfo_SalesDate = DateTimeFromQBToDB(ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesDate").InnerText)
                 If ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesPrice") IsNot Nothing Then .FixedAssetSalesInfo_SalesPrice = ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesPrice").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesExpense") IsNot Nothing Then .FixedAssetSalesInfo_SalesExpense = ItemFixedAssetRet.SelectSingleNode("./FixedAssetSalesInfo/SalesExpense").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./AssetDesc") IsNot Nothing Then .AssetDesc = ItemFixedAssetRet.SelectSingleNode("./AssetDesc").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./Location") IsNot Nothing Then .Location = ItemFixedAssetRet.SelectSingleNode("./Location").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./PONumber") IsNot Nothing Then .PONumber = ItemFixedAssetRet.SelectSingleNode("./PONumber").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./SerialNumber") IsNot Nothing Then .SerialNumber = ItemFixedAssetRet.SelectSingleNode("./SerialNumber").InnerText
-                If ItemFixedAssetRet.SelectSingleNode("./WarrantyExpDate") IsNot Nothing Then .WarrantyExpDate = DTFQTDB(ItemFixedAssetRet.SelectSingleNode("./WarrantyExpDate").InnerText)
+                If ItemFixedAssetRet.SelectSingleNode("./WarrantyExpDate") IsNot Nothing Then .WarrantyExpDate = DateTimeFromQBToDB(ItemFixedAssetRet.SelectSingleNode("./WarrantyExpDate").InnerText)
                 If ItemFixedAssetRet.SelectSingleNode("./Notes") IsNot Nothing Then .Notes = ItemFixedAssetRet.SelectSingleNode("./Notes").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./AssetNumber") IsNot Nothing Then .AssetNumber = ItemFixedAssetRet.SelectSingleNode("./AssetNumber").InnerText
                 If ItemFixedAssetRet.SelectSingleNode("./CostBasis") IsNot Nothing Then .CostBasis = ItemFixedAssetRet.SelectSingleNode("./CostBasis").InnerText

@@ -914,8 +914,8 @@ Public Class ItemGroups
             Dim _record As New ItemGroup
             With _record
                 If ItemGroupRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemGroupRet.SelectSingleNode("./ListID").InnerText
-                If ItemGroupRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemGroupRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemGroupRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemGroupRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemGroupRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemGroupRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemGroupRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemGroupRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemGroupRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemGroupRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemGroupRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemGroupRet.SelectSingleNode("./Name").InnerText
                 If ItemGroupRet.SelectSingleNode("./IsActive") IsNot Nothing Then .IsActive = ItemGroupRet.SelectSingleNode("./IsActive").InnerText

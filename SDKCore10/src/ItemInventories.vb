@@ -867,8 +867,8 @@ Public Class ItemInventories
             Dim _record As New ItemInventory
             With _record
                 If ItemInventoryRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemInventoryRet.SelectSingleNode("./ListID").InnerText
-                If ItemInventoryRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemInventoryRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemInventoryRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemInventoryRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemInventoryRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemInventoryRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemInventoryRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemInventoryRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemInventoryRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemInventoryRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemInventoryRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemInventoryRet.SelectSingleNode("./Name").InnerText
                 If ItemInventoryRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = ItemInventoryRet.SelectSingleNode("./FullName").InnerText

@@ -924,8 +924,8 @@ Public Class ItemInventoryAssemblies
             Dim _record As New ItemInventoryAssembly
             With _record
                 If ItemInventoryAssemblyRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemInventoryAssemblyRet.SelectSingleNode("./ListID").InnerText
-                If ItemInventoryAssemblyRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemInventoryAssemblyRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemInventoryAssemblyRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemInventoryAssemblyRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemInventoryAssemblyRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemInventoryAssemblyRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemInventoryAssemblyRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemInventoryAssemblyRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemInventoryAssemblyRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemInventoryAssemblyRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemInventoryAssemblyRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemInventoryAssemblyRet.SelectSingleNode("./Name").InnerText
                 If ItemInventoryAssemblyRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = ItemInventoryAssemblyRet.SelectSingleNode("./FullName").InnerText
@@ -958,7 +958,7 @@ Public Class ItemInventoryAssemblies
                 If ItemInventoryAssemblyRet.SelectSingleNode("./BuildPoint") IsNot Nothing Then .BuildPoint = ItemInventoryAssemblyRet.SelectSingleNode("./BuildPoint").InnerText
                 If ItemInventoryAssemblyRet.SelectSingleNode("./QuantityOnHand") IsNot Nothing Then .QuantityOnHand = ItemInventoryAssemblyRet.SelectSingleNode("./QuantityOnHand").InnerText
                 If ItemInventoryAssemblyRet.SelectSingleNode("./TotalValue") IsNot Nothing Then .TotalValue = ItemInventoryAssemblyRet.SelectSingleNode("./TotalValue").InnerText
-                If ItemInventoryAssemblyRet.SelectSingleNode("./InventoryDate") IsNot Nothing Then .InventoryDate = DTFQTDB(ItemInventoryAssemblyRet.SelectSingleNode("./InventoryDate").InnerText)
+                If ItemInventoryAssemblyRet.SelectSingleNode("./InventoryDate") IsNot Nothing Then .InventoryDate = DateTimeFromQBToDB(ItemInventoryAssemblyRet.SelectSingleNode("./InventoryDate").InnerText)
                 If ItemInventoryAssemblyRet.SelectSingleNode("./Max") IsNot Nothing Then .Max = ItemInventoryAssemblyRet.SelectSingleNode("./Max").InnerText
                 If ItemInventoryAssemblyRet.SelectSingleNode("./AverageCost") IsNot Nothing Then .AverageCost = ItemInventoryAssemblyRet.SelectSingleNode("./AverageCost").InnerText
                 If ItemInventoryAssemblyRet.SelectSingleNode("./QuantityOnOrder") IsNot Nothing Then .QuantityOnOrder = ItemInventoryAssemblyRet.SelectSingleNode("./QuantityOnOrder").InnerText

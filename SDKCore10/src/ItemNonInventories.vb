@@ -944,8 +944,8 @@ Public Class ItemNonInventories
             Dim _record As New ItemNonInventory
             With _record
                 If ItemNonInventoryRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemNonInventoryRet.SelectSingleNode("./ListID").InnerText
-                If ItemNonInventoryRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemNonInventoryRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemNonInventoryRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemNonInventoryRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemNonInventoryRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemNonInventoryRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemNonInventoryRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemNonInventoryRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemNonInventoryRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemNonInventoryRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemNonInventoryRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemNonInventoryRet.SelectSingleNode("./Name").InnerText
                 If ItemNonInventoryRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = ItemNonInventoryRet.SelectSingleNode("./FullName").InnerText

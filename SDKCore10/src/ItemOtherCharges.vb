@@ -942,8 +942,8 @@ Public Class ItemOtherCharges
             Dim _record As New ItemOtherCharge
             With _record
                 If ItemOtherChargeRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemOtherChargeRet.SelectSingleNode("./ListID").InnerText
-                If ItemOtherChargeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemOtherChargeRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemOtherChargeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemOtherChargeRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemOtherChargeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemOtherChargeRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemOtherChargeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemOtherChargeRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemOtherChargeRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemOtherChargeRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemOtherChargeRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemOtherChargeRet.SelectSingleNode("./Name").InnerText
                 If ItemOtherChargeRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = ItemOtherChargeRet.SelectSingleNode("./FullName").InnerText

@@ -80,9 +80,9 @@ Partial Public Class ItemPayments
             With itemPayment
                 If Not ItemPaymentRet.SelectSingleNode("./ListID") Is Nothing Then .ListID = ItemPaymentRet.SelectSingleNode("./ListID").InnerText
 
-                If Not ItemPaymentRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(ItemPaymentRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not ItemPaymentRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemPaymentRet.SelectSingleNode("./TimeCreated").InnerText)
 
-                If Not ItemPaymentRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(ItemPaymentRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not ItemPaymentRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(ItemPaymentRet.SelectSingleNode("./TimeModified").InnerText)
 
                 If Not ItemPaymentRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = ItemPaymentRet.SelectSingleNode("./EditSequence").InnerText
 

@@ -82,10 +82,10 @@ Partial Public Class ItemReceipts
                     .TxnID = ItemReceiptRet.SelectSingleNode("./TxnID").InnerText
                 End If
                 If ItemReceiptRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    .TimeCreated = DTFQTDB(ItemReceiptRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(ItemReceiptRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If ItemReceiptRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(ItemReceiptRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(ItemReceiptRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If ItemReceiptRet.SelectSingleNode("./EditSequence") IsNot Nothing Then
                     .EditSequence = ItemReceiptRet.SelectSingleNode("./EditSequence").InnerText
@@ -110,7 +110,7 @@ Partial Public Class ItemReceipts
                     End If
                 End If
                 If ItemReceiptRet.SelectSingleNode("./TxnDate") IsNot Nothing Then
-                    .TxnDate = DTFQTDB(ItemReceiptRet.SelectSingleNode("./TxnDate").InnerText)
+                    .TxnDate = DateTimeFromQBToDB(ItemReceiptRet.SelectSingleNode("./TxnDate").InnerText)
                 End If
                 If ItemReceiptRet.SelectSingleNode("./TotalAmount") IsNot Nothing Then
                     .TotalAmount = ItemReceiptRet.SelectSingleNode("./TotalAmount").InnerText
@@ -184,7 +184,7 @@ Partial Public Class ItemReceipts
                             End If
                             If bXmlNode.SelectSingleNode("./TxnDate") IsNot Nothing Then
                                 ' Linked transaction dates are kept as raw text, unlike the header
-                                ' dates, which go through DTFQTDB.
+                                ' dates, which go through DateTimeFromQBToDB.
                                 .TxnDate = bXmlNode.SelectSingleNode("./TxnDate").InnerText
                             End If
                             If bXmlNode.SelectSingleNode("./RefNumber") IsNot Nothing Then

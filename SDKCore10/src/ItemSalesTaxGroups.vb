@@ -2626,12 +2626,12 @@ Public Class ItemSalesTaxGroups
                 End If
 
                 If ItemSalesTaxGroupRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    .TimeCreated = DTFQTDB(ItemSalesTaxGroupRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(ItemSalesTaxGroupRet.SelectSingleNode("./TimeCreated").InnerText)
 
                 End If
 
                 If ItemSalesTaxGroupRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(ItemSalesTaxGroupRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(ItemSalesTaxGroupRet.SelectSingleNode("./TimeModified").InnerText)
 
                 End If
 

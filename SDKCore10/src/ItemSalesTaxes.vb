@@ -2985,12 +2985,12 @@ Retry:
 
                 If Not ItemSalesTaxRet.SelectSingleNode("./ListID") Is Nothing Then .ListID = ItemSalesTaxRet.SelectSingleNode("./ListID").InnerText
 
-                ' Both times pass through DTFQTDB before they are stored. The populate methods
+                ' Both times pass through DateTimeFromQBToDB before they are stored. The populate methods
                 ' later feed them to Convert.ToDateTime and Date.Parse, so the stored text has to
                 ' be readable by both.
-                If Not ItemSalesTaxRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(ItemSalesTaxRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not ItemSalesTaxRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemSalesTaxRet.SelectSingleNode("./TimeCreated").InnerText)
 
-                If Not ItemSalesTaxRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(ItemSalesTaxRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not ItemSalesTaxRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(ItemSalesTaxRet.SelectSingleNode("./TimeModified").InnerText)
 
                 If Not ItemSalesTaxRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = ItemSalesTaxRet.SelectSingleNode("./EditSequence").InnerText
 

@@ -943,8 +943,8 @@ Public Class ItemServices
             Dim _record As New ItemService
             With _record
                 If ItemServiceRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ItemServiceRet.SelectSingleNode("./ListID").InnerText
-                If ItemServiceRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ItemServiceRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ItemServiceRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ItemServiceRet.SelectSingleNode("./TimeModified").InnerText)
+                If ItemServiceRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ItemServiceRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ItemServiceRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ItemServiceRet.SelectSingleNode("./TimeModified").InnerText)
                 If ItemServiceRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ItemServiceRet.SelectSingleNode("./EditSequence").InnerText
                 If ItemServiceRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ItemServiceRet.SelectSingleNode("./Name").InnerText
                 If ItemServiceRet.SelectSingleNode("./FullName") IsNot Nothing Then .FullName = ItemServiceRet.SelectSingleNode("./FullName").InnerText

@@ -2155,13 +2155,13 @@ Public Class ItemSitess
                 If ItemSitesRet.SelectSingleNode("./ListID") Is Nothing Then
                 Else : .ListID = ItemSitesRet.SelectSingleNode("./ListID").InnerText
                 End If
-                ' Times go through DTFQTDB before storage. The writers later parse the stored text
+                ' Times go through DateTimeFromQBToDB before storage. The writers later parse the stored text
                 ' with Convert.ToDateTime and Date.Parse.
                 If ItemSitesRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                Else : .TimeCreated = DTFQTDB(ItemSitesRet.SelectSingleNode("./TimeCreated").InnerText)
+                Else : .TimeCreated = DateTimeFromQBToDB(ItemSitesRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If ItemSitesRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                Else : .TimeModified = DTFQTDB(ItemSitesRet.SelectSingleNode("./TimeModified").InnerText)
+                Else : .TimeModified = DateTimeFromQBToDB(ItemSitesRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If ItemSitesRet.SelectSingleNode("./EditSequence") Is Nothing Then
                 Else : .EditSequence = ItemSitesRet.SelectSingleNode("./EditSequence").InnerText

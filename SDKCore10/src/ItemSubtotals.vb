@@ -2062,8 +2062,8 @@ MISTAKE:        BuildXmlTableHeaderModRq(TableNameQB, _requestID)
             Dim itemSubtotal As New ItemSubtotal
             With itemSubtotal
                 If ItemSubtotalRet.SelectSingleNode("./" & "ListID") Is Nothing = False Then .ListID = ItemSubtotalRet.SelectSingleNode("./" & "ListID").InnerText
-                If ItemSubtotalRet.SelectSingleNode("./" & "TimeCreated") Is Nothing = False Then .TimeCreated = Module_SDKCore.DTFQTDB(ItemSubtotalRet.SelectSingleNode("./" & "TimeCreated").InnerText)
-                If ItemSubtotalRet.SelectSingleNode("./" & "TimeModified") Is Nothing = False Then .TimeModified = Module_SDKCore.DTFQTDB(ItemSubtotalRet.SelectSingleNode("./" & "TimeModified").InnerText)
+                If ItemSubtotalRet.SelectSingleNode("./" & "TimeCreated") Is Nothing = False Then .TimeCreated = Module_SDKCore.DateTimeFromQBToDB(ItemSubtotalRet.SelectSingleNode("./" & "TimeCreated").InnerText)
+                If ItemSubtotalRet.SelectSingleNode("./" & "TimeModified") Is Nothing = False Then .TimeModified = Module_SDKCore.DateTimeFromQBToDB(ItemSubtotalRet.SelectSingleNode("./" & "TimeModified").InnerText)
                 If ItemSubtotalRet.SelectSingleNode("./" & "EditSequence") Is Nothing = False Then .EditSequence = ItemSubtotalRet.SelectSingleNode("./" & "EditSequence").InnerText
                 If ItemSubtotalRet.SelectSingleNode("./" & "Name") Is Nothing = False Then .Name = ItemSubtotalRet.SelectSingleNode("./" & "Name").InnerText
                 If ItemSubtotalRet.SelectSingleNode("./" & "BarCodeValue") Is Nothing = False Then .BarCodeValue = ItemSubtotalRet.SelectSingleNode("./" & "BarCodeValue").InnerText

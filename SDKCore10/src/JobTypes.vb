@@ -693,7 +693,7 @@ Public Class JobTypes
                         ' its own leading comma.
                         If _data.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture the string that
-                            ' DTFQTDB produced when parsing.
+                            ' DateTimeFromQBToDB produced when parsing.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_data.TimeCreated))
                             _sqlStmt = _sqlStmt & "TimeCreated=@TimeCreated"
                         End If
@@ -1526,8 +1526,8 @@ Public Class JobTypes
                 ' Each child element is optional. A missing element leaves the property at its
                 ' default, and the writers then skip that column.
                 If JobTypeRet.SelectSingleNode("./" + "ListID") Is Nothing = False Then .ListID = JobTypeRet.SelectSingleNode("./" + "ListID").InnerText
-                If JobTypeRet.SelectSingleNode("./" + "TimeCreated") Is Nothing = False Then .TimeCreated = DTFQTDB(JobTypeRet.SelectSingleNode("./" + "TimeCreated").InnerText)
-                If JobTypeRet.SelectSingleNode("./" + "TimeModified") Is Nothing = False Then .TimeModified = DTFQTDB(JobTypeRet.SelectSingleNode("./" + "TimeModified").InnerText)
+                If JobTypeRet.SelectSingleNode("./" + "TimeCreated") Is Nothing = False Then .TimeCreated = DateTimeFromQBToDB(JobTypeRet.SelectSingleNode("./" + "TimeCreated").InnerText)
+                If JobTypeRet.SelectSingleNode("./" + "TimeModified") Is Nothing = False Then .TimeModified = DateTimeFromQBToDB(JobTypeRet.SelectSingleNode("./" + "TimeModified").InnerText)
                 If JobTypeRet.SelectSingleNode("./" + "EditSequence") Is Nothing = False Then .EditSequence = JobTypeRet.SelectSingleNode("./" + "EditSequence").InnerText
                 If JobTypeRet.SelectSingleNode("./" + "Name") Is Nothing = False Then .Name = JobTypeRet.SelectSingleNode("./" + "Name").InnerText
                 If JobTypeRet.SelectSingleNode("./" + "FullName") Is Nothing = False Then .FullName = JobTypeRet.SelectSingleNode("./" + "FullName").InnerText

@@ -994,11 +994,11 @@ Public Class JournalEntries
             Dim _record As New JournalEntry
             With _record
                 If JournalEntryRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = JournalEntryRet.SelectSingleNode("./TxnID").InnerText
-                If JournalEntryRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(JournalEntryRet.SelectSingleNode("./TimeCreated").InnerText)
-                If JournalEntryRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(JournalEntryRet.SelectSingleNode("./TimeModified").InnerText)
+                If JournalEntryRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(JournalEntryRet.SelectSingleNode("./TimeCreated").InnerText)
+                If JournalEntryRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(JournalEntryRet.SelectSingleNode("./TimeModified").InnerText)
                 If JournalEntryRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = JournalEntryRet.SelectSingleNode("./EditSequence").InnerText
                 If JournalEntryRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = JournalEntryRet.SelectSingleNode("./TxnNumber").InnerText
-                If JournalEntryRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(JournalEntryRet.SelectSingleNode("./TxnDate").InnerText)
+                If JournalEntryRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(JournalEntryRet.SelectSingleNode("./TxnDate").InnerText)
                 If JournalEntryRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = JournalEntryRet.SelectSingleNode("./RefNumber").InnerText
                 If JournalEntryRet.SelectSingleNode("./Memo") IsNot Nothing Then .Memo = JournalEntryRet.SelectSingleNode("./Memo").InnerText
                 If JournalEntryRet.SelectSingleNode("./IsAdjustment") IsNot Nothing Then .IsAdjustment = JournalEntryRet.SelectSingleNode("./IsAdjustment").InnerText

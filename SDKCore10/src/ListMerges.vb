@@ -449,13 +449,13 @@ Public Class ListMerges
                 If ListMergeType.SelectSingleNode("./ListMergeType") IsNot Nothing Then .ListMergeType = ListMergeType.SelectSingleNode("./ListMergeType").InnerText
                 If ListMergeType.SelectSingleNode("./MergedFrom") IsNot Nothing Then
                     If ListMergeType.SelectSingleNode("./MergedFrom/ListID") IsNot Nothing Then .MergedFrom_ListID = ListMergeType.SelectSingleNode("./MergedFrom/ListID").InnerText
-                    If ListMergeType.SelectSingleNode("./MergedFrom/TimeDeleted") IsNot Nothing Then .MergedFrom_TimeDeleted = DTFQTDB(ListMergeType.SelectSingleNode("./MergedFrom/TimeDeleted").InnerText)
+                    If ListMergeType.SelectSingleNode("./MergedFrom/TimeDeleted") IsNot Nothing Then .MergedFrom_TimeDeleted = DateTimeFromQBToDB(ListMergeType.SelectSingleNode("./MergedFrom/TimeDeleted").InnerText)
                     If ListMergeType.SelectSingleNode("./MergedFrom/FullName") IsNot Nothing Then .MergedFrom_FullName = ListMergeType.SelectSingleNode("./MergedFrom/FullName").InnerText
                 End If
                 If ListMergeType.SelectSingleNode("./MergedTo") IsNot Nothing Then
                     If ListMergeType.SelectSingleNode("./MergedTo/ListID") IsNot Nothing Then .MergedTo_ListID = ListMergeType.SelectSingleNode("./MergedTo/ListID").InnerText
-                    If ListMergeType.SelectSingleNode("./MergedTo/TimeCreated") IsNot Nothing Then .MergedTo_TimeCreated = DTFQTDB(ListMergeType.SelectSingleNode("./MergedTo/TimeCreated").InnerText)
-                    If ListMergeType.SelectSingleNode("./MergedTo/TimeModified") IsNot Nothing Then .MergedTo_TimeModified = DTFQTDB(ListMergeType.SelectSingleNode("./MergedTo/TimeModified").InnerText)
+                    If ListMergeType.SelectSingleNode("./MergedTo/TimeCreated") IsNot Nothing Then .MergedTo_TimeCreated = DateTimeFromQBToDB(ListMergeType.SelectSingleNode("./MergedTo/TimeCreated").InnerText)
+                    If ListMergeType.SelectSingleNode("./MergedTo/TimeModified") IsNot Nothing Then .MergedTo_TimeModified = DateTimeFromQBToDB(ListMergeType.SelectSingleNode("./MergedTo/TimeModified").InnerText)
                     If ListMergeType.SelectSingleNode("./MergedTo/EditSequence") IsNot Nothing Then .MergedTo_EditSequence = ListMergeType.SelectSingleNode("./MergedTo/EditSequence").InnerText
                     If ListMergeType.SelectSingleNode("./MergedTo/FullName") IsNot Nothing Then .MergedTo_FullName = ListMergeType.SelectSingleNode("./MergedTo/FullName").InnerText
                 End If

@@ -42,7 +42,7 @@ Partial Module Module_SDKCore
         End Try
     End Sub
     '' <Summary> Changed QBTime Format from Date Time Format Qb to Date Time Format DB
-    Public Function DTFQTDB(_dateFromQb As String) As String
+    Public Function DateTimeFromQBToDB(_dateFromQb As String) As String
         Try
             Dim lngYear As Integer = 0
             Dim lngMonth As Integer = 0

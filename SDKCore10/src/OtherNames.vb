@@ -3070,11 +3070,11 @@ RetryOtherNameMod:
 
                     If OtherNameRet.SelectSingleNode("./ListID") Is Nothing = False Then .ListID = OtherNameRet.SelectSingleNode("./ListID").InnerText
 
-                    ' Times pass through DTFQTDB before being stored. The populate routines later
+                    ' Times pass through DateTimeFromQBToDB before being stored. The populate routines later
                     ' parse the result with Convert.ToDateTime.
-                    If OtherNameRet.SelectSingleNode("./TimeCreated") Is Nothing = False Then .TimeCreated = DTFQTDB(OtherNameRet.SelectSingleNode("./TimeCreated").InnerText)
+                    If OtherNameRet.SelectSingleNode("./TimeCreated") Is Nothing = False Then .TimeCreated = DateTimeFromQBToDB(OtherNameRet.SelectSingleNode("./TimeCreated").InnerText)
 
-                    If OtherNameRet.SelectSingleNode("./TimeModified") Is Nothing = False Then .TimeModified = DTFQTDB(OtherNameRet.SelectSingleNode("./TimeModified").InnerText)
+                    If OtherNameRet.SelectSingleNode("./TimeModified") Is Nothing = False Then .TimeModified = DateTimeFromQBToDB(OtherNameRet.SelectSingleNode("./TimeModified").InnerText)
 
                     If OtherNameRet.SelectSingleNode("./EditSequence") Is Nothing = False Then .EditSequence = OtherNameRet.SelectSingleNode("./EditSequence").InnerText
 

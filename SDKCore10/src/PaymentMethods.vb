@@ -1447,8 +1447,8 @@ Public Class PaymentMethods
                 ' Elements missing from the XML leave the property as the new object set it. The
                 ' populate methods leave out any property equal to "", so such columns are not
                 ' written.
-                If Not PaymentMethodRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(PaymentMethodRet.SelectSingleNode("./TimeCreated").InnerText)
-                If Not PaymentMethodRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(PaymentMethodRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not PaymentMethodRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(PaymentMethodRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not PaymentMethodRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(PaymentMethodRet.SelectSingleNode("./TimeModified").InnerText)
                 If Not PaymentMethodRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = PaymentMethodRet.SelectSingleNode("./EditSequence").InnerText
                 If Not PaymentMethodRet.SelectSingleNode("./Name") Is Nothing Then .Name = PaymentMethodRet.SelectSingleNode("./Name").InnerText
                 If Not PaymentMethodRet.SelectSingleNode("./IsActive") Is Nothing Then .IsActive = PaymentMethodRet.SelectSingleNode("./IsActive").InnerText

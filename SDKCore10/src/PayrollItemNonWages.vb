@@ -1242,8 +1242,8 @@ Public Class PayrollItemNonWages
 				' with <> "", and VB treats Nothing as equal to "". A missing element and an empty
 				' one therefore both leave the column out of the statement.
 				If Not (PayrollItemNonWageRet.SelectSingleNode("./ListID") Is Nothing) Then newPayrollItemNonWage.ListID = PayrollItemNonWageRet.SelectSingleNode("./ListID").InnerText
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeCreated") Is Nothing) Then newPayrollItemNonWage.TimeCreated = DTFQTDB(PayrollItemNonWageRet.SelectSingleNode("./TimeCreated").InnerText)
-				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeModified") Is Nothing) Then newPayrollItemNonWage.TimeModified = DTFQTDB(PayrollItemNonWageRet.SelectSingleNode("./TimeModified").InnerText)
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeCreated") Is Nothing) Then newPayrollItemNonWage.TimeCreated = DateTimeFromQBToDB(PayrollItemNonWageRet.SelectSingleNode("./TimeCreated").InnerText)
+				If Not (PayrollItemNonWageRet.SelectSingleNode("./TimeModified") Is Nothing) Then newPayrollItemNonWage.TimeModified = DateTimeFromQBToDB(PayrollItemNonWageRet.SelectSingleNode("./TimeModified").InnerText)
 				If Not (PayrollItemNonWageRet.SelectSingleNode("./EditSequence") Is Nothing) Then newPayrollItemNonWage.EditSequence = PayrollItemNonWageRet.SelectSingleNode("./EditSequence").InnerText
 				If Not (PayrollItemNonWageRet.SelectSingleNode("./Name") Is Nothing) Then newPayrollItemNonWage.Name = PayrollItemNonWageRet.SelectSingleNode("./Name").InnerText
 				If Not (PayrollItemNonWageRet.SelectSingleNode("./IsActive") Is Nothing) Then newPayrollItemNonWage.IsActive = PayrollItemNonWageRet.SelectSingleNode("./IsActive").InnerText

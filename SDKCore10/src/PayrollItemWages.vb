@@ -1259,13 +1259,13 @@ Public Class PayrollItemWages
                     .ListID = PayrollItemWageRet.SelectSingleNode("./ListID").InnerText
                 End If
                 If PayrollItemWageRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    ' Times pass through DTFQTDB before they are stored. The SQL writers later
+                    ' Times pass through DateTimeFromQBToDB before they are stored. The SQL writers later
                     ' read them back with Convert.ToDateTime, so the stored text must stay
                     ' parseable.
-                    .TimeCreated = DTFQTDB(PayrollItemWageRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(PayrollItemWageRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If PayrollItemWageRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(PayrollItemWageRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(PayrollItemWageRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If PayrollItemWageRet.SelectSingleNode("./EditSequence") IsNot Nothing Then
                     .EditSequence = PayrollItemWageRet.SelectSingleNode("./EditSequence").InnerText

@@ -2044,8 +2044,8 @@ RedoIfError:
             With pl
 
                 If Not PriceLevelRet.SelectSingleNode("./ListID") Is Nothing Then .ListID = PriceLevelRet.SelectSingleNode("./ListID").InnerText
-                If Not PriceLevelRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(PriceLevelRet.SelectSingleNode("./TimeCreated").InnerText)
-                If Not PriceLevelRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(PriceLevelRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not PriceLevelRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(PriceLevelRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not PriceLevelRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(PriceLevelRet.SelectSingleNode("./TimeModified").InnerText)
                 If Not PriceLevelRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = PriceLevelRet.SelectSingleNode("./EditSequence").InnerText
                 If Not PriceLevelRet.SelectSingleNode("./Name") Is Nothing Then .Name = PriceLevelRet.SelectSingleNode("./Name").InnerText
                 If Not PriceLevelRet.SelectSingleNode("./IsActive") Is Nothing Then .IsActive = PriceLevelRet.SelectSingleNode("./IsActive").InnerText

@@ -11,7 +11,7 @@ Partial Public Class PurchaseOrders
     ''' </summary>
     Public Sub WalkPurchaseOrderRet(ByVal PurchaseOrderRet As XmlNode, _
                                     ByVal _purchaseOrderList As List(Of PurchaseOrder))
-        ' Every exception below is caught at the end of this method, including one from DTFQTDB on
+        ' Every exception below is caught at the end of this method, including one from DateTimeFromQBToDB on
         ' a bad date or from Add on a list that is Nothing. The caller only sees the order missing
         ' from the list.
         Try
@@ -35,9 +35,9 @@ Partial Public Class PurchaseOrders
                 'TxnID
                 If Not PurchaseOrderRet.SelectSingleNode("./TxnID") Is Nothing Then .TxnID = PurchaseOrderRet.SelectSingleNode("./TxnID").InnerText
                 'TimeCreated
-                If Not PurchaseOrderRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(PurchaseOrderRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not PurchaseOrderRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(PurchaseOrderRet.SelectSingleNode("./TimeCreated").InnerText)
                 'TimeModified
-                If Not PurchaseOrderRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(PurchaseOrderRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not PurchaseOrderRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(PurchaseOrderRet.SelectSingleNode("./TimeModified").InnerText)
                 'EditSequence
                 If Not PurchaseOrderRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = PurchaseOrderRet.SelectSingleNode("./EditSequence").InnerText
                 'TxnNumber
@@ -79,7 +79,7 @@ Partial Public Class PurchaseOrders
                     If Not PurchaseOrderRet.SelectSingleNode("./TemplateRef/FullName") Is Nothing Then .TemplateRef_FullName = PurchaseOrderRet.SelectSingleNode("./TemplateRef/FullName").InnerText
                 End If
                 'TxnDate
-                If Not PurchaseOrderRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DTFQTDB(PurchaseOrderRet.SelectSingleNode("./TxnDate").InnerText)
+                If Not PurchaseOrderRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DateTimeFromQBToDB(PurchaseOrderRet.SelectSingleNode("./TxnDate").InnerText)
                 'RefNumber
                 If Not PurchaseOrderRet.SelectSingleNode("./RefNumber") Is Nothing Then .RefNumber = PurchaseOrderRet.SelectSingleNode("./RefNumber").InnerText
                 'VendorAddress
@@ -117,9 +117,9 @@ Partial Public Class PurchaseOrders
                     If Not PurchaseOrderRet.SelectSingleNode("./TermsRef/FullName") Is Nothing Then .TermsRef_FullName = PurchaseOrderRet.SelectSingleNode("./TermsRef/FullName").InnerText
                 End If
                 'DueDate
-                If Not PurchaseOrderRet.SelectSingleNode("./DueDate") Is Nothing Then .DueDate = DTFQTDB(PurchaseOrderRet.SelectSingleNode("./DueDate").InnerText)
+                If Not PurchaseOrderRet.SelectSingleNode("./DueDate") Is Nothing Then .DueDate = DateTimeFromQBToDB(PurchaseOrderRet.SelectSingleNode("./DueDate").InnerText)
                 'ExpectedDate
-                If Not PurchaseOrderRet.SelectSingleNode("./ExpectedDate") Is Nothing Then .ExpectedDate = DTFQTDB(PurchaseOrderRet.SelectSingleNode("./ExpectedDate").InnerText)
+                If Not PurchaseOrderRet.SelectSingleNode("./ExpectedDate") Is Nothing Then .ExpectedDate = DateTimeFromQBToDB(PurchaseOrderRet.SelectSingleNode("./ExpectedDate").InnerText)
                 'ShipMethodRef
                 If Not PurchaseOrderRet.SelectSingleNode("./ShipMethodRef") Is Nothing Then
                     If Not PurchaseOrderRet.SelectSingleNode("./ShipMethodRef/ListID") Is Nothing Then .ShipMethodRef_ListID = PurchaseOrderRet.SelectSingleNode("./ShipMethodRef/ListID").InnerText

@@ -69,10 +69,10 @@ Partial Public Class ReceivePayments
                 ' A payment without a TxnID is dropped. Exit Sub leaves before the Add at the end,
                 ' and its TxnID is the parent key for every applied transaction below.
                 If ReceivePaymentRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = ReceivePaymentRet.SelectSingleNode("./TxnID").InnerText Else Exit Sub
-                ' Timestamps and dates go through DTFQTDB, while other scalar fields are copied as
+                ' Timestamps and dates go through DateTimeFromQBToDB, while other scalar fields are copied as
                 ' their inner text.
-                If ReceivePaymentRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ReceivePaymentRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ReceivePaymentRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ReceivePaymentRet.SelectSingleNode("./TimeModified").InnerText)
+                If ReceivePaymentRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ReceivePaymentRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ReceivePaymentRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ReceivePaymentRet.SelectSingleNode("./TimeModified").InnerText)
                 If ReceivePaymentRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ReceivePaymentRet.SelectSingleNode("./EditSequence").InnerText
                 If ReceivePaymentRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = ReceivePaymentRet.SelectSingleNode("./TxnNumber").InnerText
                 'Get the CustomerRef List ID and Name
@@ -85,7 +85,7 @@ Partial Public Class ReceivePayments
                     If ReceivePaymentRet.SelectSingleNode("./ARAccountRef/ListID") IsNot Nothing Then .ARAccountRef_ListID = ReceivePaymentRet.SelectSingleNode("./ARAccountRef/ListID").InnerText
                     If ReceivePaymentRet.SelectSingleNode("./ARAccountRef/FullName") IsNot Nothing Then .ARAccountRef_FullName = ReceivePaymentRet.SelectSingleNode("./ARAccountRef/FullName").InnerText
                 End If
-                If ReceivePaymentRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(ReceivePaymentRet.SelectSingleNode("./TxnDate").InnerText)
+                If ReceivePaymentRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(ReceivePaymentRet.SelectSingleNode("./TxnDate").InnerText)
                 If ReceivePaymentRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = ReceivePaymentRet.SelectSingleNode("./RefNumber").InnerText
                 If ReceivePaymentRet.SelectSingleNode("./TotalAmount") IsNot Nothing Then .TotalAmount = ReceivePaymentRet.SelectSingleNode("./TotalAmount").InnerText
                 'Get the CurrencyRefID and Name
@@ -134,9 +134,9 @@ Partial Public Class ReceivePayments
                         If ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ReconBatchID") IsNot Nothing Then .CCTRI_ReconBatchID = ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ReconBatchID").InnerText
                         If ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentGroupingCode") IsNot Nothing Then .CCTRI_PaymentGroupingCode = ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentGroupingCode").InnerText
                         If ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentStatus") IsNot Nothing Then .CCTRI_PaymentStatus = ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentStatus").InnerText
-                        ' The authorization time is converted with DTFQTDB like the other
+                        ' The authorization time is converted with DateTimeFromQBToDB like the other
                         ' timestamps. The authorization stamp next to it stays as raw text.
-                        If ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime") IsNot Nothing Then .CCTRI_TxnAuthorizationTime = DTFQTDB(ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime").InnerText)
+                        If ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime") IsNot Nothing Then .CCTRI_TxnAuthorizationTime = DateTimeFromQBToDB(ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime").InnerText)
                         If ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationStamp") IsNot Nothing Then .CCTRI_TxnAuthorizationStamp = ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationStamp").InnerText
                         If ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ClientTransID") IsNot Nothing Then .CCTRI_ClientTransID = ReceivePaymentRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ClientTransID").InnerText
                     End If
@@ -165,7 +165,7 @@ Partial Public Class ReceivePayments
                             If appliedToTxnNode.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = appliedToTxnNode.SelectSingleNode("./TxnID").InnerText
                             If appliedToTxnNode.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = appliedToTxnNode.SelectSingleNode("./TxnType").InnerText
                             ' The applied transaction's date is stored as raw text and is not
-                            ' passed through DTFQTDB like the payment's own dates.
+                            ' passed through DateTimeFromQBToDB like the payment's own dates.
                             If appliedToTxnNode.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = appliedToTxnNode.SelectSingleNode("./TxnDate").InnerText
                             If appliedToTxnNode.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = appliedToTxnNode.SelectSingleNode("./RefNumber").InnerText
                             If appliedToTxnNode.SelectSingleNode("./BalanceRemaining") IsNot Nothing Then .BalanceRemaining = appliedToTxnNode.SelectSingleNode("./BalanceRemaining").InnerText

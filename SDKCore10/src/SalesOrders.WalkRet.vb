@@ -28,10 +28,10 @@ Partial Public Class SalesOrders
                 ' SalesOrder default in place. TxnID comes first because every child record copies
                 ' it as its parent key.
                 If SalesOrderRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = SalesOrderRet.SelectSingleNode("./TxnID").InnerText 'As String 
-                ' Date and time fields go through DTFQTDB. The other header fields take InnerText
+                ' Date and time fields go through DateTimeFromQBToDB. The other header fields take InnerText
                 ' as it stands.
-                If SalesOrderRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(SalesOrderRet.SelectSingleNode("./TimeCreated").InnerText)
-                If SalesOrderRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(SalesOrderRet.SelectSingleNode("./TimeModified").InnerText)
+                If SalesOrderRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(SalesOrderRet.SelectSingleNode("./TimeCreated").InnerText)
+                If SalesOrderRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(SalesOrderRet.SelectSingleNode("./TimeModified").InnerText)
                 If SalesOrderRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = SalesOrderRet.SelectSingleNode("./EditSequence").InnerText 'As String 
                 If SalesOrderRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = SalesOrderRet.SelectSingleNode("./TxnNumber").InnerText 'As String 
                 ' The Ref parent is tested before its parts. A Ref that carries only one of ListID
@@ -48,7 +48,7 @@ Partial Public Class SalesOrders
                     If SalesOrderRet.SelectSingleNode("./TemplateRef/ListID") IsNot Nothing Then .TemplateRef_ListID = SalesOrderRet.SelectSingleNode("./TemplateRef/ListID").InnerText 'As String 
                     If SalesOrderRet.SelectSingleNode("./TemplateRef/FullName") IsNot Nothing Then .TemplateRef_FullName = SalesOrderRet.SelectSingleNode("./TemplateRef/FullName").InnerText 'As String 
                 End If
-                If SalesOrderRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(SalesOrderRet.SelectSingleNode("./TxnDate").InnerText)
+                If SalesOrderRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(SalesOrderRet.SelectSingleNode("./TxnDate").InnerText)
                 If SalesOrderRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = SalesOrderRet.SelectSingleNode("./RefNumber").InnerText 'As String 
                 ' Both addresses read the same ten parts. An address with only some parts present
                 ' leaves the rest at their defaults.
@@ -81,13 +81,13 @@ Partial Public Class SalesOrders
                     If SalesOrderRet.SelectSingleNode("./TermsRef/ListID") IsNot Nothing Then .TermsRef_ListID = SalesOrderRet.SelectSingleNode("./TermsRef/ListID").InnerText 'As String 
                     If SalesOrderRet.SelectSingleNode("./TermsRef/FullName") IsNot Nothing Then .TermsRef_FullName = SalesOrderRet.SelectSingleNode("./TermsRef/FullName").InnerText 'As String 
                 End If
-                If SalesOrderRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DTFQTDB(SalesOrderRet.SelectSingleNode("./DueDate").InnerText)
+                If SalesOrderRet.SelectSingleNode("./DueDate") IsNot Nothing Then .DueDate = DateTimeFromQBToDB(SalesOrderRet.SelectSingleNode("./DueDate").InnerText)
                 If SalesOrderRet.SelectSingleNode("./SalesRepRef") IsNot Nothing Then
                     If SalesOrderRet.SelectSingleNode("./SalesRepRef/ListID") IsNot Nothing Then .SalesRepRef_ListID = SalesOrderRet.SelectSingleNode("./SalesRepRef/ListID").InnerText 'As String 
                     If SalesOrderRet.SelectSingleNode("./SalesRepRef/FullName") IsNot Nothing Then .SalesRepRef_FullName = SalesOrderRet.SelectSingleNode("./SalesRepRef/FullName").InnerText 'As String 
                 End If
                 If SalesOrderRet.SelectSingleNode("./FOB") IsNot Nothing Then .FOB = SalesOrderRet.SelectSingleNode("./FOB").InnerText 'As String 
-                If SalesOrderRet.SelectSingleNode("./ShipDate") IsNot Nothing Then .ShipDate = DTFQTDB(SalesOrderRet.SelectSingleNode("./ShipDate").InnerText)
+                If SalesOrderRet.SelectSingleNode("./ShipDate") IsNot Nothing Then .ShipDate = DateTimeFromQBToDB(SalesOrderRet.SelectSingleNode("./ShipDate").InnerText)
                 If SalesOrderRet.SelectSingleNode("./ShipMethodRef") IsNot Nothing Then
                     If SalesOrderRet.SelectSingleNode("./ShipMethodRef/ListID") IsNot Nothing Then .ShipMethodRef_ListID = SalesOrderRet.SelectSingleNode("./ShipMethodRef/ListID").InnerText 'As String 
                     If SalesOrderRet.SelectSingleNode("./ShipMethodRef/FullName") IsNot Nothing Then .ShipMethodRef_FullName = SalesOrderRet.SelectSingleNode("./ShipMethodRef/FullName").InnerText 'As String 

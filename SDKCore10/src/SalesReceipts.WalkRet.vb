@@ -32,11 +32,11 @@ Partial Public Class SalesReceipts
 
                 ''record
                 If Not SalesReceiptRet.SelectSingleNode("./TxnID") Is Nothing Then .TxnID = SalesReceiptRet.SelectSingleNode("./TxnID").InnerText
-                ' Date texts pass through DTFQTDB before they are stored; TxnDate, DueDate and
+                ' Date texts pass through DateTimeFromQBToDB before they are stored; TxnDate, DueDate and
                 ' ShipDate below do the same. Each path is searched twice, once in the test and
                 ' once in the read, so both copies must be changed together.
-                If Not SalesReceiptRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(SalesReceiptRet.SelectSingleNode("./TimeCreated").InnerText)
-                If Not SalesReceiptRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(SalesReceiptRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not SalesReceiptRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(SalesReceiptRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not SalesReceiptRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(SalesReceiptRet.SelectSingleNode("./TimeModified").InnerText)
                 ' If an element appears more than once, SelectSingleNode returns the first match,
                 ' so only the first value is kept.
                 If Not SalesReceiptRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = SalesReceiptRet.SelectSingleNode("./EditSequence").InnerText
@@ -56,7 +56,7 @@ Partial Public Class SalesReceipts
                     If Not SalesReceiptRet.SelectSingleNode("./TemplateRef/ListID") Is Nothing Then .TemplateRef_ListID = SalesReceiptRet.SelectSingleNode("./TemplateRef/ListID").InnerText
                     If Not SalesReceiptRet.SelectSingleNode("./TemplateRef/FullName") Is Nothing Then .TemplateRef_FullName = SalesReceiptRet.SelectSingleNode("./TemplateRef/FullName").InnerText
                 End If
-                If Not SalesReceiptRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DTFQTDB(SalesReceiptRet.SelectSingleNode("./TxnDate").InnerText)
+                If Not SalesReceiptRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DateTimeFromQBToDB(SalesReceiptRet.SelectSingleNode("./TxnDate").InnerText)
                 If Not SalesReceiptRet.SelectSingleNode("./RefNumber") Is Nothing Then .RefNumber = SalesReceiptRet.SelectSingleNode("./RefNumber").InnerText
                 ' Address parts are read one by one. A BillAddress with only some parts present
                 ' leaves the others at their starting values.
@@ -94,12 +94,12 @@ Partial Public Class SalesReceipts
                     If Not SalesReceiptRet.SelectSingleNode("./PaymentMethodRef/ListID") Is Nothing Then .PaymentMethodRef_ListID = SalesReceiptRet.SelectSingleNode("./PaymentMethodRef/ListID").InnerText
                     If Not SalesReceiptRet.SelectSingleNode("./PaymentMethodRef/FullName") Is Nothing Then .PaymentMethodRef_FullName = SalesReceiptRet.SelectSingleNode("./PaymentMethodRef/FullName").InnerText
                 End If
-                If Not SalesReceiptRet.SelectSingleNode("./DueDate") Is Nothing Then .DueDate = DTFQTDB(SalesReceiptRet.SelectSingleNode("./DueDate").InnerText)
+                If Not SalesReceiptRet.SelectSingleNode("./DueDate") Is Nothing Then .DueDate = DateTimeFromQBToDB(SalesReceiptRet.SelectSingleNode("./DueDate").InnerText)
                 If Not SalesReceiptRet.SelectSingleNode("./SalesRepRef") Is Nothing Then
                     If Not SalesReceiptRet.SelectSingleNode("./SalesRepRef/ListID") Is Nothing Then .SalesRepRef_ListID = SalesReceiptRet.SelectSingleNode("./SalesRepRef/ListID").InnerText
                     If Not SalesReceiptRet.SelectSingleNode("./SalesRepRef/FullName") Is Nothing Then .SalesRepRef_FullName = SalesReceiptRet.SelectSingleNode("./SalesRepRef/FullName").InnerText
                 End If
-                If Not SalesReceiptRet.SelectSingleNode("./ShipDate") Is Nothing Then .ShipDate = DTFQTDB(SalesReceiptRet.SelectSingleNode("./ShipDate").InnerText)
+                If Not SalesReceiptRet.SelectSingleNode("./ShipDate") Is Nothing Then .ShipDate = DateTimeFromQBToDB(SalesReceiptRet.SelectSingleNode("./ShipDate").InnerText)
                 If Not SalesReceiptRet.SelectSingleNode("./ShipMethodRef") Is Nothing Then
                     If Not SalesReceiptRet.SelectSingleNode("./ShipMethodRef/ListID") Is Nothing Then .ShipMethodRef_ListID = SalesReceiptRet.SelectSingleNode("./ShipMethodRef/ListID").InnerText
                     If Not SalesReceiptRet.SelectSingleNode("./ShipMethodRef/FullName") Is Nothing Then .ShipMethodRef_FullName = SalesReceiptRet.SelectSingleNode("./ShipMethodRef/FullName").InnerText
@@ -171,8 +171,8 @@ Partial Public Class SalesReceipts
                         If Not SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentGroupingCode") Is Nothing Then .CCTRI_PaymentGroupingCode = SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentGroupingCode").InnerText
                         If Not SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentStatus") Is Nothing Then .CCTRI_PaymentStatus = SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/PaymentStatus").InnerText
                         ' Of the card result fields read here, only TxnAuthorizationTime passes
-                        ' through DTFQTDB.
-                        If Not SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime") Is Nothing Then .CCTRI_TxnAuthorizationTime = DTFQTDB(SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime").InnerText)
+                        ' through DateTimeFromQBToDB.
+                        If Not SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime") Is Nothing Then .CCTRI_TxnAuthorizationTime = DateTimeFromQBToDB(SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationTime").InnerText)
                         If Not SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationStamp") Is Nothing Then .CCTRI_TxnAuthorizationStamp = SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/TxnAuthorizationStamp").InnerText
                         If Not SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ClientTransID") Is Nothing Then .CCTRI_ClientTransID = SalesReceiptRet.SelectSingleNode("./CreditCardTxnInfo/CreditCardTxnResultInfo/ClientTransID").InnerText
                     End If

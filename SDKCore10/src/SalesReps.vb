@@ -1462,12 +1462,12 @@ Letsgoagain:
                     .ListID = SalesRepRet.SelectSingleNode("./ListID").InnerText
                 End If
                 If Not SalesRepRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                    ' Both times pass through DTFQTDB, and the populate methods later parse its
+                    ' Both times pass through DateTimeFromQBToDB, and the populate methods later parse its
                     ' result with Convert.ToDateTime.
-                    .TimeCreated = DTFQTDB(SalesRepRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(SalesRepRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If Not SalesRepRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                    .TimeModified = DTFQTDB(SalesRepRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(SalesRepRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If Not SalesRepRet.SelectSingleNode("./EditSequence") Is Nothing Then
                     .EditSequence = SalesRepRet.SelectSingleNode("./EditSequence").InnerText

@@ -1574,11 +1574,11 @@ Public Class SalesTaxCodes
                 '(Some will be blank if not returned in the qbXML response)
                 '*******************************************************************
                 If Not SalesTaxCodeRet.SelectSingleNode("./ListID") Is Nothing Then .ListID = SalesTaxCodeRet.SelectSingleNode("./ListID").InnerText
-                ' Times pass through DTFQTDB here and through Convert.ToDateTime in the populate
-                ' methods. DTFQTDB output must therefore be text that Convert.ToDateTime can
+                ' Times pass through DateTimeFromQBToDB here and through Convert.ToDateTime in the populate
+                ' methods. DateTimeFromQBToDB output must therefore be text that Convert.ToDateTime can
                 ' parse.
-                If Not SalesTaxCodeRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(SalesTaxCodeRet.SelectSingleNode("./TimeCreated").InnerText)
-                If Not SalesTaxCodeRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(SalesTaxCodeRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not SalesTaxCodeRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(SalesTaxCodeRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not SalesTaxCodeRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(SalesTaxCodeRet.SelectSingleNode("./TimeModified").InnerText)
                 If Not SalesTaxCodeRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = SalesTaxCodeRet.SelectSingleNode("./EditSequence").InnerText
                 If Not SalesTaxCodeRet.SelectSingleNode("./Name") Is Nothing Then .Name = SalesTaxCodeRet.SelectSingleNode("./Name").InnerText
                 If Not SalesTaxCodeRet.SelectSingleNode("./IsActive") Is Nothing Then .IsActive = SalesTaxCodeRet.SelectSingleNode("./IsActive").InnerText

@@ -27,12 +27,12 @@ Partial Public Class SalesTaxPaymentChecks
             With _salesTaxPaymentCheck
                 If Not SalesTaxPaymentCheckRet.SelectSingleNode("./TxnID") Is Nothing Then _
                     .TxnID = SalesTaxPaymentCheckRet.SelectSingleNode("./TxnID").InnerText
-                ' The two timestamps and TxnDate are passed through DTFQTDB. Every other field is
+                ' The two timestamps and TxnDate are passed through DateTimeFromQBToDB. Every other field is
                 ' assigned the element's InnerText.
                 If Not SalesTaxPaymentCheckRet.SelectSingleNode("./TimeCreated") Is Nothing Then _
-                    .TimeCreated = DTFQTDB(SalesTaxPaymentCheckRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(SalesTaxPaymentCheckRet.SelectSingleNode("./TimeCreated").InnerText)
                 If Not SalesTaxPaymentCheckRet.SelectSingleNode("./TimeModified") Is Nothing Then _
-                    .TimeModified = DTFQTDB(SalesTaxPaymentCheckRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(SalesTaxPaymentCheckRet.SelectSingleNode("./TimeModified").InnerText)
                 If Not SalesTaxPaymentCheckRet.SelectSingleNode("./EditSequence") Is Nothing Then _
                     .EditSequence = SalesTaxPaymentCheckRet.SelectSingleNode("./EditSequence").InnerText
                 If Not SalesTaxPaymentCheckRet.SelectSingleNode("./TxnNumber") Is Nothing Then _
@@ -46,7 +46,7 @@ Partial Public Class SalesTaxPaymentChecks
                         .PayeeEntityRef_FullName = SalesTaxPaymentCheckRet.SelectSingleNode("./PayeeEntityRef/FullName").InnerText
                 End If
                 If Not SalesTaxPaymentCheckRet.SelectSingleNode("./TxnDate") Is Nothing Then _
-                    .TxnDate = DTFQTDB(SalesTaxPaymentCheckRet.SelectSingleNode("./TxnDate").InnerText)
+                    .TxnDate = DateTimeFromQBToDB(SalesTaxPaymentCheckRet.SelectSingleNode("./TxnDate").InnerText)
                 If Not SalesTaxPaymentCheckRet.SelectSingleNode("./BankAccountRef") Is Nothing Then
                     If Not SalesTaxPaymentCheckRet.SelectSingleNode("./BankAccountRef/ListID") Is Nothing Then _
                         .BankAccountRef_ListID = SalesTaxPaymentCheckRet.SelectSingleNode("./BankAccountRef/ListID").InnerText

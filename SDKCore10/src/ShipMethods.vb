@@ -1449,8 +1449,8 @@ Public Class ShipMethods
                 ' An element missing from the response leaves that property at its default. Later
                 ' this means the field is left out of the UPDATE or INSERT.
                 If ShipMethodRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = ShipMethodRet.SelectSingleNode("./ListID").InnerText
-                If ShipMethodRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(ShipMethodRet.SelectSingleNode("./TimeCreated").InnerText)
-                If ShipMethodRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(ShipMethodRet.SelectSingleNode("./TimeModified").InnerText)
+                If ShipMethodRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(ShipMethodRet.SelectSingleNode("./TimeCreated").InnerText)
+                If ShipMethodRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(ShipMethodRet.SelectSingleNode("./TimeModified").InnerText)
                 If ShipMethodRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = ShipMethodRet.SelectSingleNode("./EditSequence").InnerText
                 If ShipMethodRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = ShipMethodRet.SelectSingleNode("./Name").InnerText
                 If ShipMethodRet.SelectSingleNode("./IsActive") IsNot Nothing Then .IsActive = ShipMethodRet.SelectSingleNode("./IsActive").InnerText

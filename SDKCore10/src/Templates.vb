@@ -885,12 +885,12 @@ Public Class Templates
             With qbTemplate
                 If TemplateRet.SelectSingleNode(("./ListID")) IsNot Nothing Then _
                 .ListID = TemplateRet.SelectSingleNode(("./ListID")).InnerText
-                ' Times pass through DTFQTDB before storage. The writers later feed the result to
+                ' Times pass through DateTimeFromQBToDB before storage. The writers later feed the result to
                 ' Convert.ToDateTime, so it must stay parseable there.
                 If TemplateRet.SelectSingleNode(("./TimeCreated")) IsNot Nothing Then _
-                .TimeCreated = DTFQTDB(TemplateRet.SelectSingleNode(("./TimeCreated")).InnerText)
+                .TimeCreated = DateTimeFromQBToDB(TemplateRet.SelectSingleNode(("./TimeCreated")).InnerText)
                 If TemplateRet.SelectSingleNode(("./TimeModified")) IsNot Nothing Then _
-                .TimeModified = DTFQTDB(TemplateRet.SelectSingleNode(("./TimeModified")).InnerText)
+                .TimeModified = DateTimeFromQBToDB(TemplateRet.SelectSingleNode(("./TimeModified")).InnerText)
                 If TemplateRet.SelectSingleNode(("./EditSequence")) IsNot Nothing Then _
                 .EditSequence = TemplateRet.SelectSingleNode(("./EditSequence")).InnerText
                 If TemplateRet.SelectSingleNode(("./Name")) IsNot Nothing Then _

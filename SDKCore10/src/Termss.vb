@@ -982,7 +982,7 @@ Public Class Termss
                         .Parameters.Clear()
 
                         If tempDateDrivenTerms.TimeCreated <> "" Then
-                            ' Convert.ToDateTime parses the text produced by DTFQTDB using the
+                            ' Convert.ToDateTime parses the text produced by DateTimeFromQBToDB using the
                             ' current culture. Text it cannot read throws, and the whole term goes
                             ' to the catch with this statement unexecuted.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(tempDateDrivenTerms.TimeCreated))
@@ -2938,12 +2938,12 @@ Public Class Termss
                     .ListID = DateDrivenTermsRet.SelectSingleNode("./ListID").InnerText
                 End If
                 If Not DateDrivenTermsRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                    ' Times are stored as the text DTFQTDB returns. The writers later pass that
+                    ' Times are stored as the text DateTimeFromQBToDB returns. The writers later pass that
                     ' text to Convert.ToDateTime, so the two must agree on the format.
-                    .TimeCreated = DTFQTDB(DateDrivenTermsRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(DateDrivenTermsRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If Not DateDrivenTermsRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                    .TimeModified = DTFQTDB(DateDrivenTermsRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(DateDrivenTermsRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
 
                 If Not DateDrivenTermsRet.SelectSingleNode("./EditSequence") Is Nothing Then
@@ -2998,10 +2998,10 @@ Public Class Termss
                     .ListID = StandardTermsRet.SelectSingleNode("./ListID").InnerText
                 End If
                 If Not StandardTermsRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                    .TimeCreated = DTFQTDB(StandardTermsRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(StandardTermsRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If Not StandardTermsRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                    .TimeModified = DTFQTDB(StandardTermsRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(StandardTermsRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
 
                 If Not StandardTermsRet.SelectSingleNode("./EditSequence") Is Nothing Then

@@ -2434,13 +2434,13 @@ Public Class TimeTrackings
 
             With lRet
                 If Not TimeTrackingRet.SelectSingleNode("./TxnID") Is Nothing Then .TxnID = TimeTrackingRet.SelectSingleNode("./TxnID").InnerText
-                ' Dates and times pass through DTFQTDB before storage. The database writers
+                ' Dates and times pass through DateTimeFromQBToDB before storage. The database writers
                 ' convert these strings again with Convert.ToDateTime.
-                If Not TimeTrackingRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DTFQTDB(TimeTrackingRet.SelectSingleNode("./TimeCreated").InnerText)
-                If Not TimeTrackingRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DTFQTDB(TimeTrackingRet.SelectSingleNode("./TimeModified").InnerText)
+                If Not TimeTrackingRet.SelectSingleNode("./TimeCreated") Is Nothing Then .TimeCreated = DateTimeFromQBToDB(TimeTrackingRet.SelectSingleNode("./TimeCreated").InnerText)
+                If Not TimeTrackingRet.SelectSingleNode("./TimeModified") Is Nothing Then .TimeModified = DateTimeFromQBToDB(TimeTrackingRet.SelectSingleNode("./TimeModified").InnerText)
                 If Not TimeTrackingRet.SelectSingleNode("./EditSequence") Is Nothing Then .EditSequence = TimeTrackingRet.SelectSingleNode("./EditSequence").InnerText
                 If Not TimeTrackingRet.SelectSingleNode("./TxnNumber") Is Nothing Then .TxnNumber = TimeTrackingRet.SelectSingleNode("./TxnNumber").InnerText
-                If Not TimeTrackingRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DTFQTDB(TimeTrackingRet.SelectSingleNode("./TxnDate").InnerText)
+                If Not TimeTrackingRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = DateTimeFromQBToDB(TimeTrackingRet.SelectSingleNode("./TxnDate").InnerText)
                 ' Reference IDs and names are read only when the parent element exists.
                 If Not TimeTrackingRet.SelectSingleNode("./EntityRef") Is Nothing Then
                     If Not TimeTrackingRet.SelectSingleNode("./EntityRef/ListID") Is Nothing Then .EntityRef_ListID = TimeTrackingRet.SelectSingleNode("./EntityRef/ListID").InnerText

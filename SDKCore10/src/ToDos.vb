@@ -1899,13 +1899,13 @@ Public Class ToDos
                     .ListID = ToDoRet.SelectSingleNode("./ListID").InnerText
                 End If
                 If Not ToDoRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                    ' TimeCreated, TimeModified and ReminderDate pass through DTFQTDB. The
+                    ' TimeCreated, TimeModified and ReminderDate pass through DateTimeFromQBToDB. The
                     ' Populate methods later give these strings to Convert.ToDateTime, so the
                     ' result must parse in the current culture.
-                    .TimeCreated = DTFQTDB(ToDoRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(ToDoRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If Not ToDoRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                    .TimeModified = DTFQTDB(ToDoRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(ToDoRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If Not ToDoRet.SelectSingleNode("./EditSequence") Is Nothing Then
                     .EditSequence = ToDoRet.SelectSingleNode("./EditSequence").InnerText
@@ -1926,7 +1926,7 @@ Public Class ToDos
                     .IsDone = ToDoRet.SelectSingleNode("./IsDone").InnerText
                 End If
                 If Not ToDoRet.SelectSingleNode("./ReminderDate") Is Nothing Then
-                    .ReminderDate = DTFQTDB(ToDoRet.SelectSingleNode("./ReminderDate").InnerText)
+                    .ReminderDate = DateTimeFromQBToDB(ToDoRet.SelectSingleNode("./ReminderDate").InnerText)
                 End If
                 If Not ToDoRet.SelectSingleNode("./ReminderTime") Is Nothing Then
                     .ReminderTime = ToDoRet.SelectSingleNode("./ReminderTime").InnerText

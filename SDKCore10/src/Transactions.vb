@@ -686,8 +686,8 @@ Partial Public Class Transactions
                 If TransactionRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = TransactionRet.SelectSingleNode("./TxnID").InnerText
                 If TransactionRet.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = TransactionRet.SelectSingleNode("./TxnType").InnerText
                 If TransactionRet.SelectSingleNode("./TxnLineID") IsNot Nothing Then .TxnLineID = TransactionRet.SelectSingleNode("./TxnLineID").InnerText
-                If TransactionRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(TransactionRet.SelectSingleNode("./TimeCreated").InnerText)
-                If TransactionRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(TransactionRet.SelectSingleNode("./TimeModified").InnerText)
+                If TransactionRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(TransactionRet.SelectSingleNode("./TimeCreated").InnerText)
+                If TransactionRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(TransactionRet.SelectSingleNode("./TimeModified").InnerText)
 
                 If TransactionRet.SelectSingleNode("./EntityRef") IsNot Nothing Then
                     If TransactionRet.SelectSingleNode("./EntityRef/ListID") IsNot Nothing Then .EntityRef_ListID = TransactionRet.SelectSingleNode("./EntityRef/ListID").InnerText
@@ -699,7 +699,7 @@ Partial Public Class Transactions
                     If TransactionRet.SelectSingleNode("./AccountRef/FullName") IsNot Nothing Then .AccountRef_FullName = TransactionRet.SelectSingleNode("./AccountRef/FullName").InnerText
                 End If
 
-                If TransactionRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(TransactionRet.SelectSingleNode("./TxnDate").InnerText)
+                If TransactionRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(TransactionRet.SelectSingleNode("./TxnDate").InnerText)
                 If TransactionRet.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = TransactionRet.SelectSingleNode("./RefNumber").InnerText
                 ' Amounts and rates stay as text here and are converted only when written. A bad
                 ' value therefore fails that one record's write, not the parse.

@@ -2855,10 +2855,10 @@ Public Class TransferInventories
                     .TxnID = TransferInventoryRet.SelectSingleNode("./TxnID").InnerText
                 End If
                 If TransferInventoryRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    .TimeCreated = DTFQTDB(TransferInventoryRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(TransferInventoryRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If TransferInventoryRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(TransferInventoryRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(TransferInventoryRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If TransferInventoryRet.SelectSingleNode("./EditSequence") IsNot Nothing Then
                     .EditSequence = TransferInventoryRet.SelectSingleNode("./EditSequence").InnerText
@@ -2867,7 +2867,7 @@ Public Class TransferInventories
                     .TxnNumber = TransferInventoryRet.SelectSingleNode("./TxnNumber").InnerText
                 End If
                 If TransferInventoryRet.SelectSingleNode("./TxnDate") IsNot Nothing Then
-                    .TxnDate = DTFQTDB(TransferInventoryRet.SelectSingleNode("./TxnDate").InnerText)
+                    .TxnDate = DateTimeFromQBToDB(TransferInventoryRet.SelectSingleNode("./TxnDate").InnerText)
                 End If
                 If TransferInventoryRet.SelectSingleNode("./RefNumber") IsNot Nothing Then
                     .RefNumber = TransferInventoryRet.SelectSingleNode("./RefNumber").InnerText

@@ -2035,13 +2035,13 @@ Public Class Transfers
                 ' Elements missing from the TransferRet leave the property at its default. The
                 ' writers treat empty values as absent.
                 If TransferRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = TransferRet.SelectSingleNode("./TxnID").InnerText
-                ' The three date fields pass through DTFQTDB here. The writers later read them
+                ' The three date fields pass through DateTimeFromQBToDB here. The writers later read them
                 ' with Convert.ToDateTime.
-                If TransferRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(TransferRet.SelectSingleNode("./TimeCreated").InnerText)
-                If TransferRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(TransferRet.SelectSingleNode("./TimeModified").InnerText)
+                If TransferRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(TransferRet.SelectSingleNode("./TimeCreated").InnerText)
+                If TransferRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(TransferRet.SelectSingleNode("./TimeModified").InnerText)
                 If TransferRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = TransferRet.SelectSingleNode("./EditSequence").InnerText
                 If TransferRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = TransferRet.SelectSingleNode("./TxnNumber").InnerText
-                If TransferRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(TransferRet.SelectSingleNode("./TxnDate").InnerText)
+                If TransferRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(TransferRet.SelectSingleNode("./TxnDate").InnerText)
                 If TransferRet.SelectSingleNode("./TransferFromAccountRef") IsNot Nothing Then
 
                     If TransferRet.SelectSingleNode("./TransferFromAccountRef/ListID") IsNot Nothing Then .TransferFromAccountRef_ListID = TransferRet.SelectSingleNode("./TransferFromAccountRef/ListID").InnerText

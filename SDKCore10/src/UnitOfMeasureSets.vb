@@ -1820,10 +1820,10 @@ Public Class UnitOfMeasureSets
                     .ListID = UnitOfMeasureSetRet.SelectSingleNode("./ListID").InnerText
                 End If
                 If Not UnitOfMeasureSetRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                    .TimeCreated = DTFQTDB(UnitOfMeasureSetRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(UnitOfMeasureSetRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If Not UnitOfMeasureSetRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                    .TimeModified = DTFQTDB(UnitOfMeasureSetRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(UnitOfMeasureSetRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If Not UnitOfMeasureSetRet.SelectSingleNode("./EditSequence") Is Nothing Then
                     .EditSequence = UnitOfMeasureSetRet.SelectSingleNode("./EditSequence").InnerText

@@ -2590,7 +2590,7 @@ Public Class VehicleMileages
     ''' <summary>
     ''' Copies one VehicleMileageRet into a new VehicleMileage and appends it. Absent elements leave
     ''' their property untouched, and the writers treat a property equal to "" as missing. Numbers
-    ''' stay as text until they are written, while times and dates go through DTFQTDB. UserData is
+    ''' stay as text until they are written, while times and dates go through DateTimeFromQBToDB. UserData is
     ''' never set here, and a failure drops only this record.
     ''' </summary>
     Private Sub WalkVehicleMileageRet(ByVal VehicleMileageRet As XmlNode, ByVal _vehicleMileageList As List(Of VehicleMileage))
@@ -2608,10 +2608,10 @@ Public Class VehicleMileages
                     .TxnID = VehicleMileageRet.SelectSingleNode("./TxnID").InnerText
                 End If
                 If VehicleMileageRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then
-                    .TimeCreated = DTFQTDB(VehicleMileageRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(VehicleMileageRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
                 If VehicleMileageRet.SelectSingleNode("./TimeModified") IsNot Nothing Then
-                    .TimeModified = DTFQTDB(VehicleMileageRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(VehicleMileageRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
                 If VehicleMileageRet.SelectSingleNode("./EditSequence") IsNot Nothing Then
                     .EditSequence = VehicleMileageRet.SelectSingleNode("./EditSequence").InnerText
@@ -2650,10 +2650,10 @@ Public Class VehicleMileages
                     End If
                 End If
                 If VehicleMileageRet.SelectSingleNode("./TripStartDate") IsNot Nothing Then
-                    .TripStartDate = DTFQTDB(VehicleMileageRet.SelectSingleNode("./TripStartDate").InnerText)
+                    .TripStartDate = DateTimeFromQBToDB(VehicleMileageRet.SelectSingleNode("./TripStartDate").InnerText)
                 End If
                 If VehicleMileageRet.SelectSingleNode("./TripEndDate") IsNot Nothing Then
-                    .TripEndDate = DTFQTDB(VehicleMileageRet.SelectSingleNode("./TripEndDate").InnerText)
+                    .TripEndDate = DateTimeFromQBToDB(VehicleMileageRet.SelectSingleNode("./TripEndDate").InnerText)
                 End If
                 If VehicleMileageRet.SelectSingleNode("./OdometerStart") IsNot Nothing Then
                     .OdometerStart = VehicleMileageRet.SelectSingleNode("./OdometerStart").InnerText

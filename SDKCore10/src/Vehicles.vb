@@ -1574,11 +1574,11 @@ Public Class Vehicles
                 End If
 
                 If Not VehicleRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                    .TimeCreated = DTFQTDB(VehicleRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(VehicleRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
 
                 If Not VehicleRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                    .TimeModified = DTFQTDB(VehicleRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(VehicleRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
 
                 If Not VehicleRet.SelectSingleNode("./EditSequence") Is Nothing Then

@@ -1137,8 +1137,8 @@ Public Class VendorCredits
             Dim _record As New VendorCredit
             With _record
                 If VendorCreditRet.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = VendorCreditRet.SelectSingleNode("./TxnID").InnerText
-                If VendorCreditRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(VendorCreditRet.SelectSingleNode("./TimeCreated").InnerText)
-                If VendorCreditRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(VendorCreditRet.SelectSingleNode("./TimeModified").InnerText)
+                If VendorCreditRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(VendorCreditRet.SelectSingleNode("./TimeCreated").InnerText)
+                If VendorCreditRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(VendorCreditRet.SelectSingleNode("./TimeModified").InnerText)
                 If VendorCreditRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = VendorCreditRet.SelectSingleNode("./EditSequence").InnerText
                 If VendorCreditRet.SelectSingleNode("./TxnNumber") IsNot Nothing Then .TxnNumber = VendorCreditRet.SelectSingleNode("./TxnNumber").InnerText
                 If VendorCreditRet.SelectSingleNode("./VendorRef/ListID") IsNot Nothing Then .VendorRef_ListID = VendorCreditRet.SelectSingleNode("./VendorRef/ListID").InnerText
@@ -1148,7 +1148,7 @@ Public Class VendorCredits
                 If VendorCreditRet.SelectSingleNode("./IsTaxIncluded") IsNot Nothing Then .IsTaxIncluded = VendorCreditRet.SelectSingleNode("./IsTaxIncluded").InnerText
                 If VendorCreditRet.SelectSingleNode("./SalesTaxCodeRef/ListID") IsNot Nothing Then .SalesTaxCodeRef_ListID = VendorCreditRet.SelectSingleNode("./SalesTaxCodeRef/ListID").InnerText
                 If VendorCreditRet.SelectSingleNode("./SalesTaxCodeRef/FullName") IsNot Nothing Then .SalesTaxCodeRef_FullName = VendorCreditRet.SelectSingleNode("./SalesTaxCodeRef/FullName").InnerText
-                If VendorCreditRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(VendorCreditRet.SelectSingleNode("./TxnDate").InnerText)
+                If VendorCreditRet.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(VendorCreditRet.SelectSingleNode("./TxnDate").InnerText)
                 If VendorCreditRet.SelectSingleNode("./CreditAmount") IsNot Nothing Then .CreditAmount = VendorCreditRet.SelectSingleNode("./CreditAmount").InnerText
                 If VendorCreditRet.SelectSingleNode("./CurrencyRef/ListID") IsNot Nothing Then .CurrencyRef_ListID = VendorCreditRet.SelectSingleNode("./CurrencyRef/ListID").InnerText
                 If VendorCreditRet.SelectSingleNode("./CurrencyRef/FullName") IsNot Nothing Then .CurrencyRef_FullName = VendorCreditRet.SelectSingleNode("./CurrencyRef/FullName").InnerText
@@ -1166,7 +1166,7 @@ Public Class VendorCredits
                 With _line0
                     If _node0.SelectSingleNode("./TxnID") IsNot Nothing Then .TxnID = _node0.SelectSingleNode("./TxnID").InnerText
                     If _node0.SelectSingleNode("./TxnType") IsNot Nothing Then .TxnType = _node0.SelectSingleNode("./TxnType").InnerText
-                    If _node0.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DTFQTDB(_node0.SelectSingleNode("./TxnDate").InnerText)
+                    If _node0.SelectSingleNode("./TxnDate") IsNot Nothing Then .TxnDate = DateTimeFromQBToDB(_node0.SelectSingleNode("./TxnDate").InnerText)
                     If _node0.SelectSingleNode("./RefNumber") IsNot Nothing Then .RefNumber = _node0.SelectSingleNode("./RefNumber").InnerText
                     If _node0.SelectSingleNode("./LinkType") IsNot Nothing Then .LinkType = _node0.SelectSingleNode("./LinkType").InnerText
                     If _node0.SelectSingleNode("./Amount") IsNot Nothing Then .Amount = _node0.SelectSingleNode("./Amount").InnerText

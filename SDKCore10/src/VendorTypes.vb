@@ -714,7 +714,7 @@ Public Class VendorTypes
                         ' need the comma moved as well.
                         If tempVendorType.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture, so the text
-                            ' produced by DTFQTDB must be readable in it. A parse failure
+                            ' produced by DateTimeFromQBToDB must be readable in it. A parse failure
                             ' skips this row through the catch below.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(tempVendorType.TimeCreated))
                             insertSQL = insertSQL & "TimeCreated=@TimeCreated"
@@ -1694,11 +1694,11 @@ Public Class VendorTypes
                 End If
 
                 If Not VendorTypeRet.SelectSingleNode("./TimeCreated") Is Nothing Then
-                    .TimeCreated = DTFQTDB(VendorTypeRet.SelectSingleNode("./TimeCreated").InnerText)
+                    .TimeCreated = DateTimeFromQBToDB(VendorTypeRet.SelectSingleNode("./TimeCreated").InnerText)
                 End If
 
                 If Not VendorTypeRet.SelectSingleNode("./TimeModified") Is Nothing Then
-                    .TimeModified = DTFQTDB(VendorTypeRet.SelectSingleNode("./TimeModified").InnerText)
+                    .TimeModified = DateTimeFromQBToDB(VendorTypeRet.SelectSingleNode("./TimeModified").InnerText)
                 End If
 
                 If Not VendorTypeRet.SelectSingleNode("./EditSequence") Is Nothing Then

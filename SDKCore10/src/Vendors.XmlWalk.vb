@@ -76,10 +76,10 @@ Partial Public Class Vendors
                 ' present but empty sets it to an empty string. Downstream code can therefore tell
                 ' absent from blank only by the default.
                 If VendorRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = VendorRet.SelectSingleNode("./ListID").InnerText
-                ' Vendor times go through DTFQTDB. The contact times further down are stored as
+                ' Vendor times go through DateTimeFromQBToDB. The contact times further down are stored as
                 ' raw text, so the two are not in the same form.
-                If VendorRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(VendorRet.SelectSingleNode("./TimeCreated").InnerText)
-                If VendorRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(VendorRet.SelectSingleNode("./TimeModified").InnerText)
+                If VendorRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(VendorRet.SelectSingleNode("./TimeCreated").InnerText)
+                If VendorRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(VendorRet.SelectSingleNode("./TimeModified").InnerText)
                 If VendorRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = VendorRet.SelectSingleNode("./EditSequence").InnerText
                 If VendorRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = VendorRet.SelectSingleNode("./Name").InnerText
                 If VendorRet.SelectSingleNode("./IsActive") IsNot Nothing Then .IsActive = VendorRet.SelectSingleNode("./IsActive").InnerText

@@ -709,10 +709,10 @@ Public Class WorkersCompCodes
             With newWorkersCompCode
                 'get all the fields
                 If WorkersCompCodeRet.SelectSingleNode("./ListID") IsNot Nothing Then .ListID = WorkersCompCodeRet.SelectSingleNode("./ListID").InnerText 'Identification
-                ' Only TimeCreated and TimeModified go through DTFQTDB. The other dates and rates
+                ' Only TimeCreated and TimeModified go through DateTimeFromQBToDB. The other dates and rates
                 ' are kept as text and converted when written to the database.
-                If WorkersCompCodeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DTFQTDB(WorkersCompCodeRet.SelectSingleNode("./TimeCreated").InnerText) 'IdKeys
-                If WorkersCompCodeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DTFQTDB(WorkersCompCodeRet.SelectSingleNode("./TimeModified").InnerText) 'IdKeys
+                If WorkersCompCodeRet.SelectSingleNode("./TimeCreated") IsNot Nothing Then .TimeCreated = DateTimeFromQBToDB(WorkersCompCodeRet.SelectSingleNode("./TimeCreated").InnerText) 'IdKeys
+                If WorkersCompCodeRet.SelectSingleNode("./TimeModified") IsNot Nothing Then .TimeModified = DateTimeFromQBToDB(WorkersCompCodeRet.SelectSingleNode("./TimeModified").InnerText) 'IdKeys
                 If WorkersCompCodeRet.SelectSingleNode("./EditSequence") IsNot Nothing Then .EditSequence = WorkersCompCodeRet.SelectSingleNode("./EditSequence").InnerText
                 If WorkersCompCodeRet.SelectSingleNode("./Name") IsNot Nothing Then .Name = WorkersCompCodeRet.SelectSingleNode("./Name").InnerText 'Name
                 If WorkersCompCodeRet.SelectSingleNode("./IsActive") IsNot Nothing Then .IsActive = WorkersCompCodeRet.SelectSingleNode("./IsActive").InnerText
