@@ -68,7 +68,6 @@ Public Class EstimateLineGroupRet
                 ' other types use "Desc". For a DbType not listed here, Desc keeps its earlier
                 ' value.
                 Case Enumerations.DatabaseType.Oracle : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
-                Case Enumerations.DatabaseType.Oracle : If IsDBNull(dr("Description")) Then [Desc] = "" Else [Desc] = dr("Description")
             End Select
             ' Non-string columns are converted to text here, so Quantity and TotalAmount are
             ' stored as strings.

@@ -444,7 +444,7 @@ Partial Public Class Report
                     Else
                         CreateReportTableAccess()
                     End If
-                Case DatabaseType.SQLServer, DatabaseType.Azure, DatabaseType.Azure
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     If ReportFilters.UseStandardizeColumns Then
                         CreateReportTableStandardizeColumnsSqlServer()
                     Else
@@ -478,7 +478,7 @@ Partial Public Class Report
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     SendReportDataToDatabaseAccess()
-                Case DatabaseType.SQLServer, DatabaseType.Azure, DatabaseType.Azure
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     SendReportDataToDatabaseSqlServer()
                 Case DatabaseType.MySQL
                     SendReportDataToDatabaseMySQLServer()
@@ -1266,19 +1266,8 @@ NextRow:
                     ' The as-of element name depends on the report type. Budget and general summary
                     ' reports and any type not listed leave it empty.
                     Select Case ReportType
-                        Case qbReportType.AgingReport,
-                         qbReportType.AgingReport,
-                         qbReportType.AgingReport,
-                         qbReportType.AgingReport,
-                         qbReportType.AgingReport,
-                         qbReportType.AgingReport,
-                         qbReportType.AgingReport,
-                         qbReportType.AgingReport
+                        Case qbReportType.AgingReport
                             ReportAsOfxmlTag = "ReportAgingAsOf"
-                        Case qbReportType.GeneralDetailReport
-                            ReportAsOfxmlTag = "ReportOpenBalanceAsOf"
-                        Case qbReportType.GeneralDetailReport
-                            ReportAsOfxmlTag = "ReportOpenBalanceAsOf"
                         Case qbReportType.GeneralDetailReport
                             ReportAsOfxmlTag = "ReportOpenBalanceAsOf"
                         Case qbReportType.BudgetSummaryReport
