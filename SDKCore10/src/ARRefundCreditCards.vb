@@ -239,7 +239,6 @@ Partial Public Class ARRefundCreditCards
         'So here's the thing. If your copy is out of date and you have a lot of data
         'to fetch, it is advisable to not use multi threading. You'll end up over loading
         'Quickbooks
-        Dim IteratorID = ""
         Dim TotalRecord = gtotalRecord
         Try
 

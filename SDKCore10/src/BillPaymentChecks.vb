@@ -256,7 +256,6 @@ Partial Public Class BillPaymentChecks
     ''' Writes pages to the database while GetRecordsFromQb reads and parses them on another thread.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim iteratorRemainingCount As String = ""
         Dim totalRecordCount As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)

@@ -342,7 +342,6 @@ Partial Public Class Bills
     ''' <returns>Returns True if sucessful or False otherwise.</returns>
     ''' <remarks></remarks>
     Private Function PopulateBlockMultiThreat() As Object
-        Dim fromdate As String = ""
         ' Decreased by one page size per list sent, for example 2,500 bills at 1,000 per query
         ' gives 1,500, 500, then -500, so three lists are written.
         Dim TotalRecordLeft As Integer = gtotalRecord

@@ -339,7 +339,6 @@ Partial Public Class BuildAssemblies
     ''' count that Populate parsed into gtotalRecord.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim fromDate = ""
         Dim recordsLeft As Int32 = gtotalRecord
 
         Try

@@ -269,7 +269,6 @@ Partial Public Class Charges
     ''' Returns False on cancel, on a missing database connection or on an exception.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim IteratorID = ""
         ' Starts from the count set by GetRecordCount before this method was called.
         Dim remainingRecords = gtotalRecord
         Try

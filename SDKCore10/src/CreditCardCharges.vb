@@ -245,7 +245,6 @@ Partial Public Class CreditCardCharges
     ''' thread.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim iteratorID As String = ""
         ' Starts from the count query's total and drops by one page size per batch written; the
         ' writer stops at zero or below. With 2500 records and pages of 1000 it writes three
         ' batches (2500, 1500, 500, -500).

@@ -220,7 +220,6 @@ Partial Public Class ItemReceipts
     ''' records, so it expects every batch except the last to hold AmountRecordsPerQuery rows.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim iteratorID As String = ""
         Dim totalRecordInDb As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)

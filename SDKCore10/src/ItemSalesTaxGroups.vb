@@ -262,7 +262,6 @@ Public Class ItemSalesTaxGroups
     ''' been written, and False on cancel, a missing connection or an error.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim IteratorID As String = ""
         ' Starts from the total found by Populate and counts down one page per chunk written.
         Dim remainingRecords As Integer = gtotalRecord
         Try

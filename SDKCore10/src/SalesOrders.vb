@@ -230,7 +230,6 @@ Partial Public Class SalesOrders
     ''' mSalesOrderParsedQueue, while this thread sends each parsed batch to the database.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim tStartOver As String = ""
         Dim btotalRecord As Integer = gtotalRecord
 
         Try

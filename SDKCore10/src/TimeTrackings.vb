@@ -284,7 +284,6 @@ Public Class TimeTrackings
     ''' to the database.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
-        Dim vFulFile As String = ""
         ' vRecordSent starts from the count read in Populate and drops by AmountRecordsPerQuery
         ' per page written. Example: 2500 records at 1000 per query give 1500, 500, then -500, so
         ' three pages are consumed. This holds however many rows each page actually held.
