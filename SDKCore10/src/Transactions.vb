@@ -238,7 +238,7 @@ Partial Public Class Transactions
     Private Function PopulateBlockMultiThreat()
         Dim ErrorMessage As String = ""
         ' Copied before the fetching thread starts. The stop condition below therefore uses the
-        ' count from GetRecordCount, not the value the thread later writes into gTotalRecord.
+        ' count from GetRecordCount, not the value the thread later writes into gtotalRecord.
         Dim totalRecord As Integer = gtotalRecord
 
         Try
@@ -318,7 +318,7 @@ Partial Public Class Transactions
             GetRecordAndDataStart(TableNameQB, qbTableName.Transaction, True)
             mResponseQueue.Enqueue(gResponse)
 
-            ' gTotalRecord is rebuilt from the first reply as the records returned plus the
+            ' gtotalRecord is rebuilt from the first reply as the records returned plus the
             ' iterator's remaining count. With 1000 returned and 1500 remaining the total is 2500,
             ' and the loop below keeps fetching until mRecordCount reaches 2500, or until a reply
             ' comes back empty. This thread overwrites the same global that the consumer's
