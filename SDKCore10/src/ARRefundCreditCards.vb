@@ -290,7 +290,9 @@ Partial Public Class ARRefundCreditCards
                 If gCancel Then GetRecordsFromQBThread.Abort() : RaiseEvent CancelEvent() : Return False
 
                 TotalRecord -= gTask.AmountRecordsPerQuery
-                aRRefundCreditCardList = mARRefundCreditCardParsedQueue.Dequeue()
+                SyncLock mARRefundCreditCardParsedQueue
+                    aRRefundCreditCardList = mARRefundCreditCardParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(aRRefundCreditCardList)
                 aRRefundCreditCardList = New List(Of ARRefundCreditCard)
 
@@ -317,7 +319,9 @@ Partial Public Class ARRefundCreditCards
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, mResponseQueue.Dequeue, False)
-            mARRefundCreditCardParsedQueue.Enqueue(aRRefundCreditCardList)
+            SyncLock mARRefundCreditCardParsedQueue
+                mARRefundCreditCardParsedQueue.Enqueue(aRRefundCreditCardList)
+            End SyncLock
 
             aRRefundCreditCardList = New List(Of ARRefundCreditCard)
 
@@ -341,7 +345,9 @@ Partial Public Class ARRefundCreditCards
                 aRRefundCreditCardList = New List(Of ARRefundCreditCard)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, mResponseQueue.Dequeue, False)
-                mARRefundCreditCardParsedQueue.Enqueue(aRRefundCreditCardList)
+                SyncLock mARRefundCreditCardParsedQueue
+                    mARRefundCreditCardParsedQueue.Enqueue(aRRefundCreditCardList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
 

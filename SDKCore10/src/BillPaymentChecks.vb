@@ -306,7 +306,9 @@ Partial Public Class BillPaymentChecks
                 ' records and 1000 per query, three pages are written (2300, 1300, 300, then -700
                 ' ends the loop).
                 totalRecordCount -= gTask.AmountRecordsPerQuery
-                billPaymentCheckList = mBillPaymentCheckParsedQueue.Dequeue()
+                SyncLock mBillPaymentCheckParsedQueue
+                    billPaymentCheckList = mBillPaymentCheckParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(billPaymentCheckList)
                 billPaymentCheckList = New List(Of BillPaymentCheck)
             Loop While totalRecordCount > 0
@@ -336,7 +338,9 @@ Partial Public Class BillPaymentChecks
             ' Peek before Dequeue, so the trace records the same response that is parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkBillPaymentCheckQueryRs(parsedBillPaymentCheckList, mResponseQueue.Dequeue(), False, False)
-            mBillPaymentCheckParsedQueue.Enqueue(parsedBillPaymentCheckList)
+            SyncLock mBillPaymentCheckParsedQueue
+                mBillPaymentCheckParsedQueue.Enqueue(parsedBillPaymentCheckList)
+            End SyncLock
             parsedBillPaymentCheckList = New List(Of BillPaymentCheck)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -361,7 +365,9 @@ Partial Public Class BillPaymentChecks
                 parsedBillPaymentCheckList = New List(Of BillPaymentCheck)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkBillPaymentCheckQueryRs(parsedBillPaymentCheckList, mResponseQueue.Dequeue(), False, False)
-                mBillPaymentCheckParsedQueue.Enqueue(parsedBillPaymentCheckList)
+                SyncLock mBillPaymentCheckParsedQueue
+                    mBillPaymentCheckParsedQueue.Enqueue(parsedBillPaymentCheckList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
             End While

@@ -274,7 +274,9 @@ waitForPage:
                 ' Each dequeued page counts as a full page; with 2500 records and 1000 per
                 ' query, three pages are written before the loop ends.
                 rowsLeft -= gTask.AmountRecordsPerQuery
-                billPaymentCreditCardList = mBillPaymentCreditCardParsedQueue.Dequeue
+                SyncLock mBillPaymentCreditCardParsedQueue
+                    billPaymentCreditCardList = mBillPaymentCreditCardParsedQueue.Dequeue
+                End SyncLock
 
                 SendResponseToDatabase(billPaymentCreditCardList)
                 billPaymentCreditCardList = New List(Of BillPaymentCreditCard)
@@ -312,7 +314,9 @@ waitForPage:
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
 
             WalkBillPaymentCreditCardQueryRs(billPaymentCreditCardList, mResponseQueue.Dequeue, False)
-            mBillPaymentCreditCardParsedQueue.Enqueue(billPaymentCreditCardList)
+            SyncLock mBillPaymentCreditCardParsedQueue
+                mBillPaymentCreditCardParsedQueue.Enqueue(billPaymentCreditCardList)
+            End SyncLock
 
             billPaymentCreditCardList = New List(Of BillPaymentCreditCard)
 
@@ -340,7 +344,9 @@ waitForPage:
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
 
                 WalkBillPaymentCreditCardQueryRs(billPaymentCreditCardList, mResponseQueue.Dequeue, False)
-                mBillPaymentCreditCardParsedQueue.Enqueue(billPaymentCreditCardList)
+                SyncLock mBillPaymentCreditCardParsedQueue
+                    mBillPaymentCreditCardParsedQueue.Enqueue(billPaymentCreditCardList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then Exit While
             End While

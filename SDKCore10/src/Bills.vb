@@ -409,7 +409,9 @@ Partial Public Class Bills
                 ' the status of the cycle. 
                 TotalRecordLeft -= gTask.AmountRecordsPerQuery
                 'get the bills.
-                billList = mBillParsedQueue.Dequeue()
+                SyncLock mBillParsedQueue
+                    billList = mBillParsedQueue.Dequeue()
+                End SyncLock
 
                 ''send the bills to the database.
                 SendResponseToDatabase(billList)
@@ -451,7 +453,9 @@ Partial Public Class Bills
             'parse teh bills values 
             WalkBillQueryRs(parsedBillList, mResponseQueue.Dequeue, False, False)
             'put the parsed values in the queue to send them to the database
-            mBillParsedQueue.Enqueue(parsedBillList)
+            SyncLock mBillParsedQueue
+                mBillParsedQueue.Enqueue(parsedBillList)
+            End SyncLock
             'start a new list to get the values from quickbooks
             parsedBillList = New List(Of Bill)
 
@@ -483,7 +487,9 @@ Partial Public Class Bills
                 'parse the bills 
                 WalkBillQueryRs(parsedBillList, mResponseQueue.Dequeue, False, False)
                 'send the bills to the db
-                mBillParsedQueue.Enqueue(parsedBillList)
+                SyncLock mBillParsedQueue
+                    mBillParsedQueue.Enqueue(parsedBillList)
+                End SyncLock
                 'How many bills are left
                 mRecordCount += Integer.Parse(gRetCount)
                 ' An empty page ends the download.

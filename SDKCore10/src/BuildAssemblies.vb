@@ -402,7 +402,9 @@ Partial Public Class BuildAssemblies
                     ' example, 2500 records at 1000 per query leave 1500, then 500, then -500, so
                     ' the loop stops after three pages.
                     recordsLeft = recordsLeft - gTask.AmountRecordsPerQuery
-                    buildAssemblyList = mBuildAssemblyParsedQueue.Dequeue()
+                    SyncLock mBuildAssemblyParsedQueue
+                        buildAssemblyList = mBuildAssemblyParsedQueue.Dequeue()
+                    End SyncLock
 
                     SendResponseToDatabase(buildAssemblyList)
                     ' A fresh list keeps the saved page from sharing a list with the next one.
@@ -450,7 +452,9 @@ Partial Public Class BuildAssemblies
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkBuildAssemblyQueryRs(parsedBuildAssemblyList, mResponseQueue.Dequeue)
 
-            mBuildAssemblyParsedQueue.Enqueue(parsedBuildAssemblyList)
+            SyncLock mBuildAssemblyParsedQueue
+                mBuildAssemblyParsedQueue.Enqueue(parsedBuildAssemblyList)
+            End SyncLock
             parsedBuildAssemblyList = New List(Of BuildAssembly)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -482,7 +486,9 @@ Partial Public Class BuildAssemblies
                 parsedBuildAssemblyList = New List(Of BuildAssembly)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkBuildAssemblyQueryRs(parsedBuildAssemblyList, mResponseQueue.Dequeue)
-                mBuildAssemblyParsedQueue.Enqueue(parsedBuildAssemblyList)
+                SyncLock mBuildAssemblyParsedQueue
+                    mBuildAssemblyParsedQueue.Enqueue(parsedBuildAssemblyList)
+                End SyncLock
                 mRecordCount += Int32.Parse(gRetCount)
                 If Int32.Parse(gRetCount) = 0 Then Exit While
             End While

@@ -325,7 +325,9 @@ Partial Public Class Charges
                 ' after the third batch.
                 remainingRecords -= gTask.AmountRecordsPerQuery
 
-                chargeList = mChargeParsedQueue.Dequeue
+                SyncLock mChargeParsedQueue
+                    chargeList = mChargeParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(chargeList)
                 chargeList = New List(Of Charge)
 
@@ -359,7 +361,9 @@ Partial Public Class Charges
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkChargeQueryRs(tempChargeList, mResponseQueue.Dequeue, False, False)
-            mChargeParsedQueue.Enqueue(tempChargeList)
+            SyncLock mChargeParsedQueue
+                mChargeParsedQueue.Enqueue(tempChargeList)
+            End SyncLock
             tempChargeList = New List(Of Charge)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -380,7 +384,9 @@ Partial Public Class Charges
                 tempChargeList = New List(Of Charge)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkChargeQueryRs(tempChargeList, mResponseQueue.Dequeue, False, False)
-                mChargeParsedQueue.Enqueue(tempChargeList)
+                SyncLock mChargeParsedQueue
+                    mChargeParsedQueue.Enqueue(tempChargeList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
 

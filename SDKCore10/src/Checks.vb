@@ -307,7 +307,9 @@ Partial Public Class Checks
                 ' batch.
                 RecordsRemaining = RecordsRemaining - gTask.AmountRecordsPerQuery
                 'Copy the list of parsed records and Send to database
-                checkList = mCheckParsedQueue.Dequeue()
+                SyncLock mCheckParsedQueue
+                    checkList = mCheckParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(checkList)
                 'Clear list after sendingn to database
                 checkList = New List(Of Check)
@@ -347,7 +349,9 @@ Partial Public Class Checks
             'Will parse the response in the mResponseQueue and put the parsed records in the parsed queue
             WalkCheckQueryRs(ParsedList, mResponseQueue.Dequeue, False, False)
 
-            mCheckParsedQueue.Enqueue(ParsedList)
+            SyncLock mCheckParsedQueue
+                mCheckParsedQueue.Enqueue(ParsedList)
+            End SyncLock
             'Reset the list
             ParsedList = New List(Of Check)
 
@@ -377,7 +381,9 @@ Partial Public Class Checks
                 'Will parse the response in the mResponseQueue
                 'And put the result in the parsed queue
                 WalkCheckQueryRs(ParsedList, mResponseQueue.Dequeue, False, False)
-                mCheckParsedQueue.Enqueue(ParsedList)
+                SyncLock mCheckParsedQueue
+                    mCheckParsedQueue.Enqueue(ParsedList)
+                End SyncLock
 
                 ' gRetCount is overwritten by every request, so it holds only this page's count.
                 ' An empty page ends the retrieval.

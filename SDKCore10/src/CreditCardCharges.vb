@@ -303,7 +303,9 @@ Partial Public Class CreditCardCharges
 
                 remainingRecordCount = remainingRecordCount - gTask.AmountRecordsPerQuery
 
-                creditCardChargeList = mCreditCardChargeParsedQueue.Dequeue
+                SyncLock mCreditCardChargeParsedQueue
+                    creditCardChargeList = mCreditCardChargeParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(creditCardChargeList)
 
                 creditCardChargeList = New List(Of CreditCardCharge)
@@ -339,7 +341,9 @@ Partial Public Class CreditCardCharges
             ' Peek before Dequeue so the trace saves the same response that is then parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkCreditCardChargeQueryRs(creditCardChargeParsedList, mResponseQueue.Dequeue, False, False)
-            mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+            SyncLock mCreditCardChargeParsedQueue
+                mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+            End SyncLock
             creditCardChargeParsedList = New List(Of CreditCardCharge)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -364,7 +368,9 @@ Partial Public Class CreditCardCharges
                 creditCardChargeParsedList = New List(Of CreditCardCharge)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkCreditCardChargeQueryRs(creditCardChargeParsedList, mResponseQueue.Dequeue, False, False)
-                mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+                SyncLock mCreditCardChargeParsedQueue
+                    mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
             End While

@@ -330,7 +330,9 @@ Partial Public Class CreditCardCredits
 
                 ' Each dequeue takes exactly one batch from the fetch thread, and the list is
                 ' replaced after it is sent.
-                creditCardCreditList = mCreditCardCreditParsedQueue.Dequeue
+                SyncLock mCreditCardCreditParsedQueue
+                    creditCardCreditList = mCreditCardCreditParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(creditCardCreditList)
                 creditCardCreditList = New List(Of CreditCardCredit)
                 If totalRec > 0 Then
@@ -371,7 +373,9 @@ Out:
             ' trace
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkCreditCardCreditQueryRs(lCustomerParsedQueue, mResponseQueue.Dequeue, False, False)
-            mCreditCardCreditParsedQueue.Enqueue(lCustomerParsedQueue)
+            SyncLock mCreditCardCreditParsedQueue
+                mCreditCardCreditParsedQueue.Enqueue(lCustomerParsedQueue)
+            End SyncLock
             lCustomerParsedQueue = New List(Of CreditCardCredit)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -393,7 +397,9 @@ Out:
                 lCustomerParsedQueue = New List(Of CreditCardCredit)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkCreditCardCreditQueryRs(lCustomerParsedQueue, mResponseQueue.Dequeue, False, False)
-                mCreditCardCreditParsedQueue.Enqueue(lCustomerParsedQueue)
+                SyncLock mCreditCardCreditParsedQueue
+                    mCreditCardCreditParsedQueue.Enqueue(lCustomerParsedQueue)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
             End While

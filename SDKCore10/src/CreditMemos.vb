@@ -370,7 +370,9 @@ Partial Public Class CreditMemos
 
                 transferCount -= gTask.AmountRecordsPerQuery
 
-                creditMemoList = mCreditMemoParsedQueue.Dequeue()
+                SyncLock mCreditMemoParsedQueue
+                    creditMemoList = mCreditMemoParsedQueue.Dequeue()
+                End SyncLock
 
                 SendResponseToDatabase(creditMemoList)
                 creditMemoList = New List(Of CreditMemo)()
@@ -407,7 +409,9 @@ Partial Public Class CreditMemos
 
             WalkCreditMemoQueryRs(creditMemoParsed, mResponseQueue.Dequeue())
 
-            mCreditMemoParsedQueue.Enqueue(creditMemoParsed)
+            SyncLock mCreditMemoParsedQueue
+                mCreditMemoParsedQueue.Enqueue(creditMemoParsed)
+            End SyncLock
 
             creditMemoParsed = New List(Of CreditMemo)()
 
@@ -436,7 +440,9 @@ Partial Public Class CreditMemos
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkCreditMemoQueryRs(creditMemoParsed, mResponseQueue.Dequeue())
 
-                mCreditMemoParsedQueue.Enqueue(creditMemoParsed)
+                SyncLock mCreditMemoParsedQueue
+                    mCreditMemoParsedQueue.Enqueue(creditMemoParsed)
+                End SyncLock
 
                 ' Each page's returned count is added until the running count reaches the
                 ' total, or until a page comes back empty.

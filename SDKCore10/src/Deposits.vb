@@ -254,7 +254,9 @@ Public Class Deposits
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                depositList = mDepositParsedQueue.Dequeue
+                SyncLock mDepositParsedQueue
+                    depositList = mDepositParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(depositList)
                 depositList = New List(Of Deposit)
                 If remainingRecords <= 0 Then
@@ -281,7 +283,9 @@ Public Class Deposits
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkDepositQueryRs(_blockList, mResponseQueue.Dequeue)
-            mDepositParsedQueue.Enqueue(_blockList)
+            SyncLock mDepositParsedQueue
+                mDepositParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -298,7 +302,9 @@ Public Class Deposits
                 _blockList = New List(Of Deposit)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkDepositQueryRs(_blockList, mResponseQueue.Dequeue)
-                mDepositParsedQueue.Enqueue(_blockList)
+                SyncLock mDepositParsedQueue
+                    mDepositParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then Exit While
             End While

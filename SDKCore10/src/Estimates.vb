@@ -354,7 +354,9 @@ EarlyExit:
                 End If
 
                 mtotalRecord -= gTask.AmountRecordsPerQuery
-                estimateList = mEstimateParsedQueue.Dequeue
+                SyncLock mEstimateParsedQueue
+                    estimateList = mEstimateParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(estimateList)
                 estimateList = New List(Of Estimate)
 
@@ -395,7 +397,9 @@ EarlyExit:
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
 
             WalkEstimateQueryRs(data, mResponseQueue.Dequeue, False, False)
-            mEstimateParsedQueue.Enqueue(data)
+            SyncLock mEstimateParsedQueue
+                mEstimateParsedQueue.Enqueue(data)
+            End SyncLock
             data = New List(Of Estimate)
 
 
@@ -415,7 +419,9 @@ EarlyExit:
 
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkEstimateQueryRs(data, mResponseQueue.Dequeue, False, False)
-                mEstimateParsedQueue.Enqueue(data)
+                SyncLock mEstimateParsedQueue
+                    mEstimateParsedQueue.Enqueue(data)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While

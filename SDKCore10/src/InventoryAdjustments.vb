@@ -254,7 +254,9 @@ Public Class InventoryAdjustments
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                inventoryAdjustmentList = mInventoryAdjustmentParsedQueue.Dequeue
+                SyncLock mInventoryAdjustmentParsedQueue
+                    inventoryAdjustmentList = mInventoryAdjustmentParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(inventoryAdjustmentList)
                 inventoryAdjustmentList = New List(Of InventoryAdjustment)
                 If remainingRecords <= 0 Then
@@ -281,7 +283,9 @@ Public Class InventoryAdjustments
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkInventoryAdjustmentQueryRs(_blockList, mResponseQueue.Dequeue)
-            mInventoryAdjustmentParsedQueue.Enqueue(_blockList)
+            SyncLock mInventoryAdjustmentParsedQueue
+                mInventoryAdjustmentParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -298,7 +302,9 @@ Public Class InventoryAdjustments
                 _blockList = New List(Of InventoryAdjustment)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkInventoryAdjustmentQueryRs(_blockList, mResponseQueue.Dequeue)
-                mInventoryAdjustmentParsedQueue.Enqueue(_blockList)
+                SyncLock mInventoryAdjustmentParsedQueue
+                    mInventoryAdjustmentParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then Exit While
             End While

@@ -274,7 +274,9 @@ Partial Public Class Invoices
                     ' the loop exits after three batches.
                     recordsLeft = recordsLeft - gTask.AmountRecordsPerQuery
 
-                    invoiceList = mInvoiceParsedQueue.Dequeue
+                    SyncLock mInvoiceParsedQueue
+                        invoiceList = mInvoiceParsedQueue.Dequeue
+                    End SyncLock
                     ' Each line's ItemRef_ListID is added to gTxnLineItemIDKEY once, with no
                     ' duplicates.
                     For Each tInvoice As Invoice In invoiceList
@@ -318,7 +320,9 @@ Partial Public Class Invoices
             ' Peek then Dequeue, so the trace saves the same response that is parsed next.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkInvoiceQueryRs(tInvoiceList, mResponseQueue.Dequeue, False, False)
-            mInvoiceParsedQueue.Enqueue(tInvoiceList)
+            SyncLock mInvoiceParsedQueue
+                mInvoiceParsedQueue.Enqueue(tInvoiceList)
+            End SyncLock
             tInvoiceList = New List(Of Invoice)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
@@ -343,7 +347,9 @@ Partial Public Class Invoices
                 tInvoiceList = New List(Of Invoice)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkInvoiceQueryRs(tInvoiceList, mResponseQueue.Dequeue, False, False)
-                mInvoiceParsedQueue.Enqueue(tInvoiceList)
+                SyncLock mInvoiceParsedQueue
+                    mInvoiceParsedQueue.Enqueue(tInvoiceList)
+                End SyncLock
                 ' The loop ends once the returned counts add up to the total from the first
                 ' response, or when a page comes back empty.
                 mRecordCount = mRecordCount + Integer.Parse(gRetCount)

@@ -173,7 +173,9 @@ Public Class ItemDiscounts
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemDiscountList = mItemDiscountParsedQueue.Dequeue
+                SyncLock mItemDiscountParsedQueue
+                    itemDiscountList = mItemDiscountParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemDiscountList)
                 itemDiscountList = New List(Of ItemDiscount)
                 If remainingRecords <= 0 Then
@@ -200,7 +202,9 @@ Public Class ItemDiscounts
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemDiscountQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemDiscountParsedQueue.Enqueue(_blockList)
+            SyncLock mItemDiscountParsedQueue
+                mItemDiscountParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -217,7 +221,9 @@ Public Class ItemDiscounts
                 _blockList = New List(Of ItemDiscount)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemDiscountQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemDiscountParsedQueue.Enqueue(_blockList)
+                SyncLock mItemDiscountParsedQueue
+                    mItemDiscountParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

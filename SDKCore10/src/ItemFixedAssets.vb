@@ -173,7 +173,9 @@ Public Class ItemFixedAssets
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemFixedAssetList = mItemFixedAssetParsedQueue.Dequeue
+                SyncLock mItemFixedAssetParsedQueue
+                    itemFixedAssetList = mItemFixedAssetParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemFixedAssetList)
                 itemFixedAssetList = New List(Of ItemFixedAsset)
                 If remainingRecords <= 0 Then
@@ -200,7 +202,9 @@ Public Class ItemFixedAssets
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemFixedAssetQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemFixedAssetParsedQueue.Enqueue(_blockList)
+            SyncLock mItemFixedAssetParsedQueue
+                mItemFixedAssetParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -217,7 +221,9 @@ Public Class ItemFixedAssets
                 _blockList = New List(Of ItemFixedAsset)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemFixedAssetQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemFixedAssetParsedQueue.Enqueue(_blockList)
+                SyncLock mItemFixedAssetParsedQueue
+                    mItemFixedAssetParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

@@ -175,7 +175,9 @@ Public Class ItemGroups
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemGroupList = mItemGroupParsedQueue.Dequeue
+                SyncLock mItemGroupParsedQueue
+                    itemGroupList = mItemGroupParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemGroupList)
                 itemGroupList = New List(Of ItemGroup)
                 If remainingRecords <= 0 Then
@@ -202,7 +204,9 @@ Public Class ItemGroups
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemGroupQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemGroupParsedQueue.Enqueue(_blockList)
+            SyncLock mItemGroupParsedQueue
+                mItemGroupParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -219,7 +223,9 @@ Public Class ItemGroups
                 _blockList = New List(Of ItemGroup)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemGroupQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemGroupParsedQueue.Enqueue(_blockList)
+                SyncLock mItemGroupParsedQueue
+                    mItemGroupParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

@@ -173,7 +173,9 @@ Public Class ItemInventories
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemInventoryList = mItemInventoryParsedQueue.Dequeue
+                SyncLock mItemInventoryParsedQueue
+                    itemInventoryList = mItemInventoryParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemInventoryList)
                 itemInventoryList = New List(Of ItemInventory)
                 If remainingRecords <= 0 Then
@@ -200,7 +202,9 @@ Public Class ItemInventories
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemInventoryQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemInventoryParsedQueue.Enqueue(_blockList)
+            SyncLock mItemInventoryParsedQueue
+                mItemInventoryParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -217,7 +221,9 @@ Public Class ItemInventories
                 _blockList = New List(Of ItemInventory)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemInventoryQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemInventoryParsedQueue.Enqueue(_blockList)
+                SyncLock mItemInventoryParsedQueue
+                    mItemInventoryParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

@@ -175,7 +175,9 @@ Public Class ItemInventoryAssemblies
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemInventoryAssemblyList = mItemInventoryAssemblyParsedQueue.Dequeue
+                SyncLock mItemInventoryAssemblyParsedQueue
+                    itemInventoryAssemblyList = mItemInventoryAssemblyParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemInventoryAssemblyList)
                 itemInventoryAssemblyList = New List(Of ItemInventoryAssembly)
                 If remainingRecords <= 0 Then
@@ -202,7 +204,9 @@ Public Class ItemInventoryAssemblies
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemInventoryAssemblyQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemInventoryAssemblyParsedQueue.Enqueue(_blockList)
+            SyncLock mItemInventoryAssemblyParsedQueue
+                mItemInventoryAssemblyParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -219,7 +223,9 @@ Public Class ItemInventoryAssemblies
                 _blockList = New List(Of ItemInventoryAssembly)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemInventoryAssemblyQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemInventoryAssemblyParsedQueue.Enqueue(_blockList)
+                SyncLock mItemInventoryAssemblyParsedQueue
+                    mItemInventoryAssemblyParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

@@ -175,7 +175,9 @@ Public Class ItemNonInventories
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemNonInventoryList = mItemNonInventoryParsedQueue.Dequeue
+                SyncLock mItemNonInventoryParsedQueue
+                    itemNonInventoryList = mItemNonInventoryParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemNonInventoryList)
                 itemNonInventoryList = New List(Of ItemNonInventory)
                 If remainingRecords <= 0 Then
@@ -202,7 +204,9 @@ Public Class ItemNonInventories
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemNonInventoryQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemNonInventoryParsedQueue.Enqueue(_blockList)
+            SyncLock mItemNonInventoryParsedQueue
+                mItemNonInventoryParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -219,7 +223,9 @@ Public Class ItemNonInventories
                 _blockList = New List(Of ItemNonInventory)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemNonInventoryQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemNonInventoryParsedQueue.Enqueue(_blockList)
+                SyncLock mItemNonInventoryParsedQueue
+                    mItemNonInventoryParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

@@ -175,7 +175,9 @@ Public Class ItemOtherCharges
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemOtherChargeList = mItemOtherChargeParsedQueue.Dequeue
+                SyncLock mItemOtherChargeParsedQueue
+                    itemOtherChargeList = mItemOtherChargeParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemOtherChargeList)
                 itemOtherChargeList = New List(Of ItemOtherCharge)
                 If remainingRecords <= 0 Then
@@ -202,7 +204,9 @@ Public Class ItemOtherCharges
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemOtherChargeQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemOtherChargeParsedQueue.Enqueue(_blockList)
+            SyncLock mItemOtherChargeParsedQueue
+                mItemOtherChargeParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -219,7 +223,9 @@ Public Class ItemOtherCharges
                 _blockList = New List(Of ItemOtherCharge)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemOtherChargeQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemOtherChargeParsedQueue.Enqueue(_blockList)
+                SyncLock mItemOtherChargeParsedQueue
+                    mItemOtherChargeParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

@@ -373,7 +373,9 @@ Partial Public Class ItemPayments
                 ' so the loop exits after the third page.
                 totalRemainingRecord = totalRemainingRecord - gTask.AmountRecordsPerQuery
 
-                itemPaymentList = mItemPaymentParsedQueue.Dequeue()
+                SyncLock mItemPaymentParsedQueue
+                    itemPaymentList = mItemPaymentParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(itemPaymentList)
                 itemPaymentList = New List(Of ItemPayment)
                 If Not (totalRemainingRecord > 0) Then
@@ -408,7 +410,9 @@ Partial Public Class ItemPayments
             ' Peek before Dequeue, so the trace records the same response that is then parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemPaymentQueryRs(itemPaymentTemp, mResponseQueue.Dequeue, False, False)
-            mItemPaymentParsedQueue.Enqueue(itemPaymentTemp)
+            SyncLock mItemPaymentParsedQueue
+                mItemPaymentParsedQueue.Enqueue(itemPaymentTemp)
+            End SyncLock
             itemPaymentTemp = New List(Of ItemPayment)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -433,7 +437,9 @@ Partial Public Class ItemPayments
                 itemPaymentTemp = New List(Of ItemPayment)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemPaymentQueryRs(itemPaymentTemp, mResponseQueue.Dequeue, False, False)
-                mItemPaymentParsedQueue.Enqueue(itemPaymentTemp)
+                SyncLock mItemPaymentParsedQueue
+                    mItemPaymentParsedQueue.Enqueue(itemPaymentTemp)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While

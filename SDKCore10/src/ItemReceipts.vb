@@ -256,7 +256,9 @@ Partial Public Class ItemReceipts
                 ' Worked example: with 2500 records and 1000 per query, this runs 2500 to 1500 to
                 ' 500 to -500, so exactly three batches are written.
                 totalRecordInDb -= gTask.AmountRecordsPerQuery
-                itemReceiptList = mItemReceiptParsedQueue.Dequeue
+                SyncLock mItemReceiptParsedQueue
+                    itemReceiptList = mItemReceiptParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemReceiptList)
                 itemReceiptList = New List(Of ItemReceipt)
                 If totalRecordInDb <= 0 Then Exit Do
@@ -287,7 +289,9 @@ Partial Public Class ItemReceipts
 
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemReceiptQueryRs(tempList, mResponseQueue.Dequeue, False, False)
-            mItemReceiptParsedQueue.Enqueue(tempList)
+            SyncLock mItemReceiptParsedQueue
+                mItemReceiptParsedQueue.Enqueue(tempList)
+            End SyncLock
             tempList = New List(Of ItemReceipt)
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -303,7 +307,9 @@ Partial Public Class ItemReceipts
                 tempList = New List(Of ItemReceipt)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemReceiptQueryRs(tempList, mResponseQueue.Dequeue, False, False)
-                mItemReceiptParsedQueue.Enqueue(tempList)
+                SyncLock mItemReceiptParsedQueue
+                    mItemReceiptParsedQueue.Enqueue(tempList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
             End While

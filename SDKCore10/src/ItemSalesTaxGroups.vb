@@ -322,7 +322,9 @@ Public Class ItemSalesTaxGroups
                 ' expected and 500 per query the countdown goes 1200, 700, 200, -300, so four
                 ' chunks are written before the loop exits.
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemSalesTaxGroupList = mItemSalesTaxGroupParsedQueue.Dequeue()
+                SyncLock mItemSalesTaxGroupParsedQueue
+                    itemSalesTaxGroupList = mItemSalesTaxGroupParsedQueue.Dequeue()
+                End SyncLock
 
                 SendResponseToDatabase(itemSalesTaxGroupList)
 
@@ -361,7 +363,9 @@ Public Class ItemSalesTaxGroups
 
             ' Each chunk is handed over as its own list, and a fresh list is started so later
             ' chunks never mix into one already queued.
-            mItemSalesTaxGroupParsedQueue.Enqueue(RecordList)
+            SyncLock mItemSalesTaxGroupParsedQueue
+                mItemSalesTaxGroupParsedQueue.Enqueue(RecordList)
+            End SyncLock
             RecordList = New List(Of ItemSalesTaxGroup)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -384,7 +388,9 @@ Public Class ItemSalesTaxGroups
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkItemSalesTaxGroupQueryRs(RecordList, mResponseQueue.Dequeue())
 
-                mItemSalesTaxGroupParsedQueue.Enqueue(RecordList)
+                SyncLock mItemSalesTaxGroupParsedQueue
+                    mItemSalesTaxGroupParsedQueue.Enqueue(RecordList)
+                End SyncLock
                 ' gRetCount here is the count of the chunk just fetched.
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then Exit Do

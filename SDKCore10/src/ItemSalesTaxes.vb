@@ -324,7 +324,9 @@ Public Class ItemSalesTaxes
                 End If
 
                 totalRecordTemp = totalRecordTemp - gTask.AmountRecordsPerQuery
-                itemSalesTaxList = mItemSalesTaxParsedQueue.Dequeue
+                SyncLock mItemSalesTaxParsedQueue
+                    itemSalesTaxList = mItemSalesTaxParsedQueue.Dequeue
+                End SyncLock
 
                 SendResponseToDatabase(itemSalesTaxList)
 
@@ -371,7 +373,9 @@ Public Class ItemSalesTaxes
             ' the queue.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemSalesTaxQueryRs(itemSalesTaxLists1, mResponseQueue.Dequeue)
-            mItemSalesTaxParsedQueue.Enqueue(itemSalesTaxLists1)
+            SyncLock mItemSalesTaxParsedQueue
+                mItemSalesTaxParsedQueue.Enqueue(itemSalesTaxLists1)
+            End SyncLock
             itemSalesTaxLists1 = New List(Of ItemSalesTax)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -397,7 +401,9 @@ Public Class ItemSalesTaxes
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemSalesTaxQueryRs(itemSalesTaxLists1, mResponseQueue.Dequeue)
 
-                mItemSalesTaxParsedQueue.Enqueue(itemSalesTaxLists1)
+                SyncLock mItemSalesTaxParsedQueue
+                    mItemSalesTaxParsedQueue.Enqueue(itemSalesTaxLists1)
+                End SyncLock
 
                 ' The count grows by each page's size. Paging stops once it reaches the total
                 ' taken from the first page, or when a page comes back empty.

@@ -175,7 +175,9 @@ Public Class ItemServices
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                itemServiceList = mItemServiceParsedQueue.Dequeue
+                SyncLock mItemServiceParsedQueue
+                    itemServiceList = mItemServiceParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemServiceList)
                 itemServiceList = New List(Of ItemService)
                 If remainingRecords <= 0 Then
@@ -202,7 +204,9 @@ Public Class ItemServices
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemServiceQueryRs(_blockList, mResponseQueue.Dequeue)
-            mItemServiceParsedQueue.Enqueue(_blockList)
+            SyncLock mItemServiceParsedQueue
+                mItemServiceParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -219,7 +223,9 @@ Public Class ItemServices
                 _blockList = New List(Of ItemService)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemServiceQueryRs(_blockList, mResponseQueue.Dequeue)
-                mItemServiceParsedQueue.Enqueue(_blockList)
+                SyncLock mItemServiceParsedQueue
+                    mItemServiceParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

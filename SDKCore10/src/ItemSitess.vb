@@ -276,7 +276,9 @@ Public Class ItemSitess
                 ' three blocks are written. The iterator has to deliver blocks of
                 ' AmountRecordsPerQuery for this count to agree with what GetRecordsFromQb sends.
                 tempRecordCount -= gTask.AmountRecordsPerQuery
-                itemSitesList = mItemSitesParsedQueue.Dequeue
+                SyncLock mItemSitesParsedQueue
+                    itemSitesList = mItemSitesParsedQueue.Dequeue
+                End SyncLock
                 For Each sitem As SDKCore10.ItemSites In itemSitesList
                     ' Same key collection as in Populate, done for each block before it is
                     ' written.
@@ -332,7 +334,9 @@ Public Class ItemSitess
 
             ' The parsed list is enqueued whole and a new list is created, so the writer never
             ' shares a list with the next block.
-            mItemSitesParsedQueue.Enqueue(ItemSitesParsed)
+            SyncLock mItemSitesParsedQueue
+                mItemSitesParsedQueue.Enqueue(ItemSitesParsed)
+            End SyncLock
             ItemSitesParsed = New List(Of SDKCore10.ItemSites)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -358,7 +362,9 @@ Public Class ItemSitess
                 ItemSitesParsed = New List(Of SDKCore10.ItemSites)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemSitesQueryRs(ItemSitesParsed, mResponseQueue.Dequeue)
-                mItemSitesParsedQueue.Enqueue(ItemSitesParsed)
+                SyncLock mItemSitesParsedQueue
+                    mItemSitesParsedQueue.Enqueue(ItemSitesParsed)
+                End SyncLock
                 ' Added after parsing, so the loop condition only counts blocks that are already
                 ' queued for writing.
                 mRecordCount += Integer.Parse(gRetCount)

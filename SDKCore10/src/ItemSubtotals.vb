@@ -281,7 +281,9 @@ Public Class ItemSubtotals
 
                 ' The field holds the block being written, and it is replaced with a new list once
                 ' the block has been sent.
-                itemSubtotalList = mItemSubtotalParsedQueue.Dequeue
+                SyncLock mItemSubtotalParsedQueue
+                    itemSubtotalList = mItemSubtotalParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemSubtotalList)
                 itemSubtotalList = New List(Of ItemSubtotal)()
                 If remainingRecords <= 0 Then
@@ -318,7 +320,9 @@ Public Class ItemSubtotals
             ' parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemSubtotalQueryRs(itemSubtotalList, mResponseQueue.Dequeue)
-            mItemSubtotalParsedQueue.Enqueue(itemSubtotalList)
+            SyncLock mItemSubtotalParsedQueue
+                mItemSubtotalParsedQueue.Enqueue(itemSubtotalList)
+            End SyncLock
             itemSubtotalList = New List(Of ItemSubtotal)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
@@ -340,7 +344,9 @@ Public Class ItemSubtotals
                 itemSubtotalList = New List(Of ItemSubtotal)()
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemSubtotalQueryRs(itemSubtotalList, mResponseQueue.Dequeue)
-                mItemSubtotalParsedQueue.Enqueue(itemSubtotalList)
+                SyncLock mItemSubtotalParsedQueue
+                    mItemSubtotalParsedQueue.Enqueue(itemSubtotalList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then Exit While
             End While

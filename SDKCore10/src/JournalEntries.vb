@@ -254,7 +254,9 @@ Public Class JournalEntries
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                journalEntryList = mJournalEntryParsedQueue.Dequeue
+                SyncLock mJournalEntryParsedQueue
+                    journalEntryList = mJournalEntryParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(journalEntryList)
                 journalEntryList = New List(Of JournalEntry)
                 If remainingRecords <= 0 Then
@@ -281,7 +283,9 @@ Public Class JournalEntries
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkJournalEntryQueryRs(_blockList, mResponseQueue.Dequeue)
-            mJournalEntryParsedQueue.Enqueue(_blockList)
+            SyncLock mJournalEntryParsedQueue
+                mJournalEntryParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -298,7 +302,9 @@ Public Class JournalEntries
                 _blockList = New List(Of JournalEntry)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkJournalEntryQueryRs(_blockList, mResponseQueue.Dequeue)
-                mJournalEntryParsedQueue.Enqueue(_blockList)
+                SyncLock mJournalEntryParsedQueue
+                    mJournalEntryParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then
                     Exit While

@@ -295,7 +295,9 @@ Partial Public Class PurchaseOrders
                     Return False
                 End If
                 recordsLeftToCheck -= gTask.AmountRecordsPerQuery
-                purchaseOrderList = mPurchaseOrderParsedQueue.Dequeue()
+                SyncLock mPurchaseOrderParsedQueue
+                    purchaseOrderList = mPurchaseOrderParsedQueue.Dequeue()
+                End SyncLock
                 Call SendResponseToDatabase(purchaseOrderList)
                 purchaseOrderList = New List(Of PurchaseOrder)
             Loop
@@ -326,7 +328,9 @@ Partial Public Class PurchaseOrders
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkPurchaseOrderQueryRs(purchaseOrderList, mResponseQueue.Dequeue(), False, False)
-            mPurchaseOrderParsedQueue.Enqueue(purchaseOrderList)
+            SyncLock mPurchaseOrderParsedQueue
+                mPurchaseOrderParsedQueue.Enqueue(purchaseOrderList)
+            End SyncLock
             purchaseOrderList = New List(Of PurchaseOrder)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
@@ -346,7 +350,9 @@ Partial Public Class PurchaseOrders
                 purchaseOrderList = New List(Of PurchaseOrder)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkPurchaseOrderQueryRs(purchaseOrderList, mResponseQueue.Dequeue(), False, False)
-                mPurchaseOrderParsedQueue.Enqueue(purchaseOrderList)
+                SyncLock mPurchaseOrderParsedQueue
+                    mPurchaseOrderParsedQueue.Enqueue(purchaseOrderList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 ' A page that comes back empty ends the fetch.
                 If Integer.Parse(gRetCount) = 0 Then Exit Do

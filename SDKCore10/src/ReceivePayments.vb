@@ -296,7 +296,9 @@ Partial Public Class ReceivePayments
                         ' after the third batch.
                         recordRemaining = recordRemaining - gTask.AmountRecordsPerQuery
                         'Dequeue from queue
-                        receivePaymentList = mReceivePaymentParsedQueue.Dequeue()
+                        SyncLock mReceivePaymentParsedQueue
+                            receivePaymentList = mReceivePaymentParsedQueue.Dequeue()
+                        End SyncLock
                         SendResponseToDatabase(receivePaymentList)
                         ' We now have a list full of ReceivePayment objects.  Send the List to the Database with SendResponseToDatabase() function
                         receivePaymentList = New List(Of ReceivePayment)()
@@ -334,7 +336,9 @@ Partial Public Class ReceivePayments
             ' to the parser.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkReceivePaymentQueryRs(tempReceivePaymentList, mResponseQueue.Dequeue(), False, False)
-            mReceivePaymentParsedQueue.Enqueue(tempReceivePaymentList)
+            SyncLock mReceivePaymentParsedQueue
+                mReceivePaymentParsedQueue.Enqueue(tempReceivePaymentList)
+            End SyncLock
             tempReceivePaymentList = New List(Of ReceivePayment)()
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -353,7 +357,9 @@ Partial Public Class ReceivePayments
                     tempReceivePaymentList = New List(Of ReceivePayment)()
                     TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                     WalkReceivePaymentQueryRs(tempReceivePaymentList, mResponseQueue.Dequeue(), False, False)
-                    mReceivePaymentParsedQueue.Enqueue(tempReceivePaymentList)
+                    SyncLock mReceivePaymentParsedQueue
+                        mReceivePaymentParsedQueue.Enqueue(tempReceivePaymentList)
+                    End SyncLock
                     ' This relies on gRetCount holding this batch's count. A batch that
                     ' returns 0 ends the loop.
                     mRecordCount += Integer.Parse(gRetCount)

@@ -282,7 +282,9 @@ Partial Public Class SalesOrders
                 ' countdown reaches zero or below. For example, 2500 records at 1000 per query
                 ' gives 2500, 1500, 500 and then -500, so three batches are sent.
                 btotalRecord = btotalRecord - gTask.AmountRecordsPerQuery
-                salesOrderList = mSalesOrderParsedQueue.Dequeue()
+                SyncLock mSalesOrderParsedQueue
+                    salesOrderList = mSalesOrderParsedQueue.Dequeue()
+                End SyncLock
                 ' Collects each distinct item ListID used on order lines into gTxnLineItemIDKEY.
                 ' The Contains check keeps entries unique.
                 For Each oSalesOrder In salesOrderList
@@ -325,7 +327,9 @@ Partial Public Class SalesOrders
             ' Peek comes before Dequeue so the trace saves the same response that is then parsed.
             Call TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             Call WalkSalesOrderQueryRs(aSalesOrderList, mResponseQueue.Dequeue, False, False)
-            mSalesOrderParsedQueue.Enqueue(aSalesOrderList)
+            SyncLock mSalesOrderParsedQueue
+                mSalesOrderParsedQueue.Enqueue(aSalesOrderList)
+            End SyncLock
             aSalesOrderList = New List(Of SalesOrder)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -348,7 +352,9 @@ Partial Public Class SalesOrders
                 aSalesOrderList = New List(Of SalesOrder)
                 Call TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 Call WalkSalesOrderQueryRs(aSalesOrderList, mResponseQueue.Dequeue, False, False)
-                mSalesOrderParsedQueue.Enqueue(aSalesOrderList)
+                SyncLock mSalesOrderParsedQueue
+                    mSalesOrderParsedQueue.Enqueue(aSalesOrderList)
+                End SyncLock
                 ' The fetch loop stops when the running count of returned records reaches the
                 ' total worked out from the first page, or when a page comes back empty.
                 mRecordCount = mRecordCount + Integer.Parse(gRetCount)

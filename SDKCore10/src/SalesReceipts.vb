@@ -383,7 +383,9 @@ Partial Public Class SalesReceipts
                 totalRecords -= gTask.AmountRecordsPerQuery
 
                 'Getting the next parsed list
-                salesReceiptList = mSalesReceiptParsedQueue.Dequeue
+                SyncLock mSalesReceiptParsedQueue
+                    salesReceiptList = mSalesReceiptParsedQueue.Dequeue
+                End SyncLock
 
                 'Send it to the Database. 
                 SendResponseToDatabase(salesReceiptList)
@@ -425,7 +427,9 @@ Partial Public Class SalesReceipts
             ' lines must stay in this order.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkSalesReceiptQueryRs(mSalesReceiptList, mResponseQueue.Dequeue, False, False)
-            mSalesReceiptParsedQueue.Enqueue(mSalesReceiptList)
+            SyncLock mSalesReceiptParsedQueue
+                mSalesReceiptParsedQueue.Enqueue(mSalesReceiptList)
+            End SyncLock
             mSalesReceiptList = New List(Of SalesReceipt)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -450,7 +454,9 @@ Partial Public Class SalesReceipts
                 mSalesReceiptList = New List(Of SalesReceipt)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkSalesReceiptQueryRs(mSalesReceiptList, mResponseQueue.Dequeue, False, False)
-                mSalesReceiptParsedQueue.Enqueue(mSalesReceiptList)
+                SyncLock mSalesReceiptParsedQueue
+                    mSalesReceiptParsedQueue.Enqueue(mSalesReceiptList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 ' An empty block (receipts deleted meanwhile) ends the fetch as well.
                 If Integer.Parse(gRetCount) = 0 Then Exit While

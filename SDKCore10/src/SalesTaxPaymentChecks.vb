@@ -303,7 +303,9 @@ Partial Public Class SalesTaxPaymentChecks
                 ' The consumer stops after a number of batches worked out from the count, or
                 ' earlier once the producer has ended and nothing is left queued (see above).
                 numOfIterations -= (gTask.AmountRecordsPerQuery)
-                salesTaxPaymentCheckList = mSalesTaxPaymentCheckParsedQueue.Dequeue
+                SyncLock mSalesTaxPaymentCheckParsedQueue
+                    salesTaxPaymentCheckList = mSalesTaxPaymentCheckParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(salesTaxPaymentCheckList)
                 salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)
             Loop While (numOfIterations > 0)
@@ -339,7 +341,9 @@ Partial Public Class SalesTaxPaymentChecks
             ' response queue only ever holds the one being handled.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckParsedList, mResponseQueue.Dequeue, False, False)
-            mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckParsedList)
+            SyncLock mSalesTaxPaymentCheckParsedQueue
+                mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckParsedList)
+            End SyncLock
 
             salesTaxPaymentCheckParsedList = New List(Of SalesTaxPaymentCheck)
 
@@ -360,7 +364,9 @@ Partial Public Class SalesTaxPaymentChecks
                 salesTaxPaymentCheckParsedList = New List(Of SalesTaxPaymentCheck)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckParsedList, mResponseQueue.Dequeue, False, False)
-                mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckParsedList)
+                SyncLock mSalesTaxPaymentCheckParsedQueue
+                    mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckParsedList)
+                End SyncLock
                 ' This adds the count from the response just fetched, which moves the loop toward
                 ' gtotalRecord. An empty response ends the loop.
                 mRecordCount += Int32.Parse(gRetCount)

@@ -342,7 +342,9 @@ Public Class TimeTrackings
                 vRecordSent = vRecordSent - gTask.AmountRecordsPerQuery
 
                 ' Pages come out in the order the background thread queued them.
-                timeTrackingList = mTimeTrackingParsedQueue.Dequeue()
+                SyncLock mTimeTrackingParsedQueue
+                    timeTrackingList = mTimeTrackingParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(timeTrackingList)
                 ' A fresh list, so the page just written is no longer referenced here.
                 timeTrackingList = New List(Of TimeTracking)
@@ -376,7 +378,9 @@ Public Class TimeTrackings
             ' Peek before Dequeue, so the trace saves the same response that is parsed next.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkTimeTrackingQueryRs(timeTrackingList1, mResponseQueue.Dequeue)
-            mTimeTrackingParsedQueue.Enqueue(timeTrackingList1)
+            SyncLock mTimeTrackingParsedQueue
+                mTimeTrackingParsedQueue.Enqueue(timeTrackingList1)
+            End SyncLock
 
             timeTrackingList1 = New List(Of TimeTracking)
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -399,7 +403,9 @@ Public Class TimeTrackings
                 timeTrackingList1 = New List(Of TimeTracking)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkTimeTrackingQueryRs(timeTrackingList1, mResponseQueue.Dequeue)
-                mTimeTrackingParsedQueue.Enqueue(timeTrackingList1)
+                SyncLock mTimeTrackingParsedQueue
+                    mTimeTrackingParsedQueue.Enqueue(timeTrackingList1)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit Do
             Loop

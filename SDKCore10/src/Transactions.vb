@@ -292,7 +292,9 @@ Partial Public Class Transactions
 
                     'Send QB Response in Database
                     totalRecord -= gTask.AmountRecordsPerQuery
-                    transactionList = mTransactionParsedQueue.Dequeue
+                    SyncLock mTransactionParsedQueue
+                        transactionList = mTransactionParsedQueue.Dequeue
+                    End SyncLock
                     SendResponseToDatabase(transactionList)
                     transactionList = New List(Of Transaction)
                     If Not totalRecord > 0 Then Exit Do
@@ -329,7 +331,9 @@ Partial Public Class Transactions
             ' Peek and then Dequeue let the trace and the parser work on the same reply.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkTransactionQueryRs(lTransactionList, mResponseQueue.Dequeue)
-            mTransactionParsedQueue.Enqueue(lTransactionList)
+            SyncLock mTransactionParsedQueue
+                mTransactionParsedQueue.Enqueue(lTransactionList)
+            End SyncLock
 
             ' Each reply gets a fresh list. The one just enqueued now belongs to the consumer
             ' thread and is not touched here again.
@@ -355,7 +359,9 @@ Partial Public Class Transactions
 
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkTransactionQueryRs(lTransactionList, mResponseQueue.Dequeue)
-                mTransactionParsedQueue.Enqueue(lTransactionList)
+                SyncLock mTransactionParsedQueue
+                    mTransactionParsedQueue.Enqueue(lTransactionList)
+                End SyncLock
 
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then Exit While

@@ -366,7 +366,9 @@ Public Class TransferInventories
 
                 'Fill the DB
                 TotalRecordCount = TotalRecordCount - gTask.AmountRecordsPerQuery
-                transferInventoryList = mTransferInventoryParsedQueue.Dequeue
+                SyncLock mTransferInventoryParsedQueue
+                    transferInventoryList = mTransferInventoryParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(transferInventoryList)
 
                 transferInventoryList = New List(Of TransferInventory)
@@ -413,7 +415,9 @@ Public Class TransferInventories
 
             WalkTransferInventoryQueryRs(_TransferInventoryList, mResponseQueue.Dequeue)
 
-            mTransferInventoryParsedQueue.Enqueue(_TransferInventoryList)
+            SyncLock mTransferInventoryParsedQueue
+                mTransferInventoryParsedQueue.Enqueue(_TransferInventoryList)
+            End SyncLock
 
             _TransferInventoryList = New List(Of TransferInventory)
 
@@ -443,7 +447,9 @@ Public Class TransferInventories
                 WalkTransferInventoryQueryRs(_TransferInventoryList, mResponseQueue.Dequeue)
 
                 'Add every response to the queue
-                mTransferInventoryParsedQueue.Enqueue(_TransferInventoryList)
+                SyncLock mTransferInventoryParsedQueue
+                    mTransferInventoryParsedQueue.Enqueue(_TransferInventoryList)
+                End SyncLock
                 ' The count moves by the page size QuickBooks reports, not by the number of
                 ' records parsed. The loop therefore ends on the iterator's own numbers, or on a
                 ' page that comes back empty.

@@ -221,7 +221,9 @@ Public Class Transfers
                     Return False
                 End If
                 remainingRecord -= gTask.AmountRecordsPerQuery
-                transferList = mTransferParsedQueue.Dequeue
+                SyncLock mTransferParsedQueue
+                    transferList = mTransferParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(transferList)
                 transferList = New List(Of Transfer)
             Loop
@@ -257,7 +259,9 @@ Public Class Transfers
             ' parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkTransferQueryRs(tempTransferParsedList, mResponseQueue.Dequeue)
-            mTransferParsedQueue.Enqueue(tempTransferParsedList)
+            SyncLock mTransferParsedQueue
+                mTransferParsedQueue.Enqueue(tempTransferParsedList)
+            End SyncLock
             tempTransferParsedList = New List(Of Transfer)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -276,7 +280,9 @@ Public Class Transfers
                 tempTransferParsedList = New List(Of Transfer)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkTransferQueryRs(tempTransferParsedList, mResponseQueue.Dequeue)
-                mTransferParsedQueue.Enqueue(tempTransferParsedList)
+                SyncLock mTransferParsedQueue
+                    mTransferParsedQueue.Enqueue(tempTransferParsedList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 If CInt(gRetCount) = 0 Then Exit Do
             Loop

@@ -370,7 +370,9 @@ Public Class VehicleMileages
                 ' written.
                 remainingRecordCount = remainingRecordCount - gTask.AmountRecordsPerQuery
 
-                vehicleMileageList = mVehicleMileageParsedQueue.Dequeue
+                SyncLock mVehicleMileageParsedQueue
+                    vehicleMileageList = mVehicleMileageParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(vehicleMileageList)
                 vehicleMileageList = New List(Of VehicleMileage)
 
@@ -409,7 +411,9 @@ Public Class VehicleMileages
             ' Peek comes before Dequeue so the trace and the parser see the same response.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkVehicleMileageQueryRs(vehicleMileageObject, mResponseQueue.Dequeue)
-            mVehicleMileageParsedQueue.Enqueue(vehicleMileageObject)
+            SyncLock mVehicleMileageParsedQueue
+                mVehicleMileageParsedQueue.Enqueue(vehicleMileageObject)
+            End SyncLock
 
             vehicleMileageObject = New List(Of VehicleMileage)
 
@@ -442,7 +446,9 @@ Public Class VehicleMileages
 
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkVehicleMileageQueryRs(vehicleMileageObject, mResponseQueue.Dequeue)
-                mVehicleMileageParsedQueue.Enqueue(vehicleMileageObject)
+                SyncLock mVehicleMileageParsedQueue
+                    mVehicleMileageParsedQueue.Enqueue(vehicleMileageObject)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
             End While

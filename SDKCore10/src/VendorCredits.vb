@@ -254,7 +254,9 @@ Public Class VendorCredits
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
                 remainingRecords = remainingRecords - gTask.AmountRecordsPerQuery
-                vendorCreditList = mVendorCreditParsedQueue.Dequeue
+                SyncLock mVendorCreditParsedQueue
+                    vendorCreditList = mVendorCreditParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(vendorCreditList)
                 vendorCreditList = New List(Of VendorCredit)
                 If remainingRecords <= 0 Then
@@ -281,7 +283,9 @@ Public Class VendorCredits
             mRecordCount = CInt(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkVendorCreditQueryRs(_blockList, mResponseQueue.Dequeue)
-            mVendorCreditParsedQueue.Enqueue(_blockList)
+            SyncLock mVendorCreditParsedQueue
+                mVendorCreditParsedQueue.Enqueue(_blockList)
+            End SyncLock
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 Return
@@ -298,7 +302,9 @@ Public Class VendorCredits
                 _blockList = New List(Of VendorCredit)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkVendorCreditQueryRs(_blockList, mResponseQueue.Dequeue)
-                mVendorCreditParsedQueue.Enqueue(_blockList)
+                SyncLock mVendorCreditParsedQueue
+                    mVendorCreditParsedQueue.Enqueue(_blockList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
                 'an empty block (records deleted meanwhile) ends the retrieval
                 If CInt(gRetCount) = 0 Then Exit While

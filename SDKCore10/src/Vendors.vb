@@ -379,7 +379,9 @@ Partial Public Class Vendors
                 End If
                 ' start sending data to database
                 RemainingNumberOfRecord = RemainingNumberOfRecord - gTask.AmountRecordsPerQuery
-                vendorList = mVendorParsedQueue.Dequeue
+                SyncLock mVendorParsedQueue
+                    vendorList = mVendorParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(vendorList)
                 vendorList = New List(Of Vendor)
             Loop While (RemainingNumberOfRecord > 0)
@@ -415,7 +417,9 @@ Partial Public Class Vendors
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkVendorQueryRs(inlList, mResponseQueue.Dequeue, False, False)
 
-            mVendorParsedQueue.Enqueue(inlList)
+            SyncLock mVendorParsedQueue
+                mVendorParsedQueue.Enqueue(inlList)
+            End SyncLock
 
             inlList = New List(Of Vendor)
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -437,7 +441,9 @@ Partial Public Class Vendors
                 inlList = New List(Of Vendor)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkVendorQueryRs(inlList, mResponseQueue.Dequeue, False, False)
-                mVendorParsedQueue.Enqueue(inlList)
+                SyncLock mVendorParsedQueue
+                    mVendorParsedQueue.Enqueue(inlList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
                 If Integer.Parse(gRetCount) = 0 Then Exit While
             End While
