@@ -731,6 +731,8 @@ Public Class TimeTrackings
                         sSQLString &= ",EntityRef_ListID=@EntityRef_ListID"
                         If lTimeTracking.EntityRef_FullName <> "" Then
                             .Parameters.AddWithValue("@EntityRef_FullName", lTimeTracking.EntityRef_FullName)
+                        Else
+                            .Parameters.AddWithValue("@EntityRef_FullName", Convert.DBNull)
                         End If
                         sSQLString &= ",EntityRef_FullName=@EntityRef_FullName"
                         If lTimeTracking.CustomerRef_ListID <> "" Then
@@ -1071,6 +1073,8 @@ Public Class TimeTrackings
                         sSQLString &= ",EntityRef_ListID=@EntityRef_ListID"
                         If lTimeTracking.EntityRef_FullName <> "" Then
                             .Parameters.AddWithValue("@EntityRef_FullName", lTimeTracking.EntityRef_FullName)
+                        Else
+                            .Parameters.AddWithValue("@EntityRef_FullName", Convert.DBNull)
                         End If
                         sSQLString &= ",EntityRef_FullName=@EntityRef_FullName"
                         If lTimeTracking.CustomerRef_ListID <> "" Then
