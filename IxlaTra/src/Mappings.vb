@@ -132,7 +132,7 @@ Public Class Mappings
                     'Write list
                     Dim RequiredFields As String = ""
                     For Each itm As String In map.ImportMappingFieldRequiredList
-                        RequiredFields = RequiredFields & itm & "."
+                        RequiredFields = RequiredFields & itm & vbTab
                     Next
 
                     Dim requiredListElem As XmlElement = doc.CreateElement("ImportMappingFieldRequiredList")
@@ -140,7 +140,7 @@ Public Class Mappings
 
                     Dim QBTargetFields As String = ""
                     For Each itm As String In map.ImportMappingFieldList
-                        QBTargetFields = QBTargetFields & itm & "."
+                        QBTargetFields = QBTargetFields & itm & vbTab
                     Next
 
                     Dim fieldListElem As XmlElement = doc.CreateElement("ImportMappingFieldList")
@@ -148,7 +148,7 @@ Public Class Mappings
 
                     Dim ClientSheetFields As String = ""
                     For Each itm As String In map.ImportMappedFieldByClientList
-                        ClientSheetFields = ClientSheetFields & itm & "."
+                        ClientSheetFields = ClientSheetFields & itm & vbTab
                     Next
 
                     Dim clientListElem As XmlElement = doc.CreateElement("ImportMappedFieldByClientList")
@@ -156,7 +156,7 @@ Public Class Mappings
 
                     Dim FixedValue As String = ""
                     For Each itm As String In map.ImportMappedFieldFixedValueByClientList
-                        FixedValue = FixedValue & itm & "."
+                        FixedValue = FixedValue & itm & vbTab
                     Next
 
                     Dim fixedValueListElem As XmlElement = doc.CreateElement("ImportMappedFieldFixedValueByClientList")
@@ -165,7 +165,7 @@ Public Class Mappings
 
                     Dim FieldFilter As String = ""
                     For Each itm As String In map.ImportSetFilterCLientList
-                        FieldFilter = FieldFilter & itm & "."
+                        FieldFilter = FieldFilter & itm & vbTab
                     Next
 
                     Dim filterListElem As XmlElement = doc.CreateElement("ImportSetFilterCLientList")
@@ -236,9 +236,10 @@ Public Class Mappings
 
                     If r.SelectSingleNode("ImportMappingFieldRequiredList") IsNot Nothing Then
                         Dim list As String = r.SelectSingleNode("ImportMappingFieldRequiredList").InnerText
-                        ' Splitting "Name.Amount." gives a trailing empty piece, which the loop
-                        ' below skips.
-                        Dim listSplit() = Split(list, ".")
+                        ' Save ends each item with a tab; a list saved before that ends each one
+                        ' with ".". Splitting "Name<tab>Amount<tab>" gives a trailing empty piece,
+                        ' which the loop below skips.
+                        Dim listSplit() = Split(list, If(list.Contains(vbTab), vbTab, "."))
                         Dim fnlist As New List(Of String)
 
                         For Each act As String In listSplit
@@ -250,7 +251,7 @@ Public Class Mappings
 
                     If r.SelectSingleNode("ImportMappingFieldList") IsNot Nothing Then
                         Dim list As String = r.SelectSingleNode("ImportMappingFieldList").InnerText
-                        Dim listSplit() = Split(list, ".")
+                        Dim listSplit() = Split(list, If(list.Contains(vbTab), vbTab, "."))
                         Dim fnlist As New List(Of String)
 
                         For Each act As String In listSplit
@@ -263,7 +264,7 @@ Public Class Mappings
 
                     If r.SelectSingleNode("ImportMappedFieldByClientList") IsNot Nothing Then
                         Dim list As String = r.SelectSingleNode("ImportMappedFieldByClientList").InnerText
-                        Dim listSplit() = Split(list, ".")
+                        Dim listSplit() = Split(list, If(list.Contains(vbTab), vbTab, "."))
                         Dim fnlist As New List(Of String)
 
                         For Each act As String In listSplit
@@ -275,7 +276,7 @@ Public Class Mappings
 
                     If r.SelectSingleNode("ImportMappedFieldFixedValueByClientList") IsNot Nothing Then
                         Dim list As String = r.SelectSingleNode("ImportMappedFieldFixedValueByClientList").InnerText
-                        Dim listSplit() = Split(list, ".")
+                        Dim listSplit() = Split(list, If(list.Contains(vbTab), vbTab, "."))
                         Dim fnlist As New List(Of String)
 
                         For Each act As String In listSplit
@@ -287,7 +288,7 @@ Public Class Mappings
 
                     If r.SelectSingleNode("ImportSetFilterCLientList") IsNot Nothing Then
                         Dim list As String = r.SelectSingleNode("ImportSetFilterCLientList").InnerText
-                        Dim listSplit() = Split(list, ".")
+                        Dim listSplit() = Split(list, If(list.Contains(vbTab), vbTab, "."))
                         Dim fnlist As New List(Of String)
 
                         For Each act As String In listSplit

@@ -215,7 +215,7 @@ Public Class TaskStatuses
 End Class
 
 ''' <summary>
-''' One named field-mapping filter. Column1 and Column2 are persisted as "."-joined text.
+''' One named field-mapping filter. Column1 and Column2 are persisted as text with a tab after each item.
 ''' </summary>
 Public Class Filter
 
@@ -306,18 +306,18 @@ Public Class Filters
                     nodeColumn1Header.InnerText = _filter.Column1Header
                     Dim nodeColumn2Header As XmlElement = _xmlDoc.CreateElement("Column2Header")
                     nodeColumn2Header.InnerText = _filter.Column2Header
-                    ' Same "." joining as for task tables: {"A","B"} becomes "A.B.". Load splits
-                    ' on "." and drops empty items, so a value containing "." does not round-trip.
+                    ' Each item is followed by a tab, so {"A","B"} becomes "A<tab>B<tab>" and a value
+                    ' containing "." comes back whole. Load drops empty items.
                     Dim _str As String = ""
                     For Each item As String In _filter.Column1
-                        _str = _str & item & "."
+                        _str = _str & item & vbTab
                     Next
                     Dim nodeColumn1 As XmlElement = _xmlDoc.CreateElement("Column1")
                     nodeColumn1.InnerText = _str
 
                     _str = ""
                     For Each item As String In _filter.Column2
-                        _str = _str & item & "."
+                        _str = _str & item & vbTab
                     Next
                     Dim nodeColumn2 As XmlElement = _xmlDoc.CreateElement("Column2")
                     nodeColumn2.InnerText = _str
@@ -392,7 +392,7 @@ Public Class Filters
                     If (node.SelectSingleNode("Column1") IsNot Nothing) Then
                         Dim _str As String = node.SelectSingleNode("Column1").InnerText
 
-                        Dim strArray() As String = Split(_str, ".")
+                        Dim strArray() As String = Split(_str, If(_str.Contains(vbTab), vbTab, "."))
                         Dim _lst As New List(Of String)
                         For Each item As String In strArray
                             If item = "" Then Continue For
@@ -403,7 +403,7 @@ Public Class Filters
                     If (node.SelectSingleNode("Column2") IsNot Nothing) Then
                         Dim _str As String = node.SelectSingleNode("Column2").InnerText
 
-                        Dim strArray() As String = Split(_str, ".")
+                        Dim strArray() As String = Split(_str, If(_str.Contains(vbTab), vbTab, "."))
                         Dim _lst As New List(Of String)
                         For Each item As String In strArray
                             If item = "" Then Continue For

@@ -151,6 +151,8 @@ Public Class IxlaTraConfigFileTests
         Dim map As New Mapping With {.MappingName = "M1", .QuickBooksReferenceTable = qbTableName.Customer, .mMappingType = CType(3, MappingType)}
         map.ImportMappingFieldList.AddRange({"Name", "Phone"})
         map.ImportSetFilterCLientList.Add("F1")
+        ' A fixed value or filter value that holds a period comes back as one item.
+        map.ImportMappedFieldFixedValueByClientList.AddRange({"10.50", "Acme"})
         mappings.mMappings.Add(map)
         mappings.Save()
         Dim loadedMappings As New Mappings
@@ -160,6 +162,7 @@ Public Class IxlaTraConfigFileTests
         Assert.Equal(CType(3, MappingType), m.mMappingType)
         Assert.Equal({"Name", "Phone"}, m.ImportMappingFieldList)
         Assert.Equal({"F1"}, m.ImportSetFilterCLientList)
+        Assert.Equal({"10.50", "Acme"}, m.ImportMappedFieldFixedValueByClientList)
         Dim mappingFolder = Path.Combine(DesktopFolder, "Mappings")
         Assert.Equal(File.ReadAllText(Path.Combine(mappingFolder, "ImportMappings.xml")),
                      File.ReadAllText(Path.Combine(mappingFolder, "ImportMappings_BackUp.xml")))
@@ -178,7 +181,7 @@ Public Class IxlaTraConfigFileTests
 
         Dim filters As New Filters
         Dim f As New Filter With {.FilterName = "F1", .FilterFunction = "Contains", .MatchWholeWordOnly = False, .Column1Header = "A"}
-        f.Column1.AddRange({"x", "y"})
+        f.Column1.AddRange({"x", "Inc."})
         filters.mFilterList.Add(f)
         filters.Save()
         Dim loadedFilters As New Filters
@@ -186,7 +189,7 @@ Public Class IxlaTraConfigFileTests
         Dim lf = loadedFilters.ItemExits("F1")
         Assert.Equal("Contains", lf.FilterFunction)
         Assert.False(lf.MatchWholeWordOnly)
-        Assert.Equal({"x", "y"}, lf.Column1)
+        Assert.Equal({"x", "Inc."}, lf.Column1)
         Assert.Empty(lf.Column2)
         Assert.Equal(File.ReadAllText(Path.Combine(mappingFolder, "MappingFilters.xml")),
                      File.ReadAllText(Path.Combine(mappingFolder, "MappingFilters_BackUp.xml")))
