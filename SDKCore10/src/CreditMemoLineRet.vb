@@ -360,10 +360,10 @@ Public Class CreditMemoLineRet
                 ' gCustomFieldList is global and is read right after this call. The call has to
                 ' stay directly before the loop so the list reflects this line's fifteen values.
                 CustomFieldsListMaker(CustomField1, CustomField2, CustomField3, CustomField4, CustomField5, CustomField6, CustomField7, CustomField8, CustomField9, CustomField10, CustomField11, CustomField12, CustomField13, CustomField14, CustomField15)
-                For Each ct As String In gCustomFieldList
+                For position As Integer = 1 To gCustomFieldList.Count
                     ' Runs before the EndAggregate below, so anything written to the builder here
                     ' falls inside CreditMemoLineAdd.
-                    BuildDataExtAddLineRet(ct, "Item")
+                    BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
                 Next
 
                 .EndAggregate("CreditMemoLineAdd")

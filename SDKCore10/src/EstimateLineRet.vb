@@ -498,8 +498,8 @@ Public Class EstimateLineRet
 
                 ' Add data ext to AddRq
                 CustomFieldsListMaker(CustomField1, CustomField2, CustomField3, CustomField4, CustomField5, CustomField6, CustomField7, CustomField8, CustomField9, CustomField10, CustomField11, CustomField12, CustomField13, CustomField14, CustomField15)
-                For Each anItem In gCustomFieldList
-                    BuildDataExtAddLineRet(anItem, "Item")
+                For position As Integer = 1 To gCustomFieldList.Count
+                    BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
                 Next
 
                 .EndAggregate("EstimateLineAdd")

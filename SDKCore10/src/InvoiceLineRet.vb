@@ -418,10 +418,10 @@ Public Class InvoiceLineRet
                                   CustomField6, CustomField7, CustomField8, CustomField9, CustomField10, _
                                   CustomField11, CustomField12, CustomField13, CustomField14, CustomField15)
             'end custom code
-            For Each s As String In gCustomFieldList
+            For position As Integer = 1 To gCustomFieldList.Count
                 ' CustomFieldsListMaker above fills the global gCustomFieldList, so it has to run
                 ' before this loop. Each entry is written as a data extension inside this line.
-                BuildDataExtAddLineRet(s, "Item")
+                BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
             Next
 
             ' Closes the aggregate opened at the top. An exception before this point leaves it

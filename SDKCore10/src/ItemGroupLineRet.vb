@@ -329,8 +329,8 @@ Public Class ItemGroupLineRet
                                       Me.CustomField11, Me.CustomField12, Me.CustomField13, Me.CustomField14, Me.CustomField15)
 
                 ' Each entry goes out as a data-extension line tagged "Item".
-                For Each dr As String In gCustomFieldList
-                    BuildDataExtAddLineRet(dr, "Item")
+                For position As Integer = 1 To gCustomFieldList.Count
+                    BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
                 Next
 
                 ' The aggregate is closed only after the custom fields, so they sit inside this

@@ -138,7 +138,7 @@ Partial Module Module_SDKCore
 #End Region
 
 #Region "Build Add Mod DataExt"
-    Public Function BuildDataExtAddLineRet(_customField As String, _tableName As String) As Boolean
+    Public Function BuildDataExtAddLineRet(_customField As String, _tableName As String, _customFieldPosition As Integer) As Boolean
         'for use in txn lines, used in AddLineRet Case 
         'build the data ext part for the Add Request
         Dim CFname As String = "", CFvalue As String = ""
@@ -163,17 +163,9 @@ Partial Module Module_SDKCore
             End If
         Else
             'Get Existing Data Ext Names for List Item
-            Dim i As Long = 0
-            ' This matches by value, not by name. i ends as the 1-based position of the first
-            ' entry equal to _customField. With a duplicate value the earlier position wins: list
-            ' Red, Null, Red and value Red give position 1. If nothing matches, i is left at the
-            ' list length, which is 15 for a list from CustomFieldsListMaker. gCustomFieldList
-            ' must be built before this runs.
-            For Each CfNameItem In gCustomFieldList
-                i = i + 1
-                If _customField.Equals(CfNameItem) Then Exit For
-            Next
-            CFname = gDataExtDef.GetCustomFieldNameByPosition(i, _tableName)
+            ' The caller gives the field's 1-based position in gCustomFieldList, so two fields
+            ' with the same value each keep their own name.
+            CFname = gDataExtDef.GetCustomFieldNameByPosition(_customFieldPosition, _tableName)
             CFvalue = _customField
         End If
         If CFname = "" Then
@@ -215,8 +207,8 @@ Partial Module Module_SDKCore
             Else
                 'Get Existing Data Ext Names for List Item
                 Dim i As Long = 0
-                ' This is the same value lookup as in BuildDataExtAddLineRet. The first equal
-                ' entry wins, and no match leaves i at the list length.
+                ' This matches by value. The first equal entry wins, and no match leaves i at the
+                ' list length.
                 For Each CfNameItem In gCustomFieldList
                     i = i + 1
                     If _customField.Equals(CfNameItem) Then Exit For

@@ -603,8 +603,8 @@ Public Class PurchaseOrderLineRet
             CustomFieldsListMaker(CustomField1, CustomField2, CustomField3, CustomField4, CustomField5, CustomField6, CustomField7, CustomField8, CustomField9, CustomField10, CustomField11, CustomField12, CustomField13, CustomField14, CustomField15)
             ' DataExt comes last in the add sequence, after Other2, so this loop has to stay after
             ' every other element.
-            For Each sItem As String In gCustomFieldList
-                BuildDataExtAddLineRet(sItem, "Item")
+            For position As Integer = 1 To gCustomFieldList.Count
+                BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
             Next
             tx.EndAggregate("PurchaseOrderLineAdd")
             ' This clears only the local reference; gXmlBuilder still holds the shared builder and

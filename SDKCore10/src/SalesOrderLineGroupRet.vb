@@ -280,8 +280,8 @@ Public Class SalesOrderLineGroupRet
 
                 ' Desc, IsPrintItemsInGroup, TotalAmount and CustomField1 to 15 are not written.
                 ' Only the entries of gCustomFieldList are passed on, each with "Item".
-                For Each FieldId As String In gCustomFieldList
-                    BuildDataExtAddLineRet(FieldId, "Item")
+                For position As Integer = 1 To gCustomFieldList.Count
+                    BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
                 Next
                 .EndAggregate("SalesOrderLineGroupAdd")
             End With

@@ -476,8 +476,8 @@ Public Class SalesOrderLineRet
                 ' that list is written with the "Item" argument. Custom fields go only into the
                 ' add request; BuildXml_ModRq writes none.
                 CustomFieldsListMaker(CustomField1, CustomField2, CustomField3, CustomField4, CustomField5, CustomField6, CustomField7, CustomField8, CustomField9, CustomField10, CustomField11, CustomField12, CustomField13, CustomField14, CustomField15)
-                For Each customFieldValue As String In gCustomFieldList
-                    BuildDataExtAddLineRet(customFieldValue, "Item")
+                For position As Integer = 1 To gCustomFieldList.Count
+                    BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
                 Next
                 .EndAggregate("SalesOrderLineAdd")
             End With

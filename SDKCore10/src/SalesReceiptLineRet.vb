@@ -322,8 +322,8 @@ Public Class SalesReceiptLineRet
                 ' call must stay first. The DataExt elements must also stay inside
                 ' SalesReceiptLineAdd, before it is closed.
                 CustomFieldsListMaker(CustomField1, CustomField2, CustomField3, CustomField4, CustomField5, CustomField6, CustomField7, CustomField8, CustomField9, CustomField10, CustomField11, CustomField12, CustomField13, CustomField14, CustomField15)
-                For Each customfield In gCustomFieldList
-                    BuildDataExtAddLineRet(customfield, "Item")
+                For position As Integer = 1 To gCustomFieldList.Count
+                    BuildDataExtAddLineRet(gCustomFieldList(position - 1), "Item", position)
                 Next
                 ' Closing SalesReceiptLineAdd here keeps the card info and custom fields nested
                 ' inside the line aggregate.

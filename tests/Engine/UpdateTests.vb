@@ -163,6 +163,24 @@ Public Class EngineUpdateTests
         Assert.Equal("true", CStr(QBRecord(run, "JournalEntry", "RefNumber", "ADJ-1").Element("IsAdjustment")))
     End Sub
 
+    ' Two custom fields of an invoice line that hold the same value each go to QuickBooks under their own name.
+    <Fact>
+    Public Sub LineCustomFieldsWithTheSameValueKeepTheirOwnNames()
+        Dim db As String = "t_e2e_upd_linefields"
+        FreshDatabase(db)
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.UpdateQuickBooks, 100, "Invoice")
+        EditCompany(run.CompanyPath, Sub(doc) doc.Descendants("DataExtDefRet").First().AddAfterSelf(
+            From n In {"Color", "Trim"} Select New XElement("DataExtDefRet", New XElement("OwnerID", "0"), New XElement("DataExtName", n),
+                                                           New XElement("DataExtType", "STR255TYPE"), New XElement("AssignToObject", "Item"))))
+        Exec(db, "INSERT INTO invoice (TxnID, CustomerRef_FullName, TxnDate, Operation) VALUES ('NEW-I1', 'Abbot Hardware', '2026-12-10', 'add')")
+        Exec(db, "INSERT INTO invoicelineret (PARENT_IDKEY, SeqNum, ItemRef_FullName, Quantity, Rate, CustomField1, CustomField2) VALUES ('NEW-I1', 1, 'Hinge', 2, 5, 'Red', 'Red')")
+
+        run.Run()
+
+        Dim line = XDocument.Load(run.CompanyPath).Descendants("InvoiceRet").Last().Element("InvoiceLineRet")
+        Assert.Equal({"Color:Red", "Trim:Red"}, line.Elements("DataExt").Select(Function(d) CStr(d.Element("DataExtName")) & ":" & CStr(d.Element("DataExtValue"))))
+    End Sub
+
     ' Terms rows marked refresh are read back from QuickBooks by their ListID; an added term takes its result,
     ' and an added unit set sends its base unit's abbreviation inside BaseUnit.
     <Fact>
