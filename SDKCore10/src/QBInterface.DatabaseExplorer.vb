@@ -384,8 +384,10 @@ Partial Public Class QBInterface
           End If
         End If
 
-        If dr.TableNameDB = "check" Or dr.TableNameDB = "transaction" Or dr.TableNameDB = "currency" Then
-          errorTable = "[" & dr.TableNameDB & "]"
+        ' "check" is a reserved word in Oracle, so that table is named "checks" there. Every
+        ' other name goes into the statement unchanged.
+        If dr.TableNameDB = "check" Then
+          errorTable = "checks"
         Else
           errorTable = dr.TableNameDB
         End If

@@ -485,12 +485,14 @@ Partial Public Class QBInterface
             Dim sSqlStmt As String = ""
             Dim sTableName As String = ""
             ' These names are reserved words and need quoting: backticks on MySQL, square brackets
-            ' (the Access and SQL Server form) on the others.
+            ' (the Access and SQL Server form) on Access and SQL Server.
             If _tableName = "check" Or _tableName = "transaction" Or _tableName = "currency" Then
                 sTableName = If(gDatabaseSchema.DbType = DatabaseType.MySQL, "`" & _tableName & "`", "[" & _tableName & "]")
             Else
                 sTableName = _tableName
             End If
+            ' Oracle takes these names unquoted, and names "check", a reserved word there, "checks".
+            If gDatabaseSchema.DbType = DatabaseType.Oracle Then sTableName = If(_tableName = "check", "checks", _tableName)
             sSqlStmt = "SELECT * FROM " & sTableName
             Dim sourceTable As New DataTable
             ' Only the listed DbType values run a query. Any other value returns the empty
