@@ -182,7 +182,7 @@ Partial Module Module_SDKCore
         End With
         Return True
     End Function
-    Public Sub BuildDataExtModLineRet(_customField As String, TxnDataExtType As String, TxnID As String, TxnLineID As String)
+    Public Sub BuildDataExtModLineRet(_customField As String, TxnDataExtType As String, TxnID As String, TxnLineID As String, _customFieldPosition As Integer)
         'for use in txn lines, used in ModLine Case 
         'build the data ext part for the Mod Request
         Try
@@ -206,13 +206,9 @@ Partial Module Module_SDKCore
                 End If
             Else
                 'Get Existing Data Ext Names for List Item
-                Dim i As Long = 0
-                ' This matches by value. The first equal entry wins, and no match leaves i at the
-                ' list length.
-                For Each CfNameItem In gCustomFieldList
-                    i = i + 1
-                    If _customField.Equals(CfNameItem) Then Exit For
-                Next
+                ' The caller gives the field's 1-based position in gCustomFieldList, so two fields
+                ' with the same value each keep their own name.
+                Dim i As Long = _customFieldPosition
                 CFname = gDataExtDef.GetCustomFieldNameByPosition(i, TxnDataExtType)
                 CFvalue = _customField
             End If
