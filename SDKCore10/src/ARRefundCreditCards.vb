@@ -232,7 +232,7 @@ Partial Public Class ARRefundCreditCards
     ''' <summary>
     ''' TotalRecord starts at the count known before the reader thread runs and drops by
     ''' AmountRecordsPerQuery for each batch taken off the queue. The loop stops once it reaches
-    ''' zero or below. For example, 2,500 records at 1,000 per query gives 2500, 1500, 500, then
+    ''' zero or below and the reader thread has ended with nothing left queued. For example, 2,500 records at 1,000 per query gives 2500, 1500, 500, then
     ''' -500, so three batches are written.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
@@ -243,6 +243,7 @@ Partial Public Class ARRefundCreditCards
         Try
 
             mResponseQueue = New Queue(Of String)
+            mARRefundCreditCardParsedQueue = New Queue(Of List(Of ARRefundCreditCard))
             mRecordCount = 0
 
             aRRefundCreditCardList = New List(Of ARRefundCreditCard)
@@ -296,7 +297,7 @@ Partial Public Class ARRefundCreditCards
                 SendResponseToDatabase(aRRefundCreditCardList)
                 aRRefundCreditCardList = New List(Of ARRefundCreditCard)
 
-            Loop While TotalRecord > 0
+            Loop While TotalRecord > 0 OrElse GetRecordsFromQBThread.IsAlive OrElse mARRefundCreditCardParsedQueue.Count > 0
 
             Return True
         Catch ex As Exception

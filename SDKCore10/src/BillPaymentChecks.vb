@@ -259,6 +259,7 @@ Partial Public Class BillPaymentChecks
         Dim totalRecordCount As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mBillPaymentCheckParsedQueue = New Queue(Of List(Of BillPaymentCheck))
             mRecordCount = 0
             billPaymentCheckList = New List(Of BillPaymentCheck)
             RaiseEvent StatusEvent("Querying QuickBooks")
@@ -311,7 +312,7 @@ Partial Public Class BillPaymentChecks
                 End SyncLock
                 SendResponseToDatabase(billPaymentCheckList)
                 billPaymentCheckList = New List(Of BillPaymentCheck)
-            Loop While totalRecordCount > 0
+            Loop While totalRecordCount > 0 OrElse queryExecuter.IsAlive OrElse mBillPaymentCheckParsedQueue.Count > 0
 
             Return True
         Catch ex As Exception

@@ -226,6 +226,7 @@ Partial Public Class BillPaymentCreditCards
         Dim rowsLeft As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mBillPaymentCreditCardParsedQueue = New Queue(Of List(Of BillPaymentCreditCard))
             mRecordCount = 0
 
             billPaymentCreditCardList = New List(Of BillPaymentCreditCard)
@@ -281,7 +282,7 @@ waitForPage:
                 SendResponseToDatabase(billPaymentCreditCardList)
                 billPaymentCreditCardList = New List(Of BillPaymentCreditCard)
             End If
-            If rowsLeft > 0 Then
+            If rowsLeft > 0 OrElse fetchThread.IsAlive OrElse mBillPaymentCreditCardParsedQueue.Count > 0 Then
                 GoTo waitForPage
             End If
 

@@ -349,6 +349,7 @@ Partial Public Class Bills
         Try
             ''initialize the variable
             mResponseQueue = New Queue(Of String)
+            mBillParsedQueue = New Queue(Of List(Of Bill))
             mRecordCount = 0
             ''creating a new instance for bill list.
             billList = New List(Of Bill)
@@ -384,7 +385,7 @@ Partial Public Class Bills
 
 
             'this process is intended to send the bill to the database.
-            While TotalRecordLeft > 0
+            While TotalRecordLeft > 0 OrElse t.IsAlive OrElse mBillParsedQueue.Count > 0
                 ' On cancellation the download thread is aborted before CancelEvent is raised, so
                 ' it stops requesting pages.
                 If gCancel Then

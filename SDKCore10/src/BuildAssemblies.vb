@@ -343,6 +343,7 @@ Partial Public Class BuildAssemblies
 
         Try
             mResponseQueue = New Queue(Of String)
+            mBuildAssemblyParsedQueue = New Queue(Of List(Of BuildAssembly))
             mRecordCount = 0
             buildAssemblyList = New List(Of BuildAssembly)
             RaiseEvent StatusEvent("Querying QuickBooks")
@@ -410,7 +411,7 @@ Partial Public Class BuildAssemblies
                     ' A fresh list keeps the saved page from sharing a list with the next one.
                     buildAssemblyList = New List(Of BuildAssembly)
 
-                    If recordsLeft <= 0 Then
+                    If recordsLeft <= 0 AndAlso Not t.IsAlive AndAlso mBuildAssemblyParsedQueue.Count = 0 Then
 
                         Exit While
                     End If

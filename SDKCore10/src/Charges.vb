@@ -274,6 +274,7 @@ Partial Public Class Charges
         Try
 
             mResponseQueue = New Queue(Of String)
+            mChargeParsedQueue = New Queue(Of List(Of Charge))
             mRecordCount = 0
             chargeList = New List(Of Charge)
 
@@ -331,7 +332,7 @@ Partial Public Class Charges
                 SendResponseToDatabase(chargeList)
                 chargeList = New List(Of Charge)
 
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not myThread.IsAlive AndAlso mChargeParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

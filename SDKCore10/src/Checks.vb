@@ -249,6 +249,7 @@ Partial Public Class Checks
         Dim RecordsRemaining As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mCheckParsedQueue = New Queue(Of List(Of Check))
             mRecordCount = 0
             checkList = New List(Of Check)
 
@@ -314,8 +315,8 @@ Partial Public Class Checks
                 'Clear list after sendingn to database
                 checkList = New List(Of Check)
 
-                'When the remaining record to send is 0 or negative, Will get out of the loop
-                If RecordsRemaining <= 0 Then
+                'When the remaining record to send is 0 or negative and the worker has ended with nothing queued, Will get out of the loop
+                If RecordsRemaining <= 0 AndAlso Not aGetRecordsFromQbThread.IsAlive AndAlso mCheckParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

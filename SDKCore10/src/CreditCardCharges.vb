@@ -246,12 +246,13 @@ Partial Public Class CreditCardCharges
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         ' Starts from the count query's total and drops by one page size per batch written; the
-        ' writer stops at zero or below. With 2500 records and pages of 1000 it writes three
+        ' writer stops at zero or below once the reader has ended with nothing left queued. With 2500 records and pages of 1000 it writes three
         ' batches (2500, 1500, 500, -500).
         Dim remainingRecordCount As Integer = gtotalRecord
         Try
 
             mResponseQueue = New Queue(Of String)
+            mCreditCardChargeParsedQueue = New Queue(Of List(Of CreditCardCharge))
 
             mRecordCount = 0
             creditCardChargeList = New List(Of CreditCardCharge)
@@ -310,7 +311,7 @@ Partial Public Class CreditCardCharges
 
                 creditCardChargeList = New List(Of CreditCardCharge)
 
-                If remainingRecordCount <= 0 Then
+                If remainingRecordCount <= 0 AndAlso Not dataReceiver.IsAlive AndAlso mCreditCardChargeParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -265,8 +265,8 @@ Partial Public Class CreditCardCredits
     ''' <summary>
     ''' Producer and consumer: GetRecordsFromQb fills mCreditCardCreditParsedQueue on a background
     ''' thread while this loop sends each batch to the database. totalRec starts at the record count
-    ''' and drops by AmountRecordsPerQuery for each batch sent. The loop ends once it reaches zero
-    ''' or below, or once the fetch thread has ended and the queue is empty. For example, 2500
+    ''' and drops by AmountRecordsPerQuery for each batch sent. The loop ends once the fetch thread
+    ''' has ended and the queue is empty, whether or not it has reached zero. For example, 2500
     ''' records at 1000 per query go 2500, 1500, 500, -500, so three batches are sent.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
@@ -275,6 +275,7 @@ Partial Public Class CreditCardCredits
 
         Try
             mResponseQueue = New Queue(Of String)
+            mCreditCardCreditParsedQueue = New Queue(Of List(Of CreditCardCredit))
             mRecordCount = 0
             creditCardCreditList = New List(Of CreditCardCredit)
 
@@ -335,7 +336,7 @@ Partial Public Class CreditCardCredits
                 End SyncLock
                 SendResponseToDatabase(creditCardCreditList)
                 creditCardCreditList = New List(Of CreditCardCredit)
-                If totalRec > 0 Then
+                If totalRec > 0 OrElse GetRecords.IsAlive OrElse mCreditCardCreditParsedQueue.Count > 0 Then
                     GoTo loop1
                 End If
                 GoTo Out

@@ -307,6 +307,7 @@ Partial Public Class CreditMemos
         Dim transferCount As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mCreditMemoParsedQueue = New Queue(Of List(Of CreditMemo))
 
             mRecordCount = 0
 
@@ -377,7 +378,7 @@ Partial Public Class CreditMemos
                 SendResponseToDatabase(creditMemoList)
                 creditMemoList = New List(Of CreditMemo)()
 
-            Loop While transferCount > 0
+            Loop While transferCount > 0 OrElse myObjThread.IsAlive OrElse mCreditMemoParsedQueue.Count > 0
 
             Return True
         Catch ex As Exception

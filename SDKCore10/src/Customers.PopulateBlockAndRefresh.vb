@@ -512,6 +512,7 @@ Partial Public Class Customers
 
 
             mResponseQueue = New Queue(Of String)
+            mCustomerParsedQueue = New Queue(Of List(Of Customer))
             mRecordCount = 0
             customerList = New List(Of Customer)
 
@@ -599,7 +600,7 @@ Partial Public Class Customers
                 SendResponseToDatabase(customerList)
                 customerList = New List(Of Customer)
 
-                If lRemaining <= 0 Then
+                If lRemaining <= 0 AndAlso Not GetRecordsThread.IsAlive AndAlso mCustomerParsedQueue.Count = 0 Then
 
                     Exit Do
 

@@ -259,7 +259,7 @@ Public Class Deposits
                 End SyncLock
                 SendResponseToDatabase(depositList)
                 depositList = New List(Of Deposit)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mDepositParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -301,6 +301,7 @@ EarlyExit:
         Dim mtotalRecord As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mEstimateParsedQueue = New Queue(Of List(Of Estimate))
             mRecordCount = 0
             estimateList = New List(Of Estimate)
 
@@ -332,7 +333,7 @@ EarlyExit:
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            While mtotalRecord > 0
+            While mtotalRecord > 0 OrElse workThread.IsAlive OrElse mEstimateParsedQueue.Count > 0
 
                 If gCancel Then
                     ' The worker's catch recognises the abort message and returns quietly.

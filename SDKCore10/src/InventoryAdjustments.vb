@@ -259,7 +259,7 @@ Public Class InventoryAdjustments
                 End SyncLock
                 SendResponseToDatabase(inventoryAdjustmentList)
                 inventoryAdjustmentList = New List(Of InventoryAdjustment)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mInventoryAdjustmentParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

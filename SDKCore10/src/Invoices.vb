@@ -217,6 +217,7 @@ Partial Public Class Invoices
         Dim recordsLeft As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mInvoiceParsedQueue = New Queue(Of List(Of Invoice))
             mRecordCount = 0
             invoiceList = New List(Of Invoice)
             RaiseEvent StatusEvent("Querying QuickBooks")
@@ -290,7 +291,7 @@ Partial Public Class Invoices
                     ' A new list is used so the batch just sent is not touched again.
                     invoiceList = New List(Of Invoice)
                 End If
-                If recordsLeft <= 0 Then Exit Do
+                If recordsLeft <= 0 AndAlso Not tThreadGetRecord.IsAlive AndAlso mInvoiceParsedQueue.Count = 0 Then Exit Do
             Loop
             Return True
         Catch ex As Exception

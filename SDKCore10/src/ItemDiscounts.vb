@@ -178,7 +178,7 @@ Public Class ItemDiscounts
                 End SyncLock
                 SendResponseToDatabase(itemDiscountList)
                 itemDiscountList = New List(Of ItemDiscount)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemDiscountParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

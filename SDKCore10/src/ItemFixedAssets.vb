@@ -178,7 +178,7 @@ Public Class ItemFixedAssets
                 End SyncLock
                 SendResponseToDatabase(itemFixedAssetList)
                 itemFixedAssetList = New List(Of ItemFixedAsset)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemFixedAssetParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -180,7 +180,7 @@ Public Class ItemGroups
                 End SyncLock
                 SendResponseToDatabase(itemGroupList)
                 itemGroupList = New List(Of ItemGroup)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemGroupParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

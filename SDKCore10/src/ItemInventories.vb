@@ -178,7 +178,7 @@ Public Class ItemInventories
                 End SyncLock
                 SendResponseToDatabase(itemInventoryList)
                 itemInventoryList = New List(Of ItemInventory)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemInventoryParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -180,7 +180,7 @@ Public Class ItemInventoryAssemblies
                 End SyncLock
                 SendResponseToDatabase(itemInventoryAssemblyList)
                 itemInventoryAssemblyList = New List(Of ItemInventoryAssembly)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemInventoryAssemblyParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

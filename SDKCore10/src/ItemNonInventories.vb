@@ -180,7 +180,7 @@ Public Class ItemNonInventories
                 End SyncLock
                 SendResponseToDatabase(itemNonInventoryList)
                 itemNonInventoryList = New List(Of ItemNonInventory)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemNonInventoryParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

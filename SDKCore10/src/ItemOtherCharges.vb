@@ -180,7 +180,7 @@ Public Class ItemOtherCharges
                 End SyncLock
                 SendResponseToDatabase(itemOtherChargeList)
                 itemOtherChargeList = New List(Of ItemOtherCharge)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemOtherChargeParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -318,6 +318,7 @@ Partial Public Class ItemPayments
         Dim totalRemainingRecord As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mItemPaymentParsedQueue = New Queue(Of List(Of ItemPayment))
             mRecordCount = 0
             itemPaymentList = New List(Of ItemPayment)
 
@@ -378,7 +379,7 @@ Partial Public Class ItemPayments
                 End SyncLock
                 SendResponseToDatabase(itemPaymentList)
                 itemPaymentList = New List(Of ItemPayment)
-                If Not (totalRemainingRecord > 0) Then
+                If Not (totalRemainingRecord > 0) AndAlso Not thdSendRequestToQb.IsAlive AndAlso mItemPaymentParsedQueue.Count = 0 Then
                     Exit While
                 End If
 

@@ -223,6 +223,7 @@ Partial Public Class ItemReceipts
         Dim totalRecordInDb As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mItemReceiptParsedQueue = New Queue(Of List(Of ItemReceipt))
             mRecordCount = 0
             itemReceiptList = New List(Of ItemReceipt)
 
@@ -254,14 +255,14 @@ Partial Public Class ItemReceipts
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then getRecordThread.Abort() : RaiseEvent CancelEvent() : Return False
                 ' Worked example: with 2500 records and 1000 per query, this runs 2500 to 1500 to
-                ' 500 to -500, so exactly three batches are written.
+                ' 500 to -500, so three batches are written.
                 totalRecordInDb -= gTask.AmountRecordsPerQuery
                 SyncLock mItemReceiptParsedQueue
                     itemReceiptList = mItemReceiptParsedQueue.Dequeue
                 End SyncLock
                 SendResponseToDatabase(itemReceiptList)
                 itemReceiptList = New List(Of ItemReceipt)
-                If totalRecordInDb <= 0 Then Exit Do
+                If totalRecordInDb <= 0 AndAlso Not getRecordThread.IsAlive AndAlso mItemReceiptParsedQueue.Count = 0 Then Exit Do
             Loop
             Return True
         Catch ex As Exception

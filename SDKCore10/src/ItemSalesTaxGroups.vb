@@ -266,6 +266,7 @@ Public Class ItemSalesTaxGroups
         Dim remainingRecords As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mItemSalesTaxGroupParsedQueue = New Queue(Of List(Of ItemSalesTaxGroup))
             mRecordCount = 0
             itemSalesTaxGroupList = New List(Of ItemSalesTaxGroup)
             '_________________________________________________________________________________________________________
@@ -329,8 +330,9 @@ Public Class ItemSalesTaxGroups
                 SendResponseToDatabase(itemSalesTaxGroupList)
 
                 itemSalesTaxGroupList = New List(Of ItemSalesTaxGroup)
-                ' More chunks are expected while the countdown is above zero.
-                If remainingRecords > 0 Then Continue Do
+                ' More chunks are expected while the countdown is above zero or the fetch thread
+                ' can still queue one.
+                If remainingRecords > 0 OrElse QbRecordRetrieval.IsAlive OrElse mItemSalesTaxGroupParsedQueue.Count > 0 Then Continue Do
                 Exit Do
 
             Loop

@@ -267,6 +267,7 @@ Public Class ItemSalesTaxes
         Try
 
             mResponseQueue = New Queue(Of String)
+            mItemSalesTaxParsedQueue = New Queue(Of List(Of ItemSalesTax))
             mRecordCount = 0
             itemSalesTaxList = New List(Of ItemSalesTax)
 
@@ -332,7 +333,7 @@ Public Class ItemSalesTaxes
 
                 itemSalesTaxList = New List(Of ItemSalesTax)
 
-                If totalRecordTemp <= 0 Then
+                If totalRecordTemp <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemSalesTaxParsedQueue.Count = 0 Then
                     Exit Do
                 End If
 

@@ -180,7 +180,7 @@ Public Class ItemServices
                 End SyncLock
                 SendResponseToDatabase(itemServiceList)
                 itemServiceList = New List(Of ItemService)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemServiceParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -212,8 +212,8 @@ Public Class ItemSitess
 
     ''' <summary>
     ''' Block load with a producer thread. GetRecordsFromQb fetches and parses blocks into
-    ''' mItemSitesParsedQueue while this thread writes them in arrival order. The number of blocks
-    ''' to wait for is fixed up front from the count query.
+    ''' mItemSitesParsedQueue while this thread writes them in arrival order. The count query gives
+    ''' the number of blocks to wait for; blocks the fetch thread sends beyond it are written too.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim MethodError As String = ""
@@ -222,6 +222,7 @@ Public Class ItemSitess
         Dim tempRecordCount As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mItemSitesParsedQueue = New Queue(Of List(Of SDKCore10.ItemSites))
             mRecordCount = 0
             itemSitesList = New List(Of SDKCore10.ItemSites)
 
@@ -272,9 +273,9 @@ Public Class ItemSitess
                 End If
 
                 ' Each dequeued list counts as one full block, whatever its real size. Example:
-                ' 2500 records at 1000 per query gives 2500, 1500, 500, then -500, so exactly
-                ' three blocks are written. The iterator has to deliver blocks of
-                ' AmountRecordsPerQuery for this count to agree with what GetRecordsFromQb sends.
+                ' 2500 records at 1000 per query gives 2500, 1500, 500, then -500, so three
+                ' blocks are written. Blocks the iterator sends beyond this count are written
+                ' too before the load ends.
                 tempRecordCount -= gTask.AmountRecordsPerQuery
                 SyncLock mItemSitesParsedQueue
                     itemSitesList = mItemSitesParsedQueue.Dequeue
@@ -292,7 +293,7 @@ Public Class ItemSitess
                 SendResponseToDatabase(itemSitesList)
                 itemSitesList = New List(Of SDKCore10.ItemSites)
 
-            Loop While tempRecordCount > 0
+            Loop While tempRecordCount > 0 OrElse dataThread.IsAlive OrElse mItemSitesParsedQueue.Count > 0
 
             Return True
 

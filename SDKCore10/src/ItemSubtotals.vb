@@ -230,6 +230,7 @@ Public Class ItemSubtotals
         Try
             'Resetting the queue of the responses from QB that is going to be used here
             mResponseQueue = New Queue(Of String)()
+            mItemSubtotalParsedQueue = New Queue(Of List(Of ItemSubtotal))
 
             mRecordCount = 0
             itemSubtotalList = New List(Of ItemSubtotal)()
@@ -286,7 +287,7 @@ Public Class ItemSubtotals
                 End SyncLock
                 SendResponseToDatabase(itemSubtotalList)
                 itemSubtotalList = New List(Of ItemSubtotal)()
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mItemSubtotalParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

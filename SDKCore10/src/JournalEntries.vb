@@ -259,7 +259,7 @@ Public Class JournalEntries
                 End SyncLock
                 SendResponseToDatabase(journalEntryList)
                 journalEntryList = New List(Of JournalEntry)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mJournalEntryParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -245,6 +245,7 @@ Partial Public Class PurchaseOrders
         Dim recordsLeftToCheck = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mPurchaseOrderParsedQueue = New Queue(Of List(Of PurchaseOrder))
             mRecordCount = 0
 
             purchaseOrderList = New List(Of PurchaseOrder)
@@ -275,7 +276,7 @@ Partial Public Class PurchaseOrders
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            Do While recordsLeftToCheck > 0
+            Do While recordsLeftToCheck > 0 OrElse GetRecordsFromQBThread.IsAlive OrElse mPurchaseOrderParsedQueue.Count > 0
                 If gCancel = True Then
                     ' Abort raises a ThreadAbortException in the fetch thread, which its handler
                     ' exits on quietly.

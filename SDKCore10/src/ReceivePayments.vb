@@ -249,6 +249,7 @@ Partial Public Class ReceivePayments
         Dim recordRemaining As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)()
+            mReceivePaymentParsedQueue = New Queue(Of List(Of ReceivePayment))
             mRecordCount = 0
             receivePaymentList = New List(Of ReceivePayment)()
             RaiseEvent StatusEvent("Querying QuickBooks")
@@ -280,9 +281,8 @@ Partial Public Class ReceivePayments
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' This loop checks the queue over and over without sleeping until enough
-                ' batches have been written, or until the worker has ended and its last batch
-                ' has been taken.
+                ' This loop checks the queue over and over without sleeping until the worker
+                ' has ended and its last batch has been taken.
                 If Not getRecordsFromQbWorker.IsAlive AndAlso mReceivePaymentParsedQueue.Count = 0 Then Exit While
                 If Not mReceivePaymentParsedQueue.Count = 0 Then
                     RaiseEvent StatusEvent("Sending records to database")
@@ -303,7 +303,7 @@ Partial Public Class ReceivePayments
                         ' We now have a list full of ReceivePayment objects.  Send the List to the Database with SendResponseToDatabase() function
                         receivePaymentList = New List(Of ReceivePayment)()
                         ' instantiate a new list for appending those coming...
-                        If recordRemaining <= 0 Then
+                        If recordRemaining <= 0 AndAlso Not getRecordsFromQbWorker.IsAlive AndAlso mReceivePaymentParsedQueue.Count = 0 Then
                             Exit While
                         End If
                     End If

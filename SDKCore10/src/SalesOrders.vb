@@ -234,6 +234,7 @@ Partial Public Class SalesOrders
 
         Try
             mResponseQueue = New Queue(Of String)
+            mSalesOrderParsedQueue = New Queue(Of List(Of SalesOrder))
             mRecordCount = 0
             salesOrderList = New List(Of SalesOrder)
             RaiseEvent StatusEvent("Querying QuickBooks")
@@ -279,7 +280,8 @@ Partial Public Class SalesOrders
                     Return False
                 End If
                 ' Each dequeued batch counts as one full page, and the loop ends once the
-                ' countdown reaches zero or below. For example, 2500 records at 1000 per query
+                ' countdown reaches zero or below and the fetch thread has ended with nothing
+                ' left queued. For example, 2500 records at 1000 per query
                 ' gives 2500, 1500, 500 and then -500, so three batches are sent.
                 btotalRecord = btotalRecord - gTask.AmountRecordsPerQuery
                 SyncLock mSalesOrderParsedQueue
@@ -294,7 +296,7 @@ Partial Public Class SalesOrders
                 Next
                 SendResponseToDatabase(salesOrderList)
                 salesOrderList = New List(Of SalesOrder)
-                If btotalRecord <= 0 Then Exit Do
+                If btotalRecord <= 0 AndAlso Not aThread.IsAlive AndAlso mSalesOrderParsedQueue.Count = 0 Then Exit Do
             Loop
             Return True
         Catch ex As Exception

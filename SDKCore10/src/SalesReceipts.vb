@@ -318,6 +318,7 @@ Partial Public Class SalesReceipts
 
         Try
             mResponseQueue = New Queue(Of String) 'Initialize List to hold the response 
+            mSalesReceiptParsedQueue = New Queue(Of List(Of SalesReceipt))
             mRecordCount = 0
 
             salesReceiptList = New List(Of SalesReceipt) 'Initialize salesreceiptList to a new list
@@ -395,7 +396,7 @@ Partial Public Class SalesReceipts
 
                 ' One pass per block of AmountRecordsPerQuery, e.g. 2500 records at 1000 per query
                 ' leaves 1500, 500, then -500, so three blocks are written before the loop exits.
-                If totalRecords > 0 Then Continue While
+                If totalRecords > 0 OrElse tGetFromQuickBooks.IsAlive OrElse mSalesReceiptParsedQueue.Count > 0 Then Continue While
                 Exit While
 
             End While

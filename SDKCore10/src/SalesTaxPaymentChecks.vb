@@ -254,6 +254,7 @@ Partial Public Class SalesTaxPaymentChecks
         Dim numOfIterations As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mSalesTaxPaymentCheckParsedQueue = New Queue(Of List(Of SalesTaxPaymentCheck))
             mRecordCount = 0
             salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)
 
@@ -300,15 +301,15 @@ Partial Public Class SalesTaxPaymentChecks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' The consumer stops after a number of batches worked out from the count, or
-                ' earlier once the producer has ended and nothing is left queued (see above).
+                ' The consumer stops once the producer has ended and nothing is left queued (see
+                ' above); the count alone does not stop it while more batches can come.
                 numOfIterations -= (gTask.AmountRecordsPerQuery)
                 SyncLock mSalesTaxPaymentCheckParsedQueue
                     salesTaxPaymentCheckList = mSalesTaxPaymentCheckParsedQueue.Dequeue
                 End SyncLock
                 SendResponseToDatabase(salesTaxPaymentCheckList)
                 salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)
-            Loop While (numOfIterations > 0)
+            Loop While (numOfIterations > 0) OrElse thrProducer.IsAlive OrElse mSalesTaxPaymentCheckParsedQueue.Count > 0
 
             Return True
 

@@ -291,6 +291,7 @@ Public Class TimeTrackings
         Try
             ' A fresh raw-response queue per run. mTimeTrackingParsedQueue is not recreated here.
             mResponseQueue = New Queue(Of String)
+            mTimeTrackingParsedQueue = New Queue(Of List(Of TimeTracking))
             mRecordCount = 0
             timeTrackingList = New List(Of TimeTracking)
 
@@ -348,7 +349,7 @@ Public Class TimeTrackings
                 SendResponseToDatabase(timeTrackingList)
                 ' A fresh list, so the page just written is no longer referenced here.
                 timeTrackingList = New List(Of TimeTracking)
-                If vRecordSent <= 0 Then
+                If vRecordSent <= 0 AndAlso Not gThread.IsAlive AndAlso mTimeTrackingParsedQueue.Count = 0 Then
                     Exit Do
                 End If
             Loop

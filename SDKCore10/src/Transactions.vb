@@ -243,6 +243,7 @@ Partial Public Class Transactions
 
         Try
             mResponseQueue = New Queue(Of String)
+            mTransactionParsedQueue = New Queue(Of List(Of Transaction))
             mRecordCount = 0
             transactionList = New List(Of Transaction)
             RaiseEvent StatusEvent("Querying QuickBooks")
@@ -297,7 +298,7 @@ Partial Public Class Transactions
                     End SyncLock
                     SendResponseToDatabase(transactionList)
                     transactionList = New List(Of Transaction)
-                    If Not totalRecord > 0 Then Exit Do
+                    If Not totalRecord > 0 AndAlso Not qbThread.IsAlive AndAlso mTransactionParsedQueue.Count = 0 Then Exit Do
                 End If
 
             Loop

@@ -307,6 +307,7 @@ Public Class TransferInventories
         Dim TotalRecordCount As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mTransferInventoryParsedQueue = New Queue(Of List(Of TransferInventory))
             mRecordCount = 0
             transferInventoryList = New List(Of TransferInventory)
             Dim thQueryQBRecords As Thread
@@ -341,9 +342,9 @@ Public Class TransferInventories
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            ' The loop polls the parsed queue without waiting. It ends when the countdown
-            ' reaches zero, when the reader thread has ended and the queue is empty, or when
-            ' gCancel is set.
+            ' The loop polls the parsed queue without waiting. It ends when the reader thread
+            ' has ended and the queue is empty, whatever the countdown says, or when gCancel
+            ' is set.
             Do
                 If gCancel Then
                     ' Abort raises a ThreadAbortException in the reader thread. GetRecordsFromQb
@@ -372,7 +373,7 @@ Public Class TransferInventories
                 SendResponseToDatabase(transferInventoryList)
 
                 transferInventoryList = New List(Of TransferInventory)
-                If TotalRecordCount <= 0 Then
+                If TotalRecordCount <= 0 AndAlso Not thQueryQBRecords.IsAlive AndAlso mTransferInventoryParsedQueue.Count = 0 Then
                     Exit Do
                 End If
             Loop

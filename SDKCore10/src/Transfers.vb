@@ -168,11 +168,12 @@ Public Class Transfers
     Private Function PopulateBlockMultiThreat()
         Dim response As String = ""
         ' remainingRecord is copied from gtotalRecord before the producer thread starts. The
-        ' producer later overwrites gtotalRecord, but that does not change how many blocks this
-        ' loop waits for.
+        ' producer later overwrites gtotalRecord, but that does not change this countdown. The
+        ' loop also waits for blocks the producer still sends.
         Dim remainingRecord As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mTransferParsedQueue = New Queue(Of List(Of Transfer))
             mRecordCount = 0
 
             transferList = New List(Of Transfer)
@@ -199,7 +200,7 @@ Public Class Transfers
             ' One block is consumed per pass, and AmountRecordsPerQuery is subtracted each time.
             ' Example: 1,200 records at 500 per query gives 1,200, then 700, then 200, then -300,
             ' so three blocks are written and the loop stops.
-            Do While Not remainingRecord <= 0
+            Do While Not remainingRecord <= 0 OrElse t.IsAlive OrElse mTransferParsedQueue.Count > 0
                 If gCancel Then
                     ' Thread.Abort raises a ThreadAbortException inside GetRecordsFromQb. Its
                     ' Catch returns quietly when the message shows an abort or gCancel is set.

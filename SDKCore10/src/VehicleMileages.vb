@@ -303,7 +303,7 @@ Public Class VehicleMileages
     ''' <summary>
     ''' Threaded paging: GetRecordsFromQb fetches and parses pages on a second thread while this
     ''' thread writes them to the database. The run ends after as many pages as the record count
-    ''' needs at AmountRecordsPerQuery each.
+    ''' needs at AmountRecordsPerQuery each, once the worker has ended with nothing left queued.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim DateTo As String = ""
@@ -312,6 +312,7 @@ Public Class VehicleMileages
         Dim remainingRecordCount As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mVehicleMileageParsedQueue = New Queue(Of List(Of VehicleMileage))
             mRecordCount = 0
             vehicleMileageList = New List(Of VehicleMileage)
 
@@ -376,7 +377,7 @@ Public Class VehicleMileages
                 SendResponseToDatabase(vehicleMileageList)
                 vehicleMileageList = New List(Of VehicleMileage)
 
-                If remainingRecordCount <= 0 Then Exit While
+                If remainingRecordCount <= 0 AndAlso Not oThread.IsAlive AndAlso mVehicleMileageParsedQueue.Count = 0 Then Exit While
             End While
 
             Return True

@@ -259,7 +259,7 @@ Public Class VendorCredits
                 End SyncLock
                 SendResponseToDatabase(vendorCreditList)
                 vendorCreditList = New List(Of VendorCredit)
-                If remainingRecords <= 0 Then
+                If remainingRecords <= 0 AndAlso Not QbRecordRetrieval.IsAlive AndAlso mVendorCreditParsedQueue.Count = 0 Then
                     Exit While
                 End If
             End While

@@ -329,6 +329,7 @@ Partial Public Class Vendors
         Dim RemainingNumberOfRecord As Integer = gtotalRecord
         Try
             mResponseQueue = New Queue(Of String)
+            mVendorParsedQueue = New Queue(Of List(Of Vendor))
             mRecordCount = 0
             vendorList = New List(Of Vendor)
 
@@ -384,7 +385,7 @@ Partial Public Class Vendors
                 End SyncLock
                 SendResponseToDatabase(vendorList)
                 vendorList = New List(Of Vendor)
-            Loop While (RemainingNumberOfRecord > 0)
+            Loop While (RemainingNumberOfRecord > 0) OrElse getRecordThread.IsAlive OrElse mVendorParsedQueue.Count > 0
 
             Return True
         Catch ex As Exception

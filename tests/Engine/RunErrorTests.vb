@@ -129,6 +129,28 @@ Public Class EngineRunErrorTests
         Assert.True(CInt(Scalar(db, "SELECT COUNT(*) FROM vendor")) > 0)
     End Sub
 
+    ' A page the fetch thread queued before the cancel is not written by the next run.
+    <Fact>
+    Public Sub APopulateAfterACancelledOneWritesOnlyItsOwnPages()
+        Dim db = "t_e2e_misc_requeue"
+        FreshDatabase(db)
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.Populate, 1, "Vendor")
+        Dim cancelNow As Boolean = True
+        AddHandler run.Engine.RecordEvent_RecordEvent, Sub(s, t)
+                                                           If Not cancelNow Then Return
+                                                           cancelNow = False
+                                                           Threading.Thread.Sleep(500)
+                                                           run.Engine.SetCancelVariable(True)
+                                                       End Sub
+        run.Run()
+        Assert.Single(run.Raised("TaskCancelled"))
+
+        run.Run()
+
+        Assert.Single(run.Raised("TaskCompleted"))
+        Assert.Equal(2, CInt(Scalar(db, "SELECT COUNT(*) FROM vendor")))
+    End Sub
+
     <Fact>
     Public Sub ATaskNameTheConfigLacksEndsTheRunWithItsOwnMessage()
         Dim db = "t_e2e_misc_notask"
