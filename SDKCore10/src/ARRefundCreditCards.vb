@@ -185,7 +185,7 @@ Partial Public Class ARRefundCreditCards
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, todate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(todate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), todate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
 
@@ -207,8 +207,8 @@ Partial Public Class ARRefundCreditCards
 
                     SendResponseToDatabase(aRRefundCreditCardList)
                 End If
-                ' The loop ends once a chunk's end date reaches or passes ToDate, so the last
-                ' chunk can run past ToDate.
+                ' The loop ends once a chunk's end date reaches or passes ToDate. The last
+                ' chunk's query stops at ToDate.
                 If Date.Compare(Date.Parse(todate), Date.Parse(endDate)) >= 0 Then
                     Return True
                 End If

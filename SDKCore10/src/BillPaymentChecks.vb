@@ -211,7 +211,7 @@ Partial Public Class BillPaymentChecks
                 End If
 
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, FromDate, ToDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, FromDate, If(Date.Parse(ToDate) > Date.Parse(EndDate), gXmlBuilder.QBFormatDate(EndDate), ToDate))
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
@@ -221,6 +221,10 @@ Partial Public Class BillPaymentChecks
 
 
                 GetAttributes(TableNameQB)
+                If gStatusCode = "-1" Then
+                    glog.LogEntry(gError, "BillPaymentCheck: " & gStatusMessage, gMyName, False)
+                    Return False
+                End If
 
                 If gStatusCode = "0" Then
                     TracePopulateSave(TableNameQB, "")

@@ -183,7 +183,7 @@ Partial Public Class BillPaymentCreditCards
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.BillPaymentCreditCard, FromDate, toDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.BillPaymentCreditCard, FromDate, If(Date.Parse(toDate) > Date.Parse(toDateSchedule), gXmlBuilder.QBFormatDate(toDateSchedule), toDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -191,8 +191,12 @@ Partial Public Class BillPaymentCreditCards
                 End If
 
                 GetAttributes(TableNameQB)
-                ' A range whose status is not "0" is skipped, and the loop moves on to the
-                ' next range.
+                ' A failed range ("-1") ends the populate. Any other status but "0" is skipped,
+                ' and the loop moves on to the next range.
+                If gStatusCode = "-1" Then
+                    glog.LogEntry(gError, "BillPaymentCreditCard: " & gStatusMessage, gMyName, False)
+                    Return False
+                End If
                 If gStatusCode = "0" Then
                     TracePopulateSave(TableNameQB, "")
                     WalkBillPaymentCreditCardQueryRs(billPaymentCreditCardList, "", False)
@@ -203,8 +207,8 @@ Partial Public Class BillPaymentCreditCards
                     SendResponseToDatabase(billPaymentCreditCardList)
 
                 End If
-                ' The loop stops once a range reaches the scheduled end, so the last range can
-                ' end after ToDate.
+                ' The loop stops once a range reaches the scheduled end. The last range's query
+                ' stops at ToDate.
                 If DateTime.Parse(toDate) >= DateTime.Parse(toDateSchedule) Then
                     Return True
                 End If

@@ -272,7 +272,7 @@ Partial Public Class Bills
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.Bill, fromDate, toDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.Bill, fromDate, If(Date.Parse(toDate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), toDate))
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -313,8 +313,8 @@ Partial Public Class Bills
 
                 End If
 
-                ' The loop stops after the first window whose end reaches or passes the range end,
-                ' so the last window can extend beyond it.
+                ' The loop stops after the first window whose end reaches or passes the range end.
+                ' The last window's query stops at that end.
                 If DateTime.Parse(toDate) >= DateTime.Parse(endDate) Then
                     Return True
                 End If

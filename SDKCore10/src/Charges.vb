@@ -220,7 +220,7 @@ Partial Public Class Charges
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Charge, fromDate1, ToDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Charge, fromDate1, If(Date.Parse(ToDate) > Date.Parse(toDate1), gXmlBuilder.QBFormatDate(toDate1), ToDate))
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -250,8 +250,8 @@ Partial Public Class Charges
                     SendResponseToDatabase(chargeList)
                 End If
 
-                ' Stops once a chunk end reaches or passes the requested end date. The last chunk
-                ' may therefore extend past it.
+                ' Stops once a chunk end reaches or passes the requested end date. The last chunk's
+                ' query stops at that date.
                 If Date.Parse(ToDate) >= Date.Parse(toDate1) Then
                     Return True
                 End If

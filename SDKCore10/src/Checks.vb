@@ -197,7 +197,7 @@ Partial Public Class Checks
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, aFromDate, toDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, aFromDate, If(Date.Parse(toDate) > Date.Parse(aToDate), gXmlBuilder.QBFormatDate(aToDate), toDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -224,7 +224,7 @@ Partial Public Class Checks
                 End If
 
                 ' The loop ends on the first chunk whose end reaches or passes the task's end
-                ' date, so the last chunk may reach beyond aToDate.
+                ' date. The last chunk's query stops at aToDate.
                 If Date.Parse(toDate) >= Date.Parse(aToDate) Then
                     Return True
                 End If

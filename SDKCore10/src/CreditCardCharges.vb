@@ -197,7 +197,7 @@ Partial Public Class CreditCardCharges
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditCardCharge, fromDate, inProgressFromDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditCardCharge, fromDate, If(Date.Parse(inProgressFromDate) > Date.Parse(toDate), gXmlBuilder.QBFormatDate(toDate), inProgressFromDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -221,8 +221,8 @@ Partial Public Class CreditCardCharges
                     SendResponseToDatabase(creditCardChargeList)
                 End If
 
-                ' Stops once a chunk's end reaches or passes toDate, so the last chunk may run
-                ' beyond toDate.
+                ' Stops once a chunk's end reaches or passes toDate. The last chunk's query stops
+                ' at toDate.
                 If Date.Parse(inProgressFromDate) < Date.Parse(toDate) Then
                     fromDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, Date.Parse(inProgressFromDate)).ToString)
                 Else

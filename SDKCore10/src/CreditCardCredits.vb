@@ -212,7 +212,7 @@ Partial Public Class CreditCardCredits
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.[CreditCardCredit], fromDate, resp2)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.[CreditCardCredit], fromDate, If(Date.Parse(resp2) > Date.Parse(toDate), gXmlBuilder.QBFormatDate(toDate), resp2))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -234,8 +234,8 @@ Partial Public Class CreditCardCredits
                     ' now send the records to the Database
                     SendResponseToDatabase(creditCardCreditList)
                 End If
-                ' Stops once a chunk end reaches or passes toDate. The last request can therefore
-                ' extend past toDate.
+                ' Stops once a chunk end reaches or passes toDate. The last request stops at
+                ' toDate.
                 If DateTime.Parse(resp2) >= DateTime.Parse(toDate) Then Return True
                 ' The next chunk starts the day after this chunk's end (D+31 in the example
                 ' above), so consecutive ranges do not overlap.

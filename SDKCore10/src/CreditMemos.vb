@@ -240,7 +240,7 @@ Partial Public Class CreditMemos
                 End If
 
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditMemo, FromDate, ToDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditMemo, FromDate, If(Date.Parse(ToDate) > Date.Parse(gToDate), gXmlBuilder.QBFormatDate(gToDate), ToDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -270,8 +270,8 @@ Partial Public Class CreditMemos
                     SendResponseToDatabase(creditMemoList)
                 End If
 
-                ' The last chunk may end past the overall end date; the loop stops once ToDate
-                ' reaches or passes it.
+                ' The last chunk's query stops at the overall end date; the loop stops once
+                ' ToDate reaches or passes it.
                 If CDate(ToDate) >= CDate(gToDate) Then
                     Return True
                 Else

@@ -276,7 +276,7 @@ Partial Public Class Customers
 
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Customer, lFromDate, lMaxDateToDataBase)
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Customer, lFromDate, If(Date.Parse(lMaxDateToDataBase) > Date.Parse(lToDate), gXmlBuilder.QBFormatDate(lToDate), lMaxDateToDataBase))
                 ' An internal QuickBooks error stops the whole run. Windows already written stay
                 ' in the database.
                 If gInternalQuickBooksError Then
@@ -321,7 +321,7 @@ Partial Public Class Customers
 
                 End If
 
-                ' Stops once the window end reaches ToDate, so the last window may run past it.
+                ' Stops once the window end reaches ToDate. The last window's query stops at it.
                 ' Example: 1 Jan to 20 Jan with 30 days gives one window, 1 Jan to 31 Jan.
                 If Date.Compare(Date.Parse(lMaxDateToDataBase), Date.Parse(lToDate)) >= 0 Then
 

@@ -242,7 +242,7 @@ EarlyExit:
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, GlobalstartDate, toDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, GlobalstartDate, If(Date.Parse(toDate) > Date.Parse(EndDate), gXmlBuilder.QBFormatDate(EndDate), toDate))
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
@@ -269,8 +269,8 @@ EarlyExit:
 
                 End If
 
-                ' The loop stops once a window end reaches or passes EndDate, so the last window
-                ' can run past EndDate.
+                ' The loop stops once a window end reaches or passes EndDate. The last window's
+                ' query stops at EndDate.
                 If Parse(toDate) < Parse(EndDate) Then
                     GlobalstartDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, Parse(toDate)).ToString)
                 Else

@@ -267,7 +267,7 @@ Partial Public Class ItemPayments
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, toDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(toDate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), toDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -295,8 +295,7 @@ Partial Public Class ItemPayments
                 If (Date.Parse(toDate) < Date.Parse(endDate)) Then
                     ' The next chunk starts the day after toDate, so neighbouring chunks never
                     ' share a boundary day. In the example above, the second chunk starts on
-                    ' day 31. toDate is not capped at endDate, so the last chunk can reach past
-                    ' it.
+                    ' day 31. The last chunk's query stops at endDate.
                     fromDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, Date.Parse(toDate)).ToString)
                 Else
                     Return True

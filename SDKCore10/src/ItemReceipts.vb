@@ -138,7 +138,7 @@ Partial Public Class ItemReceipts
     ''' <summary>
     ''' Each window runs from fromDate to fromDate plus NumberOfDayInChunk days, and the next window
     ''' starts the day after. With 6 days in a chunk that gives days 1 to 7, then 8 to 14. The last
-    ''' window may run past the end date.
+    ''' window's query stops at the end date.
     ''' </summary>
     Private Function PopulateBlockDateInChunk() As Boolean
         Try
@@ -182,7 +182,7 @@ Partial Public Class ItemReceipts
 
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, todate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(todate) > Date.Parse(tDate), gXmlBuilder.QBFormatDate(tDate), todate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
 

@@ -196,7 +196,7 @@ Partial Public Class PurchaseOrders
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.PurchaseOrder, fromDate, toDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.PurchaseOrder, fromDate, If(Date.Parse(toDate) > Date.Parse(ToDateStr), gXmlBuilder.QBFormatDate(ToDateStr), toDate))
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
@@ -217,8 +217,8 @@ Partial Public Class PurchaseOrders
                     Call SendResponseToDatabase(purchaseOrderList)
                 End If
 
-                ' The loop stops once a window's end reaches or passes the end date, so the last
-                ' window may reach past it.
+                ' The loop stops once a window's end reaches or passes the end date. The last
+                ' window's query stops at it.
                 If Date.Parse(toDate) >= Date.Parse(ToDateStr) Then
                     Return True
                 End If

@@ -186,7 +186,7 @@ Partial Public Class SalesOrders
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                Call SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.SalesOrder, fromDatetxt, toDate)
+                Call SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.SalesOrder, fromDatetxt, If(Date.Parse(toDate) > Date.Parse(toDateTxt), gXmlBuilder.QBFormatDate(toDateTxt), toDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -209,8 +209,8 @@ Partial Public Class SalesOrders
                     End If
                     SendResponseToDatabase(salesOrderList)
                 End If
-                ' The loop stops once a window's end reaches or passes ToDate, so the last window
-                ' may extend past ToDate.
+                ' The loop stops once a window's end reaches or passes ToDate. The last window's
+                ' query stops at ToDate.
                 If DateTime.Parse(toDate) < DateTime.Parse(toDateTxt) Then
                     fromDatetxt = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, DateTime.Parse(toDate)).ToString)
                 Else

@@ -256,7 +256,7 @@ Partial Public Class SalesReceipts
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.SalesReceipt, tempFromDate, dateTime1)
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.SalesReceipt, tempFromDate, If(Date.Parse(dateTime1) > Date.Parse(tempToDate), gXmlBuilder.QBFormatDate(tempToDate), dateTime1))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -287,7 +287,7 @@ Partial Public Class SalesReceipts
                 End If
 
                 ' Windows end inclusively, so the next one starts a day after dateTime1. The last
-                ' window can end after ToDate, and the loop stops once dateTime1 reaches ToDate.
+                ' window's query stops at ToDate, and the loop stops once dateTime1 reaches ToDate.
                 If Date.Compare(DateTime.Parse(dateTime1), DateTime.Parse(tempToDate)) < 0 Then  ' dateTime1 < tempToDate 
                     ' Prepare for the next request 
                     tempFromDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, DateTime.Parse(dateTime1)).ToString)

@@ -203,7 +203,7 @@ Partial Public Class SalesTaxPaymentChecks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, chunkToDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(chunkToDate) > Date.Parse(toDate), gXmlBuilder.QBFormatDate(toDate), chunkToDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
                 If gCancel Then
@@ -224,7 +224,7 @@ Partial Public Class SalesTaxPaymentChecks
                     End If
                     SendResponseToDatabase(salesTaxPaymentCheckList)
                 End If
-                ' chunkToDate is not limited to toDate, so the last chunk can reach past toDate.
+                ' chunkToDate can pass toDate, but the last chunk's query stops at toDate.
                 ' The loop stops once a chunk ends on or after toDate.
                 If CDate(chunkToDate) < CDate(toDate) Then
                     ' The next chunk starts the day after this one ends, so no day is queried

@@ -238,7 +238,7 @@ Public Class TimeTrackings
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, vFromDate, vToDateInChunk)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, vFromDate, If(Date.Parse(vToDateInChunk) > Date.Parse(vToDate), gXmlBuilder.QBFormatDate(vToDate), vToDateInChunk))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -246,8 +246,12 @@ Public Class TimeTrackings
                 End If
 
                 GetAttributes(TableNameQB)
-                ' A window whose status is not "0" is skipped without a log entry, and the loop
-                ' continues with the next window.
+                ' A failed window ("-1") ends the populate with a log entry. Any other status but
+                ' "0" is skipped without one, and the loop continues with the next window.
+                If gStatusCode = "-1" Then
+                    glog.LogEntry(gError, "TimeTracking: " & gStatusMessage, gMyName, False)
+                    Return False
+                End If
                 If gStatusCode = "0" Then
                     TracePopulateSave(TableNameQB)
                     WalkTimeTrackingQueryRs(timeTrackingList)
@@ -260,7 +264,7 @@ Public Class TimeTrackings
                 End If
 
                 ' Example: with ToDate on day 45 and 30-day windows, the requests cover days 1–31
-                ' and 32–62, then the loop stops. The last request can reach past ToDate. If
+                ' and 32–45, then the loop stops. The last request stops at ToDate. If
                 ' ToDate is before FromDate, one window still runs because the test sits at the
                 ' bottom of the loop.
                 If DateTime.Parse(vToDateInChunk) >= DateTime.Parse(vToDate) Then

@@ -446,7 +446,7 @@ Partial Public Class Transactions
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, lFromDate, lToDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, lFromDate, If(Date.Parse(lToDate) > Date.Parse(lToDate1), gXmlBuilder.QBFormatDate(lToDate1), lToDate))
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()
@@ -470,8 +470,8 @@ Partial Public Class Transactions
                     SendResponseToDatabase(transactionList)
                 End If
 
-                ' The loop ends once a chunk reaches or passes the end date. The last chunk is not
-                ' clipped, so its request can cover days after ToDate.
+                ' The loop ends once a chunk reaches or passes the end date. The last chunk's
+                ' request stops at ToDate.
                 If DateTime.Parse(lToDate) < DateTime.Parse(lToDate1) Then
                     lFromDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, DateTime.Parse(lToDate)).ToString)
                 Else

@@ -272,7 +272,7 @@ Partial Public Class Vendors
                     Return False
                 End If
                 ' send custom daterange request
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, startDate, currentDate)
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, startDate, If(Date.Parse(currentDate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), currentDate))
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -299,8 +299,8 @@ Partial Public Class Vendors
                     SendResponseToDatabase(vendorList)
                 End If
 
-                ' Stops once a chunk end reaches or passes endDate. The last chunk can therefore
-                ' extend past endDate.
+                ' Stops once a chunk end reaches or passes endDate. The last chunk's query stops
+                ' at endDate.
                 If CDate(currentDate) >= CDate(endDate) Then
                     Return True
                 Else : startDate = gXmlBuilder.QBFormatDate(DateAdd(DateInterval.Day, 1, CDate(currentDate)).ToString)

@@ -150,6 +150,22 @@ Public Class EnginePopulateRefreshTests
         Assert.Equal({"deposit|Populate from QuickBooks|2|0|0", "iteminventory|Populate from QuickBooks|2|0|0"}, run.Raised("TableCompleted").OrderBy(Function(e) e))
     End Sub
 
+    ' In date chunks, the last chunk's query stops at the task's end date.
+    <Fact>
+    Public Sub PopulateInDateChunksBringsOnlyTheTasksDates()
+        Dim db As String = "t_e2e_pop_chunks"
+        FreshDatabase(db)
+        Dim company As String = CompanyCopy(db)
+        EditCompany(company, Sub(doc) Copy(doc, "Deposit", "4-1764600000", "40-1764600000").Element("TxnDate").Value = "2026-11-20")
+        Dim run = NewRun(db, company, TaskOperation.Populate, 100, "Deposit")
+        run.Task.DateMacro = qbDateMacro.Custom
+        run.Task.FromDate = "2026-11-15"
+        run.Task.ToDate = "2026-11-25"
+        run.Task.NumberOfDayInChunk = 30
+        run.Run()
+        Assert.Equal({"40-1764600000"}, Column(db, "SELECT TxnID FROM deposit"))
+    End Sub
+
     ' A refund's card details sit in CreditCardTxnInfo; a line of an item group names the group line; a sales receipt
     ' carries Other and ExternalGUID; a vendor's contacts are numbered in their order.
     <Fact>
