@@ -92,17 +92,19 @@ Public Class IxlaTraConfig
             Return Nothing
         End Try
     End Function
-    Public Sub Save()
+    Public Sub Save(Optional ByRef _ConfigFilePathForLSConsole As String = "")
         Dim settingsErrorMessage = ""
         Dim companyFilesErrorMessage = ""
         Dim databasesErrorMessage = ""
         Dim tasksErrorMessage = ""
 
         Try
-            ' The main file and the backup sit in the same folder, which is created below if it is
-            ' missing.
+            ' The desktop's file and the backup sit in the same folder, which is created below if
+            ' it is missing.
             Dim configFilePath As String = appDataPath + "\IxlaTra\IxlaTraDesktop\ConfigFile.xml"
             Dim configFilePath_BackUp As String = appDataPath + "\IxlaTra\IxlaTraDesktop\ConfigFile_BackUp.xml"
+            ' A console path saves to that file instead, the one Load reads with the same path.
+            If _ConfigFilePathForLSConsole <> "" Then configFilePath = _ConfigFilePathForLSConsole
             Dim settingsXML As XmlWriterSettings = New XmlWriterSettings
             settingsXML.Indent = True
 
@@ -161,10 +163,10 @@ Public Class IxlaTraConfig
             '--------------------------------
             tasks.Save(configFilePath, tasksErrorMessage)
 
-            ' The backup is refreshed only when all four sections report an empty error message.
-            ' An exception anywhere above skips this line, so the backup is never overwritten by a
-            ' failed save.
-            If settingsErrorMessage = "" And companyFilesErrorMessage = "" And databasesErrorMessage = "" And tasksErrorMessage = "" Then
+            ' The backup is refreshed only when all four sections report an empty error message,
+            ' and only from the desktop's own file. An exception anywhere above skips this line, so
+            ' the backup is never overwritten by a failed save.
+            If settingsErrorMessage = "" And companyFilesErrorMessage = "" And databasesErrorMessage = "" And tasksErrorMessage = "" And _ConfigFilePathForLSConsole = "" Then
                 ' The True argument overwrites the previous backup.
                 System.IO.File.Copy(configFilePath, configFilePath_BackUp, True)
             End If

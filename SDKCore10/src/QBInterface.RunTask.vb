@@ -154,9 +154,9 @@ Partial Public Class QBInterface
 
     ''' <summary>
     ''' This brings the database schema up to version 8 and records that version in the saved
-    ''' config.
+    ''' config, the console's own file when it gave one.
     ''' </summary>
-    Private Sub ValidateDatabase()
+    Private Sub ValidateDatabase(ByVal _ConfigFilePathForLSConsole As String)
 
         Try
             If OpenDatabaseConnection() = False Then Exit Sub
@@ -180,8 +180,8 @@ Partial Public Class QBInterface
             ' version is unchanged and the tables are tried again on the next run.
             gDatabaseSchema.SDKDBVer = 8
             gLSConfig.databases.UpdateDatabase(gDatabaseSchema)
-            gLSConfig.Save()
-            gLSConfig.Load()
+            gLSConfig.Save(_ConfigFilePathForLSConsole)
+            gLSConfig.Load(False, "", _ConfigFilePathForLSConsole)
             CloseDatabaseConnection()
 
         Catch ex As Exception
@@ -369,7 +369,7 @@ Partial Public Class QBInterface
                     End If
                     ' Database tables are created or upgraded before QuickBooks is optionally
                     ' killed and before any sync operation touches them.
-                    ValidateDatabase()
+                    ValidateDatabase(If(_runByConsole, _ConfigFilePathForLSConsole, ""))
 
                     If gKillQuickBooksBeforeRunTask = True Then
                         KillQuickBooks()

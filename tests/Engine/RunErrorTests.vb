@@ -151,6 +151,28 @@ Public Class EngineRunErrorTests
         Assert.Equal(2, CInt(Scalar(db, "SELECT COUNT(*) FROM vendor")))
     End Sub
 
+    ' A run given the console's own config file records the schema version there and leaves the desktop's file alone.
+    <Fact>
+    Public Sub ARunWithTheConsolesConfigFileSavesTheSchemaVersionToThatFile()
+        Dim db = "t_e2e_misc_consolecfg"
+        FreshDatabase(db)
+        Dim run = NewRun(db, CompanyCopy(db), TaskOperation.Populate, 100, "Account")
+        run.Config.databases.databases(0).SDKDBVer = 7
+        run.Config.Save()
+        Dim desktopFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "IxlaTra", "IxlaTraDesktop", "ConfigFile.xml")
+        Dim consoleFile As String = Path.Combine(Path.GetTempPath(), "ixl-e2e", "console-config.xml")
+        File.Copy(desktopFile, consoleFile, True)
+        File.Delete(desktopFile)
+
+        run.Engine.RunTask(run.Task.Name, EngineAccessCode, True, False, consoleFile)
+
+        Assert.Single(run.Raised("TaskCompleted"))
+        Assert.False(File.Exists(desktopFile))
+        Dim saved As New IxlaTra.IxlaTraConfig
+        saved.Load(False, "", consoleFile)
+        Assert.Equal(8, saved.databases.databases(0).SDKDBVer)
+    End Sub
+
     <Fact>
     Public Sub ATaskNameTheConfigLacksEndsTheRunWithItsOwnMessage()
         Dim db = "t_e2e_misc_notask"
