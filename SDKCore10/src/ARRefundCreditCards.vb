@@ -185,7 +185,7 @@ Partial Public Class ARRefundCreditCards
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(todate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), todate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, todate, endDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
 

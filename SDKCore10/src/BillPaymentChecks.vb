@@ -211,7 +211,7 @@ Partial Public Class BillPaymentChecks
                 End If
 
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, FromDate, If(Date.Parse(ToDate) > Date.Parse(EndDate), gXmlBuilder.QBFormatDate(EndDate), ToDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, FromDate, ToDate, EndDate)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then

@@ -183,7 +183,7 @@ Partial Public Class BillPaymentCreditCards
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.BillPaymentCreditCard, FromDate, If(Date.Parse(toDate) > Date.Parse(toDateSchedule), gXmlBuilder.QBFormatDate(toDateSchedule), toDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.BillPaymentCreditCard, FromDate, toDate, toDateSchedule)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

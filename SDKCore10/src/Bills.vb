@@ -272,7 +272,7 @@ Partial Public Class Bills
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.Bill, fromDate, If(Date.Parse(toDate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), toDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.Bill, fromDate, toDate, endDate)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 

@@ -276,7 +276,7 @@ Partial Public Class BuildAssemblies
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(toDate) > Date.Parse(toDateOriginal), gXmlBuilder.QBFormatDate(toDateOriginal), toDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, toDate, toDateOriginal)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 

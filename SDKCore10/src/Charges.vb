@@ -220,7 +220,7 @@ Partial Public Class Charges
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Charge, fromDate1, If(Date.Parse(ToDate) > Date.Parse(toDate1), gXmlBuilder.QBFormatDate(toDate1), ToDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Charge, fromDate1, ToDate, toDate1)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 

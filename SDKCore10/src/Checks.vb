@@ -197,7 +197,7 @@ Partial Public Class Checks
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, aFromDate, If(Date.Parse(toDate) > Date.Parse(aToDate), gXmlBuilder.QBFormatDate(aToDate), toDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, aFromDate, toDate, aToDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

@@ -197,7 +197,7 @@ Partial Public Class CreditCardCharges
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditCardCharge, fromDate, If(Date.Parse(inProgressFromDate) > Date.Parse(toDate), gXmlBuilder.QBFormatDate(toDate), inProgressFromDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditCardCharge, fromDate, inProgressFromDate, toDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

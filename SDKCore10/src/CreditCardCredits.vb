@@ -212,7 +212,7 @@ Partial Public Class CreditCardCredits
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.[CreditCardCredit], fromDate, If(Date.Parse(resp2) > Date.Parse(toDate), gXmlBuilder.QBFormatDate(toDate), resp2))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.[CreditCardCredit], fromDate, resp2, toDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

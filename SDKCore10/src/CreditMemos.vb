@@ -240,7 +240,7 @@ Partial Public Class CreditMemos
                 End If
 
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditMemo, FromDate, If(Date.Parse(ToDate) > Date.Parse(gToDate), gXmlBuilder.QBFormatDate(gToDate), ToDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.CreditMemo, FromDate, ToDate, gToDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

@@ -276,7 +276,7 @@ Partial Public Class Customers
 
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Customer, lFromDate, If(Date.Parse(lMaxDateToDataBase) > Date.Parse(lToDate), gXmlBuilder.QBFormatDate(lToDate), lMaxDateToDataBase))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Customer, lFromDate, lMaxDateToDataBase, lToDate)
                 ' An internal QuickBooks error stops the whole run. Windows already written stay
                 ' in the database.
                 If gInternalQuickBooksError Then

@@ -242,7 +242,7 @@ EarlyExit:
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, GlobalstartDate, If(Date.Parse(toDate) > Date.Parse(EndDate), gXmlBuilder.QBFormatDate(EndDate), toDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, GlobalstartDate, toDate, EndDate)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then

@@ -176,7 +176,7 @@ Public Class InventoryAdjustments
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, from_date, If(Date.Parse(ToChunkDate) > Date.Parse(to_date), gXmlBuilder.QBFormatDate(to_date), ToChunkDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, from_date, ToChunkDate, to_date)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

@@ -172,7 +172,7 @@ Partial Public Class Invoices
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Invoice, tTaskDateStart, If(Date.Parse(tDateEnd) > Date.Parse(tTaskDateEnd), gXmlBuilder.QBFormatDate(tTaskDateEnd), tDateEnd))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.Invoice, tTaskDateStart, tDateEnd, tTaskDateEnd)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()

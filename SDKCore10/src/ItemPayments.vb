@@ -267,7 +267,7 @@ Partial Public Class ItemPayments
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(toDate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), toDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, toDate, endDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()

@@ -182,7 +182,7 @@ Partial Public Class ItemReceipts
 
                 RaiseEvent StatusEvent("Querying QuickBooks")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(todate) > Date.Parse(tDate), gXmlBuilder.QBFormatDate(tDate), todate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, todate, tDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then RaiseEvent CancelEvent() : Return False
 

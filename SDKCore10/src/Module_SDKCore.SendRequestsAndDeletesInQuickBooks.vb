@@ -137,10 +137,13 @@ Partial Module Module_SDKCore
     ''' <summary>
     ''' This works like SendRequestToQB but takes the range from _FromDate and _ToDate instead of
     ''' gTask. DateMacro only decides whether transactions are filtered. List tables are always
-    ''' timestamp-filtered when the dates are set.
+    ''' timestamp-filtered when the dates are set. _ToDate is capped at _EndDate, the end of the
+    ''' whole range, so the last chunk asks for nothing after it.
     ''' </summary>
-    Public Sub SendRequestToQB_CustomDateRange(ByVal _tableName As String, _tableNameEnum As qbTableName, ByVal _FromDate As String, ByVal _ToDate As String)
+    Public Sub SendRequestToQB_CustomDateRange(ByVal _tableName As String, _tableNameEnum As qbTableName, ByVal _FromDate As String, ByVal _ToDate As String, ByVal _EndDate As String)
         Try
+            ' A chunk whose _ToDate runs past the range's _EndDate is queried only up to that date.
+            If Date.Parse(_ToDate) > Date.Parse(_EndDate) Then _ToDate = gXmlBuilder.QBFormatDate(_EndDate)
 
             'If the _tableName parameter does not match the QuickBooks table name (ex. "SalesOrder" instead of "SalesOrderRet")
             'the value will be provided here. Otherwise it remains blank.

@@ -196,7 +196,7 @@ Partial Public Class PurchaseOrders
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.PurchaseOrder, fromDate, If(Date.Parse(toDate) > Date.Parse(ToDateStr), gXmlBuilder.QBFormatDate(ToDateStr), toDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.PurchaseOrder, fromDate, toDate, ToDateStr)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then

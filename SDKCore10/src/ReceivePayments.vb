@@ -204,7 +204,7 @@ Partial Public Class ReceivePayments
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.ReceivePayment, fromDate, If(Date.Parse(fromDateToString) > Date.Parse(toDate), gXmlBuilder.QBFormatDate(toDate), fromDateToString))
+                SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.ReceivePayment, fromDate, fromDateToString, toDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

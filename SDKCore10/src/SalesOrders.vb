@@ -186,7 +186,7 @@ Partial Public Class SalesOrders
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                Call SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.SalesOrder, fromDatetxt, If(Date.Parse(toDate) > Date.Parse(toDateTxt), gXmlBuilder.QBFormatDate(toDateTxt), toDate))
+                Call SendRequestToQB_CustomDateRange(TableNameQB, qbTableName.SalesOrder, fromDatetxt, toDate, toDateTxt)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

@@ -256,7 +256,7 @@ Partial Public Class SalesReceipts
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.SalesReceipt, tempFromDate, If(Date.Parse(dateTime1) > Date.Parse(tempToDate), gXmlBuilder.QBFormatDate(tempToDate), dateTime1))
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.SalesReceipt, tempFromDate, dateTime1, tempToDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

@@ -203,7 +203,7 @@ Partial Public Class SalesTaxPaymentChecks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, If(Date.Parse(chunkToDate) > Date.Parse(toDate), gXmlBuilder.QBFormatDate(toDate), chunkToDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, fromDate, chunkToDate, toDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
                 If gCancel Then

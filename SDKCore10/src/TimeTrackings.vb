@@ -238,7 +238,7 @@ Public Class TimeTrackings
                     RaiseEvent CancelEvent()
                     Return (False)
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, vFromDate, If(Date.Parse(vToDateInChunk) > Date.Parse(vToDate), gXmlBuilder.QBFormatDate(vToDate), vToDateInChunk))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, vFromDate, vToDateInChunk, vToDate)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()

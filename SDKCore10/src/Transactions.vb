@@ -446,7 +446,7 @@ Partial Public Class Transactions
                     Return False
                 End If
 
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, lFromDate, If(Date.Parse(lToDate) > Date.Parse(lToDate1), gXmlBuilder.QBFormatDate(lToDate1), lToDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, lFromDate, lToDate, lToDate1)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

@@ -247,7 +247,7 @@ Public Class TransferInventories
                 End If
 
                 'Send Request And Get Response Xml From QuickBooks
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, from_date, If(Date.Parse(FromDate) > Date.Parse(to_date), gXmlBuilder.QBFormatDate(to_date), FromDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, from_date, FromDate, to_date)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel Then
                     RaiseEvent CancelEvent()

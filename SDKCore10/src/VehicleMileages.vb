@@ -253,7 +253,7 @@ Public Class VehicleMileages
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.VehicleMileage, DateFrom, If(Date.Parse(DateTo) > Date.Parse(gTask.ToDate), gXmlBuilder.QBFormatDate(gTask.ToDate), DateTo))
+                SendRequestToQB_CustomDateRange(TableNameQB, Enumerations.qbTableName.VehicleMileage, DateFrom, DateTo, gTask.ToDate)
                 RaiseEvent StatusEvent("QuickBooks Queried") ' Event
 
                 If gCancel Then

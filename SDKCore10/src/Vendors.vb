@@ -272,7 +272,7 @@ Partial Public Class Vendors
                     Return False
                 End If
                 ' send custom daterange request
-                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, startDate, If(Date.Parse(currentDate) > Date.Parse(endDate), gXmlBuilder.QBFormatDate(endDate), currentDate))
+                SendRequestToQB_CustomDateRange(TableNameQB, EnumTableName, startDate, currentDate, endDate)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
