@@ -208,8 +208,7 @@ Partial Module Module_SDKCore
                 'Get Existing Data Ext Names for List Item
                 ' The caller gives the field's 1-based position in gCustomFieldList, so two fields
                 ' with the same value each keep their own name.
-                Dim i As Long = _customFieldPosition
-                CFname = gDataExtDef.GetCustomFieldNameByPosition(i, TxnDataExtType)
+                CFname = gDataExtDef.GetCustomFieldNameByPosition(_customFieldPosition, TxnDataExtType)
                 CFvalue = _customField
             End If
 
